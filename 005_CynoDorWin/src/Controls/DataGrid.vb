@@ -1,0 +1,10 @@
+Imports Infragistics.Win.UltraWinGrid
+
+Namespace Controls
+
+    Partial Public Class DataGrid
+
+
+    End Class
+
+End Namespace

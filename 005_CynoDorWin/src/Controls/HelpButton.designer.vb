@@ -1,0 +1,48 @@
+Namespace Controls
+
+    Partial Public Class HelpButton
+        Inherits PictureButton
+        Private components As System.ComponentModel.IContainer
+
+        <System.Diagnostics.DebuggerNonUserCode()> _
+        Public Sub New(ByVal container As System.ComponentModel.IContainer)
+            MyClass.New()
+
+            If container IsNot Nothing Then
+                container.Add(Me)
+            End If
+        End Sub
+
+        <System.Diagnostics.DebuggerNonUserCode()> _
+        Public Sub New()
+            MyBase.New()
+
+            Me.InitializeComponent()
+        End Sub
+
+        <System.Diagnostics.DebuggerNonUserCode()> _
+        Protected Overloads Overrides Sub Dispose(ByVal disposing As Boolean)
+            Try
+                If disposing AndAlso Me.components IsNot Nothing Then
+                    Me.components.Dispose()
+                End If
+            Finally
+                MyBase.Dispose(disposing)
+            End Try
+        End Sub
+
+        <System.Diagnostics.DebuggerStepThrough()> _
+        Private Sub InitializeComponent()
+            Dim Appearance1 As Infragistics.Win.Appearance = New Infragistics.Win.Appearance()
+            Me.SuspendLayout()
+            'HelpButton
+            Appearance1.Image = PictureButton.PicIndex.Help
+            Me.Appearance = Appearance1
+            Me.StandardImage = PictureButton.PicIndex.Help
+            Me.ResumeLayout(False)
+
+        End Sub
+
+    End Class
+
+End Namespace

@@ -1,0 +1,80 @@
+Imports System.ComponentModel
+
+Namespace Data.Tables
+  <CLSCompliant(True)>
+  Public Interface ILink
+    Class LinkInfo
+      Public Id As Integer
+      Public VonTab As String
+      Public VonTabKey As String
+      Public NachTab As String
+      Public NachTabKey As String
+      Public Verbindung As LinkVerbindung
+      Public LinkTyp As String
+      Public KeineLoeschWeitergabe As Boolean
+
+      ''' <summary>
+      ''' Every kind other than Join, Base and Multijoin counts as spatial. A newly added enum
+      ''' member is therefore spatial unless it is also excluded here.
+      ''' </summary>
+      ReadOnly Property IsSpatial As Boolean
+        Get
+          Return Verbindung <> Contracts.Data.Tables.ILink.LinkVerbindung.Join _
+                AndAlso Verbindung <> Contracts.Data.Tables.ILink.LinkVerbindung.Base _
+                AndAlso Verbindung <> Contracts.Data.Tables.ILink.LinkVerbindung.Multijoin
+        End Get
+      End Property
+
+      ''' <summary>
+      ''' Every field is an Integer, String, Boolean or enum, so the copy shares no mutable state
+      ''' with the original. A new field must be added here too.
+      ''' </summary>
+      Public Function Clone() As LinkInfo
+        Return New LinkInfo() With {
+        .Id = Id,
+          .VonTab = VonTab,
+          .VonTabKey = VonTabKey,
+          .NachTab = NachTab,
+          .NachTabKey = NachTabKey,
+          .Verbindung = Verbindung,
+          .LinkTyp = Me.LinkTyp,
+          .KeineLoeschWeitergabe = KeineLoeschWeitergabe
+        }
+      End Function
+
+    End Class
+    ''' <summary>
+    ''' The numbers are explicit, so reordering members keeps each value. The Description text is
+    ''' display text, not a value.
+    ''' </summary>
+    Enum LinkVerbindung
+      <Description("=")>
+      Join = 0
+      <Description("Mehrfachverküpfung")>
+      Multijoin = 1
+      <Description("berührt/überlappt")>
+      Intersects = 2
+      <Description("enthält")>
+      Contains = 3
+      <Description("ist innerhalb")>
+      Within = 4
+      <Description("CENTROIDWITHIN")>
+      CentroidWithin = 5
+      <Description("CONTAINSCENTROID")>
+      ContainsCentroid = 6
+      <Description("Basisverknüpfung")>
+      Base = 7
+      <Description("überlappt")>
+      Overlaps = 8
+    End Enum
+    ''' <summary>
+    ''' Flags values combine bitwise. None (0) means no flag is set, and new members need distinct
+    ''' powers of two.
+    ''' </summary>
+    <Flags>
+    Enum LinkTyp
+      None = 0
+      NoPrimaryKeyUpdate = 1
+    End Enum
+  End Interface
+End Namespace

@@ -1,0 +1,122 @@
+Option Explicit On
+Option Strict On
+
+Namespace Developer
+    <CLSCompliant(True)>
+    Public Interface IGcfControlInfo
+
+#Region "Structures"
+        ''' <summary>
+        ''' Numbers are explicit and do not follow declaration order: PictureIndex = 13 comes before
+        ''' Border = 12, FktCondition = 34 sits among the 20s, and 20 and 22 are not assigned. Add
+        ''' new members by choosing a free number, not by position. The enum is Byte-backed, so 255
+        ''' is the highest possible value.
+        ''' </summary>
+        Enum ItemNameEnum As Byte
+            HideNew = 0
+            HideDelete = 1
+            LinkId = 2
+            DialogId = 3
+            ListId = 4
+            Table = 5
+            Value = 6
+            Typ = 7
+            Width = 8
+            Path = 9
+            PictureControl = 10
+            PictureColumn = 11
+            PictureIndex = 13
+            Border = 12
+            Dock = 14
+            DialogBoxId = 15
+            ShowCancel = 16
+            ExpandLevel = 17
+            AlwaysNew = 18
+            OnlyRead = 19
+            Order = 21
+            KeyCol = 23
+            Fkt = 24
+            FktTab = 25
+            FktCondition = 34
+            DefaultValue = 26
+            AutoApply = 27
+            CancelCriteria = 28
+            Values = 29
+            CancelCol = 30
+            TypCol = 31
+            Columns = 32
+            File = 33
+            OrderBy = 35
+            DropTableId = 36
+            DoubleClickAction = 37
+            Filter = 38
+            NegativeStyle = 39
+            RadioGroup = 40
+            [Default] = 41
+            SelectOnRowChange = 42
+            RefreshParent = 43
+            ''' <summary>
+            ''' CmdTarget through SpecialLink take 97 to 100, apart from the low range.
+            ''' </summary>
+            CmdTarget = 97
+            Command = 98
+            SpecialAction = 99
+            SpecialLink = 100
+        End Enum
+#End Region
+
+#Region "Properties"
+        Property Id() As Long
+
+        Property DialogId() As Long
+
+        Property ParentControlId() As Long
+
+        ''' <summary>
+        ''' Zeile, Spalte and the width and height fields are Byte, so each holds only 0 to 255.
+        ''' </summary>
+        Property Zeile() As Byte
+
+        Property Spalte() As Byte
+
+        Property Text1() As String
+
+        Property Breite1() As Byte
+
+        Property Oben1() As Boolean
+
+        Property DbSpalte() As String
+
+        Property Hoehe() As Byte
+
+        Property Breite() As Byte
+
+        Property Text2() As String
+
+        Property Breite2() As Byte
+
+        Property Typ() As String
+
+        Property Zugriff() As Boolean
+
+        Property Style() As String
+
+        Property Format() As String
+
+        Property Sortierung() As Integer
+
+        Property Trigger() As Integer
+#End Region
+
+#Region "Methoden"
+        ''' <summary>
+        ''' Every item is read and written as a String keyed by ItemNameEnum, whatever the item
+        ''' means; callers convert values themselves.
+        ''' </summary>
+        Function GetFunktionItemValue(ByVal itemName As ItemNameEnum) As String
+
+        Sub SetFunktionItemValue(ByVal itemName As ItemNameEnum, ByVal value As String)
+#End Region
+
+    End Interface
+End Namespace

@@ -1,0 +1,41 @@
+Imports System.IO
+Imports System.Xml.Serialization
+Imports System.Xml.Schema
+
+Namespace Update.Model
+  ''' <summary>
+  ''' The root element is spelled "Versioninfo". Files must use that exact name, whatever the class
+  ''' is called.
+  ''' </summary>
+  <XmlRoot("Versioninfo")>
+  Public Class VersionInfo
+    Public Shared Function DeserializeFromXml(filename As String) As VersionInfo
+      Dim stream As FileStream = Nothing
+      Try
+        stream = New FileStream(filename, FileMode.Open, FileAccess.Read)
+        ' The stream is closed in Finally even when deserialization throws.
+        Dim Serializer As New XmlSerializer(GetType(VersionInfo), GetType(VersionInfo).GetNestedTypes)
+        Return CType(Serializer.Deserialize(stream), VersionInfo)
+      Finally
+        If Not IsNothing(stream) Then stream.Close()
+      End Try
+    End Function
+
+    Public Shared Sub Serialize(filename As String, info As VersionInfo)
+      Dim stream As FileStream = Nothing
+      Try
+        ' FileMode.Create overwrites any existing file at this path.
+        stream = New FileStream(filename, FileMode.Create, FileAccess.Write)
+        Dim Serializer As New XmlSerializer(GetType(VersionInfo), GetType(VersionInfo).GetNestedTypes)
+        Serializer.Serialize(stream, info)
+        stream.Flush()
+      Finally
+        If Not IsNothing(stream) Then stream.Close()
+      End Try
+    End Sub
+
+    Public Property Version As String
+    Public Property Type As String
+
+  End Class
+End Namespace

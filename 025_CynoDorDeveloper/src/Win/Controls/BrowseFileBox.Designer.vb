@@ -1,0 +1,41 @@
+Namespace Win.Controls
+<Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
+Partial Class BrowseFileBox
+    Inherits CynoDor.Developer.Win.Controls.BrowseBox
+
+    'Das Formular überschreibt den Löschvorgang, um die Komponentenliste zu bereinigen.
+    <System.Diagnostics.DebuggerNonUserCode()> _
+    Protected Overrides Sub Dispose(ByVal disposing As Boolean)
+        If disposing AndAlso components IsNot Nothing Then
+            components.Dispose()
+        End If
+        MyBase.Dispose(disposing)
+    End Sub
+
+    'Wird vom Windows Form-Designer benötigt.
+    Private components As System.ComponentModel.IContainer
+
+    'Hinweis: Die folgende Prozedur ist für den Windows Form-Designer erforderlich.
+    'Das Bearbeiten ist mit dem Windows Form-Designer möglich.  
+    'Das Bearbeiten mit dem Code-Editor ist nicht möglich.
+    <System.Diagnostics.DebuggerStepThrough()> _
+    Private Sub InitializeComponent()
+        Me.components = New System.ComponentModel.Container()
+        Dim resources As System.ComponentModel.ComponentResourceManager = New System.ComponentModel.ComponentResourceManager(GetType(BrowseFileBox))
+        Me.DlgOpenFile = New System.Windows.Forms.OpenFileDialog()
+        Me.SuspendLayout()
+        '
+        'DLGOpenFile
+        '
+        resources.ApplyResources(Me.DlgOpenFile, "DLGOpenFile")
+        '
+        'BrowseFileBox
+        '
+        Me.Name = "BrowseFileBox"
+        Me.ResumeLayout(False)
+        Me.PerformLayout()
+
+    End Sub
+    Friend WithEvents DlgOpenFile As System.Windows.Forms.OpenFileDialog
+End Class
+End Namespace

@@ -1,0 +1,6 @@
+Namespace Developer
+''' <summary>
+''' Callback that receives a status text to show.
+''' </summary>
+Public Delegate Sub StatusSetterDelegate(ByVal txt As String)
+End Namespace

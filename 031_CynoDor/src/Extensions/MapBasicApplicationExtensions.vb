@@ -1,0 +1,16 @@
+Imports System.Runtime.CompilerServices
+Imports MapInfo.Types
+
+Namespace Extensions
+Public Module MapBasicApplicationExtensions
+    <Extension>
+    Public Sub SetGlobalVariable(mbApp As IMapBasicApplication, name As String, value As String)
+        ' Any failure is swallowed, so the caller gets no sign that the value was not set.
+        Try
+            mbApp.GetGlobalVariable(name).Value = value
+        Catch ex As Exception
+
+        End Try
+    End Sub
+End Module
+End Namespace

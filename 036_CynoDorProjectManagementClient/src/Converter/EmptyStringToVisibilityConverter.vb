@@ -1,0 +1,22 @@
+Imports System.Windows
+Imports System.Windows.Data
+Imports CynoDor.Project.Extensions
+
+Namespace Converter
+    Partial Public Class EmptyStringToVisibilityConverter
+        Implements IValueConverter
+
+        ''' <summary>
+        ''' A value that is not a String reaches IsNotEmpty as Nothing. Collapsed is returned
+        ''' whenever IsNotEmpty reports False.
+        ''' </summary>
+        Function Convert(value As Object, targetType As Type, parameter As Object, culture As System.Globalization.CultureInfo) As Object Implements IValueConverter.Convert
+
+
+            Dim strvalue As String = TryCast(TryCast(value, String), String)
+            Return If(strvalue.IsNotEmpty(), Windows.Visibility.Visible, Windows.Visibility.Collapsed)
+
+        End Function
+
+    End Class
+End Namespace

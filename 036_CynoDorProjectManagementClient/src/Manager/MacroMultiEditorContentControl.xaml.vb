@@ -1,0 +1,12 @@
+Namespace Manager
+''' <summary>
+''' Content host with an empty grid and no behaviour beyond InitializeComponent.
+''' </summary>
+Public Class MacroMultiEditorContentControl
+
+    Public Sub New()
+        InitializeComponent()
+    End Sub
+
+End Class
+End Namespace

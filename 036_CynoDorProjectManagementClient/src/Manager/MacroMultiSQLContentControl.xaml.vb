@@ -1,0 +1,10 @@
+Namespace Manager
+''' <summary>
+''' Content host with an empty grid and no behaviour beyond InitializeComponent.
+''' </summary>
+Public Class MacroMultiSQLContentControl
+    Public Sub New()
+        InitializeComponent()
+    End Sub
+End Class
+End Namespace

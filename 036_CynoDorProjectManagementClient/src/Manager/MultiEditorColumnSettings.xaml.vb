@@ -1,0 +1,30 @@
+Imports CynoDor.Project.Management.Client.Fehler
+
+Namespace Manager
+Public Class MultiEditorColumnSettings
+
+    Private _columSettings As GroupManagement.ViewModel.ColumnSettingsVM
+
+    Public Sub New()
+        InitializeComponent()
+        ' This dialog never offers the hide-in-view option.
+        Me.ColumnSettingsCtrl.ColHideInView.Visibility = Windows.Visibility.Collapsed
+    End Sub
+
+    Public ReadOnly Property ColumnSettings As GroupManagement.ViewModel.ColumnSettingsVM
+        Get
+            ' Read once and cached. If reading fails, the error is logged, Nothing is returned and
+            ' the next read tries again.
+            If _columSettings Is Nothing Then
+                Try
+                    _columSettings = ColumnSettingsCtrl.ViewModel
+                Catch ex As Exception
+                    Protocol.Write(ex)
+                End Try
+            End If
+            Return _columSettings
+        End Get
+    End Property
+
+End Class
+End Namespace

@@ -1,0 +1,9 @@
+Imports System.ComponentModel
+
+''' <summary>
+''' By declaration order, Arbeitsplatzlizenz = 0 and Zugriffslizenz = 1.
+''' </summary>
+Public Enum CityLicenceType
+	<Description("Arbeitsplatzlizenz")> Arbeitsplatzlizenz
+	<Description("Zugriffslizenz")> Zugriffslizenz
+End Enum

@@ -1,0 +1,9 @@
+Imports System.ComponentModel
+
+''' <summary>
+''' FTP is 0 and FTP_SSL is 1; the descriptions hold display text.
+''' </summary>
+Public Enum CloudPathType
+	<Description("FTP")> FTP
+	<Description("FTP (SSL)")> FTP_SSL
+End Enum

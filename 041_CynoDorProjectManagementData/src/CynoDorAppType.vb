@@ -1,0 +1,9 @@
+Imports System.ComponentModel
+
+''' <summary>
+''' Numbering differs from ApplicationTypeEnum, so casting between the two mismatches values.
+''' </summary>
+Public Enum CynoDorAppType 'Sehr ähnlich zu ApplicationTypeEnum
+	<Description("CynoDor Project")> CynoDorProject
+	<Description("CynoDor City")> CynoDorCity
+End Enum

@@ -1,0 +1,53 @@
+''' <summary>
+''' No member has a MetaData attribute and numbering is implicit, so inserting a member shifts every
+''' later value.
+''' </summary>
+<MetaDataEnum("CynoDorMetaData", MetaDataTable.CynoDor)>
+Public Enum CynoDorMetaDataKey
+	UseEnhancedRendering
+
+	UseGroupFolders
+
+	ProjectAllUsersMessage ' GEE-10223
+	CityAllUsersMessage ' GEE-10223
+
+	FirstLogin ' GEE-1473
+	ProxyHost ' GEE-1473
+	ProxyPort ' GEE-1473
+	ProxyBypassProxyOnLocal ' GEE-1473
+	ProxyPassword ' GEE-1473
+	ProxyUser ' GEE-1473
+	ProxyUserPasswordAuthentication ' GEE-1473
+
+	CustomerName
+	CustomerID
+	CustomerEMail
+	CustomerTelefon
+	SuperAdmin
+
+	InternetCitySettings
+	IsLocked
+	LockMessage
+	LockFullLicensesForInfoUsers
+
+	LogoPath
+	AppAlias
+
+	Preview
+
+	SyncId
+	ShowCityMessage
+	ShowProjectMessage
+
+
+	UseDbSearch ' GEE-9690
+
+	UseAuthSelection
+
+	TeamviewerPath
+	EMailServer
+	EMailUseSsl
+	EMailUser
+	EMailPassword
+	EMailFrom
+End Enum

@@ -1,0 +1,15 @@
+''' <summary>
+''' MetaDataEnum attributes reference these values to tie each key enum to its table.
+''' </summary>
+Public Enum MetaDataTable
+	Group
+	GroupFolder
+	Table
+	Column
+	User
+	UserAppData
+	None
+	CynoDor
+	IC
+	DatabasePath
+End Enum

@@ -1,0 +1,44 @@
+Imports System.Text
+Imports CynoDor.Data.DataTools
+
+Namespace StoredProcedures
+Public Class GetInverseGroupUserGroups
+
+    Public Const PROC_NAME As String = "GetInverseGroupUserGroups"
+
+    Public Shared Function GetStoredProcedureInfo() As StoredProcedureInfo
+
+        Dim result As New StoredProcedureInfo
+        result.Name = PROC_NAME
+
+        Dim tSql As New StringBuilder
+        tSql.AppendLine("	-- Add the parameters for the stored procedure here")
+        tSql.AppendLine("	@grpID uniqueidentifier")
+        result.Params = tSql.ToString
+
+        tSql = New StringBuilder
+        tSql.AppendLine("BEGIN")
+        tSql.AppendLine(" -- SET NOCOUNT ON added to prevent extra result sets from")
+        tSql.AppendLine(" -- interfering with SELECT statements.")
+        tSql.AppendLine(" SET NOCOUNT ON;")
+        tSql.AppendLine("")
+        tSql.AppendLine(" -- Insert statements for procedure here")
+        tSql.AppendLine(" SELECT dbo.[UserGroup].*")
+        tSql.AppendLine(" FROM dbo.[UserGroup]")
+        ' EXCEPT drops every linked user group and returns distinct rows. An unknown @grpID
+        ' returns all user groups. There is no ORDER BY, so row order is not fixed.
+        tSql.AppendLine(" EXCEPT")
+        tSql.AppendLine(" SELECT DISTINCT dbo.[UserGroup].*")
+        tSql.AppendLine(" FROM dbo.[Group] INNER JOIN")
+        tSql.AppendLine("     dbo.[GroupUserGroup] ON dbo.[Group].[GroupID] = dbo.[GroupUserGroup].[GroupID] INNER JOIN")
+        tSql.AppendLine("     dbo.[UserGroup] ON dbo.[GroupUserGroup].[UserGroupID] = dbo.[UserGroup].[UserGroupID]")
+        tSql.AppendLine(" WHERE dbo.[Group].[GroupID] = @grpID")
+        tSql.AppendLine("END")
+        result.SQL = tSql.ToString
+
+        Return result
+
+    End Function
+
+End Class
+End Namespace

@@ -1,0 +1,10 @@
+''' <summary>
+''' Implicit numbering runs from Table = 0 to FileOpen = 4.
+''' </summary>
+Public Enum TableBrowserMode
+	Table
+	File
+	FilePath ' do not use local path
+	FileSave
+	FileOpen
+End Enum

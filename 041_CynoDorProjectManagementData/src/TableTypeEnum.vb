@@ -1,0 +1,9 @@
+''' <summary>
+''' NoSelection is last (3), so the default value 0 means Filesystem.
+''' </summary>
+Public Enum TableTypeEnum
+	Filesystem
+	Database
+	FilesystemOnly
+	NoSelection
+End Enum

@@ -1,0 +1,17 @@
+using System.Reflection;
+
+namespace CynoDor.Shared.Tools
+{
+    internal class AssemblyInfo
+    {
+        public static Assembly GetEntryAssembly()
+        {
+            return Assembly.GetEntryAssembly() ?? Assembly.GetCallingAssembly();
+        }
+
+        public static Assembly GetExecutingAssembly()
+        {
+            return Assembly.GetExecutingAssembly();
+        }
+    }
+}

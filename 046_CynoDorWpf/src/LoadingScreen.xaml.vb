@@ -1,0 +1,5 @@
+Public Class LoadingScreen
+    Public Sub New()
+    End Sub
+
+End Class

@@ -1,0 +1,4 @@
+Public Class LoadingSpinner
+    Public Sub New()
+    End Sub
+End Class
