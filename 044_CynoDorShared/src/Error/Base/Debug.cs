@@ -47,14 +47,14 @@ namespace CynoDor.Shared.Error.Base
 			}
 		}
 
-		public void Write(string message, string category = null)
+		public virtual void Write(string message, string category = null)
 		{
 			WriteLogEntry(message, category);
 		}
 
 		#region Methoden
 
-		private void WriteLogEntry(string message, string category)
+		protected void WriteLogEntry(string message, string category)
 		{
 			bool append = false;
 			if (File.Exists(ProtocolFile))
