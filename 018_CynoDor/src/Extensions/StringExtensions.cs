@@ -1,3 +1,5 @@
+using System;
+
 namespace CynoDor.Extensions
 {
     public static class StringExtensions
@@ -20,6 +22,119 @@ namespace CynoDor.Extensions
         {
             // Returns false for null as well as for an empty string.
             return !string.IsNullOrEmpty(value);
+        }
+
+        /// <summary>
+        /// Extension form of string.IsNullOrEmpty.
+        /// </summary>
+        public static bool IsNullOrEmpty(this string value)
+        {
+            return string.IsNullOrEmpty(value);
+        }
+
+        /// <summary>
+        /// Marks a name inside a message: "Die Tabelle [Name] wurde nicht gefunden".
+        /// </summary>
+        public static string Highlight(this string value)
+        {
+            return "[" + value + "]";
+        }
+
+        public static string Highlight(this object value)
+        {
+            return Highlight(value == null ? "" : value.ToString());
+        }
+
+        // The ...IC forms compare ignoring case; null never matches.
+        public static bool StartsWithIC(this string value, string start)
+        {
+            return value != null && start != null && value.StartsWith(start, StringComparison.OrdinalIgnoreCase);
+        }
+
+        public static bool EndsWithIC(this string value, string end)
+        {
+            return value != null && end != null && value.EndsWith(end, StringComparison.OrdinalIgnoreCase);
+        }
+
+        /// <summary>
+        /// True when the value ends with any of the endings.
+        /// </summary>
+        public static bool EndsWithIC(this string value, params string[] ends)
+        {
+            if (ends == null)
+                return false;
+            foreach (string end in ends)
+                if (EndsWithIC(value, end))
+                    return true;
+            return false;
+        }
+
+        public static bool ContainsIC(this string value, string part)
+        {
+            return value != null && part != null && value.IndexOf(part, StringComparison.OrdinalIgnoreCase) >= 0;
+        }
+
+        /// <summary>
+        /// Compares two strings; null and "" count as equal.
+        /// </summary>
+        public static bool IsEqual(this string value, string other, bool ignoreCase = false)
+        {
+            return string.Equals(value ?? "", other ?? "", ignoreCase ? StringComparison.OrdinalIgnoreCase : StringComparison.Ordinal);
+        }
+
+        /// <summary>
+        /// True when the value equals one of the items, ignoring case (names, file extensions).
+        /// </summary>
+        public static bool IsIn(this string value, params string[] items)
+        {
+            return IsIn(value, (System.Collections.Generic.IEnumerable<string>)items);
+        }
+
+        public static bool IsIn(this string value, System.Collections.Generic.IEnumerable<string> items)
+        {
+            if (value == null || items == null)
+                return false;
+            foreach (string item in items)
+                if (IsEqual(value, item, true))
+                    return true;
+            return false;
+        }
+
+        public static string EnsureEndsWith(this string value, string end)
+        {
+            if (value == null)
+                return end;
+            return value.EndsWith(end, StringComparison.OrdinalIgnoreCase) ? value : value + end;
+        }
+
+        /// <summary>
+        /// Puts the value between start and end, e.g. Quote("'", "'") or Quote("[", "]").
+        /// </summary>
+        public static string Quote(this string value, string start, string end)
+        {
+            return start + value + end;
+        }
+
+        public static string Quote(this string value, char start, char end)
+        {
+            return Quote(value, start.ToString(), end.ToString());
+        }
+
+        /// <summary>
+        /// Quotes every item and joins them: {a, b}.QuoteJoin(",", "[", "]") gives "[a],[b]".
+        /// </summary>
+        public static string QuoteJoin(this System.Collections.Generic.IEnumerable<string> list, string separator, string start, string end)
+        {
+            return string.Join(separator, System.Linq.Enumerable.Select(list, s => Quote(s, start, end)));
+        }
+
+        /// <summary>
+        /// Reads "1.2.3.4" as a Version; an empty or unreadable text gives null.
+        /// </summary>
+        public static Version ToVersion(this string value)
+        {
+            Version version;
+            return Version.TryParse((value ?? "").Trim(), out version) ? version : null;
         }
     }
 }

@@ -1,0 +1,150 @@
+using System;
+using System.Globalization;
+using Microsoft.VisualBasic.CompilerServices;
+
+namespace CynoDor.Extensions
+{
+    /// <summary>
+    /// Null checks and conversions for any value. A StandardModule, so Visual Basic callers also reach
+    /// IsNull(x)/IsNotNull(x) without the class name.
+    /// </summary>
+    [StandardModule]
+    public static class ObjectExtensions
+    {
+        /// <summary>
+        /// Nothing and DBNull (an empty database field) both count as null.
+        /// </summary>
+        public static bool IsNull<T>(this T value)
+        {
+            return value == null || value is DBNull;
+        }
+
+        public static bool IsNotNull<T>(this T value)
+        {
+            return !IsNull(value);
+        }
+
+        public static bool IsDbNull(this object value)
+        {
+            return value is DBNull;
+        }
+
+        /// <summary>
+        /// Converts the value to T; null, DBNull and values that do not convert give defaultValue.
+        /// </summary>
+        public static T ConvertTo<T>(this object value, T defaultValue = default(T))
+        {
+            if (IsNull(value))
+                return defaultValue;
+            if (value is T)
+                return (T)value;
+
+            Type target = Nullable.GetUnderlyingType(typeof(T)) ?? typeof(T);
+            try
+            {
+                if (target.IsEnum)
+                {
+                    if (value is string)
+                        return (T)Enum.Parse(target, (string)value, true);
+                    return (T)Enum.ToObject(target, value);
+                }
+                if (target == typeof(bool))
+                    return (T)(object)ToBool(value, defaultValue is bool ? (bool)(object)defaultValue : false);
+                if (target == typeof(Guid))
+                    return (T)(object)new Guid(value.ToString());
+                if (target == typeof(Version))
+                    return (T)(object)new Version(value.ToString());
+                if (value is string && ((string)value).Trim().Length == 0 && target != typeof(string))
+                    return defaultValue;
+                return (T)Conversions.ChangeType(value, target);
+            }
+            catch (Exception)
+            {
+                return defaultValue;
+            }
+        }
+
+        public static string ConvertToString(this object value, string defaultValue = "")
+        {
+            return ConvertTo(value, defaultValue);
+        }
+
+        public static int ConvertToInt(this object value, int defaultValue = 0)
+        {
+            return ConvertTo(value, defaultValue);
+        }
+
+        public static long ConvertToLong(this object value, long defaultValue = 0)
+        {
+            return ConvertTo(value, defaultValue);
+        }
+
+        public static byte ConvertToByte(this object value, byte defaultValue = 0)
+        {
+            return ConvertTo(value, defaultValue);
+        }
+
+        public static bool ConvertToBoolean(this object value, bool defaultValue = false)
+        {
+            return ConvertTo(value, defaultValue);
+        }
+
+        /// <summary>
+        /// True for true, non-zero numbers and the words MapBasic and the settings use
+        /// ("T", "True", "1", "-1", "Ja", "Yes", "On", "Wahr"); everything else is false.
+        /// </summary>
+        public static bool ToBool(this object value)
+        {
+            return ToBool(value, false);
+        }
+
+        private static bool ToBool(object value, bool defaultValue)
+        {
+            if (IsNull(value))
+                return defaultValue;
+            if (value is bool)
+                return (bool)value;
+            if (value is string)
+            {
+                string s = ((string)value).Trim();
+                if (s.Length == 0)
+                    return defaultValue;
+                switch (s.ToUpperInvariant())
+                {
+                    case "T": case "TRUE": case "J": case "JA": case "Y": case "YES": case "ON": case "WAHR":
+                        return true;
+                    case "F": case "FALSE": case "N": case "NEIN": case "NO": case "OFF": case "FALSCH":
+                        return false;
+                }
+                double d;
+                if (double.TryParse(s, NumberStyles.Any, CultureInfo.InvariantCulture, out d))
+                    return d != 0;
+                return defaultValue;
+            }
+            if (value is IConvertible)
+            {
+                try { return Convert.ToDouble(value, CultureInfo.InvariantCulture) != 0; }
+                catch (Exception) { return defaultValue; }
+            }
+            return defaultValue;
+        }
+
+        /// <summary>
+        /// True when the value equals one of the items.
+        /// </summary>
+        public static bool IsIn<T>(this T value, params T[] items)
+        {
+            return IsIn(value, (System.Collections.Generic.IEnumerable<T>)items);
+        }
+
+        public static bool IsIn<T>(this T value, System.Collections.Generic.IEnumerable<T> items)
+        {
+            if (items == null)
+                return false;
+            foreach (T item in items)
+                if (Equals(value, item))
+                    return true;
+            return false;
+        }
+    }
+}
