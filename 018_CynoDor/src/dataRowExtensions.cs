@@ -7,14 +7,14 @@ using Microsoft.VisualBasic.CompilerServices;
 /// events and can move the row to Modified.
 /// </summary>
 [StandardModule]
-public sealed class DataRowExtensions
+public static class DataRowExtensions
 {
-    public static T Get<T>(DataRow row, string field, DataRowVersion version = DataRowVersion.Default)
+    public static T Get<T>(this DataRow row, string field, DataRowVersion version = DataRowVersion.Default)
     {
         return Get<T>(row, field, default(T), version);
     }
 
-    public static T Get<T>(DataRow row, string field, T defaultValue, DataRowVersion version = DataRowVersion.Default)
+    public static T Get<T>(this DataRow row, string field, T defaultValue, DataRowVersion version = DataRowVersion.Default)
     {
         var value = row[field, version];
 
@@ -36,12 +36,12 @@ public sealed class DataRowExtensions
         }
     }
 
-    public static byte[] GetBytes(DataRow row, string field, DataRowVersion version = DataRowVersion.Default)
+    public static byte[] GetBytes(this DataRow row, string field, DataRowVersion version = DataRowVersion.Default)
     {
         return row[field, version] as byte[];
     }
 
-    public static string GetString(DataRow row, string field, string defaultValue = "", DataRowVersion version = DataRowVersion.Default, bool trim = false)
+    public static string GetString(this DataRow row, string field, string defaultValue = "", DataRowVersion version = DataRowVersion.Default, bool trim = false)
     {
         string result = Get<string>(row, field, defaultValue, version);
         if (!trim)
@@ -50,36 +50,36 @@ public sealed class DataRowExtensions
         return result.Trim();
     }
 
-    public static Guid GetGuid(DataRow row, string field, DataRowVersion version = DataRowVersion.Default)
+    public static Guid GetGuid(this DataRow row, string field, DataRowVersion version = DataRowVersion.Default)
     {
         return Get<Guid>(row, field, Guid.Empty, version);
     }
 
-    public static DateTime? GetDateTimeNullable(DataRow row, string field, DataRowVersion version = DataRowVersion.Default)
+    public static DateTime? GetDateTimeNullable(this DataRow row, string field, DataRowVersion version = DataRowVersion.Default)
     {
         DateTime result = GetDateTime(row, field, DateTime.MinValue, version);
 
         return DateTimeExtensions.IsDateNotEmpty(result) ? result : (DateTime?)null;
     }
 
-    public static DateTime GetDateTime(DataRow row, string field, DataRowVersion version = DataRowVersion.Default)
+    public static DateTime GetDateTime(this DataRow row, string field, DataRowVersion version = DataRowVersion.Default)
     {
         return GetDateTime(row, field, DateTime.MinValue, version);
     }
 
-    public static DateTime GetDateTime(DataRow row, string field, DateTime defaultValue, DataRowVersion version = DataRowVersion.Default)
+    public static DateTime GetDateTime(this DataRow row, string field, DateTime defaultValue, DataRowVersion version = DataRowVersion.Default)
     {
         return Get<DateTime>(row, field, defaultValue, version);
     }
 
-    public static DateTimeOffset GetDateTimeOffset(DataRow row, string field, DataRowVersion version = DataRowVersion.Default)
+    public static DateTimeOffset GetDateTimeOffset(this DataRow row, string field, DataRowVersion version = DataRowVersion.Default)
     {
         // The stored clock time is taken as UTC. A Local-kind value throws here unless the local
         // offset is zero.
         return new DateTimeOffset(GetDateTime(row, field, version), TimeSpan.Zero);
     }
 
-    public static DateTimeOffset GetDateTimeOffset(DataRow row, string field, DateTimeOffset defaultValue, DataRowVersion version = DataRowVersion.Default)
+    public static DateTimeOffset GetDateTimeOffset(this DataRow row, string field, DateTimeOffset defaultValue, DataRowVersion version = DataRowVersion.Default)
     {
         DateTime dateTime = GetDateTime(row, field, version);
 
@@ -91,47 +91,47 @@ public sealed class DataRowExtensions
         return new DateTimeOffset(dateTime, TimeSpan.Zero);
     }
 
-    public static int GetInt32(DataRow row, string field, int defaultValue = 0, DataRowVersion version = DataRowVersion.Default)
+    public static int GetInt32(this DataRow row, string field, int defaultValue = 0, DataRowVersion version = DataRowVersion.Default)
     {
         return Get<int>(row, field, defaultValue, version);
     }
 
-    public static long GetInt64(DataRow row, string field, int defaultValue = 0, DataRowVersion version = DataRowVersion.Default)
+    public static long GetInt64(this DataRow row, string field, int defaultValue = 0, DataRowVersion version = DataRowVersion.Default)
     {
         return Get<long>(row, field, defaultValue, version);
     }
 
-    public static decimal GetDecimal(DataRow row, string field, long defaultValue = 0, DataRowVersion version = DataRowVersion.Default)
+    public static decimal GetDecimal(this DataRow row, string field, long defaultValue = 0, DataRowVersion version = DataRowVersion.Default)
     {
         return new decimal(Get<long>(row, field, defaultValue, version));
     }
 
-    public static bool GetBoolean(DataRow row, string field, bool defaultValue = false, DataRowVersion version = DataRowVersion.Default)
+    public static bool GetBoolean(this DataRow row, string field, bool defaultValue = false, DataRowVersion version = DataRowVersion.Default)
     {
         return Get<bool>(row, field, defaultValue, version);
     }
 
-    public static double GetDouble(DataRow row, string field, double defaultValue = 0, DataRowVersion version = DataRowVersion.Default)
+    public static double GetDouble(this DataRow row, string field, double defaultValue = 0, DataRowVersion version = DataRowVersion.Default)
     {
         return Get<double>(row, field, defaultValue, version);
     }
 
-    public static long GetLong(DataRow row, string field, long defaultValue = 0, DataRowVersion version = DataRowVersion.Default)
+    public static long GetLong(this DataRow row, string field, long defaultValue = 0, DataRowVersion version = DataRowVersion.Default)
     {
         return Get<long>(row, field, defaultValue, version);
     }
 
-    public static byte GetByte(DataRow row, string field, byte defaultValue = 0, DataRowVersion version = DataRowVersion.Default)
+    public static byte GetByte(this DataRow row, string field, byte defaultValue = 0, DataRowVersion version = DataRowVersion.Default)
     {
         return Get<byte>(row, field, defaultValue, version);
     }
 
-    public static Type GetType(DataRow row, string field)
+    public static Type GetType(this DataRow row, string field)
     {
         return GetType(row, field, null);
     }
 
-    public static Type GetType(DataRow row, string field, Type defaultValue)
+    public static Type GetType(this DataRow row, string field, Type defaultValue)
     {
         string fullTypeName = GetString(row, field);
         Type type;
@@ -149,12 +149,12 @@ public sealed class DataRowExtensions
         return defaultValue;
     }
 
-    public static object GetTypeInstance(DataRow row, string field)
+    public static object GetTypeInstance(this DataRow row, string field)
     {
         return GetTypeInstance(row, field, null);
     }
 
-    public static object GetTypeInstance(DataRow row, string field, Type defaultValue)
+    public static object GetTypeInstance(this DataRow row, string field, Type defaultValue)
     {
         Type type = GetType(row, field, defaultValue);
         if (type == null)
@@ -164,13 +164,13 @@ public sealed class DataRowExtensions
         return Activator.CreateInstance(type);
     }
 
-    public static T GetTypeInstance<T>(DataRow row, string field) where T : class
+    public static T GetTypeInstance<T>(this DataRow row, string field) where T : class
     {
         // An instance that is not a T is dropped and null is returned.
         return GetTypeInstance(row, field, null) as T;
     }
 
-    public static T GetTypeInstanceSafe<T>(DataRow row, string field, Type type) where T : class
+    public static T GetTypeInstanceSafe<T>(this DataRow row, string field, Type type) where T : class
     {
         // The fallback type is used when the column is empty, unresolvable or holds a type that is
         // not a T. If that type is not a T either, the result is null.
@@ -182,7 +182,7 @@ public sealed class DataRowExtensions
         return t;
     }
 
-    public static T GetTypeInstanceSafe<T>(DataRow row, string field) where T : class, new()
+    public static T GetTypeInstanceSafe<T>(this DataRow row, string field) where T : class, new()
     {
         T t = GetTypeInstance(row, field, null) as T;
 
@@ -192,12 +192,12 @@ public sealed class DataRowExtensions
         return t;
     }
 
-    public static bool IsValueDBNull(DataRow row, string field)
+    public static bool IsValueDBNull(this DataRow row, string field)
     {
         return row[field] == DBNull.Value;
     }
 
-    public static void UpdateColumn(DataRow row, string colName, string value)
+    public static void UpdateColumn(this DataRow row, string colName, string value)
     {
         // Compares in binary mode, so case matters, and the stored value goes through ToString
         // first, so a stored 5 equals "5" and is left alone. A null value counts as equal to an
@@ -208,7 +208,7 @@ public sealed class DataRowExtensions
         }
     }
 
-    public static void UpdateColumn(DataRow row, string colName, int value)
+    public static void UpdateColumn(this DataRow row, string colName, int value)
     {
         if (ObjectExtensions.IsDbNull(row[colName]) || (Conversions.ToInteger(row[colName]) != value))
         {
@@ -216,7 +216,7 @@ public sealed class DataRowExtensions
         }
     }
 
-    public static void UpdateColumn(DataRow row, string colName, bool value)
+    public static void UpdateColumn(this DataRow row, string colName, bool value)
     {
         if (ObjectExtensions.IsDbNull(row[colName]) || (Conversions.ToBoolean(row[colName]) != value))
         {
@@ -224,7 +224,7 @@ public sealed class DataRowExtensions
         }
     }
 
-    public static void UpdateColumn(DataRow row, string colName, long value)
+    public static void UpdateColumn(this DataRow row, string colName, long value)
     {
         if (ObjectExtensions.IsDbNull(row[colName]) || (Conversions.ToLong(row[colName]) != value))
         {
@@ -232,7 +232,7 @@ public sealed class DataRowExtensions
         }
     }
 
-    public static void UpdateColumn(DataRow row, string colName, byte value)
+    public static void UpdateColumn(this DataRow row, string colName, byte value)
     {
         if (ObjectExtensions.IsDbNull(row[colName]) || (Conversions.ToByte(row[colName]) != value))
         {
@@ -240,7 +240,7 @@ public sealed class DataRowExtensions
         }
     }
 
-    public static void UpdateColumn(DataRow row, string colName, double value)
+    public static void UpdateColumn(this DataRow row, string colName, double value)
     {
         // Exact comparison, so a stored NaN is always rewritten.
         if (ObjectExtensions.IsDbNull(row[colName]) || (Conversions.ToDouble(row[colName]) != value))

@@ -1,5 +1,6 @@
 using System;
 using System.Collections.Generic;
+using System.Linq;
 
 namespace CynoDor.Extensions
 {
@@ -31,6 +32,23 @@ namespace CynoDor.Extensions
                 return;
             foreach (T item in items)
                 AddUnique(list, item);
+        }
+
+        /// <summary>
+        /// Removes every entry that holds the value.
+        /// </summary>
+        public static void RemoveByValue<TKey, TValue>(this IDictionary<TKey, TValue> dictionary, TValue value)
+        {
+            foreach (var key in dictionary.Where(e => Equals(e.Value, value)).Select(e => e.Key).ToList())
+                dictionary.Remove(key);
+        }
+
+        /// <summary>
+        /// A one-item array, for calls that take an array.
+        /// </summary>
+        public static T[] ToNewArray<T>(this T item)
+        {
+            return new[] { item };
         }
     }
 }

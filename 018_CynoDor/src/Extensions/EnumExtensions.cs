@@ -1,4 +1,6 @@
 using System;
+using System.ComponentModel;
+using System.Reflection;
 
 namespace CynoDor.Extensions
 {
@@ -22,6 +24,26 @@ namespace CynoDor.Extensions
             if (string.IsNullOrEmpty(value) || !Enum.TryParse(value.Trim(), true, out result) || !Enum.IsDefined(typeof(T), result))
                 return defaultValue;
             return result;
+        }
+
+        /// <summary>
+        /// The member's [Description], else its name.
+        /// </summary>
+        public static string GetEnumDescription(this Enum value)
+        {
+            var attr = GetEnumAttribute<DescriptionAttribute>(value);
+            return attr == null ? GetEnumName(value) : attr.Description;
+        }
+
+        /// <summary>
+        /// The attribute of type T on the enum member; null when the member has none.
+        /// </summary>
+        public static T GetEnumAttribute<T>(this Enum value) where T : Attribute
+        {
+            if (value == null)
+                return null;
+            FieldInfo field = value.GetType().GetField(Enum.GetName(value.GetType(), value) ?? value.ToString());
+            return field == null ? null : field.GetCustomAttribute<T>(false);
         }
     }
 }

@@ -5,10 +5,9 @@ using Microsoft.VisualBasic.CompilerServices;
 namespace CynoDor.Extensions
 {
     /// <summary>
-    /// Null checks and conversions for any value. A StandardModule, so Visual Basic callers also reach
-    /// IsNull(x)/IsNotNull(x) without the class name.
+    /// Null checks and conversions for any value (the forms without a receiver for Visual Basic are
+    /// in ExtensionFunctions).
     /// </summary>
-    [StandardModule]
     public static class ObjectExtensions
     {
         /// <summary>
@@ -89,6 +88,11 @@ namespace CynoDor.Extensions
             return ConvertTo(value, defaultValue);
         }
 
+        public static double ConvertToDouble(this object value, double defaultValue = 0)
+        {
+            return ConvertTo(value, defaultValue);
+        }
+
         /// <summary>
         /// True for true, non-zero numbers and the words MapBasic and the settings use
         /// ("T", "True", "1", "-1", "Ja", "Yes", "On", "Wahr"); everything else is false.
@@ -127,24 +131,6 @@ namespace CynoDor.Extensions
                 catch (Exception) { return defaultValue; }
             }
             return defaultValue;
-        }
-
-        /// <summary>
-        /// True when the value equals one of the items.
-        /// </summary>
-        public static bool IsIn<T>(this T value, params T[] items)
-        {
-            return IsIn(value, (System.Collections.Generic.IEnumerable<T>)items);
-        }
-
-        public static bool IsIn<T>(this T value, System.Collections.Generic.IEnumerable<T> items)
-        {
-            if (items == null)
-                return false;
-            foreach (T item in items)
-                if (Equals(value, item))
-                    return true;
-            return false;
         }
     }
 }

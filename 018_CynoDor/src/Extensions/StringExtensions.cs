@@ -1,4 +1,7 @@
 using System;
+using System.IO;
+using System.Text.RegularExpressions;
+using Microsoft.VisualBasic;
 
 namespace CynoDor.Extensions
 {
@@ -135,6 +138,89 @@ namespace CynoDor.Extensions
         {
             Version version;
             return Version.TryParse((value ?? "").Trim(), out version) ? version : null;
+        }
+
+        /// <summary>
+        /// The first maxLength characters; shorter text stays as it is.
+        /// </summary>
+        public static string TrimToMaxLength(this string value, int maxLength)
+        {
+            if (value == null || value.Length <= maxLength)
+                return value;
+            return value.Substring(0, maxLength);
+        }
+
+        /// <summary>
+        /// Regex.Replace: pattern is a regular expression, e.g. "\\n|\\r" or "_" + sessionId with IgnoreCase.
+        /// </summary>
+        public static string ReplaceWith(this string value, string pattern, string replacement, RegexOptions options = RegexOptions.None)
+        {
+            if (value == null)
+                return null;
+            return Regex.Replace(value, pattern, replacement, options);
+        }
+
+        /// <summary>
+        /// Like Visual Basic's IsNumeric: true for text that reads as a number.
+        /// </summary>
+        public static bool IsNumeric(this string value)
+        {
+            return Information.IsNumeric(value);
+        }
+
+        /// <summary>
+        /// True for text that DateTime.Parse reads (current culture).
+        /// </summary>
+        public static bool IsDate(this string value)
+        {
+            DateTime date;
+            return DateTime.TryParse(value, out date);
+        }
+
+        public static string FormatStr(this string format, params object[] args)
+        {
+            return string.Format(format, args);
+        }
+
+        /// <summary>
+        /// The text between the first start and the next end after it, e.g. "Select a From t Where x"
+        /// .GetBetween("From", "Where") gives " t ". "" when start or end is missing.
+        /// </summary>
+        public static string GetBetween(this string value, string start, string end, bool ignoreCase = false)
+        {
+            StringComparison comparison = ignoreCase ? StringComparison.OrdinalIgnoreCase : StringComparison.Ordinal;
+            if (value == null)
+                return "";
+            int i = value.IndexOf(start, comparison);
+            if (i < 0)
+                return "";
+            i += start.Length;
+            int j = value.IndexOf(end, i, comparison);
+            return j < 0 ? "" : value.Substring(i, j - i);
+        }
+
+        /// <summary>
+        /// The text after the first start; "" when start is missing.
+        /// </summary>
+        public static string GetAfter(this string value, string start, bool ignoreCase = false)
+        {
+            if (value == null)
+                return "";
+            int i = value.IndexOf(start, ignoreCase ? StringComparison.OrdinalIgnoreCase : StringComparison.Ordinal);
+            return i < 0 ? "" : value.Substring(i + start.Length);
+        }
+
+        /// <summary>
+        /// True when the path lies in rootPath or below it (case and the separator at the end do not matter).
+        /// </summary>
+        public static bool StartsWithPath(this string path, string rootPath)
+        {
+            if (path.IsEmpty() || rootPath.IsEmpty())
+                return false;
+            string root = Path.GetFullPath(rootPath).TrimEnd(Path.DirectorySeparatorChar, Path.AltDirectorySeparatorChar);
+            string full = Path.GetFullPath(path);
+            return full.Equals(root, StringComparison.OrdinalIgnoreCase)
+                || full.StartsWithIC(root + Path.DirectorySeparatorChar);
         }
     }
 }
