@@ -22,6 +22,14 @@ namespace CynoDor.Extensions
             return assembly.GetName().Version.ToString();
         }
 
+        /// <summary>
+        /// The file version as a Version, e.g. to compare it.
+        /// </summary>
+        public static System.Version GetFileVersion2(this Assembly assembly)
+        {
+            return new System.Version(GetFileVersion(assembly));
+        }
+
         public static string GetCopyright(this Assembly assembly)
         {
             var attr = assembly.GetCustomAttribute<AssemblyCopyrightAttribute>();

@@ -15,14 +15,14 @@ namespace CynoDor.Extensions
         }
 
         /// <summary>
-        /// Reads a stored name (or number) back into the enum, ignoring case; an empty or unknown
-        /// value gives defaultValue.
+        /// Reads a stored name (or number) into the enum T, ignoring case; an empty or unknown value
+        /// gives defaultValue. Called as Link.GetEnum(Of LinkType)(name) with the current value as default.
         /// </summary>
-        public static T GetEnum<T>(this T defaultValue, string value) where T : struct
+        public static T GetEnum<T>(this Enum defaultValue, string value) where T : struct
         {
             T result;
             if (string.IsNullOrEmpty(value) || !Enum.TryParse(value.Trim(), true, out result) || !Enum.IsDefined(typeof(T), result))
-                return defaultValue;
+                return defaultValue is T ? (T)(object)defaultValue : default(T);
             return result;
         }
 

@@ -1,4 +1,5 @@
 using System;
+using System.Data;
 using System.Globalization;
 using Microsoft.VisualBasic.CompilerServices;
 
@@ -131,6 +132,15 @@ namespace CynoDor.Extensions
                 catch (Exception) { return defaultValue; }
             }
             return defaultValue;
+        }
+
+        /// <summary>
+        /// Sets a table column's caption and its maximum text length.
+        /// </summary>
+        public static void SetCaption(this DataColumn column, string caption, int maxLength)
+        {
+            column.Caption = caption;
+            column.MaxLength = maxLength;
         }
     }
 }

@@ -35,6 +35,11 @@ namespace CynoDor.Extensions
             return string.IsNullOrEmpty(value);
         }
 
+        public static bool IsNotNullOrEmpty(this string value)
+        {
+            return !string.IsNullOrEmpty(value);
+        }
+
         /// <summary>
         /// Marks a name inside a message: "Die Tabelle [Name] wurde nicht gefunden".
         /// </summary>
@@ -111,11 +116,12 @@ namespace CynoDor.Extensions
         }
 
         /// <summary>
-        /// Puts the value between start and end, e.g. Quote("'", "'") or Quote("[", "]").
+        /// Puts the value between start and end, e.g. Quote("'", "'") or Quote("[", "]"); without
+        /// arguments in double quotes (MapBasic strings), with one argument between two of it.
         /// </summary>
-        public static string Quote(this string value, string start, string end)
+        public static string Quote(this string value, string start = "\"", string end = null)
         {
-            return start + value + end;
+            return start + value + (end ?? start);
         }
 
         public static string Quote(this string value, char start, char end)
