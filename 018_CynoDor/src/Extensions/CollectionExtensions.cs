@@ -1,4 +1,5 @@
 using System;
+using System.Collections;
 using System.Collections.Generic;
 using System.Linq;
 
@@ -7,23 +8,26 @@ namespace CynoDor.Extensions
     public static class CollectionExtensions
     {
         /// <summary>
-        /// Adds the item only when the list does not hold it yet.
+        /// Adds the item only when the list does not hold it yet; with ignoreCase texts are compared
+        /// without case.
         /// </summary>
-        public static void AddUnique<T>(this ICollection<T> list, T item)
+        public static void AddUnique<T>(this ICollection<T> list, T item, bool ignoreCase = false)
         {
-            if (!list.Contains(item))
+            if (!Holds(list, item, ignoreCase))
                 list.Add(item);
         }
 
-        /// <summary>
-        /// Adds the text only when the list does not hold it yet; ignoreCase compares without case.
-        /// </summary>
-        public static void AddUnique(this ICollection<string> list, string item, bool ignoreCase)
+        public static void AddUnique(this ArrayList list, object item, bool ignoreCase = false)
         {
-            foreach (string s in list)
-                if (string.Equals(s, item, ignoreCase ? StringComparison.OrdinalIgnoreCase : StringComparison.Ordinal))
-                    return;
-            list.Add(item);
+            if (!Holds(list.Cast<object>(), item, ignoreCase))
+                list.Add(item);
+        }
+
+        private static bool Holds<T>(IEnumerable<T> list, T item, bool ignoreCase)
+        {
+            if (ignoreCase && item is string)
+                return list.Any(x => x is string && string.Equals((string)(object)x, (string)(object)item, StringComparison.OrdinalIgnoreCase));
+            return list.Contains(item);
         }
 
         public static void AddRangeUnique<T>(this ICollection<T> list, IEnumerable<T> items)
@@ -32,6 +36,14 @@ namespace CynoDor.Extensions
                 return;
             foreach (T item in items)
                 AddUnique(list, item);
+        }
+
+        /// <summary>
+        /// True when the list holds the text, ignoring case.
+        /// </summary>
+        public static bool ContainsIC(this IEnumerable<string> list, string value)
+        {
+            return list != null && list.Any(s => string.Equals(s, value, StringComparison.OrdinalIgnoreCase));
         }
 
         /// <summary>
