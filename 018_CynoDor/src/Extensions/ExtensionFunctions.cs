@@ -3,10 +3,12 @@ using Microsoft.VisualBasic.CompilerServices;
 namespace CynoDor.Extensions
 {
     /// <summary>
-    /// The extensions Visual Basic files call without a receiver: IsNull(x), ConvertTo(Of T)(x, default),
-    /// IsEqual(a, b, True)... A StandardModule, so Imports CynoDor.Extensions brings them in scope.
-    /// Plain methods (no extension), so x.IsNull still binds to ObjectExtensions alone; no name here
-    /// may repeat a Microsoft.VisualBasic function (IsDBNull, IsNumeric...), or VB calls of it turn ambiguous.
+    /// The extensions Visual Basic files call without a receiver: IsEqual(a, b, True), IsNotEmpty(s),
+    /// TrimToMaxLength(s, n) anywhere; IsNull(x), ConvertTo(Of T)(x, d), ToBool(x) in modules (inside a
+    /// class VB binds those to Me.IsNull...). A StandardModule, so Imports CynoDor.Extensions brings
+    /// them in scope. Plain methods (no extension), so x.IsNull still binds to ObjectExtensions alone;
+    /// no name here may repeat a Microsoft.VisualBasic function (IsDBNull, IsNumeric...), or VB calls
+    /// of it turn ambiguous.
     /// </summary>
     [StandardModule]
     public static class ExtensionFunctions

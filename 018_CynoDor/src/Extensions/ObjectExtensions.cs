@@ -6,8 +6,9 @@ using Microsoft.VisualBasic.CompilerServices;
 namespace CynoDor.Extensions
 {
     /// <summary>
-    /// Null checks and conversions for any value (the forms without a receiver for Visual Basic are
-    /// in ExtensionFunctions).
+    /// Null checks and conversions for any value. Visual Basic binds x.IsNull only where x is typed
+    /// (an Object receiver is late-bound and fails at run time); there, and for IsNull(x) inside a
+    /// class (which VB reads as Me.IsNull), call ObjectExtensions.IsNull(x).
     /// </summary>
     public static class ObjectExtensions
     {
@@ -24,7 +25,11 @@ namespace CynoDor.Extensions
             return !IsNull(value);
         }
 
-        public static bool IsDbNull(this object value)
+        /// <summary>
+        /// Called as ObjectExtensions.IsDbNull(x). No extension on purpose: in a Visual Basic class an
+        /// extension IsDbNull would take over every plain IsDBNull(x) call (as Me.IsDbNull).
+        /// </summary>
+        public static bool IsDbNull(object value)
         {
             return value is DBNull;
         }
