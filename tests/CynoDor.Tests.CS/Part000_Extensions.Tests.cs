@@ -19,6 +19,7 @@ namespace CynoDor.Tests
             Assert.True(DBNull.Value.IsNull());
             Assert.True("x".IsNotNull());
             Assert.True(((string)null).IsEmpty() && "".IsNullOrEmpty() && "a".IsNotEmpty());
+            Assert.True("  ".IsNotEmpty() && "  ".IsEmpty(true));
         }
 
         [Theory]

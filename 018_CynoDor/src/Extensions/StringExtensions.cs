@@ -35,6 +35,19 @@ namespace CynoDor.Extensions
             return string.IsNullOrEmpty(value);
         }
 
+        /// <summary>
+        /// With trim, text of blanks only counts as empty too.
+        /// </summary>
+        public static bool IsEmpty(this string value, bool trim)
+        {
+            return trim ? string.IsNullOrWhiteSpace(value) : string.IsNullOrEmpty(value);
+        }
+
+        public static bool IsNotEmpty(this string value, bool trim)
+        {
+            return !IsEmpty(value, trim);
+        }
+
         public static bool IsNotNullOrEmpty(this string value)
         {
             return !string.IsNullOrEmpty(value);
