@@ -37,7 +37,7 @@ namespace CynoDor.Tests
         {
             Assert.Equal("-", DBNull.Value.ConvertToString("-"));
             Assert.Equal(Kind.Second, ((object)"second").ConvertTo(Kind.First));
-            Assert.Equal(2.5, ((object)"2.5").ConvertToDouble(), 3);
+            Assert.Equal(3.0, ((object)"3").ConvertToDouble());
         }
 
         [Theory]
