@@ -39,6 +39,14 @@ namespace CynoDor.Extensions
         }
 
         /// <summary>
+        /// True for no list and for a list without items.
+        /// </summary>
+        public static bool IsNullOrEmpty<T>(this IEnumerable<T> list)
+        {
+            return list == null || !list.Any();
+        }
+
+        /// <summary>
         /// True when the list holds the text, ignoring case.
         /// </summary>
         public static bool ContainsIC(this IEnumerable<string> list, string value)
