@@ -20,7 +20,7 @@ namespace CynoDor.Tests
             Assert.True("x".IsNotNull());
             Assert.True(((string)null).IsEmpty() && "".IsNullOrEmpty() && "a".IsNotEmpty());
             Assert.True("  ".IsNotEmpty() && "  ".IsEmpty(true));
-            Assert.True(new List<string>().IsNullOrEmpty() && !new[] { "a" }.IsNullOrEmpty());
+            Assert.True(new List<string>().IsNullOrEmpty() && new[] { "a" }.IsNotEmpty());
         }
 
         [Theory]

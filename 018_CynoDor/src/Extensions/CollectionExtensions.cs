@@ -46,6 +46,16 @@ namespace CynoDor.Extensions
             return list == null || !list.Any();
         }
 
+        public static bool IsEmpty<T>(this IEnumerable<T> list)
+        {
+            return IsNullOrEmpty(list);
+        }
+
+        public static bool IsNotEmpty<T>(this IEnumerable<T> list)
+        {
+            return !IsNullOrEmpty(list);
+        }
+
         /// <summary>
         /// True when the list holds the text, ignoring case.
         /// </summary>
