@@ -181,8 +181,8 @@ namespace CynoDor.SharedUI.ViewModel
         /// Anchor for a shift-click range. It is static, so the anchor is shared across every item.
         /// </summary>
         private static TreeViewItemViewModel _lastSelectedItem = null;
-        public static ObservableCollection<TreeViewItemViewModel> Items { get => new ObservableCollection<TreeViewItemViewModel>(); }
-        public static ObservableCollection<TreeViewItemViewModel> SelectedItems { get => new ObservableCollection<TreeViewItemViewModel>(); }
+        public static ObservableCollection<TreeViewItemViewModel> Items { get; } = new ObservableCollection<TreeViewItemViewModel>();
+        public static ObservableCollection<TreeViewItemViewModel> SelectedItems { get; } = new ObservableCollection<TreeViewItemViewModel>();
 
         private void BaseTreeViewItemPropertyChanged(object sender, PropertyChangedEventArgs e) {
             try {

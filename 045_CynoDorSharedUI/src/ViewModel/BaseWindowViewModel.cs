@@ -131,6 +131,11 @@ namespace CynoDor.SharedUI.ViewModel
             Window?.Activate();
         }
 
+        protected void OnPropertyChanged(string propertyName)
+        {
+            NotifyOfPropertyChange(propertyName);
+        }
+
         #endregion
 
         #region Overriden Methods

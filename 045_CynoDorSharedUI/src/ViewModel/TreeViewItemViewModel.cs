@@ -172,6 +172,12 @@ namespace CynoDor.SharedUI.ViewModel
         public virtual bool IsChecked
         {
             get { return _isChecked.GetValueOrDefault(); }
+            set
+            {
+                // Raised on every set, also without a change; BaseTreeViewItem reacts to each one.
+                _isChecked = value;
+                RaisePropertyChanged(nameof(IsChecked));
+            }
         }
 
         public virtual bool IsSelected

@@ -29,6 +29,17 @@ namespace CynoDor.SharedUI.ViewModel
            PropertyChanged?.Invoke(this,new PropertyChangedEventArgs(propertyName));
         }
 
+        /// <summary>
+        /// Raises PropertyChanged for the property the lambda reads, e.g. () => Filter.
+        /// </summary>
+        public void RaisePropertyChanged<T>(System.Linq.Expressions.Expression<Func<T>> property)
+        {
+            var body = property.Body as System.Linq.Expressions.MemberExpression
+                       ?? (property.Body as System.Linq.Expressions.UnaryExpression)?.Operand as System.Linq.Expressions.MemberExpression;
+            if (body == null) throw new ArgumentException("'property' should be a member expression");
+            RaisePropertyChanged(body.Member.Name);
+        }
+
         private static bool? _isInDesignMode;
         
 

@@ -17,7 +17,7 @@ namespace CynoDor.SharedUI.Controls.Treeview.ViewModel
         /// </summary>
         public TreeviewLetterNavigator()
         {
-            Strategy = BL.ScanStrategy.ScanOnlyVisibleItems;
+            Strategy = ScanStrategy.ScanOnlyVisibleItems;
         }
 
         #region Properties

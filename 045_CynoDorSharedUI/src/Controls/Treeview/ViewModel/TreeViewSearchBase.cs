@@ -1,4 +1,5 @@
 using System.Collections.Generic;
+using System.Linq;
 using CynoDor.SharedUI.Contracts;
 using CynoDor.SharedUI.Controls.Treeview.BL;
 using CynoDor.SharedUI.Extensions;
