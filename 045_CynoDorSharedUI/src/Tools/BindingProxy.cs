@@ -1,6 +1,6 @@
 using System.Windows;
 
-namespace CynoDor.SharedUI.Tools
+namespace CynoDor.SharedUI.Util
 {
     /// <summary>
     /// Being a Freezable lets the proxy inherit the DataContext as a resource, so elements outside
