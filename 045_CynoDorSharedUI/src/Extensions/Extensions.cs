@@ -3,7 +3,6 @@ using System.Collections.Generic;
 using System.Collections.ObjectModel;
 using System.Diagnostics;
 using System.Linq;
-using System.Reflection;
 using System.Windows;
 using System.Windows.Interop;
 using System.Windows.Media;
@@ -12,33 +11,11 @@ using static CynoDor.SharedUI.Windows.MessageBox.ViewModels.MessageBoxTwoButtons
 
 namespace CynoDor.SharedUI.Extensions
 {
+    /// <summary>
+    /// WPF helpers no other part holds (string and list checks come from CynoDor.Extensions).
+    /// </summary>
     public static class Extensions
     {
-        public static bool IsEmpty(this string value)
-        {
-            return string.IsNullOrEmpty(value);
-        }
-
-        public static bool IsNotEmpty(this string value)
-        {
-            return !string.IsNullOrEmpty(value);
-        }
-
-        public static bool IsNullOrEmpty(this string value)
-        {
-            return string.IsNullOrEmpty(value);
-        }
-
-        public static bool IsNullOrEmpty<T>(this IEnumerable<T> items)
-        {
-            return items == null || !items.Any();
-        }
-
-        public static bool IsNotEmpty<T>(this IEnumerable<T> items)
-        {
-            return items != null && items.Any();
-        }
-
         /// <summary>
         /// The first button gives Cmd1, the second Cmd2, a window closed without a choice None.
         /// </summary>
@@ -113,16 +90,6 @@ namespace CynoDor.SharedUI.Extensions
         {
             var index = items.IndexOf(target);
             items.Insert(index < 0 ? items.Count : index + 1, item);
-        }
-
-        public static string GetFileVersion(this Assembly assembly)
-        {
-            return FileVersionInfo.GetVersionInfo(assembly.Location).FileVersion;
-        }
-
-        public static string GetCopyright(this Assembly assembly)
-        {
-            return assembly.GetCustomAttribute<AssemblyCopyrightAttribute>()?.Copyright;
         }
     }
 }

@@ -4,6 +4,7 @@ using System.Collections.ObjectModel;
 using System.ComponentModel;
 using System.Linq;
 using System.Security.Cryptography;
+using CynoDor.Extensions;
 using CynoDor.SharedUI.Extensions;
 using System.Windows.Input;
 

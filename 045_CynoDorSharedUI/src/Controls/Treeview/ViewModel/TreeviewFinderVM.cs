@@ -8,6 +8,7 @@ using Caliburn.Micro;
 using CynoDor.SharedUI.Commands;
 using CynoDor.SharedUI.Contracts;
 using CynoDor.SharedUI.Controls.Treeview.BL;
+using CynoDor.Extensions;
 using CynoDor.SharedUI.Extensions;
 using CynoDor.SharedUI.ViewModel;
 
