@@ -4,6 +4,8 @@ using System.ComponentModel;
 using System.Diagnostics.CodeAnalysis;
 using System.Reflection;
 using Caliburn.Micro;
+using CynoDor.Extensions;
+using CynoDor.Shared.Tools;
 using CynoDor.SharedUI.Extensions;
 using CynoDor.SharedUI.Tools;
 
