@@ -1,5 +1,6 @@
 using System.Windows.Input;
 using CynoDor.SharedUI.Commands;
+using CynoDor.Extensions;
 using CynoDor.SharedUI.Extensions;
 using CynoDor.SharedUI.ViewModel;
 
