@@ -1,6 +1,5 @@
 using System;
 using CynoDor.Gis.MapInfo64;
-using CynoDor.Gis.MapInfo64.CynoDor.Gis.MapInfo64;
 
 namespace CynoDor.Gis.MapInfo64.Error
 {

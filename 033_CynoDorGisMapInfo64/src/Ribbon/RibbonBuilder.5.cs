@@ -587,8 +587,6 @@ namespace CynoDor.Gis.MapInfo64.Ribbon
 			}
 		}
 
-		public Serializer.ApplicationInfo AppInfo { get; }
-
 		#endregion
 
 		#region Methods

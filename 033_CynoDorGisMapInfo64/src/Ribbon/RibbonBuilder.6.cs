@@ -7,7 +7,6 @@ using System.Windows;
 using System.IO;
 using CynoDor.Gis.MapInfo64.Serializer;
 using CynoDor.Gis.MapInfo64.Error;
-using CynoDor.Gis.MapInfo64.Ctrl;
 using Control = CynoDor.Gis.MapInfo64.Serializer.Control;
 
 namespace CynoDor.Gis.MapInfo64.Ribbon

@@ -1,17 +1,8 @@
-using CynoDor.Extensions.WPF.Controls.WindowsDialogs;
 using CynoDor.Gis.MapInfo64.Contracts;
 using CynoDor.Gis.MapInfo64.Error;
 using CynoDor.Gis.MapInfo64.Extensions;
-using CynoDor.Gis.MapInfo64.Extensions.CommandLogger;
-using CynoDor.Gis.MapInfo64.Layout.MapLayout;
-using CynoDor.Gis.MapInfo64.Layout.MapLayout.Window;
-using CynoDor.Gis.MapInfo64.Layout.MapLayout.Window.MapWindow;
-using CynoDor.Gis.MapInfo64.MapCommands;
 using CynoDor.Gis.MapInfo64.Serializer;
-using CynoDor.Gis.MapInfo64.Storage;
 using CynoDor.Gis.MapInfo64.TextResources;
-using CynoDor.NonUi.Assistant;
-using CynoDor.Unmanaged.MapInfo;
 using MapInfo.Types;
 using System;
 using System.Collections.Generic;

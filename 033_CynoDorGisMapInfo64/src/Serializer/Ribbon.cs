@@ -6,9 +6,8 @@ using System.Threading;
 using System.Xml;
 using System.Xml.Serialization;
 using CynoDor.Gis.MapInfo64.Contracts;
-using CynoDor.Gis.MapInfo64.DesignerForms;
 using CynoDor.Gis.MapInfo64.Licensing;
-using CynoDor.Gis.MapInfo64.Ribbon.RibbonBuilder;
+using static CynoDor.Gis.MapInfo64.Ribbon.RibbonBuilder;
 
 namespace CynoDor.Gis.MapInfo64.Serializer
 {

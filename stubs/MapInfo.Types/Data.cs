@@ -1,0 +1,27 @@
+// Stand-in for MapInfo Pro's .NET API (MapInfo.Types.dll, namespace MapInfo.Types.Data): tables and columns.
+using System.Collections.Generic;
+
+namespace MapInfo.Types.Data
+{
+    public interface ITable
+    {
+        string Alias { get; }
+        bool IsMappable { get; }
+        bool IsReadOnly { get; }
+        IEnumerable<IColumn> Columns { get; }
+        string CoordSysWithoutBounds { get; }
+        long RowCount();
+        void Close(bool interactive);
+    }
+
+    public interface ITables : IEnumerable<ITable>
+    {
+        int Count { get; }
+        ITable this[string alias] { get; }
+    }
+
+    public interface IColumn
+    {
+        string Name { get; }
+    }
+}
