@@ -10,6 +10,7 @@ namespace MapInfo.Types.Data
         bool IsReadOnly { get; }
         IEnumerable<IColumn> Columns { get; }
         string CoordSysWithoutBounds { get; }
+        string MappableTableName { get; }
         long RowCount();
         void Close(bool interactive);
     }

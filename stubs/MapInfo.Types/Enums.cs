@@ -204,4 +204,10 @@ namespace MapInfo.Types
     {
         VisibleLayerChanged,
     }
+
+    public enum NotificationType
+    {
+        Info,
+        Information,
+    }
 }

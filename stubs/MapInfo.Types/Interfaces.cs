@@ -6,6 +6,8 @@ using System.Collections.Generic;
 using System.Windows;
 using System.Windows.Controls;
 using System.Windows.Controls.Primitives;
+using System.Windows.Media.Imaging;
+using MapInfo.Geometry;
 using MapInfo.Types.Data;
 
 namespace MapInfo.Types
@@ -30,6 +32,9 @@ namespace MapInfo.Types
         void OpenHelp(int helpId);
         void LogEvent(string mbxName, string eventType);
         IntPtr MainHwnd { get; }
+        BitmapImage DrawPointStyleSwatch(System.Drawing.Size size, string symbolStyle);
+        BitmapImage DrawLineStyleSwatch(System.Drawing.Size size, DPoint[] points, string penStyle);
+        BitmapImage DrawRegionStyleSwatch(System.Drawing.Size size, DPoint[] points, string penBrushStyle);
     }
 
     /// <summary>A running MapBasic application (.mbx) in the host.</summary>
@@ -37,6 +42,7 @@ namespace MapInfo.Types
     {
         string Name { get; }
         string MbxFileName { get; }
+        string MbxPath { get; }
         bool IsActive { get; }
         IMapBasicGlobalVariable GetGlobalVariable(string name);
         string EvaluateMapBasicFunction(string functionName, params string[] parameters);
@@ -310,12 +316,15 @@ namespace MapInfo.Types
         int SelectionCount();
         ITable SelectionBaseTable();
         ITable ConvertSelectionToTable();
+        ITable HiddenTable(string alias);
     }
 
     public class NotificationObject
     {
         public string Title { get; set; }
         public string Message { get; set; }
+        public int TimeToShow { get; set; }
+        public NotificationType Type { get; set; }
     }
 
     public class MapInfoRibbonToolTip : IRibbonToolTip

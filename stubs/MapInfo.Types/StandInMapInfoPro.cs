@@ -8,6 +8,8 @@ using System.Collections.Generic;
 using System.Linq;
 using System.Windows;
 using System.Windows.Controls;
+using System.Windows.Media.Imaging;
+using MapInfo.Geometry;
 using MapInfo.Events;
 using MapInfo.Types.Data;
 
@@ -94,6 +96,17 @@ namespace MapInfo.Types
         public void OpenHelp(int helpId) => Record("OpenHelp " + helpId);
 
         public void LogEvent(string mbxName, string eventType) => Record($"LogEvent {mbxName} {eventType}");
+
+        // The stand-in draws no style swatches (MapInfo Pro's renderer is not rebuilt): it records the request.
+        public BitmapImage DrawPointStyleSwatch(System.Drawing.Size size, string symbolStyle) => Swatch("Point", symbolStyle);
+        public BitmapImage DrawLineStyleSwatch(System.Drawing.Size size, DPoint[] points, string penStyle) => Swatch("Line", penStyle);
+        public BitmapImage DrawRegionStyleSwatch(System.Drawing.Size size, DPoint[] points, string penBrushStyle) => Swatch("Region", penBrushStyle);
+
+        private BitmapImage Swatch(string kind, string style)
+        {
+            Record($"Draw{kind}StyleSwatch {style}");
+            return null;
+        }
     }
 
     public class StandInMapBasicApplication : IMapBasicApplication
@@ -109,6 +122,7 @@ namespace MapInfo.Types
 
         public string Name => System.IO.Path.GetFileName(MbxFileName);
         public string MbxFileName { get; }
+        public string MbxPath => MbxFileName;
         public bool IsActive { get; set; } = true;
 
         /// <summary>Answers for EvaluateMapBasicFunction, by function name (set by the caller).</summary>
@@ -494,6 +508,7 @@ namespace MapInfo.Types
         public int SelectionCount() => Selection.Count;
         public ITable SelectionBaseTable() => SelectionTable == null ? null : this[SelectionTable];
         public ITable ConvertSelectionToTable() => SelectionBaseTable();
+        public ITable HiddenTable(string alias) => this[alias];
         public IEnumerator<ITable> GetEnumerator() => Items.Cast<ITable>().GetEnumerator();
         IEnumerator IEnumerable.GetEnumerator() => GetEnumerator();
     }
@@ -507,6 +522,7 @@ namespace MapInfo.Types
         public List<StandInColumn> ColumnList { get; } = new List<StandInColumn>();
         public IEnumerable<IColumn> Columns => ColumnList;
         public string CoordSysWithoutBounds { get; set; }
+        public string MappableTableName { get; set; }
         public long Rows { get; set; }
         public long RowCount() => Rows;
         public bool Closed { get; private set; }

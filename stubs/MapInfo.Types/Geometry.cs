@@ -1,0 +1,15 @@
+// Stand-in for MapInfo Pro's .NET API (MapInfo.Types.dll, namespace MapInfo.Geometry): a point in double precision.
+namespace MapInfo.Geometry
+{
+    public struct DPoint
+    {
+        public DPoint(double x, double y)
+        {
+            x_ = x;
+            y_ = y;
+        }
+
+        public double x_;
+        public double y_;
+    }
+}
