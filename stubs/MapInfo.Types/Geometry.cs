@@ -5,11 +5,11 @@ namespace MapInfo.Geometry
     {
         public DPoint(double x, double y)
         {
-            x_ = x;
-            y_ = y;
+            X = x;
+            Y = y;
         }
 
-        public double x_;
-        public double y_;
+        public double X { get; }
+        public double Y { get; }
     }
 }
