@@ -210,4 +210,12 @@ namespace MapInfo.Types
         Info,
         Information,
     }
+
+    public enum DataType
+    {
+        Decimal,
+        Float,
+        Integer,
+        SmallInt,
+    }
 }

@@ -30,7 +30,10 @@ namespace MapInfo.Types
         int RegisterCustomTool(string callingHandler, int drawMode, string cursor);
         void UnRegisterCustomTool(int toolId);
         void OpenHelp(int helpId);
-        void LogEvent(string mbxName, string eventType);
+        void LogEvent(string mbxName, string eventType, Dictionary<string, string> eventDetails = null);
+        string GetPbId(IntPtr ownerWindow);
+        string GetPbId(Window ownerWindow);
+        IDictionary<WindowType, IDictionary<char, MapInfo.Commands.MappedKeyCommand>> WindowKeyShortcuts { get; }
         IntPtr MainHwnd { get; }
         BitmapImage DrawPointStyleSwatch(System.Drawing.Size size, string symbolStyle);
         BitmapImage DrawLineStyleSwatch(System.Drawing.Size size, DPoint[] points, string penStyle);
@@ -66,6 +69,7 @@ namespace MapInfo.Types
         int Count { get; }
         IRibbonTab Add(string name, string caption);
         IRibbonTab this[int index] { get; }
+        IRibbonTab this[string name] { get; }
         IRibbonTab Insert(int index, string name, string caption);
         bool Remove(IRibbonTab tab);
     }
@@ -91,6 +95,7 @@ namespace MapInfo.Types
         int Count { get; }
         IRibbonControlGroup Add(string name, string caption);
         IRibbonControlGroup this[int index] { get; }
+        IRibbonControlGroup this[string name] { get; }
         IRibbonControlGroup Insert(int index, string name, string caption);
         bool Remove(IRibbonControlGroup group);
         void Clear();
@@ -107,7 +112,7 @@ namespace MapInfo.Types
         bool Enabled { get; set; }
         bool IsQatItem { get; set; }
         string KeyTip { get; set; }
-        int ContextHelpIdentifier { get; set; }
+        object ContextHelpIdentifier { get; set; }
         HorizontalAlignment HorizontalAlignment { get; set; }
         IRibbonToolTip ToolTip { get; set; }
     }
@@ -149,6 +154,7 @@ namespace MapInfo.Types
     public interface IRibbonButtonControl : ICommandControl, IImageControl
     {
         bool IsToggle { get; set; }
+        string Keywords { get; set; }
         bool IsSelected { get; set; }
     }
 
@@ -306,6 +312,7 @@ namespace MapInfo.Types
         bool IsReparented { get; }
         bool Visible { get; set; }
         string WindowGroup { get; set; }
+        void Close(bool interactive);
     }
 
     public interface ICatalog

@@ -10,6 +10,7 @@ using System.Windows;
 using System.Windows.Controls;
 using System.Windows.Media.Imaging;
 using MapInfo.Geometry;
+using MapInfo.Commands;
 using MapInfo.Events;
 using MapInfo.Types.Data;
 
@@ -95,7 +96,18 @@ namespace MapInfo.Types
 
         public void OpenHelp(int helpId) => Record("OpenHelp " + helpId);
 
-        public void LogEvent(string mbxName, string eventType) => Record($"LogEvent {mbxName} {eventType}");
+        public void LogEvent(string mbxName, string eventType, Dictionary<string, string> eventDetails = null) => Record($"LogEvent {mbxName} {eventType}");
+
+        public IDictionary<WindowType, IDictionary<char, MappedKeyCommand>> WindowKeyShortcuts { get; } = new Dictionary<WindowType, IDictionary<char, MappedKeyCommand>>();
+
+        // No account is signed in to the stand-in host: the account id is null.
+        public string GetPbId(IntPtr ownerWindow) => GetPbId((Window)null);
+
+        public string GetPbId(Window ownerWindow)
+        {
+            Record("GetPbId");
+            return null;
+        }
 
         // The stand-in draws no style swatches (MapInfo Pro's renderer is not rebuilt): it records the request.
         public BitmapImage DrawPointStyleSwatch(System.Drawing.Size size, string symbolStyle) => Swatch("Point", symbolStyle);
@@ -242,13 +254,17 @@ namespace MapInfo.Types
             return true;
         }
 
+        private StandInControl ByName(string name) => Items.FirstOrDefault(i => i.Name == name);
+
         IRibbonTab IRibbonTabCollection.this[int index] => Items[index];
+        IRibbonTab IRibbonTabCollection.this[string name] => ByName(name);
         IRibbonTab IRibbonTabCollection.Add(string name, string caption) => Insert(Items.Count, name, caption, null);
         IRibbonTab IRibbonTabCollection.Insert(int index, string name, string caption) => Insert(index, name, caption, null);
         bool IRibbonTabCollection.Remove(IRibbonTab tab) => Remove(tab);
         IEnumerator<IRibbonTab> IEnumerable<IRibbonTab>.GetEnumerator() => Items.Cast<IRibbonTab>().GetEnumerator();
 
         IRibbonControlGroup IRibbonControlGroupCollection.this[int index] => Items[index];
+        IRibbonControlGroup IRibbonControlGroupCollection.this[string name] => ByName(name);
         IRibbonControlGroup IRibbonControlGroupCollection.Add(string name, string caption) => Insert(Items.Count, name, caption, null);
         IRibbonControlGroup IRibbonControlGroupCollection.Insert(int index, string name, string caption) => Insert(index, name, caption, null);
         bool IRibbonControlGroupCollection.Remove(IRibbonControlGroup group) => Remove(group);
@@ -305,7 +321,7 @@ namespace MapInfo.Types
         public bool Enabled { get; set; } = true;
         public bool IsQatItem { get; set; }
         public string KeyTip { get; set; }
-        public int ContextHelpIdentifier { get; set; }
+        public object ContextHelpIdentifier { get; set; }
         public HorizontalAlignment HorizontalAlignment { get; set; }
         public IRibbonToolTip ToolTip { get; set; }
         public ICommandContract Command { get; set; }
@@ -317,6 +333,7 @@ namespace MapInfo.Types
         public bool IsLarge { get; set; }
         public Uri CollapsedImage { get; set; }
         public bool IsToggle { get; set; }
+        public string Keywords { get; set; }
         public bool IsSelected { get; set; }
         public bool IsChecked { get; set; }
         public int ToolButtonId => ControlId;
@@ -468,6 +485,8 @@ namespace MapInfo.Types
         public bool IsReparented { get; set; }
         public bool Visible { get; set; } = true;
         public string WindowGroup { get; set; }
+        public bool Closed { get; private set; }
+        public void Close(bool interactive) => Closed = true;
     }
 
     /// <summary>The host's document windows; a caller adds the windows a run needs.</summary>
