@@ -149,6 +149,7 @@ namespace MapInfo.Types
     public interface IRibbonControlGroup : IControlGroup
     {
         Uri CollapsedImage { get; set; }
+        bool IsLauncherVisible { get; set; }
     }
 
     public interface IRibbonButtonControl : ICommandControl, IImageControl

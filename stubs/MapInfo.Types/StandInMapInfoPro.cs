@@ -332,6 +332,7 @@ namespace MapInfo.Types
         public Uri LargeIcon { get; set; }
         public bool IsLarge { get; set; }
         public Uri CollapsedImage { get; set; }
+        public bool IsLauncherVisible { get; set; }
         public bool IsToggle { get; set; }
         public string Keywords { get; set; }
         public bool IsSelected { get; set; }

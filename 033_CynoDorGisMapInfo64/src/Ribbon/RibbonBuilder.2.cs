@@ -202,8 +202,8 @@ namespace CynoDor.Gis.MapInfo64.Ribbon
 
                 // Controls with RequireFlags are always created enabled. Only controls without
                 // flags use their Enabled value, which defaults to true when unset.
-                miControl.Enabled = ((control.RequireFlags == CoreFlags.None) && (control.Enabled.GetValueOrDefault(true) == true))
-                    || (control.RequireFlags != CoreFlags.None);
+                miControl.Enabled = ((control.RequireFlags == Serializer.Control.RequireFlagsEnum.None) && (control.Enabled.GetValueOrDefault(true) == true))
+                    || (control.RequireFlags != Serializer.Control.RequireFlagsEnum.None);
 
                 if (control.Visible != null)
                     miControl.Visible = control.Visible.GetValueOrDefault(true);
@@ -346,7 +346,7 @@ namespace CynoDor.Gis.MapInfo64.Ribbon
             {
                 //Modify existing MI control
                 if (!child.ModifyExistingControl)
-                    child.Controls?.Add(Controls.GetSeparator(0));
+                    child.Controls?.Add(Serializer.Controls.GetSeparator(0));
                 else
                 {
                     ModifyControl(miControl, child);
@@ -388,7 +388,7 @@ namespace CynoDor.Gis.MapInfo64.Ribbon
                 {
                     // Create new MI control
                     var mi = GetInsertControl(galleryGroup.Controls, itm);
-                    mi.Enabled = ((itm.RequireFlags == CoreFlags.None) && (itm.Enabled.GetValueOrDefault(true) == true)) || (itm.RequireFlags != CoreFlags.None);
+                    mi.Enabled = ((itm.RequireFlags == Serializer.Control.RequireFlagsEnum.None) && (itm.Enabled.GetValueOrDefault(true) == true)) || (itm.RequireFlags != Serializer.Control.RequireFlagsEnum.None);
 
                     if (itm.Visible != null)
                         mi.Visible = itm.Visible.GetValueOrDefault(true);
@@ -408,7 +408,7 @@ namespace CynoDor.Gis.MapInfo64.Ribbon
                 else //Modify existing MI control
                 {
                     if (!itm.ModifyExistingControl)
-                        itm.Controls?.Add(Controls.GetSeparator(0));
+                        itm.Controls?.Add(Serializer.Controls.GetSeparator(0));
                     else
                     {
                         ModifyControl(miControl, itm);
@@ -564,7 +564,7 @@ namespace CynoDor.Gis.MapInfo64.Ribbon
                 {
                     //Modify existing MI control
                     if (!child.ModifyExistingControl)
-                        child.Controls?.Add(Controls.GetSeparator(0));
+                        child.Controls?.Add(Serializer.Controls.GetSeparator(0));
                     else
                     {
                         ModifyControl(miControl, child);

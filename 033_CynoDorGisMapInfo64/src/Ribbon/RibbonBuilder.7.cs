@@ -221,17 +221,17 @@ namespace CynoDor.Gis.MapInfo64.Ribbon
             {
                 return GetWindowTooltip(reqs);
             }
-            if (reqs.Editable != Control.EditableEnum.None && reqs.Selection != Control.SelectionEnum.None)
+            if (reqs.Editable != Control.BoolEnum.None && reqs.Selection != Control.BoolEnum.None)
             {
                 // Each resource lookup falls back to the generic DefaultDisabledText when its
                 // specific key has no value.
                 return GetResourceString("DefaultDisabledTextRequiresSelectionEditable", GetResourceString("DefaultDisabledText", string.Empty));
             }
-            if (reqs.Editable != Control.EditableEnum.None)
+            if (reqs.Editable != Control.BoolEnum.None)
             {
                 return GetResourceString("DefaultDisabledTextRequiresLayerEditable", GetResourceString("DefaultDisabledText", string.Empty));
             }
-            if (reqs.Selection != Control.SelectionEnum.None)
+            if (reqs.Selection != Control.BoolEnum.None)
             {
                 return GetResourceString("DefaultDisabledTextRequiresSelection", GetResourceString("DefaultDisabledText", string.Empty));
             }

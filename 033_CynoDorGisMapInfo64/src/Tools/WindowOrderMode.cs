@@ -19,6 +19,7 @@ namespace CynoDor.Gis.MapInfo64.Tools
         GroupedVerticalSingleVertical = 5,          ///< The last Window of the group is selected - it occupies its own Windows taskbar entry. Windows are arranged vertically.
         GroupedVerticalSingleHorizontal = 6,        ///< The last Window of the group is selected - it occupies its own Windows taskbar entry. Windows are arranged horizontally.
         GroupedHorizontalSingleVerticalAndHorizontal = 7,   ///< The last Windows is shown, but not maximized - it occupies its own Windows taskbar entry.Windows are arranged horizontally.
-        GroupedHorizontalSingleHorizontal = 8       ///< The last Windows is shown ans maximized - it occupies its own Windows taskbar entry.Windows are arranged horizontally.
+        GroupedHorizontalSingleHorizontal = 8,      ///< The last Windows is shown ans maximized - it occupies its own Windows taskbar entry.Windows are arranged horizontally.
+        Normal = 9                                  ///< The windows stay as they are.
     };
 }
