@@ -11,6 +11,9 @@ namespace MapInfo.Types.Data
         IEnumerable<IColumn> Columns { get; }
         string CoordSysWithoutBounds { get; }
         string MappableTableName { get; }
+        string FullPath { get; }
+        bool IsTemporary { get; }
+        bool IsHidden { get; }
         long RowCount();
         void Close(bool interactive);
     }

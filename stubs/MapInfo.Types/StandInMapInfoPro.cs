@@ -543,6 +543,9 @@ namespace MapInfo.Types
         public IEnumerable<IColumn> Columns => ColumnList;
         public string CoordSysWithoutBounds { get; set; }
         public string MappableTableName { get; set; }
+        public string FullPath => Path;
+        public bool IsTemporary { get; set; }
+        public bool IsHidden { get; set; }
         public long Rows { get; set; }
         public long RowCount() => Rows;
         public bool Closed { get; private set; }

@@ -18,6 +18,7 @@ using CynoDor.Gis.MapInfo64.Licensing;
 using CynoDor.Gis.MapInfo64.Ribbon;
 using CynoDor.Gis.MapInfo64.Serializer;
 using static CynoDor.Gis.MapInfo64.Serializer.Control;
+using Group = CynoDor.Gis.MapInfo64.Serializer.Group;
 using MapInfo.Types;
 using MapInfo.Types.Data;
 
@@ -381,7 +382,7 @@ namespace CynoDor.RibbonSDK
             }
         }
 
-        public static string GetCurrentApplicationRibbonAsString => RibbonBuilder.ApplicationRibbon.Serialize();
+        public static string GetCurrentApplicationRibbonAsString => RibbonBuilder.ApplicationRibbon.Serialize("");
 
         public static void AlterControlEnable(string controlName, bool enable)
         {
@@ -997,7 +998,7 @@ namespace CynoDor.RibbonSDK
             {
                 case ParentTypesEnum.BackstageOptionTab:
                     if (GetAllowedChildrentypes(typeof(BackstageOptionTabControlsEnum), ctrl.Type.ToString()))
-                        RibbonBuilder.CreateBackStageTabs(ctrl);
+                        RibbonBuilder.CreateBackStageTabs(ctrl, null);
                     break;
                 case ParentTypesEnum.RibbonGroup:
                     {
@@ -1023,11 +1024,11 @@ namespace CynoDor.RibbonSDK
                     }
                 case ParentTypesEnum.ContextMenu:
                     if (GetAllowedChildrentypes(typeof(ContextMenuControlsEnum), ctrl.Type.ToString()))
-                        RibbonBuilder.CreateContextMenus(ctrl, parentTab);
+                        RibbonBuilder.CreateContextMenus(ctrl, parentTab, null);
                     break;
                 case ParentTypesEnum.MiniToolbarGroup:
                     if (GetAllowedChildrentypes(typeof(MiniToolbarGroupControlsEnum), ctrl.Type.ToString()))
-                        RibbonBuilder.CreateMiniToolbars(ctrl);
+                        RibbonBuilder.CreateMiniToolbars(ctrl, null);
                     break;
             }
 
