@@ -32,12 +32,8 @@ namespace MapInfo.Types
         void OpenHelp(int helpId);
         void LogEvent(string mbxName, string eventType, Dictionary<string, string> eventDetails = null);
         string GetPbId(IntPtr ownerWindow);
-        string GetPbId(Window ownerWindow);
         IDictionary<WindowType, IDictionary<char, MapInfo.Commands.MappedKeyCommand>> WindowKeyShortcuts { get; }
         IntPtr MainHwnd { get; }
-        BitmapImage DrawPointStyleSwatch(System.Drawing.Size size, string symbolStyle);
-        BitmapImage DrawLineStyleSwatch(System.Drawing.Size size, DPoint[] points, string penStyle);
-        BitmapImage DrawRegionStyleSwatch(System.Drawing.Size size, DPoint[] points, string penBrushStyle);
     }
 
     /// <summary>A running MapBasic application (.mbx) in the host.</summary>
@@ -113,7 +109,8 @@ namespace MapInfo.Types
         bool IsQatItem { get; set; }
         string KeyTip { get; set; }
         object ContextHelpIdentifier { get; set; }
-        HorizontalAlignment HorizontalAlignment { get; set; }
+        /// <summary>A System.Windows.HorizontalAlignment (typed object: the interface holds no WPF type, see MapInfoProExtensions).</summary>
+        object HorizontalAlignment { get; set; }
         IRibbonToolTip ToolTip { get; set; }
     }
 
@@ -227,7 +224,8 @@ namespace MapInfo.Types
 
     public interface IStackPanel : IControlGroup
     {
-        Orientation Orientation { get; set; }
+        /// <summary>A System.Windows.Controls.Orientation (typed object: the interface holds no WPF type).</summary>
+        object Orientation { get; set; }
     }
 
     public interface IWrapPanel : IStackPanel
@@ -292,7 +290,7 @@ namespace MapInfo.Types
         void SetDockingManagerProperty(IWindowInfo window, string property, string value);
         IWindowInfo FrontDocumentWindow { get; }
         IWindowInfo ActiveWindow { get; set; }
-        void CreateTabGroup(IWindowInfo window, Orientation orientation);
+        void CreateTabGroup(IWindowInfo window, object orientation);
         void AddToExistingTabGroup(IWindowInfo groupWindow, IWindowInfo window);
         void RemoveFromTabGroup(IWindowInfo window);
         IWindowInfo DockUserControl(NativeHandleContractInsulator content, string title, IEnumerable<KeyValuePair<string, string>> properties);
@@ -343,7 +341,7 @@ namespace MapInfo.Types
         public bool ShowSimpleToolTip { get; set; }
         public bool ShowOnDisabled { get; set; }
         public bool ShowHelpText { get; set; }
-        public PlacementMode Placement { get; set; }
+        public object Placement { get; set; }
         public double HorizontalOffSet { get; set; }
         public double VerticalOffSet { get; set; }
     }
@@ -356,9 +354,30 @@ namespace MapInfo.Types
             Contract = contract;
         }
 
-        public INativeHandleContract Contract { get; }
+        /// <summary>The INativeHandleContract (typed object, so the type loads where System.AddIn is missing, as on Mono).</summary>
+        public object Contract { get; }
 
         public string Name { get; set; }
+    }
+
+    /// <summary>
+    /// The host's members whose signatures name WPF types. They stand here, outside IMapInfoPro, because Mono (where the
+    /// tests and the host example run) has no WPF: an interface naming a WPF type cannot be loaded there at all.
+    /// </summary>
+    public static class MapInfoProExtensions
+    {
+        public static string GetPbId(this IMapInfoPro pro, Window ownerWindow) => pro.GetPbId(IntPtr.Zero);
+
+        // The stand-in draws no style swatches (MapInfo Pro's renderer is not rebuilt): it records the request.
+        public static BitmapImage DrawPointStyleSwatch(this IMapInfoPro pro, System.Drawing.Size size, string symbolStyle) => Swatch(pro, "Point", symbolStyle);
+        public static BitmapImage DrawLineStyleSwatch(this IMapInfoPro pro, System.Drawing.Size size, DPoint[] points, string penStyle) => Swatch(pro, "Line", penStyle);
+        public static BitmapImage DrawRegionStyleSwatch(this IMapInfoPro pro, System.Drawing.Size size, DPoint[] points, string penBrushStyle) => Swatch(pro, "Region", penBrushStyle);
+
+        private static BitmapImage Swatch(IMapInfoPro pro, string kind, string style)
+        {
+            (pro as StandInMapInfoPro)?.Record($"Draw{kind}StyleSwatch {style}");
+            return null;
+        }
     }
 
     /// <summary>Turns the add-in's WPF command into the contract a control runs.</summary>

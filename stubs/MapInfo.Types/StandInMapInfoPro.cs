@@ -6,10 +6,6 @@ using System;
 using System.Collections;
 using System.Collections.Generic;
 using System.Linq;
-using System.Windows;
-using System.Windows.Controls;
-using System.Windows.Media.Imaging;
-using MapInfo.Geometry;
 using MapInfo.Commands;
 using MapInfo.Events;
 using MapInfo.Types.Data;
@@ -101,22 +97,9 @@ namespace MapInfo.Types
         public IDictionary<WindowType, IDictionary<char, MappedKeyCommand>> WindowKeyShortcuts { get; } = new Dictionary<WindowType, IDictionary<char, MappedKeyCommand>>();
 
         // No account is signed in to the stand-in host: the account id is null.
-        public string GetPbId(IntPtr ownerWindow) => GetPbId((Window)null);
-
-        public string GetPbId(Window ownerWindow)
+        public string GetPbId(IntPtr ownerWindow)
         {
             Record("GetPbId");
-            return null;
-        }
-
-        // The stand-in draws no style swatches (MapInfo Pro's renderer is not rebuilt): it records the request.
-        public BitmapImage DrawPointStyleSwatch(System.Drawing.Size size, string symbolStyle) => Swatch("Point", symbolStyle);
-        public BitmapImage DrawLineStyleSwatch(System.Drawing.Size size, DPoint[] points, string penStyle) => Swatch("Line", penStyle);
-        public BitmapImage DrawRegionStyleSwatch(System.Drawing.Size size, DPoint[] points, string penBrushStyle) => Swatch("Region", penBrushStyle);
-
-        private BitmapImage Swatch(string kind, string style)
-        {
-            Record($"Draw{kind}StyleSwatch {style}");
             return null;
         }
     }
@@ -322,7 +305,7 @@ namespace MapInfo.Types
         public bool IsQatItem { get; set; }
         public string KeyTip { get; set; }
         public object ContextHelpIdentifier { get; set; }
-        public HorizontalAlignment HorizontalAlignment { get; set; }
+        public object HorizontalAlignment { get; set; }
         public IRibbonToolTip ToolTip { get; set; }
         public ICommandContract Command { get; set; }
         public object CommandParameter { get; set; }
@@ -351,7 +334,7 @@ namespace MapInfo.Types
         public double ItemHeight { get; set; }
         public double Width { get; set; }
         public double Height { get; set; }
-        public Orientation Orientation { get; set; }
+        public object Orientation { get; set; }
         public double LeftMargin { get; set; }
         public double RightMargin { get; set; }
         public double TopMargin { get; set; }
@@ -462,7 +445,7 @@ namespace MapInfo.Types
             }
         }
 
-        public void CreateTabGroup(IWindowInfo window, Orientation orientation) => _host.Record($"Docking CreateTabGroup {window?.WindowId} {orientation}");
+        public void CreateTabGroup(IWindowInfo window, object orientation) => _host.Record($"Docking CreateTabGroup {window?.WindowId} {orientation}");
 
         public void AddToExistingTabGroup(IWindowInfo groupWindow, IWindowInfo window) => _host.Record($"Docking AddToExistingTabGroup {groupWindow?.WindowId} {window?.WindowId}");
 
