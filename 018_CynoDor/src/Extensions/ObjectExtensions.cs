@@ -69,6 +69,24 @@ namespace CynoDor.Extensions
             }
         }
 
+        /// <summary>
+        /// Converts the value to T with the given culture (e.g. numbers MapInfo returns in invariant form); null, DBNull
+        /// and values that do not convert give defaultValue.
+        /// </summary>
+        public static T ConvertTo<T>(this object value, T defaultValue, IFormatProvider provider)
+        {
+            if (IsNull(value))
+                return defaultValue;
+            try
+            {
+                return (T)Convert.ChangeType(value, Nullable.GetUnderlyingType(typeof(T)) ?? typeof(T), provider);
+            }
+            catch (Exception)
+            {
+                return defaultValue;
+            }
+        }
+
         public static string ConvertToString(this object value, string defaultValue = "")
         {
             return ConvertTo(value, defaultValue);
