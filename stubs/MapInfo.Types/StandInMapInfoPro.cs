@@ -189,6 +189,7 @@ namespace MapInfo.Types
         public void RaiseMapInfoProExiting() => MapInfoProExiting?.Invoke(this, new MapInfoProExitingEventArgs());
         public void RaiseTableOpened(string alias) => TableOpened?.Invoke(this, new TableEventArgs { TableAlias = alias });
         public void RaiseWindowCreated(IWindowInfo window) => WindowCreated?.Invoke(this, window);
+        public void RaisePreviewWindowClosing(IWindowInfo window) => PreviewWindowClosing?.Invoke(this, window);
     }
 
     public class StandInRibbon : IMapInfoRibbon

@@ -46,11 +46,24 @@ namespace MapInfoPro
             }
 
             var assembly = Assembly.LoadFrom(addinPath);
-            var entryType = assembly.GetTypes().FirstOrDefault(t => t.IsClass && t.IsPublic && !t.IsAbstract
-                && t.GetMethod("Initialize", new[] { typeof(IMapInfoPro), typeof(string) }) != null);
+            Type entryType = null;
+            foreach (var type in assembly.GetExportedTypes().Where(t => t.IsClass && !t.IsAbstract))
+            {
+                try
+                {
+                    if (type.GetMethod("Initialize", new[] { typeof(IMapInfoPro), typeof(string) }) == null) continue;
+                    entryType = type;
+                    break;
+                }
+                catch (TypeLoadException e)
+                {
+                    // e.g. under Mono, which has no WPF, a class holding a WPF element cannot be loaded.
+                    Console.WriteLine($"{type.FullName} cannot be loaded: {e.Message}");
+                }
+            }
             if (entryType == null)
             {
-                Console.WriteLine($"{assembly.GetName().Name}: no class with Initialize(IMapInfoPro, string)");
+                Console.WriteLine($"{assembly.GetName().Name}: no class with Initialize(IMapInfoPro, string) could be loaded");
                 return 2;
             }
 
