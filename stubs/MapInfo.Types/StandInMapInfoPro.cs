@@ -64,14 +64,17 @@ namespace MapInfo.Types
             throw new MapBasicException("No value set for expression: " + command);
         }
 
+        /// <summary>The running MapBasic application of that .mbx, null when it does not run.</summary>
         public IMapBasicApplication GetMapBasicApplication(string mbxName)
         {
-            var app = _applications.FirstOrDefault(a => string.Equals(a.MbxFileName, mbxName, StringComparison.OrdinalIgnoreCase));
-            if (app == null)
-            {
-                app = new StandInMapBasicApplication(this, mbxName);
-                _applications.Add(app);
-            }
+            return _applications.FirstOrDefault(a => string.Equals(a.MbxFileName, mbxName, StringComparison.OrdinalIgnoreCase));
+        }
+
+        /// <summary>Starts an .mbx in the host (as Run Application does), so an add-in can find its MapBasic application.</summary>
+        public StandInMapBasicApplication RunMapBasicApplication(string mbxFileName)
+        {
+            var app = new StandInMapBasicApplication(this, mbxFileName);
+            _applications.Add(app);
             return app;
         }
 

@@ -67,7 +67,7 @@ namespace MapInfoPro
                 return 2;
             }
 
-            var mbApp = (StandInMapBasicApplication)host.GetMapBasicApplication(mbxPath);
+            var mbApp = host.RunMapBasicApplication(mbxPath);
             foreach (var f in functions) mbApp.FunctionValues[f.Key] = f.Value;
 
             Console.WriteLine($"Add-in {entryType.FullName} ({Path.GetFileName(addinPath)}), {Path.GetFileName(mbxPath)}");

@@ -99,7 +99,7 @@ namespace CynoDor.Tests
             var host = new StandInMapInfoPro();
             host.EvalValues["SystemInfo(19)"] = "2100"; // MapInfo Pro 21.0, build 40
             host.EvalValues["SystemInfo(18)"] = "40";
-            host.GetMapBasicApplication(@"/addins/Tool.mbx").GetGlobalVariable("VersionAddIn").Value = "1.2";
+            host.RunMapBasicApplication(@"/addins/Tool.mbx").GetGlobalVariable("VersionAddIn").Value = "1.2";
             var addin = new CynoDor.Gis.MapInfo64.AddIn.MapInfoProAddInBase();
 
             addin.Initialize(host, @"/addins/Tool.mbx");
