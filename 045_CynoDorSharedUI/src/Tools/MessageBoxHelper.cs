@@ -1,3 +1,4 @@
+using CynoDor.Extensions;
 using CynoDor.SharedUI.Extensions;
 using CynoDor.SharedUI.Windows.MessageBox.Views;
 using CynoDor.SharedUI.Windows.TaskDialog;

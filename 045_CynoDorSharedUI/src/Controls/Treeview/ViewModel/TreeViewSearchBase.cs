@@ -1,6 +1,8 @@
 using System.Collections.Generic;
+using System.Linq;
 using CynoDor.SharedUI.Contracts;
 using CynoDor.SharedUI.Controls.Treeview.BL;
+using CynoDor.Extensions;
 using CynoDor.SharedUI.Extensions;
 using CynoDor.SharedUI.ViewModel;
 
