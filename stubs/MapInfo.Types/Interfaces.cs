@@ -4,8 +4,6 @@ using System;
 using System.AddIn.Contract;
 using System.Collections.Generic;
 using System.Windows;
-using System.Windows.Controls;
-using System.Windows.Controls.Primitives;
 using System.Windows.Media.Imaging;
 using MapInfo.Geometry;
 using MapInfo.Types.Data;
