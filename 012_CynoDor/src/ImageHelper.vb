@@ -17,6 +17,7 @@ Public Class ImageHelper
         Unknown = 0
         Small = 16
         Large = 32
+        Size32 = 32
     End Enum
 
     Private Enum ImageType
@@ -119,5 +120,28 @@ Public Class ImageHelper
         Return newimage
     End Function
 
+    ''' <summary>
+    ''' Dreht bzw. spiegelt das Bild nach seiner EXIF-Orientierung (Property 0x0112), so wie die Kamera
+    ''' es aufgenommen hat, und entfernt die Angabe danach. Bilder ohne Angabe bleiben, wie sie sind.
+    ''' </summary>
+    Public Shared Function ImageRotateWithExifOrientation(ByVal img As Image) As Image
+        Const ExifOrientationId As Integer = &H112
+        If Array.IndexOf(img.PropertyIdList, ExifOrientationId) < 0 Then Return img
+
+        Dim rotateFlip As RotateFlipType
+        Select Case BitConverter.ToUInt16(img.GetPropertyItem(ExifOrientationId).Value, 0)
+            Case 2 : rotateFlip = RotateFlipType.RotateNoneFlipX
+            Case 3 : rotateFlip = RotateFlipType.Rotate180FlipNone
+            Case 4 : rotateFlip = RotateFlipType.Rotate180FlipX
+            Case 5 : rotateFlip = RotateFlipType.Rotate90FlipX
+            Case 6 : rotateFlip = RotateFlipType.Rotate90FlipNone
+            Case 7 : rotateFlip = RotateFlipType.Rotate270FlipX
+            Case 8 : rotateFlip = RotateFlipType.Rotate270FlipNone
+            Case Else : Return img
+        End Select
+        img.RotateFlip(rotateFlip)
+        img.RemovePropertyItem(ExifOrientationId)
+        Return img
+    End Function
 
 End Class
