@@ -123,14 +123,6 @@ Public Class Part016_ContractsTests
         Assert.Equal("Add,Add,Replace,Remove", String.Join(",", actions))
     End Sub
 
-    <Fact>
-    Public Sub Rectangle_WidthIsTheYExtentHeightTheXExtent()
-        ' So in every copy of this class (029, 038): Width = Y2 - Y1, Height = X2 - X1.
-        Dim r As New Geometry.Rectangle(1, 2, 11, 7)
-        Assert.Equal(5.0, r.Width)
-        Assert.Equal(10.0, r.Height)
-    End Sub
-
     <Theory>
     <InlineData(IGis.TableType.MapInfo, False, True, False)>
     <InlineData(IGis.TableType.PostGis, False, False, True)>

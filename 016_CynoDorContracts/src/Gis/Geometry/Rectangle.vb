@@ -21,14 +21,14 @@ Namespace Gis.Geometry
 		''' <summary> Gets the width of the rectangle </summary>
 		Public ReadOnly Property Width As Double
 			Get
-				Return Y2 - Y1
+				Return X2 - X1
 			End Get
 		End Property
 
 		''' <summary> Gets the height of the rectangle </summary>
 		Public ReadOnly Property Height As Double
 			Get
-				Return X2 - X1
+				Return Y2 - Y1
 			End Get
 		End Property
 
