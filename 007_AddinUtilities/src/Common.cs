@@ -34,7 +34,7 @@ namespace AddinUtilities
             if (toolDir != null)
             {
                 // go up one level from the application's directory to get the toolDir
-                toolDir = Path.GetFullPath(Path.Combine(toolDir, @"..\"));
+                toolDir = Path.GetFullPath(Path.Combine(toolDir, ".." + Path.DirectorySeparatorChar));
             }
 
             return toolDir;
