@@ -10,10 +10,7 @@ using System.Windows.Threading;
 using Application = System.Windows.Application;
 using AddinUtilities;
 using MarketplaceContentManagement.Exceptions;
-using MarketplaceContentManagement.LocalAppInfoStorage.Properties;
 using MarketplaceContentManagement.Properties;
-using MarketplaceContentManagement.ServiceAccesor.Internal;
-using MarketplaceContentManagement.Util;
 using MarketplaceContentManagement.RepoImplementations;
 
 namespace MarketplaceContentManagement
@@ -55,8 +52,8 @@ namespace MarketplaceContentManagement
                     else
                     {
                         // Product not found in Store or Same version of Add-In is in Store
-                        result = new InstallResult() {Location = appStoreItem.InstallLocation + @"\" + 
-                                                                ((AppStoreAddinItem)appStoreItem).MbxName, 
+                        result = new InstallResult() {Location = System.IO.Path.Combine(appStoreItem.InstallLocation, 
+                                                                ((AppStoreAddinItem)appStoreItem).MbxName), 
                                                 Result = EnumInstallResult.AlreadyInstalled};
                     }
                 }

@@ -35,7 +35,7 @@ namespace MarketplaceContentManagement
         private int _progressAmount_CopyContents = 75;
         private int _progressAmount_RegisterAddin = 85;
         private int _progressAmount_Complete = 100;
-        private const string _appContentFolderName = @"\AppContent";
+        private const string _appContentFolderName = @"AppContent";
         private const string _metaDataFileRootnode = @"/MarketplaceProduct";
 
         IntPtr GetMainWindowHandleAndUIThread(ref Dispatcher uiDispatcher, IMapInfoPro mapInfo)
@@ -45,7 +45,7 @@ namespace MarketplaceContentManagement
             {
                 uiDispatcher = Dispatcher.CurrentDispatcher;
             }
-            uiDispatcher.Invoke(() =>
+            uiDispatcher.InvokeOnUi(() =>
             {
                 ptr = mapInfo?.MainHwnd ?? IntPtr.Zero;
             });
@@ -91,7 +91,7 @@ namespace MarketplaceContentManagement
             string fullVersion = null;
             string lang = null;
             
-            uiDispatcher.Invoke(() =>
+            uiDispatcher.InvokeOnUi(() =>
             {
                 mainHwnd = mapInfo?.MainHwnd ?? IntPtr.Zero;
                 majorVersion = Common.GetMiProMajorVersion(mapInfo);
@@ -109,7 +109,7 @@ namespace MarketplaceContentManagement
                     // if its an add-in and we're suppose to run the app after installation, do so
                     if ((newProduct.Type == ProductType.Addin) & runApplication)
                     {
-                        uiDispatcher.Invoke(() =>
+                        uiDispatcher.InvokeOnUi(() =>
                         {
                             mapInfo.RunMapBasicCommand(string.Format(@"run application ""{0}\{1}""",
                                 newProduct.InstallLocation.TrimEnd(new char[] { '\\' }).Replace("\"", "\"\""),
@@ -170,7 +170,7 @@ namespace MarketplaceContentManagement
                                                 DateTime.Now, _progressAmount_Metadata));
                     // Read Metadata
                     XmlDocument doc = new XmlDocument { XmlResolver = null };
-                    doc.Load(packagePath + @"\Metadata.xml");
+                    doc.Load(Path.Combine(packagePath, @"Metadata.xml"));
                     XmlNode root = doc.DocumentElement.SelectSingleNode(_metaDataFileRootnode);
 
                     foreach (XmlNode metaNode in root.ChildNodes)
@@ -234,7 +234,7 @@ namespace MarketplaceContentManagement
 
                                 // Check if Add-in is running
                                 // If so, terminate it on UI thread
-                                uiDispatcher.Invoke(() =>
+                                uiDispatcher.InvokeOnUi(() =>
                                 {
                                     var runningApp = mapInfo?.GetMapBasicApplication(addInItem.MbxName);
                                     if (runningApp != null)
@@ -275,7 +275,7 @@ namespace MarketplaceContentManagement
                                         OnProgressChanged(
                                             new InstallProgressChangedEvent(Resources.ProgressMessage_CopyContents,
                                                 DateTime.Now, _progressAmount_CopyContents));
-                                        DirectoryCopy(packagePath + _appContentFolderName, addInItem.InstallLocation,
+                                        DirectoryCopy(Path.Combine(packagePath, _appContentFolderName), addInItem.InstallLocation,
                                             true);
 
                                         // Register if tool and not self-register
@@ -299,7 +299,7 @@ namespace MarketplaceContentManagement
                                         return result;
                                     }
 
-                                    result = new InstallResult() { Location = addInItem.InstallLocation + addInItem.MbxName, Result = EnumInstallResult.Successful };
+                                    result = new InstallResult() { Location = Path.Combine(addInItem.InstallLocation, addInItem.MbxName), Result = EnumInstallResult.Successful };
                                 }
                             }
 
@@ -467,7 +467,7 @@ namespace MarketplaceContentManagement
                 {
                     isInstalled = true;
                 }
-                else if (Path.Combine(addin.InstallLocation + addin.MbxName).ToLower().Equals(
+                else if (Path.Combine(addin.InstallLocation, addin.MbxName).ToLower().Equals(
                     location?.ToLower()))
                 {
                     // This tools for all intents and purposes is the same as the one being installed
@@ -480,7 +480,7 @@ namespace MarketplaceContentManagement
                 {
                     // update registration
                     rkTool?.SetValue("Title", addin.Name);
-                    rkTool?.SetValue("Location", addin.InstallLocation + addin.MbxName);
+                    rkTool?.SetValue("Location", Path.Combine(addin.InstallLocation, addin.MbxName));
                     rkTool?.SetValue("ImageUri", addin.ImageUri);
                     rkTool?.SetValue("Description", addin.ShortDescription);
                     rkTool?.SetValue("Owner", addin.Author);
@@ -492,12 +492,12 @@ namespace MarketplaceContentManagement
             if (!isInstalled)
             {
                 // store the registration entry in the MapInfo Pro registry
-                var subkeyintvalue = int.Parse(rkSoft.GetSubKeyNames().OrderBy(p => p.Length).ThenBy(p => p).Last()) + 1;
+                var subkeyintvalue = rkSoft.GetSubKeyNames().Select(p => int.TryParse(p, out var n) ? n : 0).DefaultIfEmpty(0).Max() + 1;
                 RegistryKey rkTool = rkSoft.CreateSubKey(subkeyintvalue.ToString());
                 if (rkTool != null)
                 {
                     rkTool.SetValue("Title", addin.Name);
-                    rkTool.SetValue("Location", addin.InstallLocation + addin.MbxName);
+                    rkTool.SetValue("Location", Path.Combine(addin.InstallLocation, addin.MbxName));
                     rkTool.SetValue("ImageUri", addin.ImageUri);
                     rkTool.SetValue("Description", addin.ShortDescription);
                     rkTool.SetValue("Owner", addin.Author);

@@ -6,7 +6,6 @@ using System.Windows.Threading;
 using MapInfo.Types;
 using MarketplaceContentManagement.Interfaces;
 using MarketplaceContentManagement.Properties;
-using AddinUtilities.Exceptions;
 using MarketplaceContentManagement.RepoImplementations;
 using MarketplaceContentManagement.Exceptions;
 using MarketplaceContentManagement.LocalAppInfoStorage;
@@ -40,7 +39,7 @@ namespace MarketplaceContentManagement
             this._uIDispatcher = dispatcher;
             _messages.ItemAdded += OnMessageAdded;
             var mainHwnd = IntPtr.Zero;
-            this._uIDispatcher.Invoke(() => mainHwnd = _pro?.MainHwnd ?? IntPtr.Zero);
+            this._uIDispatcher.InvokeOnUi(() => mainHwnd = _pro?.MainHwnd ?? IntPtr.Zero);
             
             // get the product of the array in the App Store
             _productForInstall = RepositoryFactory.Instance.GetAppStoreItemInfoFromRepository(productId, 
@@ -237,7 +236,7 @@ namespace MarketplaceContentManagement
             }
             else
             {
-                this._uIDispatcher.Invoke(() =>
+                this._uIDispatcher.InvokeOnUi(() =>
                     this.Description = string.Format(Resources.Installation_Task_Final_Description,
                         _productForInstall.Name));
                 ProgressMessage = Resources.ProgressMessage_Success;
@@ -260,7 +259,7 @@ namespace MarketplaceContentManagement
 
             // read out the user Id on the UI thread
             string userId = null;
-            _uIDispatcher.Invoke(() =>
+            _uIDispatcher.InvokeOnUi(() =>
             {
                 userId = _pro.GetPbId((Window)null);
             });

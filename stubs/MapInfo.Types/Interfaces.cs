@@ -32,6 +32,7 @@ namespace MapInfo.Types
         string GetPbId(IntPtr ownerWindow);
         IDictionary<WindowType, IDictionary<char, MapInfo.Commands.MappedKeyCommand>> WindowKeyShortcuts { get; }
         IntPtr MainHwnd { get; }
+        IBackgroundTasks BackgroundTasks { get; }
     }
 
     /// <summary>A running MapBasic application (.mbx) in the host.</summary>

@@ -23,6 +23,7 @@ namespace MapInfo.Types
             BackStage = new StandInBackStage(this);
             ContextMenus = new StandInContextMenus(this);
             DockingManager = new StandInDockingManager(this);
+            BackgroundTasks = new StandInBackgroundTasks(this);
         }
 
         /// <summary>What the add-in asked of the host, in order.</summary>
@@ -45,6 +46,10 @@ namespace MapInfo.Types
         public IContextMenus ContextMenus { get; }
         public IDockingManager DockingManager { get; }
         public IntPtr MainHwnd => IntPtr.Zero;
+
+        /// <summary>The background tasks add-ins queued. Like the rest of this host it records the request and runs nothing: it keeps the tasks.</summary>
+        public StandInBackgroundTasks BackgroundTasks { get; }
+        IBackgroundTasks IMapInfoPro.BackgroundTasks => BackgroundTasks;
         public IEnumerable<IMapBasicApplication> MapBasicApplications => _applications;
 
         internal void Record(string entry)
@@ -542,5 +547,23 @@ namespace MapInfo.Types
     public class StandInColumn : IColumn
     {
         public string Name { get; set; }
+    }
+
+    public class StandInBackgroundTasks : IBackgroundTasks
+    {
+        private readonly StandInMapInfoPro _host;
+
+        public StandInBackgroundTasks(StandInMapInfoPro host)
+        {
+            _host = host;
+        }
+
+        public List<ITimedTask> Tasks { get; } = new List<ITimedTask>();
+
+        public void AddTask(ITimedTask task, bool start)
+        {
+            Tasks.Add(task);
+            _host.Record($"BackgroundTask {task.Name}" + (start ? " (start)" : ""));
+        }
     }
 }

@@ -23,10 +23,9 @@ namespace MarketplaceContentManagement.LocalAppInfoStorage
         public string AppDataPath { get; }
 
         /// <summary>
-        /// AppDataPath is expected to have no trailing backslash. An empty path puts the file in
-        /// the working directory.
+        /// An empty path puts the file in the working directory.
         /// </summary>
-        private string _productInfoFileName => $"{AppDataPath}\\productInfo.sqlite";
+        private string _productInfoFileName => System.IO.Path.Combine(AppDataPath, "productInfo.sqlite");
         
         /// <summary>
         /// Creates the table and the client row if they are missing. Any failure is rethrown as
