@@ -250,9 +250,7 @@ namespace MarketplaceContentManagement.LocalAppInfoStorage
                     $"update {_productInfoTableName} set {_version} = @version where {_productId} = @productId";
                 using (var cmd = new SQLiteCommand(commandString, conn))
                 {
-                    // The parameter name differs in case from @productId in the SQL. Binding
-                    // depends on SQLite matching parameter names without regard to case.
-                    cmd.Parameters.Add(new SQLiteParameter("@productid", productId));
+                    cmd.Parameters.Add(new SQLiteParameter("@productId", productId));
                     cmd.Parameters.Add(new SQLiteParameter("@version", newVersionNumber));
                     cmd.ExecuteNonQuery();
                 }
