@@ -47,7 +47,18 @@ namespace MapInfoPro
 
             var assembly = Assembly.LoadFrom(addinPath);
             Type entryType = null;
-            foreach (var type in assembly.GetExportedTypes().Where(t => t.IsClass && !t.IsAbstract))
+            Type[] exported;
+            try
+            {
+                exported = assembly.GetExportedTypes();
+            }
+            catch (ReflectionTypeLoadException e)
+            {
+                // e.g. under Mono, which has no WPF, the add-in's WPF views cannot be loaded; the other classes can.
+                Console.WriteLine($"{assembly.GetName().Name}: some classes cannot be loaded: {e.LoaderExceptions.FirstOrDefault()?.Message}");
+                exported = e.Types.Where(t => t != null).ToArray();
+            }
+            foreach (var type in exported.Where(t => t.IsClass && !t.IsAbstract))
             {
                 try
                 {

@@ -7,6 +7,7 @@ using Xunit;
 
 namespace CynoDor.Tests
 {
+    [Collection("MapInfo registry")]
     public class Part007_AddinUtilitiesTests
     {
         [Fact]

@@ -41,6 +41,7 @@ namespace CynoDor.Tests
         /// <summary>Puts a product version into the store; withPackage false lists it without a package.</summary>
         public static void Publish(string id, string name, string version, bool withPackage = true)
         {
+            _ = Store;
             var folder = Path.Combine(_root, "store", id, version);
             Directory.CreateDirectory(folder);
             File.WriteAllText(Path.Combine(folder, "product.json"),
