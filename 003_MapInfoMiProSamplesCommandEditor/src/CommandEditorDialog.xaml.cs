@@ -21,6 +21,7 @@ using MapInfo.MiPro.Samples.CommandEditor.Properties;
 using MapInfo.Types;
 using Key = System.Windows.Input.Key;
 using ListViewItem = System.Windows.Controls.ListViewItem;
+using SelectionChangedEventArgs = System.Windows.Controls.SelectionChangedEventArgs;
 
 namespace MapInfo.MiPro.Samples.CommandEditor
 {
@@ -341,7 +342,8 @@ namespace MapInfo.MiPro.Samples.CommandEditor
             // reads them through x:Static when the markup loads. They are rebuilt from the
             // baseline on every construction, so edits from a cancelled dialog are dropped.
             MapInfoCommandsData = new List<MapInfoProCommand>();
-            foreach (var command in BackUpCommandsData)
+            // BackUpCommandsData is null when commands.xml could not be parsed: the list then stays empty.
+            foreach (var command in BackUpCommandsData ?? new List<MapInfoProCommand>())
             {
                 var tmpCommandData = new MapInfoProCommand();
                 DeepCopyMapInfoProCommand(tmpCommandData, command);

@@ -46,6 +46,7 @@ namespace MapInfo.Commands
     {
         RotateMapWindow = 1,
         RotateLayout = 2,
+        LoadKeyGestures = 3,
     }
 }
 
