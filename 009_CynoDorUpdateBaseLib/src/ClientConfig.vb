@@ -13,6 +13,10 @@ Public Class ClientConfig
     Public Property ExtractionFolder As String
     Public Property RegexTargetVersion As String
     Public Property RegexPrefixLength As Integer
+    ''' <summary>
+    ''' Adresse des Update-Dienstes (basicHttp). Leer: der Client-Endpunkt aus der Anwendungskonfiguration gilt.
+    ''' </summary>
+    Public Property UpdateServiceUrl As String
 
     <XmlArrayItem("InstallerFile")>
     Public Property InstallerFiles As ObservableCollection(Of String)
@@ -21,6 +25,13 @@ Public Class ClientConfig
 #End Region
 
 #Region "Methods"
+
+    ''' <summary>
+    ''' Ohne CommonConfig-Datei und -Bytes gelten die eingebauten Vorgaben von CommonConfig.
+    ''' </summary>
+    Protected Overrides Function GetDefaultCommonConfig() As CommonConfig
+        Return CommonConfig.Deserialize(Nothing)
+    End Function
 
     ''' <summary>
     ''' Returns Nothing if reading fails, because the exception is swallowed. A missing file gives

@@ -182,7 +182,7 @@ Public Class VersionNumber
         End Get
     End Property
 
-    Public ReadOnly Property ShortDisplay As String
+    Public ReadOnly Property ShortDisplay As String Implements IVersionNumber.ShortDisplay
         Get
             Dim part As String = Me._Major.ToString & "." & Me._Minor.ToString
             If Me._Revision > 0 OrElse Me._Build > 0 Then part &= "." & Me._Revision.ToString
@@ -191,7 +191,7 @@ Public Class VersionNumber
         End Get
     End Property
 
-    Public Overridable Sub Init(version As String)
+    Public Overridable Sub Init(version As String) Implements IVersionNumber.Init
         Dim parts As String() = version.Split(New Char() {"."c})
         ' At least Major and Minor are needed. An empty string splits into one part and throws.
         ' Nothing throws before this check.

@@ -51,9 +51,9 @@ Namespace ViewModel
                     If Not Directory.Exists(dlDirectory) Then
                         Directory.CreateDirectory(dlDirectory)
                     End If
-                    ' DownloadFileAsync returns at once. Progress and completion arrive through
-                    ' the handlers, so the properties below are set before the file is complete.
-                    wc.DownloadFileAsync(FileToDownload, targetFile)
+                    ' Progress and completion arrive through the handlers; the worker waits here
+                    ' until the file is complete (a transfer error is thrown from Wait).
+                    wc.DownloadFileTaskAsync(FileToDownload, targetFile).Wait()
 
                     ' Write Properties
                     '-----------------
@@ -63,8 +63,8 @@ Namespace ViewModel
 
                 Globals.GetInfo.Debug.Write("Download beendet.", Nothing)
             Catch ex As Exception
-                ' Only errors raised while starting the download arrive here. Transfer errors come
-                ' through e.Error in wc_DownloadCompleted.
+                ' Errors while starting and transfer errors arrive here; wc_DownloadCompleted has
+                ' already deleted a partly downloaded file.
                 Throw New Exception("Download ist wegen eines Fehlers abgebrochen.", ex)
             End Try
         End Sub

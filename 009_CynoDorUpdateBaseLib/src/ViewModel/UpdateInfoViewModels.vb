@@ -197,7 +197,7 @@ Namespace ViewModel
             ' Only Add and Remove update _versions. Replace, Move and Reset leave it unchanged.
             Select Case e.Action
                 Case NotifyCollectionChangedAction.Add
-                    For Each item In e.NewItems
+                    For Each item As Object In e.NewItems
                         Dim uim = TryCast(item, UpdateInfoModel)
                         If Not IsNothing(uim) Then
                             ' Add this UpdateInfoModel to the _versions list, if it is not used as a message.
@@ -208,7 +208,7 @@ Namespace ViewModel
                     Next
 
                 Case NotifyCollectionChangedAction.Remove
-                    For Each item In e.OldItems
+                    For Each item As Object In e.OldItems
                         Dim uim = TryCast(item, UpdateInfoModel)
                         ' Removing an entry that was never grouped, such as a message, leaves the
                         ' groups as they are.

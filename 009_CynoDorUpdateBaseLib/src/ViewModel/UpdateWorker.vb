@@ -27,7 +27,7 @@ Public Class UpdateWorker(Of T As {New, Model.ClientCynoDorInfo})
     ''' gives Beta, and anything else, or Nothing, gives Manipulation.
     ''' </summary>
     Public Sub New(maximalUpdateStage As String)
-        If IsNull(maximalUpdateStage) Then
+        If ObjectExtensions.IsNull(maximalUpdateStage) Then
             MinimumStage = UpdateStage.Manipulation
             Return
         End If
@@ -203,7 +203,7 @@ Public Class UpdateWorker(Of T As {New, Model.ClientCynoDorInfo})
                     Dim version = notInstalled.GetNewestVersion(ui.ComponentName)
                     If ui.ComponentName = Config.Client.GetAppComponentName Then
                         'Release nur ergänzen, wenn wirklich das Newest enthalten ist
-                        If Not IsNothing(version) AndAlso version.CompareTo(ui.NewestVersion) Then
+                        If Not IsNothing(version) AndAlso version.CompareTo(ui.NewestVersion) > 0 Then
                             Exit For
                         End If
                         list.Add(ui)

@@ -30,10 +30,10 @@ Namespace Progressing.UI
             Get
                 ' The window is kept in the base field, so this property only casts it to
                 ' StepWindow.
-                Return _ProgressingWindow
+                Return ProgressingWindow
             End Get
             Set(ByVal value As StepWindow)
-                _ProgressingWindow = value
+                ProgressingWindow = value
             End Set
         End Property
 
@@ -92,10 +92,10 @@ Namespace Progressing.UI
 
         Public Property StepWindow() As StepWindow
             Get
-                Return _ProgressingWindow
+                Return ProgressingWindow
             End Get
             Set(ByVal value As StepWindow)
-                _ProgressingWindow = value
+                ProgressingWindow = value
             End Set
         End Property
 
@@ -149,10 +149,10 @@ Namespace Progressing.UI
 
         Public Property ProgressBarWindow() As ProgressBarWindow
             Get
-                Return _ProgressingWindow
+                Return ProgressingWindow
             End Get
             Set(ByVal value As ProgressBarWindow)
-                _ProgressingWindow = value
+                ProgressingWindow = value
             End Set
         End Property
 

@@ -11,5 +11,6 @@ Namespace Update.Model
         ReadOnly Property ShortDisplay As String
         Function CompareTo(version2 As IVersionNumber) As Integer
         Sub Init(version As String)
+        Function IsBuildUpdate(installVersion As IVersionNumber) As Boolean
     End Interface
 End Namespace
