@@ -163,9 +163,9 @@ namespace CynoDor.UpdateService
             var filesUri = new Uri(baseUri, "UpdateFiles/");
             var service = new UpdateService(_folder, filesUri, CommonConfig.Deserialize(commonConfigFile));
             _host = new ServiceHost(service);
-            _host.AddServiceEndpoint(typeof(IUpdateService), new BasicHttpBinding { MaxReceivedMessageSize = 131072 }, ServiceUri);
+            _host.AddServiceEndpoint(typeof(IUpdateService), new BasicHttpBinding { MaxReceivedMessageSize = 131072, HostNameComparisonMode = HostNameComparisonMode.Exact }, ServiceUri);
             _host.Open();
-            _files.Prefixes.Add(filesUri.Scheme + "://*:" + filesUri.Port + filesUri.AbsolutePath);
+            _files.Prefixes.Add(filesUri.ToString());
             _files.Start();
             new Thread(ServeFiles) { IsBackground = true }.Start();
         }
