@@ -66,7 +66,12 @@ Public Class Part009_UpdateBaseLibTests
 
         Using StartService(zips)
             Dim worker As New UpdateWorker(Of ClientCynoDorInfo)(Nothing)
-            worker.Init(True, "Project", Guid.NewGuid.ToString, "srv", "db")
+            Dim customerId As String = Guid.NewGuid.ToString
+            worker.Init(True, "Project", customerId, "srv", "db")
+            If worker.UpdatingState = UpdatingStates.NetworkNotAvailable Then
+                ' A machine without a network interface: the worker does not ask the service; ask through its Info.
+                worker.Info.Init(True, "Project", customerId, "srv", "db", worker.MinimumStage)
+            End If
 
             Assert.Null(worker.RequestError)
             Assert.Equal("8.0", worker.Info.InstalledVersion("Project 64").ShortDisplay)
