@@ -16,7 +16,7 @@ namespace CynoDor.Wpf.Layout
     {
         #region Fields
 
-        private const string HEADER_IMAGE_URI = "pack://application:,,,/CynoDor.Wpf2;component/Layout/Images/InfoLarge.png";
+        private const string HEADER_IMAGE_URI = "pack://application:,,,/CynoDor.Wpf.Layout;component/Images/InfoLarge.png";
         private Button _okButton;
         private Button _cancelButton;
         private Button _helpButton;
@@ -88,7 +88,7 @@ namespace CynoDor.Wpf.Layout
 
             // 0 is the "not set" marker that ParentLayoutInvalidated replaces with the control's
             // FontSize.
-            HeaderFontSizeProperty = DependencyProperty.Register("FontSize", typeof(double), typeof(DialogLayoutControl),
+            HeaderFontSizeProperty = DependencyProperty.Register("HeaderFontSize", typeof(double), typeof(DialogLayoutControl),
                 new PropertyMetadata(0d));
 
             // null is the "not set" marker that ParentLayoutInvalidated replaces with the
@@ -97,7 +97,7 @@ namespace CynoDor.Wpf.Layout
                 new PropertyMetadata(null));
 
             HeaderFontWeightProperty = DependencyProperty.Register("HeaderFontWeight", typeof(FontWeight), typeof(DialogLayoutControl),
-                new PropertyMetadata(null));
+                new PropertyMetadata(FontWeights.Normal));
 
             // Default false; the change callback fires only when the value actually changes.
             ApplyDialogPropertiesProperty = DependencyProperty.Register("ApplyDialogProperties", typeof(bool), typeof(DialogLayoutControl),
@@ -602,12 +602,12 @@ namespace CynoDor.Wpf.Layout
         {
             get
             {
-                return (FontWeight)GetValue(FontWeightProperty);
+                return (FontWeight)GetValue(HeaderFontWeightProperty);
             }
 
             set
             {
-                SetValue(FontWeightProperty, value);
+                SetValue(HeaderFontWeightProperty, value);
             }
         }
 

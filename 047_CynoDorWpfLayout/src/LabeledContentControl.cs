@@ -55,7 +55,7 @@ namespace CynoDor.Wpf.Layout
             LabelSpacingProperty = DependencyProperty.Register(
                 "LabelSpacing",
                 typeof(double),
-                typeof(DialogLayoutControl),
+                typeof(LabeledContentControl),
                 new PropertyMetadata(
                     5.0d,
                     new PropertyChangedCallback(LabeledContentControl.OnLabelSpacingPropertyChanged)
@@ -66,7 +66,7 @@ namespace CynoDor.Wpf.Layout
             LabelWidthProperty = DependencyProperty.Register(
                 "LabelWidth",
                 typeof(GridLength),
-                typeof(DialogLayoutControl),
+                typeof(LabeledContentControl),
                 new PropertyMetadata(
                     new GridLength(1, GridUnitType.Auto),
                     new PropertyChangedCallback(LabeledContentControl.OnLabelWidthPropertyChanged)
@@ -75,7 +75,7 @@ namespace CynoDor.Wpf.Layout
             ContentWidthProperty = DependencyProperty.Register(
                 "ContentWidth",
                 typeof(GridLength),
-                typeof(DialogLayoutControl),
+                typeof(LabeledContentControl),
                 new PropertyMetadata(
                     new GridLength(1, GridUnitType.Star),
                     new PropertyChangedCallback(LabeledContentControl.OnContentWidthPropertyChanged)
