@@ -53,7 +53,7 @@ Public Class WpfImage
     ''' Encodes the bitmap as PNG and disposes it, so the bitmap passed in cannot be used
     ''' afterwards. Any failure, including a Nothing bitmap, returns Nothing.
     ''' </summary>
-    Private Function LoadBitmapImageFromDrawingBitmap(ByVal bitm As Drawing.Bitmap) As BitmapImage
+    Private Function LoadBitmapImageFromDrawingBitmap(ByVal bitm As System.Drawing.Bitmap) As BitmapImage
         Try
             Dim ms As New MemoryStream()
             bitm.Save(ms, ImageFormat.Png)

@@ -82,7 +82,7 @@ Namespace My
         ''' <summary>
         ''' Provides strongly typed access to all Windows in the application.
         ''' </summary>
-        <Global.Microsoft.VisualBasic.MyGroupCollection("System.Windows.Window", "Create__Instance__", "Dispose__Instance__", "My.MyWpfExtenstionModule.Windows"), Global.System.ComponentModel.EditorBrowsableAttribute(Global.System.ComponentModel.EditorBrowsableState.Never)> _
+        <Global.System.ComponentModel.EditorBrowsableAttribute(Global.System.ComponentModel.EditorBrowsableState.Never)> _
         Friend NotInheritable Class MyWindows
 
             ''' <summary>
@@ -177,26 +177,6 @@ Namespace My
             ''' </summary>
             <Global.System.Diagnostics.CodeAnalysis.SuppressMessageAttribute("Microsoft.Performance", "CA1811:AvoidUncalledPrivateCode")> _
             <Global.System.ComponentModel.EditorBrowsable(Global.System.ComponentModel.EditorBrowsableState.Never)> Public m_AboutWindow As Global.CynoDor.Wpf.Windows.AboutWindow
-
-            ''' <summary>
-            ''' Same create-on-read and clear-with-Nothing rules as AboutWindow.
-            ''' </summary>
-            Public Property ChooserWindow() As Global.CynoDor.Wpf.Windows.ChooserWindow
-                Get
-                    Me.m_ChooserWindow = Create__Instance__(Me.m_ChooserWindow)
-                    Return Me.m_ChooserWindow
-                End Get
-                Set(ByVal value As Global.CynoDor.Wpf.Windows.ChooserWindow)
-                    If value IsNot Me.m_ChooserWindow Then
-                        If value IsNot Nothing Then
-                            Throw New Global.System.ArgumentException("Property can only be set to Nothing")
-                        End If
-                        Me.Dispose__Instance__(Me.m_ChooserWindow)
-                    End If
-                End Set
-            End Property
-            <Global.System.Diagnostics.CodeAnalysis.SuppressMessageAttribute("Microsoft.Performance", "CA1811:AvoidUncalledPrivateCode")> _
-            <Global.System.ComponentModel.EditorBrowsable(Global.System.ComponentModel.EditorBrowsableState.Never)> Public m_ChooserWindow As Global.CynoDor.Wpf.Windows.ChooserWindow
 
             ''' <summary>
             ''' Same create-on-read and clear-with-Nothing rules as AboutWindow.

@@ -98,7 +98,7 @@ Namespace ViewModel
 
         Private _isExpanded As Boolean
 
-        Public Overridable Property IsExpanded As Boolean
+        Public Overridable Property IsExpanded As Boolean Implements ITreeViewNode.IsExpanded
             Get
                 Return _isExpanded
             End Get
@@ -143,7 +143,7 @@ Namespace ViewModel
         End Property
 
         Private _isSelected As Boolean
-        Public Overridable Property IsSelected As Boolean
+        Public Overridable Property IsSelected As Boolean Implements ITreeViewNode.IsSelected
             Get
                 Return _isSelected
             End Get
@@ -172,7 +172,7 @@ Namespace ViewModel
         End Property
 
         Private _isVisible As Boolean = True
-        Public Property IsVisible As Boolean
+        Public Property IsVisible As Boolean Implements ITreeViewNode.IsVisible
             Get
                 Return _isVisible
             End Get
@@ -206,16 +206,16 @@ Namespace ViewModel
             End Set
         End Property
 
-        Private ReadOnly _myDefaultBrush As New Windows.Media.SolidColorBrush(Windows.Media.Colors.White)
-        Private _background As Windows.Media.SolidColorBrush = _myDefaultBrush
+        Private ReadOnly _myDefaultBrush As New System.Windows.Media.SolidColorBrush(System.Windows.Media.Colors.White)
+        Private _background As System.Windows.Media.SolidColorBrush = _myDefaultBrush
 
-        Public Property Background As Windows.Media.SolidColorBrush
+        Public Property Background As System.Windows.Media.SolidColorBrush
             ' Unfortunately, this strange logic is absolutely requied to speed up selection in treeview
             ' when a trigger sets the background to lightblue on selection
             Get
                 Return _background
             End Get
-            Set(ByVal value As Windows.Media.SolidColorBrush)
+            Set(ByVal value As System.Windows.Media.SolidColorBrush)
                 ' Compared by reference, so a different brush instance with the same colour still
                 ' counts as a change and raises SaveChanges.
                 If Not value Is _background Then
@@ -228,12 +228,12 @@ Namespace ViewModel
             End Set
         End Property
 
-        Private _borderBrush As Windows.Media.SolidColorBrush
-        Public Property BorderBrush As Windows.Media.SolidColorBrush
+        Private _borderBrush As System.Windows.Media.SolidColorBrush
+        Public Property BorderBrush As System.Windows.Media.SolidColorBrush
             Get
                 Return _borderBrush
             End Get
-            Set(ByVal value As Windows.Media.SolidColorBrush)
+            Set(ByVal value As System.Windows.Media.SolidColorBrush)
                 _borderBrush = value
                 RaisePropertyChanged("BorderBrush")
             End Set
