@@ -1,3 +1,4 @@
+using CynoDor.Extensions;
 using CynoDor.SharedUI.Extensions;
 using CynoDor.SharedUI.ViewModel;
 using CynoDor.SharedUI.Windows.Assign.ViewModels;
