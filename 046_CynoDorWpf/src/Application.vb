@@ -4,7 +4,7 @@ Friend Class Application
     ''' <summary>
     ''' Each access builds a new AssemblyInfo for the assembly holding this class.
     ''' </summary>
-    Friend ReadOnly Property Info() As Microsoft.VisualBasic.ApplicationServices.AssemblyInfo
+    Friend Shared ReadOnly Property Info() As Microsoft.VisualBasic.ApplicationServices.AssemblyInfo
         <System.Diagnostics.DebuggerHidden()>
         Get
             Return New Microsoft.VisualBasic.ApplicationServices.AssemblyInfo(System.Reflection.Assembly.GetExecutingAssembly)

@@ -29,7 +29,7 @@ Namespace Converter
             Else
                 ' The first error whose exception has an inner exception wins: its message alone
                 ' is returned and every other error is dropped.
-                For Each err In validationErrors
+                For Each err As ValidationError In validationErrors
                     If err.Exception.IsNotNull AndAlso err.Exception.InnerException.IsNotNull Then
                         Return err.Exception.InnerException.Message
                     End If

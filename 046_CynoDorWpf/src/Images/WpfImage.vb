@@ -45,7 +45,7 @@ Public Class WpfImage
 
     Private Function LoadBitmapImageFromPath(ByVal path As String) As BitmapImage
         Dim curBitmap As System.Drawing.Bitmap
-        curBitmap = New Drawing.Bitmap(path)
+        curBitmap = New System.Drawing.Bitmap(path)
         Return LoadBitmapImageFromDrawingBitmap(curBitmap)
     End Function
 

@@ -30,10 +30,10 @@ Namespace My
         ''' Returns information about the current application.
         ''' </summary>
         <Global.System.Diagnostics.CodeAnalysis.SuppressMessageAttribute("Microsoft.Performance", "CA1811:AvoidUncalledPrivateCode")>
-        Friend ReadOnly Property Application() As Global.System.Windows.Application
+        Friend ReadOnly Property Application() As Application
             Get
-                ' This is Nothing when no WPF Application object exists in the AppDomain.
-                Return DirectCast(Global.System.Windows.Application.Current, Global.System.Windows.Application)
+                ' Nothing unless the running WPF Application is this class; its Shared Info works regardless.
+                Return TryCast(Global.System.Windows.Application.Current, Application)
             End Get
         End Property
         ''' <summary>

@@ -66,7 +66,7 @@ Namespace FileExplorer.ViewModel
                 Children = New ObservableCollection(Of TreeViewItemViewModel)
                 ' Drives that are not ready are skipped, for example a card reader with no card.
                 ' The order is by drive name, so C:\ comes before D:\.
-                For Each directory In My.Computer.FileSystem.Drives.Where(Function(d) d.IsReady).OrderBy(Function(d) d.Name).Select(Function(d) d)
+                For Each directory As DriveInfo In My.Computer.FileSystem.Drives.Where(Function(d) d.IsReady).OrderBy(Function(d) d.Name).Select(Function(d) d)
                     Children.Add(New DriveTreeViewItemModel(directory, Me, DoLoadFiles, IsEditable, FileFilter))
                 Next
             Catch ex As Exception
