@@ -1,17 +1,8 @@
-using CynoDor.Extensions.WPF.Controls.WindowsDialogs;
 using CynoDor.Gis.MapInfo64.Contracts;
 using CynoDor.Gis.MapInfo64.Error;
 using CynoDor.Gis.MapInfo64.Extensions;
-using CynoDor.Gis.MapInfo64.Extensions.CommandLogger;
-using CynoDor.Gis.MapInfo64.Layout.MapLayout;
-using CynoDor.Gis.MapInfo64.Layout.MapLayout.Window;
-using CynoDor.Gis.MapInfo64.Layout.MapLayout.Window.MapWindow;
-using CynoDor.Gis.MapInfo64.MapCommands;
 using CynoDor.Gis.MapInfo64.Serializer;
-using CynoDor.Gis.MapInfo64.Storage;
 using CynoDor.Gis.MapInfo64.TextResources;
-using CynoDor.NonUi.Assistant;
-using CynoDor.Unmanaged.MapInfo;
 using MapInfo.Types;
 using System;
 using System.Collections.Generic;
@@ -230,17 +221,17 @@ namespace CynoDor.Gis.MapInfo64.Ribbon
             {
                 return GetWindowTooltip(reqs);
             }
-            if (reqs.Editable != Control.EditableEnum.None && reqs.Selection != Control.SelectionEnum.None)
+            if (reqs.Editable != Control.BoolEnum.None && reqs.Selection != Control.BoolEnum.None)
             {
                 // Each resource lookup falls back to the generic DefaultDisabledText when its
                 // specific key has no value.
                 return GetResourceString("DefaultDisabledTextRequiresSelectionEditable", GetResourceString("DefaultDisabledText", string.Empty));
             }
-            if (reqs.Editable != Control.EditableEnum.None)
+            if (reqs.Editable != Control.BoolEnum.None)
             {
                 return GetResourceString("DefaultDisabledTextRequiresLayerEditable", GetResourceString("DefaultDisabledText", string.Empty));
             }
-            if (reqs.Selection != Control.SelectionEnum.None)
+            if (reqs.Selection != Control.BoolEnum.None)
             {
                 return GetResourceString("DefaultDisabledTextRequiresSelection", GetResourceString("DefaultDisabledText", string.Empty));
             }
