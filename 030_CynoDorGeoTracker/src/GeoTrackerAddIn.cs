@@ -6,7 +6,7 @@ using System.Windows.Interop;
 using CynoDor.Gis.MapInfo64.AddIn;
 using CynoDor.Gis.MapInfo64.Extensions;
 using CynoDor.GeoTracker.Types;
-using CynoDor.GeoTracker.Types.Data;
+using static CynoDor.GeoTracker.Types.Data;
 using CynoDor.GeoTracker.ViewModels;
 using CynoDor.Project.Contracts.Annotations;
 using CynoDor.RibbonSDK;

@@ -4,7 +4,7 @@ using System.IO;
 using CynoDor.Contracts;
 using CynoDor.Gis.MapInfo64;
 using CynoDor.GeoTracker.Types;
-using CynoDor.GeoTracker.Types.Data;
+using static CynoDor.GeoTracker.Types.Data;
 using CynoDor.GeoTracker.Views;
 using CynoDor.Project.Contracts.Debug;
 using CynoDor.Project.Contracts.Enums;

@@ -3,6 +3,7 @@
 /// </summary>
 public static class ModuleInitializer
 {
+    [System.Runtime.CompilerServices.ModuleInitializer]
     public static void Initialize()
     {
         // Constructing the bootstrapper is enough; its constructor runs Caliburn initialization.

@@ -28,4 +28,15 @@ namespace MapInfo.Types.Data
     {
         string Name { get; }
     }
+
+    /// <summary>The MapBasic column types a table column can have.</summary>
+    public enum ColumnType
+    {
+        Character,
+        Integer,
+        Float,
+        Date,
+        DateTime,
+        Logical
+    }
 }

@@ -13,7 +13,7 @@ using System.Windows.Threading;
 using CynoDor.Gis.MapInfo64;
 using CynoDor.GeoTracker.Types;
 using CynoDor.Shared;
-using CynoDor.Shared.Core.Extensions;
+using CynoDor.Extensions;
 using CynoDor.Shared.Error;
 using MapInfo.Types.Data;
 using TableInfo = CynoDor.GeoTracker.Types.TableInfo;

@@ -1,3 +1,5 @@
+using System;
+using System.Linq.Expressions;
 using System.Reflection;
 using System.Windows;
 using System.Windows.Input;
@@ -9,6 +11,10 @@ namespace CynoDor.GeoTracker.ViewModels
   public abstract class BaseWindowViewModel : Screen
   {
     public abstract int HelpId { get; }
+
+    protected void OnPropertyChanged(string propertyName) => NotifyOfPropertyChange(propertyName);
+
+    protected void OnPropertyChanged<TProperty>(Expression<Func<TProperty>> property) => NotifyOfPropertyChange(property);
 
     protected virtual Window MyView() => GetView() as Window;
 

@@ -1,6 +1,6 @@
 using System;
 using CynoDor.GeoTracker.Tracker;
-using CynoDor.GeoTracker.Types.Data;
+using static CynoDor.GeoTracker.Types.Data;
 using CynoDor.Project.Contracts.Annotations;
 
 namespace CynoDor.GeoTracker.ViewModels
@@ -25,14 +25,14 @@ namespace CynoDor.GeoTracker.ViewModels
     /// Setters compare ordinally and return on equal text, so reloading the same value raises no
     /// change notification.
     /// </summary>
-    [PublicAPI] public string Longitude { get { return longitude; } set { if (string.Equals(longitude, value, StringComparison.Ordinal)) return; longitude = value; OnPropertyChanged(Name.Longitude); } }
-    [PublicAPI] public string Latitude { get { return latitude; } set { if (string.Equals(latitude, value, StringComparison.Ordinal)) return; latitude = value; OnPropertyChanged(Name.Latitude); } }
-    [PublicAPI] public string Altitude { get { return altitude; } set { if (string.Equals(altitude, value, StringComparison.Ordinal)) return; altitude = value; OnPropertyChanged(Name.Altitude); } }
-    [PublicAPI] public string HorizontalAccuracy { get { return horizontalAccuracy; } set { if (string.Equals(horizontalAccuracy, value, StringComparison.Ordinal)) return; horizontalAccuracy = value; OnPropertyChanged(Name.HorizontalAccuracy); } }
-    [PublicAPI] public string VerticalAccuracy { get { return verticalAccuracy; } set { if (string.Equals(verticalAccuracy, value, StringComparison.Ordinal)) return; verticalAccuracy = value; OnPropertyChanged(Name.VerticalAccuracy); } }
-    [PublicAPI] public string Course { get { return course; } set { if (string.Equals(course, value, StringComparison.Ordinal)) return; course = value; OnPropertyChanged(Name.Course); } }
-    [PublicAPI] public string Speed { get { return speed; } set { if (string.Equals(speed, value, StringComparison.Ordinal)) return; speed = value; OnPropertyChanged(Name.Speed); } }
-    [PublicAPI] public string Time { get { return time; } set { if (string.Equals(time, value, StringComparison.Ordinal)) return; time = value; OnPropertyChanged(Name.Time); } }
+    [PublicAPI] public string Longitude { get { return longitude; } set { if (string.Equals(longitude, value, StringComparison.Ordinal)) return; longitude = value; OnPropertyChanged(nameof(Longitude)); } }
+    [PublicAPI] public string Latitude { get { return latitude; } set { if (string.Equals(latitude, value, StringComparison.Ordinal)) return; latitude = value; OnPropertyChanged(nameof(Latitude)); } }
+    [PublicAPI] public string Altitude { get { return altitude; } set { if (string.Equals(altitude, value, StringComparison.Ordinal)) return; altitude = value; OnPropertyChanged(nameof(Altitude)); } }
+    [PublicAPI] public string HorizontalAccuracy { get { return horizontalAccuracy; } set { if (string.Equals(horizontalAccuracy, value, StringComparison.Ordinal)) return; horizontalAccuracy = value; OnPropertyChanged(nameof(HorizontalAccuracy)); } }
+    [PublicAPI] public string VerticalAccuracy { get { return verticalAccuracy; } set { if (string.Equals(verticalAccuracy, value, StringComparison.Ordinal)) return; verticalAccuracy = value; OnPropertyChanged(nameof(VerticalAccuracy)); } }
+    [PublicAPI] public string Course { get { return course; } set { if (string.Equals(course, value, StringComparison.Ordinal)) return; course = value; OnPropertyChanged(nameof(Course)); } }
+    [PublicAPI] public string Speed { get { return speed; } set { if (string.Equals(speed, value, StringComparison.Ordinal)) return; speed = value; OnPropertyChanged(nameof(Speed)); } }
+    [PublicAPI] public string Time { get { return time; } set { if (string.Equals(time, value, StringComparison.Ordinal)) return; time = value; OnPropertyChanged(nameof(Time)); } }
 
     public PositionInfoViewModel() => DisplayName = Globals.Info.GetResourceString(UiResourceKey.PositionInfoTitle, "");
 

@@ -4,7 +4,7 @@ using System.Drawing;
 using System.Windows;
 using System.Windows.Media.Imaging;
 using CynoDor.GeoTracker.Types;
-using CynoDor.GeoTracker.Types.Data;
+using static CynoDor.GeoTracker.Types.Data;
 using CynoDor.Gis.MapInfo64.Extensions;
 using CynoDor.Shared.Extensions;
 using CynoDor.SharedUI.Services.Contracts;

@@ -10,7 +10,7 @@ namespace CynoDor.GeoTracker.Views
             InitializeComponent();
             // Rounded corners are applied after InitializeComponent, once the window object is
             // fully built.
-            SafeNativeMethods.SetRoundedCorners(this, NativeMethods.DWM_WINDOW_CORNER_PREFERENCE.Round);
+            SafeNativeMethods.SetRoundedCorners(this, NativeMethods.DWM_WINDOW_CORNER_PREFERENCE.DWMWCP_ROUND);
         }
     }
 }
