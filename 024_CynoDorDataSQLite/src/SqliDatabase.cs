@@ -14,7 +14,7 @@ using CynoDor.Data.SQLite.DataTypes;
 
 namespace CynoDor.Data.SQLite
 {
-	public class SqliDatabase : IDatabase, IDisposable
+	public partial class SqliDatabase : IDatabase, IDisposable
 	{
 		#region Fields
 

@@ -4,7 +4,7 @@ using System.Data;
 using System.Linq;
 using System.Runtime.InteropServices;
 using System.Text;
-using DataTools;
+using static CynoDor.Data.DataTools;
 using CynoDor.Contracts;
 using CynoDor.Contracts.Data;
 using CynoDor.Contracts.Gis;
@@ -92,7 +92,7 @@ namespace CynoDor.Data.PostgreSQL
         /// PrÃ¼ft ob die benannte Datenbank auf dem DBMS vorhanden ist.
         /// </summary>
         /// <param name="databaseName">Der Name der Datenbank</param>
-        public bool DataBaseExists(string databaseName)
+        public bool DatabaseExists(string databaseName)
         {
             var connection = this.GetMasterConnection();
             try
@@ -1109,7 +1109,7 @@ namespace CynoDor.Data.PostgreSQL
         {
             switch (expression)
             {
-                case IGisData.DbExpression.Length:
+                case IGisData.DbExpression.Len:
                     // The cast to text lets LENGTH also take numbers and dates.
                     return $@"LENGTH(({arguments[0]})::text)";
 
@@ -1121,13 +1121,13 @@ namespace CynoDor.Data.PostgreSQL
                     return $@"EXTRACT({expression} FROM {arguments[0]})";
                 case IGisData.DbExpression.IsNull:
                     return $@"CASE WHEN {arguments[0]} IS NULL THEN {arguments[1]} ELSE {arguments[0]} END";
-                case IGisData.DbExpression.DateString:
+                case IGisData.DbExpression.ConvertToDate:
                     return $@"({arguments[0]})::date";
-                case IGisData.DbExpression.XmlString:
+                case IGisData.DbExpression.ConvertToXml:
                     return $@"({arguments[0]})::xml";
-                case IGisData.DbExpression.Integer:
+                case IGisData.DbExpression.ConvertToInt:
                     return $@"({arguments[0]})::int";
-                case IGisData.DbExpression.String:
+                case IGisData.DbExpression.ConvertToVarchar:
                     // String expects two arguments, and arguments[1] is the length. An empty
                     // length gives an unbounded text cast.
                     if (arguments[1].IsEmpty())
@@ -1136,20 +1136,20 @@ namespace CynoDor.Data.PostgreSQL
                     }
 
                     return $@"({arguments[0]})::varchar({arguments[1]})";
-                case IGisData.DbExpression.PointFromText:
+                case IGisData.DbExpression.ConvertToGeom:
                     return $@"('{arguments[0]}')::geometry";
-                case IGisData.DbExpression.GeomFromText:
+                case IGisData.DbExpression.ConvertWktToGeom:
                     // The SRID is optional. For example ST_GeomFromText('POINT(1 2)', 4326), or
                     // without the second argument when it is left out.
                     var srridSql = arguments.Length > 1 ? $", {arguments[1]}" : "";
-                    return $@"ST_GeomFromText('{arguments[0]}'{srridSql})";
+                    return $@"ST_GeomFromText({arguments[0]}{srridSql})";
                 case IGisData.DbExpression.ConvertGeomToWkt:
                     return $@"ST_AsText({arguments[0]})";
                 case IGisData.DbExpression.Concat:
                     return arguments.Join(" || ");
-                case IGisData.DbExpression.True:
+                case IGisData.DbExpression.BoolTrue:
                     return "True";
-                case IGisData.DbExpression.False:
+                case IGisData.DbExpression.BoolFalse:
                     return "False";
                 default:
                     // Any other expression is emitted as a function call named after the enum
@@ -2081,11 +2081,11 @@ namespace CynoDor.Data.PostgreSQL
         /// Erstellt eine Datenbank auf dem SQL-Server.
         /// </summary>
         /// <param name="databaseName">Der Name der Datenbank.</param>
-        public void CreateDataBase(string databaseName)
+        public void CreateDatabase(string databaseName)
         {
             // The name is put in double quotes, so it keeps its case. The overload taking a
             // template inserts the name unquoted.
-            this.CreateDataBase("\"" + databaseName + "\"", null);
+            this.CreateDatabase("\"" + databaseName + "\"", null);
         }
 
         /// <summary>
@@ -2093,7 +2093,7 @@ namespace CynoDor.Data.PostgreSQL
         /// </summary>
         /// <param name="databaseName">Der Name der Datenbank.</param>
         /// <param name="template">Das Template</param>
-        public void CreateDataBase(string databaseName, string template)
+        public void CreateDatabase(string databaseName, string template)
         {
             var connection = this.GetMasterConnection();
             try
