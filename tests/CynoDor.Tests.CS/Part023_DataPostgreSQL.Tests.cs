@@ -1,0 +1,163 @@
+using System;
+using System.Collections.Generic;
+using System.Data;
+using System.Linq;
+using CynoDor.Contracts.Data;
+using CynoDor.Contracts.Gis;
+using CynoDor.Data.PostgreSQL;
+using Xunit;
+
+namespace CynoDor.Tests
+{
+    /// <summary>
+    /// PgDatabase against a PostgreSQL server: PGHOST, PGPORT, PGUSER, PGPASSWORD, PGDATABASE
+    /// (defaults 127.0.0.1:5432, cynodor/cynodor, cynodor_test; .ci/run sets the server up).
+    /// </summary>
+    public class Part023_DataPostgreSQL
+    {
+        private static string Env(string name, string value) => Environment.GetEnvironmentVariable(name) is string v && v != "" ? v : value;
+
+        private static PgSettings Settings(int? port = null) => new PgSettings(Env("PGHOST", "127.0.0.1"), port ?? int.Parse(Env("PGPORT", "5432")),
+            Env("PGUSER", "cynodor"), Env("PGPASSWORD", "cynodor"), Env("PGDATABASE", "cynodor_test"), "public");
+
+        private static string NewName() => "t023_" + Guid.NewGuid().ToString("N").Substring(0, 10);
+
+        private static DataTable Persons(string name)
+        {
+            var dt = new DataTable(name);
+            dt.Columns.Add("id", typeof(int));
+            dt.Columns.Add("name", typeof(string)).MaxLength = 20;
+            dt.Columns.Add("amount", typeof(decimal));
+            dt.PrimaryKey = new[] { dt.Columns["id"] };
+            dt.Rows.Add(1, "Anna", 1.5m);
+            dt.Rows.Add(2, "O'Brien", 2m);
+            return dt;
+        }
+
+        private static object Scalar(PgDatabase db, string sql, int id) =>
+            db.ExecuteScalar(sql, CommandType.Text, new List<IDatabase.DataParameter> { new IDatabase.DataParameter("id", id) });
+
+        [Fact]
+        public void TableFromDataTable_IsCreatedFilledUpdatedReadAndDropped()
+        {
+            var name = NewName();
+            using (var db = new PgDatabase(Settings()))
+            {
+                Assert.True(db.DatabaseExists(Env("PGDATABASE", "cynodor_test")));
+                db.CreateTableFromDatatableWithContent(Persons(name), name);
+                try
+                {
+                    Assert.True(db.TableExists(name));
+                    var read = db.GetDataTable(name);
+                    Assert.Equal(2, read.Rows.Count);
+                    read.Rows.Find(2)["name"] = "Bert";
+                    read.Rows.Add(3, "Carl", 3.25m);
+                    read.Rows.Find(1).Delete();
+                    Assert.True(db.UpdateDataTable(read));
+
+                    var table = db.HandleTableName(name);
+                    Assert.Equal("Bert", Scalar(db, $"SELECT name FROM {table} WHERE id = @id", 2));
+                    Assert.Equal(3.25m, Scalar(db, $"SELECT amount FROM {table} WHERE id = @id", 3));
+                    Assert.Equal(new[] { 2, 3 }, db.GetDataTable(name).Rows.Cast<DataRow>().Select(r => (int)r["id"]).OrderBy(i => i));
+                }
+                finally
+                {
+                    db.DropTable(name);
+                }
+                Assert.False(db.TableExists(name));
+            }
+        }
+
+        [Fact]
+        public void Schema_ListsTablesColumnsAndTableInfo()
+        {
+            var name = NewName();
+            using (var db = new PgDatabase(Settings()))
+            {
+                db.CreateTableFromDatatableWithContent(Persons(name), name);
+                try
+                {
+                    var table = db.GetTables("public").Single(t => t.Name == name);
+                    Assert.Equal(DbTableType.Table, table.TableType);
+                    Assert.Equal(new[] { "id", "name", "amount" }, db.GetColumnList(name));
+                    Assert.True(db.ColumnExists(name, "amount"));
+                    Assert.Equal(new[] { "id" }, db.GetPrimaryKeyColumnNames(name));
+
+                    var info = db.GetTableInfo(name);
+                    var columns = info.ColumnInfos.ToDictionary(c => c.ColumnName);
+                    Assert.Equal(typeof(int).FullName, columns["id"].DataTypeFullName);
+                    Assert.False(columns["id"].AllowNull);
+                    Assert.Equal(typeof(string).FullName, columns["name"].DataTypeFullName);
+                    Assert.Equal(20, columns["name"].ColumnSize);
+                    Assert.Equal(typeof(decimal).FullName, columns["amount"].DataTypeFullName);
+                    Assert.Contains(info.ConstraintInfos, c => c.ColumnNames.Contains("id"));
+                }
+                finally
+                {
+                    db.DropTable(name);
+                }
+            }
+        }
+
+        [Fact]
+        public void Transaction_RollbackDiscardsAndCommitKeeps()
+        {
+            var name = NewName();
+            using (var db = new PgDatabase(Settings()))
+            {
+                db.CreateTableFromDatatableWithContent(Persons(name), name);
+                try
+                {
+                    var insert = $"INSERT INTO {db.HandleTableName(name)} (id, name) VALUES (@id, @name)";
+                    var count = $"SELECT count(*) FROM {db.HandleTableName(name)}";
+                    db.BeginTransaction();
+                    db.ExecuteNonQuery(insert, CommandType.Text, new List<IDatabase.DataParameter> { new IDatabase.DataParameter("id", 10), new IDatabase.DataParameter("name", "x") });
+                    Assert.Equal(3L, db.ExecuteScalar(count));
+                    db.RollbackTransaction();
+                    Assert.False(db.HasTransaction);
+                    Assert.Equal(2L, db.ExecuteScalar(count));
+
+                    db.BeginTransaction();
+                    db.ExecuteNonQuery(insert, CommandType.Text, new List<IDatabase.DataParameter> { new IDatabase.DataParameter("id", 11), new IDatabase.DataParameter("name", "y") });
+                    db.CommitTransaction();
+                    using (var other = new PgDatabase(Settings()))
+                        Assert.Equal(3L, other.ExecuteScalar(count));
+                }
+                finally
+                {
+                    db.DropTable(name);
+                }
+            }
+        }
+
+        [Theory]
+        [InlineData(IGisData.DbExpression.Len, "LENGTH((a)::text)")]
+        [InlineData(IGisData.DbExpression.IsNull, "CASE WHEN a IS NULL THEN b ELSE a END")]
+        [InlineData(IGisData.DbExpression.ConvertToVarchar, "(a)::varchar(b)")]
+        [InlineData(IGisData.DbExpression.ConvertWktToGeom, "ST_GeomFromText(a, b)")]
+        [InlineData(IGisData.DbExpression.ConvertGeomToWkt, "ST_AsText(a)")]
+        [InlineData(IGisData.DbExpression.Concat, "a || b")]
+        [InlineData(IGisData.DbExpression.BoolTrue, "True")]
+        public void Sql_ExpressionsAndQuoting(IGisData.DbExpression expression, string expected)
+        {
+            var db = new PgDatabase(Settings());
+            Assert.Equal(expected, db.GetExpression(expression, "a", "b"));
+            Assert.Equal("'O''Brien'", db.Hq("O'Brien"));
+            Assert.Equal("\"geo\".\"My Table\"", db.HandleTableName("geo", "My Table"));
+            Assert.Equal("\"public\".\"t\"", db.HandleTableName("", "t"));
+        }
+
+        [Fact]
+        public void Errors_MissingTableAndBadConnectionThrow()
+        {
+            using (var db = new PgDatabase(Settings()))
+            {
+                Assert.False(db.TableExists("t023_missing"));
+                Assert.ThrowsAny<Exception>(() => db.GetDataTable("t023_missing"));
+                Assert.False(db.HasTransaction);
+            }
+            using (var db = new PgDatabase(Settings(port: 1)))
+                Assert.ThrowsAny<Exception>(() => db.ExecuteScalar("SELECT 1"));
+        }
+    }
+}
