@@ -4,7 +4,7 @@ using CynoDor.Contracts.Data;
 namespace CynoDor.Data.SQLite.DataTypes
 {
 	/// <summary>
-	/// A column of a SQLite table: the declared type (DataType, e.g. "VARCHAR(50)") gives the
+	/// A column of a SQLite table: the declared type (DataType, e.g. "VARCHAR") gives the
 	/// .NET Type; the FDO type of fdo_columns, where the database has that table, is DataType2.
 	/// </summary>
 	public class SqliColumn : IColumn
@@ -43,8 +43,8 @@ namespace CynoDor.Data.SQLite.DataTypes
 		public string DisplayName { get; set; }
 
 		/// <summary>
-		/// Setting the declared type sets Type, Searchable and, from "(n)" or "(p, s)", the
-		/// length and decimal places.
+		/// Setting the declared type name (as the reader's schema gives it, without a size) sets
+		/// Type and Searchable.
 		/// </summary>
 		public string DataType
 		{
@@ -53,16 +53,6 @@ namespace CynoDor.Data.SQLite.DataTypes
 			{
 				_dataType = value;
 				var typeName = (value ?? "").Trim().ToLower();
-				var bracket = typeName.IndexOf('(');
-				if (bracket >= 0)
-				{
-					var sizes = typeName.Substring(bracket + 1).TrimEnd(')').Split(',');
-					int.TryParse(sizes[0].Trim(), out var length);
-					DataTypeLength = length;
-					if (sizes.Length > 1 && int.TryParse(sizes[1].Trim(), out var decimals)) DataTypeDecimalplaces = decimals;
-					typeName = typeName.Substring(0, bracket).Trim();
-				}
-
 				Searchable = true;
 				switch (typeName)
 				{
