@@ -22,14 +22,6 @@ namespace CynoDor.Extensions
         }
 
         /// <summary>
-        /// True when the string has text; with ignoreWhiteSpace, text of blanks only counts as empty.
-        /// </summary>
-        public static bool IsNotEmpty(this string value, bool ignoreWhiteSpace)
-        {
-            return ignoreWhiteSpace ? !string.IsNullOrWhiteSpace(value) : !string.IsNullOrEmpty(value);
-        }
-
-        /// <summary>
         /// True when the value is not its type's default (0, false, Guid.Empty...).
         /// </summary>
         public static bool IsNotEmpty<T>(this T value) where T : struct
