@@ -130,6 +130,39 @@ namespace CynoDor.Tests
             }
         }
 
+        [Fact]
+        public void Ddl_CreateTableFromTableInfoAndChangeColumnsAndIndex()
+        {
+            var name = NewName();
+            using (var db = new PgDatabase(Settings()))
+            {
+                var code = new CynoDor.Data.DataTools.ColumnInfo { ColumnName = "code", DataTypeFullName = typeof(string).FullName, ColumnSize = 8, AllowNull = false };
+                var info = new CynoDor.Data.DataTools.TableInfo { TableName = name };
+                info.ColumnInfos.Add(code);
+                info.ColumnInfos.Add(new CynoDor.Data.DataTools.ColumnInfo { ColumnName = "flag", DataTypeFullName = typeof(bool).FullName, AllowNull = true });
+                db.CreateTable(info);
+                try
+                {
+                    db.AddColumn(name, new CynoDor.Data.DataTools.ColumnInfo { ColumnName = "amount", DataTypeFullName = typeof(decimal).FullName, ColumnSize = 12, ColumnDecimalPlaces = 3, AllowNull = true });
+                    db.DropColumn(name, "flag");
+                    var columns = db.GetTableInfo(name).ColumnInfos.ToDictionary(c => c.ColumnName);
+                    Assert.Equal(new[] { "code", "amount" }, columns.Keys);
+                    Assert.Equal(8, columns["code"].ColumnSize);
+                    Assert.False(columns["code"].AllowNull);
+                    Assert.Equal(3, columns["amount"].ColumnDecimalPlaces);
+
+                    var index = CynoDor.Data.DataTools.IndexInfo.NewUniqueIndex(name, "ux_" + name, code);
+                    Assert.False(db.IndexExists(index));
+                    db.CreateIndex(index);
+                    Assert.True(db.IndexExists(index));
+                }
+                finally
+                {
+                    db.DropTable(name);
+                }
+            }
+        }
+
         [Theory]
         [InlineData(IGisData.DbExpression.Len, "LENGTH((a)::text)")]
         [InlineData(IGisData.DbExpression.IsNull, "CASE WHEN a IS NULL THEN b ELSE a END")]
