@@ -131,6 +131,30 @@ namespace CynoDor.Tests
         }
 
         [Fact]
+        public void Geometry_IsReadAsWktAndWrittenFromWkt()
+        {
+            var name = NewName();
+            using (var db = new PgDatabase(Settings()))
+            {
+                db.ExecuteNonQuery($"CREATE TABLE {db.HandleTableName(name)} (id integer PRIMARY KEY, geom geometry)");
+                try
+                {
+                    db.ExecuteNonQuery($"INSERT INTO {db.HandleTableName(name)} VALUES (1, ST_GeomFromText('POINT(1 2)'))");
+                    var dt = db.GetDataTableGeom(name, "");
+                    Assert.Equal("POINT(1 2)", dt.Rows[0]["geom"]);
+                    dt.Rows[0]["geom"] = "POINT(3 4)";
+                    dt.Rows.Add(2, "LINESTRING(0 0,1 1)");
+                    Assert.True(db.UpdateDataTableGeom(dt));
+                    Assert.Equal(new[] { "POINT(3 4)", "LINESTRING(0 0,1 1)" }, db.GetList($"SELECT ST_AsText(geom) FROM {db.HandleTableName(name)} ORDER BY id"));
+                }
+                finally
+                {
+                    db.DropTable(name);
+                }
+            }
+        }
+
+        [Fact]
         public void Ddl_CreateTableFromTableInfoAndChangeColumnsAndIndex()
         {
             var name = NewName();
