@@ -302,7 +302,7 @@ Public Class DataTools
         Public Property AutoColumns As Boolean Implements ITableInfo.AutoColumns
         Public Property AutoColumnsTableName As String Implements ITableInfo.AutoColumnsTableName
         Private _columnInfos As List(Of IColumnInfo)
-        Public ReadOnly Property ColumnInfos As List(Of IColumnInfo) Implements ITableInfo.ColumnInfos
+        Public Property ColumnInfos As List(Of IColumnInfo) Implements ITableInfo.ColumnInfos
             Get
                 ' Created on first access, so callers never see Nothing and can add entries
                 ' directly.
@@ -311,46 +311,61 @@ Public Class DataTools
                 End If
                 Return _columnInfos
             End Get
+            Set(value As List(Of IColumnInfo))
+                _columnInfos = value
+            End Set
         End Property
 
         Private _indexInfos As List(Of IIndexInfo)
-        Public ReadOnly Property IndexInfos As List(Of IIndexInfo) Implements ITableInfo.IndexInfos
+        Public Property IndexInfos As List(Of IIndexInfo) Implements ITableInfo.IndexInfos
             Get
                 If _indexInfos Is Nothing Then
                     _indexInfos = New List(Of IIndexInfo)
                 End If
                 Return _indexInfos
             End Get
+            Set(value As List(Of IIndexInfo))
+                _indexInfos = value
+            End Set
         End Property
 
         Private _relationShipInfos As List(Of IRelationShipInfo)
-        Public ReadOnly Property RelationShipInfos As List(Of IRelationShipInfo) Implements ITableInfo.RelationShipInfos
+        Public Property RelationShipInfos As List(Of IRelationShipInfo) Implements ITableInfo.RelationShipInfos
             Get
                 If _relationShipInfos Is Nothing Then
                     _relationShipInfos = New List(Of IRelationShipInfo)
                 End If
                 Return _relationShipInfos
             End Get
+            Set(value As List(Of IRelationShipInfo))
+                _relationShipInfos = value
+            End Set
         End Property
 
         Private _triggerInfos As List(Of ITriggerInfo)
-        Public ReadOnly Property TriggerInfos As List(Of ITriggerInfo) Implements ITableInfo.TriggerInfos
+        Public Property TriggerInfos As List(Of ITriggerInfo) Implements ITableInfo.TriggerInfos
             Get
                 If _triggerInfos Is Nothing Then
                     _triggerInfos = New List(Of ITriggerInfo)
                 End If
                 Return _triggerInfos
             End Get
+            Set(value As List(Of ITriggerInfo))
+                _triggerInfos = value
+            End Set
         End Property
 
-        Private _constraintInfos As List(Of ConstraintInfo)
-        Public ReadOnly Property ConstraintInfos As List(Of ConstraintInfo)
+        Private _constraintInfos As List(Of IConstraintInfo)
+        Public Property ConstraintInfos As List(Of IConstraintInfo) Implements ITableInfo.ConstraintInfos
             Get
                 If _constraintInfos Is Nothing Then
-                    _constraintInfos = New List(Of ConstraintInfo)
+                    _constraintInfos = New List(Of IConstraintInfo)
                 End If
                 Return _constraintInfos
             End Get
+            Set(value As List(Of IConstraintInfo))
+                _constraintInfos = value
+            End Set
         End Property
 
         Public Function ContainsConstraint(constraintName As String) As Boolean
@@ -373,7 +388,7 @@ Public Class DataTools
             Return Nothing
         End Function
 
-        Public Function ContainsColumn(columnName As String) As Boolean
+        Public Function ContainsColumn(columnName As String) As Boolean Implements ITableInfo.ContainsColumn
             ' The loop casts every entry to ColumnInfo, so ColumnInfos must hold only ColumnInfo
             ' objects. The name match ignores case.
             For Each item As ColumnInfo In ColumnInfos
@@ -383,7 +398,7 @@ Public Class DataTools
             Next
             Return False
         End Function
-        Public Function GetColumnInfo(columnName As String) As IColumnInfo
+        Public Function GetColumnInfo(columnName As String) As IColumnInfo Implements ITableInfo.GetColumnInfo
             For Each item As ColumnInfo In ColumnInfos
                 If item.ColumnName.ToLower = columnName.ToLower Then
                     Return item
@@ -392,15 +407,16 @@ Public Class DataTools
             Return Nothing
         End Function
 
-        Public Function GetColumnNames() As List(Of String)
+        Public Function GetColumnNames() As List(Of String) Implements ITableInfo.GetColumnNames
             Return ColumnInfos.Select(Function(ci) ci.ColumnName).ToList()
         End Function
 
     End Class
 
     Public Class ConstraintInfo
+        Implements IConstraintInfo
         Private _columnNames As List(Of String)
-        Public Property ColumnNames As List(Of String)
+        Public Property ColumnNames As List(Of String) Implements IConstraintInfo.ColumnNames
             Get
                 ' The setter may store Nothing, and the next read then replaces it with a new
                 ' empty list.
@@ -421,15 +437,24 @@ Public Class DataTools
 
         Public [Type] As ConstraintType
 
+        Private Property IConstraintInfo_Type As IConstraintInfo.ConstraintType Implements IConstraintInfo.Type
+            Get
+                Return CType([Type], IConstraintInfo.ConstraintType)
+            End Get
+            Set(value As IConstraintInfo.ConstraintType)
+                [Type] = CType(value, ConstraintType)
+            End Set
+        End Property
+
         Private _Name As String
-        Public ReadOnly Property Name As String
+        Public ReadOnly Property Name As String Implements IConstraintInfo.Name
             Get
                 Return _Name
             End Get
         End Property
 
         Private _Constraint As String
-        Public Property Constraint As String
+        Public Property Constraint As String Implements IConstraintInfo.Constraint
             Get
                 Return _Constraint
             End Get
@@ -482,7 +507,7 @@ Public Class DataTools
         ''' nullability counts unless ignoreNullable is True, and size counts only for string
         ''' columns.
         ''' </summary>
-        Public Overloads Function Equals(x As IColumnInfo, y As IColumnInfo, ignoreNullable As Boolean) As Boolean
+        Public Overloads Function Equals(x As IColumnInfo, y As IColumnInfo, ignoreNullable As Boolean) As Boolean Implements IColumnInfo.Equals
             If Not ignoreNullable Then
                 If x.AllowNull <> y.AllowNull Then Return False
             End If
@@ -515,10 +540,10 @@ Public Class DataTools
             Return Equals(Me, other)
         End Function
 
-        Public Overloads Function Equals(other As IColumnInfo) As Boolean
+        Public Overloads Function Equals(other As IColumnInfo) As Boolean Implements IColumnInfo.Equals
             Return Equals(Me, other, ignoreNullable:=False)
         End Function
-        Public Overloads Function Equals(other As IColumnInfo, ignoreNullable As Boolean) As Boolean
+        Public Overloads Function Equals(other As IColumnInfo, ignoreNullable As Boolean) As Boolean Implements IColumnInfo.Equals
             Return Equals(Me, other, ignoreNullable)
         End Function
     End Class

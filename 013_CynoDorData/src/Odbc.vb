@@ -313,7 +313,7 @@ Public Class Odbc
             Me.New()
             _server = server
             _database = database
-            _IntegratedSecurity = username IsNot Nothing AndAlso username.Length > 0
+            _IntegratedSecurity = username Is Nothing OrElse username.Length = 0
             _UserName = username
             _Password = password
             Me.Dsn = dsn
