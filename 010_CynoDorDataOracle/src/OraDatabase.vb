@@ -97,16 +97,16 @@ Public Class OraDatabase
 
 #Region "Informationen über die Datenbank"
 
-	Public Function GetSelectAllQuery(tableName As String, schema As String) As String Implements IQuery.GetSelectAllQuery
+	Public Function GetSelectAllQuery(tableName As String, schema As String) As String
 		Return String.Format("select * from {0}", HandleTableName(schema, tableName))
 	End Function
 
 	<Obsolete("Nicht benutzen -> ohne Schema")>
-	Public Function GetDataTable(tableName As String) As DataTable Implements ISelect.GetDataTable
+	Public Function GetDataTable(tableName As String) As DataTable Implements IDatabase.GetDataTable
 		Return GetDataTable(tableName, "")
 	End Function
 
-	Public Function GetDataTable(tableName As String, query As String, Optional addKey As Boolean = True) As DataTable Implements ISelect.GetDataTable
+	Public Function GetDataTable(tableName As String, query As String, Optional addKey As Boolean = True) As DataTable Implements IDatabase.GetDataTable
 		Return GetDataTable(tableName, query, CommandType.Text, Nothing, addKey)
 	End Function
 
@@ -114,7 +114,7 @@ Public Class OraDatabase
 															 cmdText As String,
 															 cmdTyp As CommandType,
 															 params As List(Of IDatabase.DataParameter),
-															 Optional addKey As Boolean = True) As DataTable Implements ISelect.GetDataTable
+															 Optional addKey As Boolean = True) As DataTable Implements IDatabase.GetDataTable
 		Dim da As OracleDataAdapter = Nothing
 		Dim con As OracleConnection = Nothing
 
@@ -170,7 +170,7 @@ Public Class OraDatabase
 
 #Region "Datenänderungen: ExecuteQuery, ExecuteScalar, ExecuteNonQuery, ..."
 
-	Public Function ExecuteScalar(query As String) As Object
+	Public Function ExecuteScalar(query As String) As Object Implements IDatabase.ExecuteScalar
 		Return ExecuteScalar(query, CommandType.Text, Nothing, Nothing)
 	End Function
 
@@ -183,7 +183,7 @@ Public Class OraDatabase
 	Public Function ExecuteScalar(cmdText As String,
 																cmdTyp As CommandType,
 																timeoutVal As Integer?,
-																params As List(Of IDatabase.DataParameter)) As Object Implements IDatabase.ExecuteScalar
+																params As List(Of IDatabase.DataParameter)) As Object
 		Dim scmd As OracleCommand = Nothing
 		Dim con As OracleConnection = Nothing
 
@@ -219,7 +219,7 @@ Public Class OraDatabase
 
 	End Function
 
-	Public Function ExecuteNonQuery(query As String) As Integer Implements IExecuteNonQuery.ExecuteNonQuery
+	Public Function ExecuteNonQuery(query As String) As Integer Implements IDatabase.ExecuteNonQuery
 		Return ExecuteNonQuery(query, CommandType.Text, Nothing)
 	End Function
 
@@ -227,7 +227,7 @@ Public Class OraDatabase
 	''' With ignoreError, any failure yields 0 instead of an exception. Without it, the
 	''' exception is rethrown unchanged.
 	''' </summary>
-	Public Function ExecuteNonQuery(query As String, ignoreError As Boolean) As Integer Implements IExecuteNonQuery.ExecuteNonQuery
+	Public Function ExecuteNonQuery(query As String, ignoreError As Boolean) As Integer
 		Try
 			Return ExecuteNonQuery(query, CommandType.Text, Nothing)
 		Catch ex As Exception
@@ -240,7 +240,7 @@ Public Class OraDatabase
 
 	Public Function ExecuteNonQuery(cmdText As String,
 																	cmdTyp As CommandType,
-																	params As List(Of IDatabase.DataParameter)) As Integer Implements IExecuteNonQuery.ExecuteNonQuery
+																	params As List(Of IDatabase.DataParameter)) As Integer Implements IDatabase.ExecuteNonQuery
 		Dim scmd As OracleCommand = Nothing
 		Dim con As OracleConnection = Nothing
 
@@ -267,7 +267,7 @@ Public Class OraDatabase
 		End Try
 	End Function
 
-	Public Function ExecuteNonQueryBatch(query As String) As Integer Implements IExecuteNonQueryBatch.ExecuteNonQueryBatch
+	Public Function ExecuteNonQueryBatch(query As String) As Integer
 		Return ExecuteNonQueryBatch(query, _
 																CommandType.Text, _
 																Nothing)
@@ -275,7 +275,7 @@ Public Class OraDatabase
 
 	Public Function ExecuteNonQueryBatch(cmdText As String,
 																			 cmdTyp As CommandType,
-																			 params As List(Of IDatabase.DataParameter)) As Integer Implements IExecuteNonQueryBatch.ExecuteNonQueryBatch
+																			 params As List(Of IDatabase.DataParameter)) As Integer
 		Dim scmd As OracleCommand = Nothing
 		Dim con As OracleConnection = Nothing
 
@@ -314,7 +314,7 @@ Public Class OraDatabase
 
 #Region "Table / View Infos"
 
-	Public Function TableExists(tableName As String, Optional schema As String = "") As Boolean Implements ISchema.TableExists
+	Public Function TableExists(tableName As String, Optional schema As String = "") As Boolean Implements IDatabase.TableExists
 		Return TableExistsBase(tableName, schema) OrElse TableExistsView(tableName, schema)
 	End Function
 
@@ -331,7 +331,7 @@ Public Class OraDatabase
 		Return ObjectExtensions.ConvertToInt(ExecuteScalar(cmdText), -1) > 0
 	End Function
 
-	Public Function GetColumnList(tableName As String, Optional schema As String = "") As List(Of String) Implements IColumns.GetColumnList
+	Public Function GetColumnList(tableName As String, Optional schema As String = "") As List(Of String) Implements IDatabase.GetColumnList
 		Return GetColumns(tableName, schema).Select(Function(c) c.Name).ToList
 	End Function
 
@@ -339,7 +339,7 @@ Public Class OraDatabase
 	''' Returns the first matching row, or Nothing if the column does not exist. Unlike
 	''' GetColumns, DefaultOrder is always -1.
 	''' </summary>
-	Public Function GetColumn(tableName As String, columnName As String, Optional schema As String = "") As IColumn Implements IColumns.GetColumn
+	Public Function GetColumn(tableName As String, columnName As String, Optional schema As String = "") As IColumn
 		Dim owner As String = GetSchema(schema)
 		Using c As OracleConnection = OpenConnection()
 			Using scmd As OracleCommand = c.CreateCommand()
@@ -382,15 +382,15 @@ Public Class OraDatabase
 	''' <summary>
 	''' If a base table and a view share the name, the base table wins.
 	''' </summary>
-	Public Function GetTableType(tblName As String, Optional schema As String = "") As DbTableType Implements ISchema.GetTableType
-		Return If(TableExistsBase(tblName, schema), DbTableType.Tbl, If(TableExistsView(tblName, schema), DbTableType.View, DbTableType.NotExist))
+	Public Function GetTableType(tblName As String, Optional schema As String = "") As DbTableType
+		Return If(TableExistsBase(tblName, schema), DbTableType.Table, If(TableExistsView(tblName, schema), DbTableType.View, DbTableType.Unknown))
 	End Function
 
-	Public Function GetTableTypeDescription(tblName As String, Optional schema As String = "") As String Implements IGetSchema.GetTableTypeDescription
+	Public Function GetTableTypeDescription(tblName As String, Optional schema As String = "") As String Implements IDatabase.GetTableTypeDescription
 		Return GetTableType(tblName, schema).GetEnumDescription
 	End Function
 
-	Public Function GetConnectionSchemaTable(collectionName As String) As DataTable Implements IGetSchema.GetConnectionSchemaTable
+	Public Function GetConnectionSchemaTable(collectionName As String) As DataTable
 		Dim con As OracleConnection = Nothing
 
 		Try
@@ -406,7 +406,7 @@ Public Class OraDatabase
 		End Try
 	End Function
 
-	Public Function GetSchemaTable(tableName As String, Optional schema As String = "") As DataTable Implements IGetSchema.GetSchemaTable
+	Public Function GetSchemaTable(tableName As String, Optional schema As String = "") As DataTable Implements IDatabase.GetSchemaTable
 		Dim cmd As IDbCommand = Nothing
 		Dim dr As IDataReader = Nothing
 		Dim con As OracleConnection = Nothing
@@ -436,7 +436,7 @@ Public Class OraDatabase
 		End Try
 	End Function
 
-	Public Function GetList(query As String) As List(Of String) Implements IGetSchema.GetList
+	Public Function GetList(query As String) As List(Of String) Implements IDatabase.GetList
 		Return GetList(query, _
 									 CommandType.Text, _
 									 Nothing)
@@ -446,7 +446,7 @@ Public Class OraDatabase
 	''' Reads only the first column and skips null values, so the list can be shorter than the
 	''' number of rows.
 	''' </summary>
-	Public Function GetList(cmdText As String, cmdTyp As CommandType, params As List(Of IDatabase.DataParameter)) As List(Of String) Implements IGetSchema.GetList
+	Public Function GetList(cmdText As String, cmdTyp As CommandType, params As List(Of IDatabase.DataParameter)) As List(Of String) Implements IDatabase.GetList
 		Dim rd As IDataReader = Nothing
 		Dim resList As New List(Of String)
 		Dim con As OracleConnection = Nothing
@@ -489,7 +489,7 @@ Public Class OraDatabase
 	''' Only one transaction per instance. The connection opened here stays open until commit or
 	''' rollback, and every command in between runs on it.
 	''' </summary>
-	Public Sub BeginTransaction() Implements ITransaction.BeginTransaction
+	Public Sub BeginTransaction() Implements IDatabase.BeginTransaction
 		If Me.HasTransaction Then
 			Throw New NotSupportedException("Das DataBase-Objekt besitzt bereits eine Transaktion!")
 		End If
@@ -497,7 +497,7 @@ Public Class OraDatabase
 		_transaction = con.BeginTransaction()
 	End Sub
 
-	Public Sub CommitTransaction() Implements ITransaction.CommitTransaction
+	Public Sub CommitTransaction() Implements IDatabase.CommitTransaction
 		If _transaction Is Nothing Then
 			Exit Sub
 		End If
@@ -512,7 +512,7 @@ Public Class OraDatabase
 		_transaction = Nothing
 	End Sub
 
-	Public Sub RollbackTransaction() Implements ITransaction.RollbackTransaction
+	Public Sub RollbackTransaction() Implements IDatabase.RollbackTransaction
 		If _transaction Is Nothing Then
 			Exit Sub
 		End If
@@ -535,7 +535,7 @@ Public Class OraDatabase
 		Return UpdateDataTable(dt, GetSchema(""))
 	End Function
 
-	Public Function UpdateDataTable(dt As DataTable, schema As String) As Boolean Implements IDatabase.UpdateDataTable
+	Public Function UpdateDataTable(dt As DataTable, schema As String) As Boolean
 		Dim da As OracleDataAdapter = Nothing
 		Dim dcb As OracleCommandBuilder = Nothing
 		Dim con As OracleConnection = Nothing
@@ -593,14 +593,14 @@ Public Class OraDatabase
 
 #Region "Spalten allgemein"
 
-	Public Function ColumnExists(tableName As String, columnName As String, Optional schema As String = "") As Boolean
+	Public Function ColumnExists(tableName As String, columnName As String, Optional schema As String = "") As Boolean Implements IDatabase.ColumnExists
 		Dim schemaTab = GetSchemaTable(tableName, schema)
 		schemaTab.DefaultView.RowFilter = String.Format("ColumnName = '{0}'", columnName)
 
 		Return (schemaTab.DefaultView.Count <> 0)
 	End Function
 
-	Public Function GetColumnDataType(tableName As String, columnName As String, Optional schema As String = "") As String
+	Public Function GetColumnDataType(tableName As String, columnName As String, Optional schema As String = "") As String Implements IDatabase.GetColumnDataType
 		Dim schemaTab = GetSchemaTable(tableName, schema)
 		schemaTab.DefaultView.RowFilter = String.Format("ColumnName = '{0}'", columnName)
 
@@ -612,7 +612,7 @@ Public Class OraDatabase
 		Return DirectCast(schemaTab.DefaultView(0)("DataType"), Type).FullName
 	End Function
 
-	Public Function GetTableInfo(tableName As String, Optional schema As String = "") As ITableInfo
+	Public Function GetTableInfo(tableName As String, Optional schema As String = "") As ITableInfo Implements IDatabase.GetTableInfo
 		Dim schemaTab = GetSchemaTable(tableName, schema)
 
 		If schemaTab.IsNull Then
@@ -660,7 +660,7 @@ Public Class OraDatabase
 	''' used. CEIL rounds up: 1500 bytes gives "2 KB" and 65536 bytes gives "64 KB". With no
 	''' matching segment, the number part is empty.
 	''' </summary>
-	Public Function GetTableSize(tableName As String, Optional schema As String = "") As String Implements ISchema.GetTableSize
+	Public Function GetTableSize(tableName As String, Optional schema As String = "") As String Implements IDatabase.GetTableSize
 		Dim cmdText As String = String.Format("SELECT CEIL(BYTES / 1024 ) FROM USER_SEGMENTS WHERE  SEGMENT_NAME = '{0}'", tableName.ToUpper.Replace("'", "''"))
 		Return String.Format("{0} KB", ExecuteScalar(cmdText))
 	End Function
@@ -669,7 +669,7 @@ Public Class OraDatabase
 
 #Region "Index allgemein"
 
-	Public Function GetPrimaryKeyColumnNames(tableName As String, Optional schema As String = "") As List(Of String)
+	Public Function GetPrimaryKeyColumnNames(tableName As String, Optional schema As String = "") As List(Of String) Implements IDatabase.GetPrimaryKeyColumnNames
 		' Ordered by POSITION, so the first entry is the leading column of the primary key.
 		Dim sqlCmd As String = String.Format("SELECT COLS.COLUMN_NAME FROM ALL_CONSTRAINTS CONS, ALL_CONS_COLUMNS COLS WHERE COLS.TABLE_NAME = '{0}' AND COLS.OWNER = '{1}' AND CONS.CONSTRAINT_TYPE = 'P' AND CONS.CONSTRAINT_NAME = COLS.CONSTRAINT_NAME AND CONS.OWNER = COLS.OWNER ORDER BY COLS.TABLE_NAME, COLS.POSITION", tableName.ToUpper.Replace("'", "''"), GetSchema(schema).ToUpper.Replace("'", "''"))
 		Return GetList(sqlCmd)
@@ -679,7 +679,7 @@ Public Class OraDatabase
 
 #Region "Tabelle"
 
-	Public Sub CreateTable(table As DataTable)
+	Public Sub CreateTable(table As DataTable) Implements IDatabase.CreateTable
 		Dim tabInfo As New DataTools.TableInfo With {.TableName = table.TableName}
 
 		For Each col As DataColumn In table.Columns
@@ -694,7 +694,7 @@ Public Class OraDatabase
 	''' Each matched name is removed, so afterwards colList holds the names not found in the
 	''' table. If a name is listed twice, only one copy is removed per column.
 	''' </summary>
-	Public Sub CreateTable(table As DataTable, ByRef colList As List(Of String))
+	Public Sub CreateTable(table As DataTable, ByRef colList As List(Of String)) Implements IDatabase.CreateTable
 		Dim tabInfo As New DataTools.TableInfo With {.TableName = table.TableName}
 
 		For Each col As DataColumn In table.Columns
@@ -712,7 +712,7 @@ Public Class OraDatabase
 		CreateTable(tabInfo)
 	End Sub
 
-	Public Sub CreateTable(tabInfo As ITableInfo)
+	Public Sub CreateTable(tabInfo As ITableInfo) Implements IDatabase.CreateTable
 		Dim name As String = tabInfo.TableName
 
 		Dim col As String = (From c As IColumnInfo In tabInfo.ColumnInfos
@@ -731,7 +731,7 @@ Public Class OraDatabase
 	''' CONSTRAINTS also removes foreign keys in other tables that reference this one. PURGE
 	''' bypasses the recycle bin, so the table cannot be restored from it.
 	''' </summary>
-	Public Sub DropTable(tableName As String, Optional schema As String = "")
+	Public Sub DropTable(tableName As String, Optional schema As String = "") Implements IDatabase.DropTable
 		If tableName.IsEmpty Then
 			Exit Sub
 		End If
@@ -770,7 +770,7 @@ Public Class OraDatabase
 		End If
 	End Sub
 
-	Public Sub DropView(viewName As String, Optional schema As String = "") Implements IDatabase.DropView
+	Public Sub DropView(viewName As String, Optional schema As String = "")
 		If viewName.IsNotEmpty AndAlso TableExistsView(viewName, GetSchema(schema)) Then
 			Dim cmdText As String = String.Format("DROP VIEW {0}.{1} CASCADE CONSTRAINTS",
 																						GetSchema(schema).ToUpper,
@@ -812,12 +812,12 @@ Public Class OraDatabase
 
 #Region "Andere"
 
-	Public Function DefaultSchema() As String Implements ISchema.DefaultSchema
+	Public Function DefaultSchema() As String Implements IDatabase.DefaultSchema
 		' The session's current schema, or an empty string if the query returns null.
 		Return ObjectExtensions.ConvertToString(ExecuteScalar("SELECT SYS_CONTEXT('USERENV', 'CURRENT_SCHEMA') FROM DUAL"), "")
 	End Function
 
-	Public Function GetSchemaName(tableName As String) As String Implements ISchema.GetSchemaName
+	Public Function GetSchemaName(tableName As String) As String Implements IDatabase.GetSchemaName
 		' The table name is not used. Every table maps to the schema GetSchema resolves.
 		Return GetSchema("")
 	End Function
@@ -829,8 +829,7 @@ Public Class OraDatabase
 
 	Public Function CreateTableFromDatatableWithContent(dataTable As DataTable,
 																											tableName As String,
-																											tableSchema As String) As Boolean _
-		Implements IMisc.CreateTableFromDatatableWithContent
+																											tableSchema As String) As Boolean
 
 		Dim con As OracleConnection = Nothing
 
@@ -883,11 +882,11 @@ Public Class OraDatabase
 		End If
 	End Function
 
-	Public Function QuoteValue(value As String) As String Implements IMisc.Hq
+	Public Function Hq(value As String) As String Implements IDatabase.Hq
 		Return value.Replace("'", "''").Quote("'", "'")
 	End Function
 
-	Public Function HandleDate(value As String) As String Implements IMisc.HandleDate
+	Public Function HandleDate(value As String) As String Implements IDatabase.HandleDate
 		Try
 			Return CDate(value).ToString("'yyyy-MM-dd'")
 		Catch ex As Exception
@@ -895,15 +894,15 @@ Public Class OraDatabase
 		End Try
 	End Function
 
-	Public Function HandleColumnName(value As String) As String Implements IMisc.HandleColumnName
+	Public Function HandleColumnName(value As String) As String Implements IDatabase.HandleColumnName
 		Return value
 	End Function
 
-	Public Function HandleTableName(tableName As String) As String Implements IMisc.HandleTableName
+	Public Function HandleTableName(tableName As String) As String Implements IDatabase.HandleTableName
 		Return HandleTableName("", tableName)
 	End Function
 
-	Public Function HandleTableName(schema As String, tableName As String) As String Implements IMisc.HandleTableName
+	Public Function HandleTableName(schema As String, tableName As String) As String Implements IDatabase.HandleTableName
 		Return HandleNames(GetSchema(schema), tableName)
 	End Function
 
@@ -911,7 +910,7 @@ Public Class OraDatabase
 	''' Empty parts are dropped and the rest upper-cased and joined with dots. ("gis", "roads")
 	''' gives "GIS.ROADS", and ("", "roads") gives "ROADS".
 	''' </summary>
-	Public Function HandleNames(ParamArray values() As String) As String Implements IMisc.HandleNames
+	Public Function HandleNames(ParamArray values() As String) As String
 		Return (From v As String In values
 						Where v.IsNotEmpty
 						Select
@@ -923,7 +922,7 @@ Public Class OraDatabase
 	''' called as a function on the first argument. Further arguments are ignored, and at least
 	''' one must be passed.
 	''' </summary>
-	Public Function GetExpression(expression As IGisData.DbExpression, ParamArray arguments() As String) As String Implements IMisc.GetExpression
+	Public Function GetExpression(expression As IGisData.DbExpression, ParamArray arguments() As String) As String Implements IDatabase.GetExpression
 		Select Case expression
 			Case IGisData.DbExpression.ConcatFunction
 				Return arguments.Join(" || ")
@@ -936,12 +935,12 @@ Public Class OraDatabase
 	''' Maps a text value to an SQL literal based on the column's .NET type. Types not listed
 	''' throw.
 	''' </summary>
-	Public Function CreateSqlValue(tabName As String, colName As String, val As String) As String Implements IMisc.CreateSqlValue
+	Public Function CreateSqlValue(tabName As String, colName As String, val As String) As String Implements IDatabase.CreateSqlValue
 		Dim dt As String = GetColumnDataType(tabName, colName)
 
 		Select Case dt
 			Case GetType(String).FullName, GetType(Char).FullName
-				Return QuoteValue(val)
+				Return Hq(val)
 			Case GetType(Single).FullName, GetType(Decimal).FullName, GetType(Byte).FullName, GetType(Int16).FullName, GetType(Int32).FullName, GetType(Int64).FullName, GetType(Double).FullName, GetType(Single).FullName
 				If val.IsNumeric Then
 					' The round trip through Double uses the current culture, so a decimal
@@ -1012,7 +1011,7 @@ Public Class OraDatabase
 		If columnInfo.IsNotNull AndAlso columnInfo.DefaultValue.IsNotEmpty Then
 			' Only string defaults are quoted. Every other default is inserted into the DDL as
 			' written.
-			Dim val As String = If(columnInfo.DataTypeFullName = GetType(String).FullName, QuoteValue(columnInfo.DefaultValue), columnInfo.DefaultValue)
+			Dim val As String = If(columnInfo.DataTypeFullName = GetType(String).FullName, Hq(columnInfo.DefaultValue), columnInfo.DefaultValue)
 			Return String.Format(" DEFAULT {0}", val)
 		End If
 
@@ -1030,7 +1029,7 @@ Public Class OraDatabase
 	''' until enumeration ends or the enumerator is disposed. UNION drops duplicate rows, and
 	''' views are tagged 'VIEW', base tables 'BASE TABLE'.
 	''' </summary>
-	Public Iterator Function GetTables(Optional schema As String = "") As IEnumerable(Of ITable)
+	Public Iterator Function GetTables(Optional schema As String = "") As IEnumerable(Of ITable) Implements IDatabase.GetTables
 		Dim cmdText As String = String.Format("(SELECT TABLE_NAME AS TABLE_NAME, OWNER AS TABLE_SCHEMA, 'BASE TABLE' AS TABLE_TYPE FROM ALL_TABLES WHERE OWNER = '{0}') UNION (SELECT VIEW_NAME AS TABLE_NAME, OWNER AS TABLE_SCHEMA, 'VIEW' AS TABLE_TYPE FROM ALL_VIEWS WHERE OWNER = '{0}') ORDER BY TABLE_NAME", GetSchema(schema).ToUpper.Replace("'", "''"))
 		Dim rd As IDataReader = Nothing
 		Dim con As OracleConnection = Nothing
@@ -1064,7 +1063,7 @@ Public Class OraDatabase
 	''' Deferred like GetTables. Columns come in COLUMN_ID order, and DefaultOrder is the
 	''' zero-based position in that order.
 	''' </summary>
-	Public Iterator Function GetColumns(tableName As String, Optional schema As String = "") As IEnumerable(Of IColumn)
+	Public Iterator Function GetColumns(tableName As String, Optional schema As String = "") As IEnumerable(Of IColumn) Implements IDatabase.GetColumns
 		Dim owner As String = GetSchema(schema)
 		Using c As OracleConnection = OpenConnection()
 			Using scmd As OracleCommand = c.CreateCommand()
@@ -1112,7 +1111,7 @@ Public Class OraDatabase
 		End Using
 	End Function
 
-	Public Iterator Function GetEnumerable(query As String) As IEnumerable(Of Object) Implements IGetEnumerable.GetEnumerable
+	Public Iterator Function GetEnumerable(query As String) As IEnumerable(Of Object) Implements IDatabase.GetEnumerable
 		For Each o As Object In GetEnumerable(query, CommandType.Text, Nothing)
 			Yield o
 		Next
@@ -1124,7 +1123,7 @@ Public Class OraDatabase
 	''' </summary>
 	Public Iterator Function GetEnumerable(cmdText As String,
 																cmdTyp As CommandType,
-																params As IEnumerable(Of IDatabase.DataParameter)) As IEnumerable(Of Object) Implements IGetEnumerable.GetEnumerable
+																params As IEnumerable(Of IDatabase.DataParameter)) As IEnumerable(Of Object)
 		Dim rd As IDataReader = Nothing
 		Dim con As OracleConnection = Nothing
 
@@ -1154,6 +1153,133 @@ Public Class OraDatabase
 			CloseConnection(con)
 		End Try
 	End Function
+
+#End Region
+
+#Region "IDatabase: Datenbank, Index, Beziehung, Trigger, Prozedur"
+
+	''' <summary>
+	''' Eine Oracle-Verbindung hat genau eine Datenbank: gibt es die Verbindung, gibt es die
+	''' Datenbank. databaseName wird nicht ausgewertet; ein Verbindungsfehler wird geworfen.
+	''' </summary>
+	Public Function DataBaseExists(databaseName As String) As Boolean Implements IDatabase.DataBaseExists
+		Return ObjectExtensions.ConvertToInt(ExecuteScalar("SELECT 1 FROM DUAL"), 0) = 1
+	End Function
+
+	Public Sub CreateDataBase(databaseName As String) Implements IDatabase.CreateDataBase
+		Throw New NotSupportedException("CreateDataBase wird für Oracle nicht unterstützt (Schema/Benutzer legt der DBA an).")
+	End Sub
+
+	''' <summary>
+	''' Wie ExecuteNonQuery(cmdText, cmdTyp, params), mit eigenem Timeout für diesen Aufruf.
+	''' </summary>
+	Public Function ExecuteNonQuery(cmdText As String, cmdTyp As CommandType, timeoutVal As Integer?, params As List(Of IDatabase.DataParameter)) As Integer Implements IDatabase.ExecuteNonQuery
+		Dim con As OracleConnection = Nothing
+		Try
+			con = OpenConnection()
+			Using scmd As OracleCommand = con.CreateCommand()
+				If timeoutVal.HasValue Then scmd.CommandTimeout = timeoutVal.Value
+				scmd.CommandType = cmdTyp
+				scmd.Transaction = _transaction
+				scmd.CommandText = cmdText
+				If params.IsNotNull Then
+					scmd.Parameters.AddRange(params.Select(Function(param) New OracleParameter(param.Name, param.Value)).ToArray)
+				End If
+				Return scmd.ExecuteNonQuery
+			End Using
+		Catch ex As Exception
+			Throw New Exception(ex.Message & Environment.NewLine & cmdText, ex)
+		Finally
+			CloseConnection(con)
+		End Try
+	End Function
+
+	Public Function GetPrimaryKeyColumnNames(indexInfo As IIndexInfo) As List(Of String) Implements IDatabase.GetPrimaryKeyColumnNames
+		Return GetPrimaryKeyColumnNames(indexInfo.TableName, indexInfo.TableSchema)
+	End Function
+
+	Public Function IndexExists(indexInfo As IIndexInfo) As Boolean Implements IDatabase.IndexExists
+		If indexInfo.IsNull OrElse indexInfo.IndexName.IsEmpty OrElse indexInfo.TableName.IsEmpty Then Return False
+		Dim params As New List(Of IDatabase.DataParameter) From {
+			New IDatabase.DataParameter("idx", indexInfo.IndexName.ToUpper),
+			New IDatabase.DataParameter("owner", GetSchema(indexInfo.TableSchema).ToUpper)}
+		Return ObjectExtensions.ConvertToInt(ExecuteScalar("SELECT COUNT(*) FROM ALL_INDEXES WHERE INDEX_NAME = :idx AND OWNER = :owner", CommandType.Text, params), 0) > 0
+	End Function
+
+	''' <summary>
+	''' Primärschlüssel als Constraint, sonst (UNIQUE) INDEX. Räumliche Indizes brauchen
+	''' USER_SDO_GEOM_METADATA und werden hier nicht angelegt.
+	''' </summary>
+	Public Sub CreateIndex(indexInfo As IIndexInfo) Implements IDatabase.CreateIndex
+		If indexInfo.IsNull OrElse indexInfo.ColumnInfos.Count = 0 OrElse indexInfo.IndexName.IsEmpty OrElse indexInfo.TableName.IsEmpty Then Exit Sub
+		If indexInfo.Spatial Then Throw New NotSupportedException("Räumliche Indizes werden für Oracle nicht angelegt.")
+		Dim cols As String = indexInfo.ColumnInfos.Select(Function(c) HandleNames(c.ColumnName)).ToList.Join(", ")
+		If indexInfo.PrimaryKey Then
+			ExecuteNonQuery(String.Format("ALTER TABLE {0} ADD CONSTRAINT {1} PRIMARY KEY ({2})", HandleTableName(indexInfo.TableSchema, indexInfo.TableName), HandleNames(indexInfo.IndexName), cols))
+		Else
+			ExecuteNonQuery(String.Format("CREATE {0}INDEX {1} ON {2} ({3})", If(indexInfo.Unique, "UNIQUE ", ""), HandleNames(GetSchema(indexInfo.TableSchema), indexInfo.IndexName), HandleTableName(indexInfo.TableSchema, indexInfo.TableName), cols))
+		End If
+	End Sub
+
+	Public Sub DropIndex(indexInfo As IIndexInfo) Implements IDatabase.DropIndex
+		If indexInfo.IsNull OrElse indexInfo.IndexName.IsEmpty OrElse indexInfo.TableName.IsEmpty Then Exit Sub
+		If indexInfo.PrimaryKey Then
+			ExecuteNonQuery(String.Format("ALTER TABLE {0} DROP CONSTRAINT {1}", HandleTableName(indexInfo.TableSchema, indexInfo.TableName), HandleNames(indexInfo.IndexName)))
+		Else
+			ExecuteNonQuery(String.Format("DROP INDEX {0}", HandleNames(GetSchema(indexInfo.TableSchema), indexInfo.IndexName)))
+		End If
+	End Sub
+
+	Public Sub CreateRelationShip(relInfo As IRelationShipInfo) Implements IDatabase.CreateRelationShip
+		If relInfo.IsNull OrElse relInfo.PrimaryKeyColumns.Count = 0 OrElse relInfo.ForeignKeyColumns.Count = 0 Then Exit Sub
+		ExecuteNonQuery(String.Format("ALTER TABLE {0} ADD CONSTRAINT {1} FOREIGN KEY ({2}) REFERENCES {3} ({4})",
+																	HandleTableName(relInfo.ForeignKeyTableSchema, relInfo.ForeignKeyTableName), HandleNames(relInfo.RelationShipName),
+																	relInfo.ForeignKeyColumns.Select(Function(c) HandleNames(c)).ToList.Join(", "),
+																	HandleTableName(relInfo.PrimaryKeyTableSchema, relInfo.PrimaryKeyTableName),
+																	relInfo.PrimaryKeyColumns.Select(Function(c) HandleNames(c)).ToList.Join(", ")))
+	End Sub
+
+	Public Sub DropRelationShip(relInfo As IRelationShipInfo) Implements IDatabase.DropRelationShip
+		If relInfo.IsNull OrElse Not RelationShipExists(relInfo) Then Exit Sub
+		ExecuteNonQuery(String.Format("ALTER TABLE {0} DROP CONSTRAINT {1}", HandleTableName(relInfo.ForeignKeyTableSchema, relInfo.ForeignKeyTableName), HandleNames(relInfo.RelationShipName)))
+	End Sub
+
+	Public Sub DropRelationShip(relInfos As List(Of IRelationShipInfo)) Implements IDatabase.DropRelationShip
+		For Each relInfo In relInfos
+			DropRelationShip(relInfo)
+		Next
+	End Sub
+
+	Public Function RelationShipExists(relInfo As IRelationShipInfo) As Boolean Implements IDatabase.RelationShipExists
+		Dim params As New List(Of IDatabase.DataParameter) From {
+			New IDatabase.DataParameter("name", relInfo.RelationShipName.ToUpper),
+			New IDatabase.DataParameter("owner", GetSchema(relInfo.ForeignKeyTableSchema).ToUpper)}
+		Return ObjectExtensions.ConvertToInt(ExecuteScalar("SELECT COUNT(*) FROM ALL_CONSTRAINTS WHERE CONSTRAINT_TYPE = 'R' AND CONSTRAINT_NAME = :name AND OWNER = :owner", CommandType.Text, params), 0) > 0
+	End Function
+
+	Public Sub CreateTrigger(trigInfo As ITriggerInfo) Implements IDatabase.CreateTrigger
+		Throw New NotSupportedException("CreateTrigger wird für Oracle nicht unterstützt.")
+	End Sub
+
+	Public Sub DropTrigger(trigInfo As ITriggerInfo) Implements IDatabase.DropTrigger
+		Throw New NotSupportedException("DropTrigger wird für Oracle nicht unterstützt.")
+	End Sub
+
+	Public Sub CreateStoredProcedure(procInfo As IStoredProcedureInfo) Implements IDatabase.CreateStoredProcedure
+		Throw New NotSupportedException("StoredProcedures werden für Oracle nicht unterstützt.")
+	End Sub
+
+	Public Sub DropStoredProcedure(procInfo As IStoredProcedureInfo) Implements IDatabase.DropStoredProcedure
+		Throw New NotSupportedException("StoredProcedures werden für Oracle nicht unterstützt.")
+	End Sub
+
+	Public Sub CreateFunction(info As IFunctionInfo) Implements IDatabase.CreateFunction
+		Throw New NotSupportedException("Functions werden für Oracle nicht unterstützt.")
+	End Sub
+
+	Public Sub DropFunction(info As IFunctionInfo) Implements IDatabase.DropFunction
+		Throw New NotSupportedException("Functions werden für Oracle nicht unterstützt.")
+	End Sub
 
 #End Region
 
