@@ -209,7 +209,7 @@ Public Class AccDatabase
         Return Nothing
     End Function
 
-    Public Function GetDataSet() As DataSet Implements IDatabase.GetDataSet
+    Public Function GetDataSet() As DataSet
         Dim dataAdapter As OleDbDataAdapter = Nothing
 
         Dim conn As OleDbConnection = Nothing
@@ -327,7 +327,7 @@ Public Class AccDatabase
         End Try
     End Function
 
-    Public Function GetTableList() As List(Of String) Implements IDatabase.GetTableList
+    Public Function GetTableList() As List(Of String)
         Dim conn As OleDbConnection = Nothing
         Try
             conn = OpenConnection()
@@ -505,7 +505,7 @@ Public Class AccDatabase
         End Select
     End Function
 
-    Public Sub OpenExclusiveConnection() Implements IDatabase.OpenExclusiveConnection
+    Public Sub OpenExclusiveConnection()
         ' Exclusive mode can only start when no transaction and no exclusive connection exist.
         If _transaction IsNot Nothing Then Throw New Exception("Die Datenbank ist bereits für eine Transaktion geöffnet!")
 
@@ -543,7 +543,7 @@ Public Class AccDatabase
         End If
     End Function
 
-    Public Sub CloseExclusiveConnection() Implements IDatabase.CloseExclusiveConnection
+    Public Sub CloseExclusiveConnection()
         ' A transaction started while exclusive mode is on runs on the exclusive connection,
         ' so closing that connection now would end the transaction.
         If _transaction IsNot Nothing Then Throw New Exception("Der Datenbankverbindung ist noch eine offene Transaktion zugeordnet")
@@ -571,7 +571,7 @@ Public Class AccDatabase
     ''' <summary>
     ''' Succeeds when the connection opens; any failure surfaces as the exception from Open.
     ''' </summary>
-    Public Sub ConnectionTest() Implements IDatabase.ConnectionTest
+    Public Sub ConnectionTest()
         Dim conn As OleDbConnection = Nothing
         Try
             conn = OpenConnection()
@@ -909,7 +909,7 @@ Public Class AccDatabase
     ''' after enumeration ends or the enumerator is disposed, so callers must finish or dispose
     ''' it. Rows whose first column is DBNull are skipped.
     ''' </summary>
-    Public Iterator Function GetEnumerable(query As String) As IEnumerable(Of Object)
+    Public Iterator Function GetEnumerable(query As String) As IEnumerable(Of Object) Implements IDatabase.GetEnumerable
         Dim reader As IDataReader = Nothing
         Dim conn As OleDbConnection = Nothing
         Try

@@ -66,7 +66,7 @@ Public Class AccSettings
             Return Engine.IsEqual(JetProvider, True)
         End Get
         Set(value As Boolean)
-            Engine = JetProvider
+            Engine = If(value, JetProvider, AceProvider)
         End Set
     End Property
 
@@ -75,7 +75,7 @@ Public Class AccSettings
             Return Engine.IsEqual(AceProvider, True)
         End Get
         Set(value As Boolean)
-            Engine = AceProvider
+            Engine = If(value, AceProvider, JetProvider)
         End Set
     End Property
 

@@ -924,7 +924,7 @@ Public Class OraDatabase
 	''' </summary>
 	Public Function GetExpression(expression As IGisData.DbExpression, ParamArray arguments() As String) As String Implements IDatabase.GetExpression
 		Select Case expression
-			Case IGisData.DbExpression.ConcatFunction
+			Case IGisData.DbExpression.Concat
 				Return arguments.Join(" || ")
 			Case Else
 				Return String.Format("{0}({1})", expression.ToString, arguments(0))

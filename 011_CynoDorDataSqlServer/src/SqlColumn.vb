@@ -43,7 +43,7 @@ Public Class SqlColumn
     DefaultOrder = -1
   End Sub
 
-  Public Overrides Function ToString() As String
+  Public Overrides Function ToString() As String Implements IColumn.ToString
     Return DisplayName
   End Function
 

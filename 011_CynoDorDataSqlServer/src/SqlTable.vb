@@ -4,14 +4,14 @@ Public Class SqlTable
   Implements ITable
   Public Property Name As String Implements ITable.Name
   Public Property [Schema] As String Implements ITable.Schema
-  Public Property TableTypeName As String
+  Public Property TableTypeName As String Implements ITable.TableTypeName
   Public ReadOnly Property TableType As DbTableType Implements ITable.TableType
     Get
       ' The match is on the exact strings below. Any other value, including Nothing, maps to
       ' Unknown.
       Select Case TableTypeName
         Case "BASE TABLE"
-          Return DbTableType.BaseTable
+          Return DbTableType.Table
         Case "VIEW"
           Return DbTableType.View
         Case Else
@@ -26,7 +26,7 @@ Public Class SqlTable
     Get
       Dim typeName As String
       Select Case TableType
-        Case DbTableType.BaseTable
+        Case DbTableType.Table
           typeName = "SQL Server Tabelle"
         Case DbTableType.View
           typeName = "SQL Server Sicht"
