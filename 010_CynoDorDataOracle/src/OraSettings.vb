@@ -169,7 +169,7 @@ Public Class OraSettings
 	''' Direct verbindet zum Host vor "/" und gibt die SID getrennt an ("host/orcl" gibt Server
 	''' "host" und SID "orcl"); sonst geht der Server-Text unverändert durch.
 	''' </summary>
-	Public Function GetConnString() As String
+	Private Function GetConnString() As String
 		Dim builder As New Devart.Data.Oracle.OracleConnectionStringBuilder()
 		If IntegratedSecurity Then
 			builder.UserId = "/"

@@ -82,7 +82,7 @@ Public Class SqlDatabase
       Using cmd = CreateCommand(con, cmdText, cmdTyp, params, timeoutVal)
         Return work(cmd)
       End Using
-    Catch ex As SqlException
+    Catch ex As Exception
       Throw New Exception(ex.Message & Environment.NewLine & cmdText, ex)
     Finally
       CloseConnection(con)
