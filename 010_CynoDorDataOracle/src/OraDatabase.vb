@@ -888,7 +888,7 @@ Public Class OraDatabase
 
 	Public Function HandleDate(value As String) As String Implements IDatabase.HandleDate
 		Try
-			Return CDate(value).ToString("'yyyy-MM-dd'")
+			Return CDate(value).ToString("\'yyyy-MM-dd\'")
 		Catch ex As Exception
 			Return "0"
 		End Try

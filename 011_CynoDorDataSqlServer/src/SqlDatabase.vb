@@ -644,7 +644,7 @@ Public Class SqlDatabase
   ''' </summary>
   Public Function HandleDate(value As String) As String Implements IDatabase.HandleDate
     Try
-      Return CDate(value).ToString("'yyyyMMdd'")
+      Return CDate(value).ToString("\'yyyyMMdd\'")
     Catch ex As Exception
       Return "0"
     End Try

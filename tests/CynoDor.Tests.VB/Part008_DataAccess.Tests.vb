@@ -53,10 +53,12 @@ Public Class Part008_DataAccessTests
   End Sub
 
   <Fact>
-  Public Sub GetDataTable_WithoutDatabase_ThrowsWithSelect()
+  Public Sub GetDataTable_NoConnection_ThrowsWithQuery()
     Dim db As New AccDatabase(New AccSettings(IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid().ToString() & ".mdb")))
-    Dim ex = Assert.ThrowsAny(Of Exception)(Function() db.GetDataTable("Strassen"))
-    Assert.Contains("SELECT * FROM [Strassen]", ex.Message)
+    Dim ex = Assert.ThrowsAny(Of Exception)(Function() db.GetDataTable("Strassen", "SELECT [Name] FROM [Strassen]"))
+    Assert.Contains("SELECT [Name] FROM [Strassen]", ex.Message)
+    Assert.NotNull(ex.InnerException)
+    Assert.ThrowsAny(Of Exception)(Sub() db.BeginTransaction())
     Assert.False(db.HasTransaction)
   End Sub
 
