@@ -10,6 +10,7 @@ using CynoDor.SharedUI.Contracts;
 using CynoDor.SharedUI.Controls.Treeview.BL;
 using CynoDor.SharedUI.Controls.Treeview.ViewModel;
 using CynoDor.SharedUI.DragDrop;
+using CynoDor.Extensions;
 using CynoDor.SharedUI.Extensions;
 using CynoDor.SharedUI.Tools;
 using CynoDor.SharedUI.ViewModel;
