@@ -3,8 +3,6 @@ Imports CynoDor.Data.Tables
 Public MustInherit Class BaseUpgradeDb
     Private ReadOnly _tableList As IEnumerable(Of ITable)
 
-    Public Const ColMapinfoid As String = "MAPINFO_ID"
-
     ''' <summary>
     ''' Datenbankverbindung zur Konfigurationsdatenbank
     ''' </summary>

@@ -958,7 +958,7 @@ namespace CynoDor.Data.PostgreSQL
                 using (var command = new NpgsqlCommand(string.Format(constraintQuery, this.Hq(tableName.ToUpper())), this.Connection))
                 {
                     command.CommandType = CommandType.Text;
-                    var reader = command.ExecuteReader();
+                    using var reader = command.ExecuteReader();
                     if (!reader.HasRows)
                     {
                         return retval;
