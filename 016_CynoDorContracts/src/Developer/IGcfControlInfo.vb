@@ -55,6 +55,7 @@ Namespace Developer
             [Default] = 41
             SelectOnRowChange = 42
             RefreshParent = 43
+            Fields = 44
             ''' <summary>
             ''' CmdTarget through SpecialLink take 97 to 100, apart from the low range.
             ''' </summary>

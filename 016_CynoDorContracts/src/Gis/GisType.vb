@@ -63,6 +63,13 @@ Namespace Gis
 			SQLite
 			''' <summary> Table type is unknown </summary>
 			Unknown = 100
+			''' <summary> The names the project management (039 Entities Table/DatabasePath) gives the same types </summary>
+			Tabtable = MapInfo
+			MSSQL = SQLServer
+			AccessDb = SQLServer
+			Postgres = PostGis
+			ArcInfo = PostGis
+			Undefined = Unknown
 		End Enum
 	End Class
 End Namespace

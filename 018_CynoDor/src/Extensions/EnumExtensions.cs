@@ -45,5 +45,13 @@ namespace CynoDor.Extensions
             FieldInfo field = value.GetType().GetField(Enum.GetName(value.GetType(), value) ?? value.ToString());
             return field == null ? null : field.GetCustomAttribute<T>(false);
         }
+
+        /// <summary>
+        /// The member's number, e.g. to store it in a table column.
+        /// </summary>
+        public static int GetEnumValue(this Enum value)
+        {
+            return Convert.ToInt32(value);
+        }
     }
 }

@@ -165,5 +165,19 @@ namespace CynoDor.Extensions
             column.Caption = caption;
             column.MaxLength = maxLength;
         }
+
+        /// <summary>
+        /// Copies the values of source's public properties onto the writable properties of target with the same name and
+        /// a fitting type (e.g. from a base-class instance onto a derived one).
+        /// </summary>
+        public static void CopyProperties(this object source, object target)
+        {
+            foreach (var sourceProperty in source.GetType().GetProperties())
+            {
+                var targetProperty = target.GetType().GetProperty(sourceProperty.Name);
+                if (sourceProperty.CanRead && sourceProperty.GetIndexParameters().Length == 0 && targetProperty != null && targetProperty.CanWrite && targetProperty.PropertyType.IsAssignableFrom(sourceProperty.PropertyType))
+                    targetProperty.SetValue(target, sourceProperty.GetValue(source, null), null);
+            }
+        }
     }
 }

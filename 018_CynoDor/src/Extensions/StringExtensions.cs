@@ -241,5 +241,13 @@ namespace CynoDor.Extensions
             return full.Equals(root, StringComparison.OrdinalIgnoreCase)
                 || full.StartsWithIC(root + Path.DirectorySeparatorChar);
         }
+
+        /// <summary>
+        /// The text as one SQL/filter string literal in single quotes, quotes inside doubled: O'Neil gives 'O''Neil'.
+        /// </summary>
+        public static string HQ(this string value)
+        {
+            return "'" + value.Replace("'", "''") + "'";
+        }
     }
 }

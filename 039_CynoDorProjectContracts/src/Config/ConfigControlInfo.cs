@@ -5,7 +5,6 @@ using System.Linq;
 using CynoDor.Contracts.Developer;
 using CynoDor.Shared.Error;
 using CynoDor.Shared.Tools;
-using CynoDor.Shared.ValueCheck;
 
 namespace CynoDor.Project.Contracts.Config
 {

@@ -1,6 +1,5 @@
 using System.Data;
 using CynoDor.Shared.Tools;
-using CynoDor.Shared.ValueCheck;
 
 namespace CynoDor.Project.Contracts.Config
 {

@@ -2,7 +2,7 @@ using System;
 using System.Xml;
 using System.Xml.Serialization;
 using System.ComponentModel;
-using Globals = CynoDor.Contracts.Globals;
+using Globals = CynoDor.Project.Contracts.Globals;
 
 namespace CynoDor.Project.Contracts.Entities
 {

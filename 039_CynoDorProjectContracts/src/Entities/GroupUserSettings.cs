@@ -3,7 +3,7 @@ using System.Collections.Generic;
 using System.IO;
 using System.Xml;
 using System.Xml.Serialization;
-using Globals = CynoDor.Contracts.Globals;
+using Globals = CynoDor.Project.Contracts.Globals;
 
 namespace CynoDor.Project.Contracts.Entities
 {

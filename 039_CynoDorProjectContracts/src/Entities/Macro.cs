@@ -8,7 +8,6 @@ using System.Text;
 using CynoDor.Project.Contracts.Constants;
 using CynoDor.Project.Contracts.DataTypes.Search;
 using CynoDor.Project.Contracts.Enums;
-using CynoDor.Project.Contracts.Utilities;
 using PropertyChanged;
 
 namespace CynoDor.Project.Contracts.Entities

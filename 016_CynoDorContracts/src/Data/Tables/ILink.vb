@@ -66,6 +66,13 @@ Namespace Data.Tables
       Base = 7
       <Description("überlappt")>
       Overlaps = 8
+      ' The link kinds of the developer configuration's Link table (039 Config.Tables.ConfigLink parses them by name).
+      Auf = 9
+      Interlink = 10
+      Compound = 11
+      BackCompound = 12
+      Gemeinsam = 13
+      Nachfahre = 14
     End Enum
     ''' <summary>
     ''' Flags values combine bitwise. None (0) means no flag is set, and new members need distinct

@@ -81,7 +81,7 @@ namespace CynoDor.Project.Contracts.Config.Tables
             tabInfo.ColumnInfos.Add(new ColumnInfo { ColumnName = ColStartmakro, DataTypeFullName = typeof(string).FullName, ColumnSize = 536870910 });
             // The primary key index must reuse the same ColumnInfo object added to the column list
             // above.
-            tabInfo.PrimaryKey = IndexInfo.NewPrimaryKeyIndex(Name, new[] { priColInfo });
+            tabInfo.PrimaryKey = IndexInfo.NewPrimaryKeyIndex(Name, priColInfo);
             return tabInfo;
         }
 

@@ -1,14 +1,8 @@
 using System;
 using System.Data;
 using CynoDor.Contracts.Data;
-using CynoDor.Contracts.Enumerables.Db;
-using CynoDor.Contracts.Enumerables.Graph;
-using CynoDor.Contracts.Enumerables.Graph.X;
-using CynoDor.Contracts.Enumerables.Graph.Y;
-using CynoDor.Contracts.Environment;
 using CynoDor.Extensions;
 using CynoDor.Shared;
-using CynoDor.Contracts.Documents;
 
 namespace CynoDor.Project.Contracts.Config.Tables
 {

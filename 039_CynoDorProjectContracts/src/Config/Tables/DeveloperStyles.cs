@@ -4,8 +4,6 @@ using System.Data;
 using System.Linq;
 using CynoDor.Contracts.Data;
 using CynoDor.Contracts.Gis;
-using CynoDor.Contracts.Gis.Interfaces;
-using CynoDor.Contracts.Project;
 using CynoDor.Extensions;
 using CynoDor.Shared;
 
@@ -244,7 +242,7 @@ namespace CynoDor.Project.Contracts.Config.Tables
             }
             catch (Exception e)
             {
-                Globals.Info.Debug.Write(e, null);
+                Globals.Info.Debug.Write(e.ToString(), null);
             }
             finally
             {

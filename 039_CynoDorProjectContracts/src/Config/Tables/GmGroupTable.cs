@@ -1,6 +1,5 @@
 using System;
 using System.Data;
-using CynoDor.Contracts.Project;
 using CynoDor.Extensions;
 
 namespace CynoDor.Project.Contracts.Config.Tables

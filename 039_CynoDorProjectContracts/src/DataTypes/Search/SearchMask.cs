@@ -9,7 +9,6 @@ using System.Xml;
 using System.Xml.Serialization;
 using CynoDor.Project.Contracts;
 using CynoDor.Project.Contracts.Enums;
-using StringExtensions = CynoDor.Project.Contracts.StringExtensions;
 
 namespace CynoDor.Project.Contracts.DataTypes.Search
 {
