@@ -18,7 +18,7 @@ namespace CynoDor.Project.Contracts.Debug
             string connectionString = "",
             string fileName = "debug.txt",
             bool append = true)
-            : base(appInfo, fileName) 
+            : base(appInfo)
         {
             DebugType = type;
             ConnectionString = connectionString;
