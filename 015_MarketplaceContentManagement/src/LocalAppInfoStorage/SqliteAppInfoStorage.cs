@@ -23,10 +23,9 @@ namespace MarketplaceContentManagement.LocalAppInfoStorage
         public string AppDataPath { get; }
 
         /// <summary>
-        /// AppDataPath is expected to have no trailing backslash. An empty path puts the file in
-        /// the working directory.
+        /// An empty path puts the file in the working directory.
         /// </summary>
-        private string _productInfoFileName => $"{AppDataPath}\\productInfo.sqlite";
+        private string _productInfoFileName => System.IO.Path.Combine(AppDataPath, "productInfo.sqlite");
         
         /// <summary>
         /// Creates the table and the client row if they are missing. Any failure is rethrown as
@@ -251,9 +250,7 @@ namespace MarketplaceContentManagement.LocalAppInfoStorage
                     $"update {_productInfoTableName} set {_version} = @version where {_productId} = @productId";
                 using (var cmd = new SQLiteCommand(commandString, conn))
                 {
-                    // The parameter name differs in case from @productId in the SQL. Binding
-                    // depends on SQLite matching parameter names without regard to case.
-                    cmd.Parameters.Add(new SQLiteParameter("@productid", productId));
+                    cmd.Parameters.Add(new SQLiteParameter("@productId", productId));
                     cmd.Parameters.Add(new SQLiteParameter("@version", newVersionNumber));
                     cmd.ExecuteNonQuery();
                 }
