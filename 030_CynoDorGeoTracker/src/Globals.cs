@@ -57,7 +57,7 @@ namespace CynoDor.GeoTracker
             GlobalsType = AppType.Ribbon;
             // Computed here and again in Init, because Init runs on an instance that already
             // exists.
-            IsDebug = this.UserSettings.DebugType != DebugType.Off;
+            IsDebug = this.UserSettings.DebugType != DebugType.None;
 
             // Services must be registered before any GetService call, including MessageBox.
             ServiceManager.RegisterDefaultServices();
@@ -82,7 +82,7 @@ namespace CynoDor.GeoTracker
             this.MiPro = miPro;
             this.MiGis = gis;
             this.Addin = addin;
-            this.IsDebug = this.UserSettings.DebugType != DebugType.Off;
+            this.IsDebug = this.UserSettings.DebugType != DebugType.None;
         }
 
         #endregion

@@ -102,7 +102,7 @@ namespace CynoDor.Project.Contracts
         private Message _message;
         public Message Message => _message ?? (_message = new Message(this));
 
-        private Debug.Debug _debug;
+        protected Debug.Debug _debug;
         public Debug.Debug Debug => _debug ?? (_debug = new Debug.Debug(this, UserSettings.DebugType));
 
         #endregion

@@ -1,4 +1,5 @@
 using System.Collections.Generic;
+using CynoDor.GeoTracker.Tracker;
 using MapInfo.Types.Data;
 
 namespace CynoDor.GeoTracker.Types

@@ -4,6 +4,7 @@
 using System;
 using System.Collections.Generic;
 using System.Threading.Tasks;
+using CynoDor.GeoTracker.Tracker;
 
 namespace CynoDor.GeoTracker.Types
 {

@@ -1,10 +1,10 @@
 using System;
 
-namespace CynoDor.GeoTracker.Types
+namespace CynoDor.GeoTracker.Tracker
 {
     /// <summary>
     /// One position of the GPS receiver in WGS 84 (EPSG:4326). Values the receiver does not deliver are NaN.
-    /// The property names are the column names of the tracking and recording tables (see <see cref="Data.GetTableInfo"/>).
+    /// The property names are the column names of the tracking and recording tables (see <see cref="Types.Data.GetTableInfo"/>).
     /// </summary>
     public class Position
     {
