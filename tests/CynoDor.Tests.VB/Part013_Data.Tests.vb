@@ -1,5 +1,6 @@
 Imports CynoDor.Contracts.Data
 Imports CynoDor.Data
+Imports CynoDor.Data.PostgreSQL
 
 ''' <summary>
 ''' 013 CynoDor.Data: DataTools value helpers and schema-info classes, GSysVersion, ODBC settings.
@@ -130,5 +131,86 @@ Public Class Part013_DataTests
     Assert.Equal(integrated, s.IntegratedSecurity)
     Assert.Equal("dsn1", s.GetParameter("dsn"))
   End Sub
+
+  ''' <summary>
+  ''' BaseUpgradeDB on PostgreSQL (PGHOST, PGPORT, PGUSER, PGPASSWORD, PGDATABASE; defaults
+  ''' 127.0.0.1:5432, cynodor/cynodor, cynodor_test), in a schema of its own that is dropped after.
+  ''' </summary>
+  <Fact>
+  Public Sub BaseUpgradeDB_UpgradesVersionInGSysVersion_OnPostgreSQL()
+    Dim schema = "f2vb_" & Guid.NewGuid().ToString("N").Substring(0, 10)
+    Dim env = Function(name As String, value As String) If(Environment.GetEnvironmentVariable(name), value)
+    Using db As New PgDatabase(New PgSettings(env("PGHOST", "127.0.0.1"), CInt(env("PGPORT", "5432")), env("PGUSER", "cynodor"), env("PGPASSWORD", "cynodor"), env("PGDATABASE", "cynodor_test"), schema))
+      db.ExecuteNonQuery($"CREATE SCHEMA {schema}")
+      Try
+        Dim item = schema & "_item"
+        Assert.True(New TestUpgrade(db, 1.5, item, False).IsUpToDate)
+        Assert.Equal(1.5, Tables.GSysVersion.GetVersion(db, TestUpgrade.Type))
+        Assert.True(db.TableExists(item))
+
+        ' a newer code version adds the column and stores the version
+        Assert.True(New TestUpgrade(db, 1.6, item, True).IsUpToDate)
+        Assert.Equal(1.6, Tables.GSysVersion.GetVersion(db, TestUpgrade.Type))
+        Assert.True(db.ColumnExists(item, "Nummer"))
+
+        ' noUpgrade refuses an older database; a failing upgrade is rolled back
+        Dim ex = Assert.Throws(Of DataException)(Function() New TestUpgrade(db, 1.7, item, True, noUpgrade:=True))
+        Assert.Contains("IST: 1.6, SOLL: 1.7", ex.Message)
+        Assert.Throws(Of InvalidOperationException)(Function() New TestUpgrade(db, 1.7, item, True, failAfterChecks:=True))
+        Assert.Equal(1.6, Tables.GSysVersion.GetVersion(db, TestUpgrade.Type))
+        Assert.False(db.HasTransaction)
+      Finally
+        db.ExecuteNonQuery($"DROP SCHEMA {schema} CASCADE")
+      End Try
+    End Using
+  End Sub
+
+  Private Class TestUpgrade
+    Inherits BaseUpgradeDB
+    Public Const Type As String = "Part013"
+    Private Shared _codeVersion As Double, _item As String, _withNumber As Boolean, _fail As Boolean
+
+    Public Sub New(db As IDatabase, codeVersion As Double, item As String, withNumber As Boolean, Optional noUpgrade As Boolean = False, Optional failAfterChecks As Boolean = False)
+      MyBase.New(Init(db, codeVersion, item, withNumber, failAfterChecks), True, noUpgrade, True)
+    End Sub
+
+    ' the base constructor runs the upgrade, so the values are set before it
+    Private Shared Function Init(db As IDatabase, codeVersion As Double, item As String, withNumber As Boolean, fail As Boolean) As IDatabase
+      _codeVersion = codeVersion : _item = item : _withNumber = withNumber : _fail = fail
+      Return db
+    End Function
+
+    Public Overrides ReadOnly Property CodeVersion As Double
+      Get
+        Return _codeVersion
+      End Get
+    End Property
+
+    Public Overrides ReadOnly Property CodeType As String
+      Get
+        Return Type
+      End Get
+    End Property
+
+    Public Overrides Sub CheckConfigTables()
+      Dim ti As New DataTools.TableInfo With {.TableName = _item}
+      Dim id As New DataTools.ColumnInfo With {.ColumnName = "Id", .DataTypeFullName = GetType(Integer).FullName}
+      ti.ColumnInfos.Add(id)
+      ti.ColumnInfos.Add(New DataTools.ColumnInfo With {.ColumnName = "Name", .DataTypeFullName = GetType(String).FullName, .ColumnSize = 50, .AllowNull = True})
+      If _withNumber Then ti.ColumnInfos.Add(New DataTools.ColumnInfo With {.ColumnName = "Nummer", .DataTypeFullName = GetType(Integer).FullName, .AllowNull = True})
+      ti.PrimaryKey = DataTools.IndexInfo.NewPrimaryKeyIndex(_item, id)
+      CheckTable(ti, True)
+      If _fail Then Throw New InvalidOperationException("Abbruch nach den Tabellen")
+    End Sub
+
+    Public Overrides Sub CheckConfigViews()
+    End Sub
+
+    Public Overrides Sub CheckStoredProcedures()
+    End Sub
+
+    Public Overrides Sub CheckConfigFormat()
+    End Sub
+  End Class
 
 End Class
