@@ -1,4 +1,5 @@
 using System.Collections.Generic;
+using CynoDor.Extensions;
 using CynoDor.SharedUI.Extensions;
 using CynoDor.SharedUI.ViewModel;
 
