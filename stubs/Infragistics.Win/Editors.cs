@@ -35,6 +35,15 @@ namespace Infragistics.Win.UltraWinEditors
             if (!_appearance.ForeColor.IsEmpty) ForeColor = _appearance.ForeColor;
         }
 
+        /// <summary>Raised when the user leaves the editor after editing in it.</summary>
+        public event EventHandler AfterExitEditMode;
+
+        protected override void OnLeave(EventArgs e)
+        {
+            base.OnLeave(e);
+            AfterExitEditMode?.Invoke(this, EventArgs.Empty);
+        }
+
         public void BeginInit() { }
         public void EndInit() { }
     }

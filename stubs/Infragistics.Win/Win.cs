@@ -31,6 +31,12 @@ namespace Infragistics.Win
         public object Image { get => _image; set { _image = value; OnChanged(); } }
         public HAlign TextHAlign { get => _textHAlign; set { _textHAlign = value; OnChanged(); } }
         public Color BorderColor { get; set; }
+        public Color BorderColor3DBase { get; set; }
+        public Color BackColor2 { get; set; }
+        public Color BackColorDisabled { get; set; }
+        public Color BackColorDisabled2 { get; set; }
+        public Color ForeColorDisabled { get; set; }
+        public Cursor Cursor { get; set; }
         public Alpha BackColorAlpha { get; set; }
         public Alpha BorderAlpha { get; set; }
         public Alpha ForegroundAlpha { get; set; }

@@ -1,5 +1,5 @@
 Imports CynoDor.Data.DataTools
-Imports CynoDor.Res.Resource
+Imports CynoDor.Resource
 
 
 Namespace Dialogs
@@ -167,8 +167,7 @@ Namespace Dialogs
 
                     ' ...dimensionieren...
                     nIndex += 1
-                    ' Grows the array by one per non-null row. If every row is null, values stays
-                    ' Nothing.
+                    ' Grows the array by one per non-null row.
                     ReDim Preserve values(nIndex)
 
                     ' ...und füllen
@@ -184,14 +183,17 @@ Namespace Dialogs
                 ' Kollekion: Nächste Zeile
             Next
             ' values-Array ist ebenfalls mit füllung und preselect ndx
+            ' Nur DBNull: nichts zur Auswahl
+            If values Is Nothing Then Return False
 
             ' Dialog aufrufen
+            selectedIndex = ndxPreselected
             Return GetChooseDLG( _
                 values, _
                 dialogTitel, _
                 title, _
                 selectedValue, _
-                ndxPreselected _
+                selectedIndex _
                 )
 
         End Function
@@ -249,14 +251,17 @@ Namespace Dialogs
                 ' Kollekion: Nächste Zeile
             Next
             ' values-Array ist ebenfalls mit füllung und preselect ndx
+            ' Nur DBNull: nichts zur Auswahl
+            If values Is Nothing Then Return False
 
             ' Dialog aufrufen
+            selectedIndex = ndxPreselected
             Return GetChooseDLG( _
                 values, _
                 dialogTitel, _
                 title, _
                 selectedValue, _
-                ndxPreselected _
+                selectedIndex _
                 )
 
         End Function

@@ -193,7 +193,7 @@ Public Class DocumentDLG
         Else
             ' A relative path is resolved against Path before its type is detected.
             str = GetAbsolutePath(str)
-            _doc = InOut.GetFileType(str)
+            _doc = GetFileType(str)
             Select Case _doc.Typ
                 Case FileTypeProps.Type.File
                     RbtFile.Checked = True

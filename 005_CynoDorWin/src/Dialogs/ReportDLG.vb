@@ -257,6 +257,7 @@ Public Class ReportDLG
                     fi = New IO.FileInfo(dbFile)
                     msg &= "Die benötigte Datei " & fi.Name & " ist nicht vorhanden." & vbNewLine & vbNewLine
                     msg &= "Bitte öffnen Sie einen gültigen Report."
+                    MessageBox.ShowWarning(msg)
                 End If
                 ' After the loop, DBName holds the path built from the last logon entry.
                 DBName = dbFile

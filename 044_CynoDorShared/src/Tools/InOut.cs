@@ -127,7 +127,11 @@ namespace CynoDor.Shared.Tools
                 Unknown,
                 File,
                 Directory,
-                Link
+                Link,
+                // names 005's DocumentDLG uses
+                Unknow2 = Unknown,
+                Folder = Directory,
+                Hyperlink = Link
             }
 
             public string FullName;
