@@ -1,4 +1,5 @@
 using System;
+using CynoDor.Shared.Tools;
 
 namespace CynoDor.MapBasicHelper
 {

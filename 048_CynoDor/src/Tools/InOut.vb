@@ -259,9 +259,9 @@ Namespace CynoDor.Tools
                 Case "pdf"
                     ext = "pdf"
                 Case "doc", "docx"
-                    ext = "doc"
+                    ext = "docx"
                 Case "xls", "xlsx"
-                    ext = "xls"
+                    ext = "xlsx"
                 Case "mdb", "mde"
                     ext = "mdb"
                 Case "ppt", "pptx"
@@ -298,7 +298,7 @@ Namespace CynoDor.Tools
 
             Dim obj As Object = My.Resources.ResourceManager.GetObject(String.Format("{0}{1}{2}", ext, sTypeIdentifier, sSizeIdentifier), My.Resources.Culture)
             If obj Is Nothing Then _
-            My.Resources.ResourceManager.GetObject(String.Format("{0}_{1}{2}", "unknown", type, size), My.Resources.Culture)
+            obj = My.Resources.ResourceManager.GetObject(String.Format("{0}{1}{2}", "unknown", sTypeIdentifier, sSizeIdentifier), My.Resources.Culture)
             Return obj
 
         End Function

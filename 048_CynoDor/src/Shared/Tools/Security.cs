@@ -29,7 +29,7 @@ namespace CynoDor.Shared.Tools
             try
             {
                 string str;
-                if (encryptionKey.Length <= 3)
+                if (encryptionKey.Length <= 7)
                     str = encryptionKey.PadRight(8);
                 else
                     str = encryptionKey.Substring(0, 8);
@@ -65,7 +65,7 @@ namespace CynoDor.Shared.Tools
             try
             {
                 string str;
-                if (encryptionKey.Length <= 3)
+                if (encryptionKey.Length <= 7)
                     str = encryptionKey.PadRight(8);
                 else
                     str = encryptionKey.Substring(0, 8);
