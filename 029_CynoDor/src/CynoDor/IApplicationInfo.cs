@@ -1,4 +1,4 @@
-using CynoDor.Data.Tables;
+using CynoDor.Contracts.Data;
 
 namespace CynoDor
 {
@@ -45,7 +45,7 @@ namespace CynoDor
         /// <summary>
         /// die Verbindung zur Konfigurationsdatenbank
         /// </summary>
-        Data.IDatabase ConfigDB { get; set; }
+        IDatabase ConfigDB { get; set; }
         string HelpDirectory { get; }
 
     }

@@ -7,6 +7,8 @@ using System.Runtime.InteropServices;
 using System.Windows.Forms;
 using Microsoft.VisualBasic;
 using Microsoft.VisualBasic.CompilerServices;
+using MeasureTextHelper = CynoDor.Shared.Tools.MeasureTextHelper;
+using TextboxUnfocusable = CynoDor.Shared.Error.Views.TextboxUnfocusable;
 
 namespace CynoDor
 {

@@ -2,6 +2,7 @@ using System;
 using System.Collections;
 using System.Collections.Generic;
 using Microsoft.VisualBasic;
+using CynoDor.Extensions;
 
 namespace CynoDor.Gis {
   // ====================================================================================

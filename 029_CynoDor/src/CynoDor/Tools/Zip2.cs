@@ -439,7 +439,7 @@ namespace CynoDor.Tools
                 // The name may use backslashes; it is converted to the archive's forward slashes
                 // and compared case-insensitively.
                 result = !(Microsoft.VisualBasic.Information.IsNothing((from entry in zf.Entries.Where(entry => entry.FileName.ToLower() == filename.Replace("\\", "/").ToLower()).Select(entry => entry)
-                                                                        select entry)).FirstOrDefault());
+                                                                        select entry).FirstOrDefault()));
             }
 
             return result;
