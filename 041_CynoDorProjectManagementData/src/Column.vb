@@ -148,31 +148,31 @@ Public Class Column
     #Region "Methods"
 
 
-    Public Overrides Function ToString() As String
+    Public Overrides Function ToString() As String Implements IColumn.ToString
         Return DisplayName
     End Function
 
     ''' <summary>
     ''' Columns are equal when their Names match. Other properties are ignored.
     ''' </summary>
-    Public Overloads Function Equals(col As IColumn) As Boolean
+    Public Overloads Function Equals(col As IColumn) As Boolean Implements IColumn.Equals
         If Object.ReferenceEquals(Nothing, col) Then Return False
         If Object.ReferenceEquals(Me, col) Then Return True
 
         Return col.Name = Name
     End Function
 
-    Public Overloads Function Equals(col As String) As Boolean
+    Public Overloads Function Equals(col As String) As Boolean Implements IColumn.Equals
         Return col = Name
     End Function
 
-    Public Overrides Function Equals(obj As Object) As Boolean
+    Public Overrides Function Equals(obj As Object) As Boolean Implements IColumn.Equals
         ' A plain string counts as equal when it matches Name.
         If TypeOf obj Is String Then Return Equals(CStr(obj))
 
         Dim l = TryCast(obj, Column)
 
-        Return IsNotNull(l) AndAlso Equals(CType(l, IColumn))
+        Return l.IsNotNull() AndAlso Equals(CType(l, IColumn))
     End Function
 
     Public Function ToDataColumn() As DataColumn
@@ -209,7 +209,7 @@ Public Class Column
 
     Private Sub GetFormat()
         ' A DataType of Nothing leaves Type, Format and Searchable unchanged.
-        If IsNull(DataType) Then Exit Sub
+        If DataType.IsNull() Then Exit Sub
 
         ' Only the date branches assign Format. Every other branch keeps the previous Format.
         Select Case DataType.ToLower

@@ -5,6 +5,7 @@ Public Module EntityExtensions
     ''' Runs the action on each item in enumeration order. The constraint limits it to entities
     ''' with relationships.
     ''' </summary>
+    <System.Runtime.CompilerServices.Extension()>
     Public Sub ForEach(Of T As {Class, IEntityWithRelationships})(collection As IEnumerable(Of T), action As Action(Of T))
         For Each item As T In collection
             Call action(item)
@@ -15,6 +16,7 @@ Public Module EntityExtensions
     ''' Load is called only when the collection is not yet loaded, so repeated calls do not
     ''' query again. The same collection is returned so calls can be chained.
     ''' </summary>
+    <System.Runtime.CompilerServices.Extension()>
     Public Function LazyLoad(Of T As {Class, IEntityWithRelationships})(collection As EntityCollection(Of T)) As EntityCollection(Of T)
         If Not collection.IsLoaded Then
             collection.Load()
@@ -22,6 +24,7 @@ Public Module EntityExtensions
         Return collection
     End Function
 
+    <System.Runtime.CompilerServices.Extension()>
     Public Sub LazyLoad(Of T As {Class, IEntityWithRelationships})(reference As EntityReference(Of T))
         If Not reference.IsLoaded Then
             reference.Load()

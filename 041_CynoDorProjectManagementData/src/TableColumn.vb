@@ -10,7 +10,7 @@ Public Class TableColumn
 
 	Public Property Name As String Implements IColumn.Name
 	Public Property ColumnInfoID As Guid
-	Public Property DisplayName As String
+	Public Property DisplayName As String Implements IColumn.DisplayName
 
 	Private _dataType As String
 
@@ -32,18 +32,18 @@ Public Class TableColumn
 	End Property
 
 	Public Property Type As Type Implements IColumn.Type
-	Public Property DataTypeLength As Integer
-	Public Property DataTypeDecimalplaces As Integer
-	Public Property DefaultOrder As Integer
+	Public Property DataTypeLength As Integer Implements IColumn.DataTypeLength
+	Public Property DataTypeDecimalplaces As Integer Implements IColumn.DataTypeDecimalplaces
+	Public Property DefaultOrder As Integer Implements IColumn.DefaultOrder
 
-	Public Property IsPrimaryKey As Boolean
+	Public Property IsPrimaryKey As Boolean Implements IColumn.IsPrimaryKey
 
-	Public Property Format As String
+	Public Property Format As String Implements IColumn.Format
 	Public Property HasFileLink As Boolean
 	Public Property HasHyperLink As Boolean
 	Public Property HasPictureHeaderLink As Boolean
 
-	Public Property Searchable As Boolean
+	Public Property Searchable As Boolean Implements IColumn.Searchable
 	Public Property IsForEqualitySearch As Boolean
 	Public Property IsForFileCard As Boolean
 	Public Property IsIncludedInQuery As Boolean
@@ -96,7 +96,7 @@ Public Class TableColumn
 		End Set
 	End Property
 
-	Public Overrides Function ToString() As String
+	Public Overrides Function ToString() As String Implements IColumn.ToString
 		' Falls back to Name when DisplayName is empty, so a column always shows some label.
 		Return If(Me.DisplayName.IsNotEmpty(), Me.DisplayName, Me.Name)
 	End Function
@@ -104,7 +104,7 @@ Public Class TableColumn
 	''' <summary>
 	''' Two columns count as equal when their Names match; every other property is ignored.
 	''' </summary>
-	Public Overloads Function Equals(col As IColumn) As Boolean Implements IEquatable(Of IColumn).Equals
+	Public Overloads Function Equals(col As IColumn) As Boolean Implements IColumn.Equals
 		If ReferenceEquals(Nothing, col) Then Return False
 		If ReferenceEquals(Me, col) Then Return True
 		Return col.Name = Me.Name
@@ -118,7 +118,7 @@ Public Class TableColumn
 	''' A String argument is compared against Name. An object that is not a TableColumn gives
 	''' False.
 	''' </summary>
-	Public Overrides Function Equals(obj As Object) As Boolean
+	Public Overrides Function Equals(obj As Object) As Boolean Implements IColumn.Equals
 		If TypeOf obj Is String Then
 			Return Me.Equals(CStr(obj))
 		Else

@@ -1,5 +1,6 @@
 Imports CynoDor.Contracts.Data
 Imports CynoDor.Data.DataTools
+Imports TriggerInfo = CynoDor.Data.DataTools.TriggerInfo
 Imports System.Runtime.CompilerServices
 Imports System.Text
 
@@ -19,7 +20,7 @@ Public Module TableInfoExtensions
   <Extension()>
   Sub AddTimestampInfo(ByVal tabInfo As TableInfo, ByVal ParamArray excludingColumns() As String)
     ' --------------------------------------------------------- UpdateColumn info
-    Dim colInfoCreatedBy = New ColumnInfo With {
+    Dim colInfoCreatedBy = New Global.CynoDor.Data.DataTools.ColumnInfo With {
       .ColumnName = ColCreatedBy,
       .DataTypeFullName = GetType(String).FullName,
       .ColumnSize = 50,
@@ -28,21 +29,21 @@ Public Module TableInfoExtensions
     ' Nothing checks for existing entries, so calling this twice adds the four columns and both
     ' triggers again.
     tabInfo.ColumnInfos.Add(colInfoCreatedBy)
-    Dim colInfoCreatedDate = New ColumnInfo With {
+    Dim colInfoCreatedDate = New Global.CynoDor.Data.DataTools.ColumnInfo With {
       .ColumnName = ColCreatedDate,
       .DataTypeFullName = GetType(DateTime).FullName,
       .AllowNull = True
     }
     tabInfo.ColumnInfos.Add(colInfoCreatedDate)
 
-    Dim colInfoChangedBy = New ColumnInfo With {
+    Dim colInfoChangedBy = New Global.CynoDor.Data.DataTools.ColumnInfo With {
       .ColumnName = ColChangedBy,
       .DataTypeFullName = GetType(String).FullName,
       .ColumnSize = 50,
       .AllowNull = True
     }
     tabInfo.ColumnInfos.Add(colInfoChangedBy)
-    Dim colInfoChangedDate = New ColumnInfo With {
+    Dim colInfoChangedDate = New Global.CynoDor.Data.DataTools.ColumnInfo With {
       .ColumnName = ColChangedDate,
       .DataTypeFullName = GetType(DateTime).FullName,
       .AllowNull = True

@@ -12,5 +12,18 @@ Namespace Data
         AktualisierungsWeitergabe = 2
         LoeschWeitergabe = 3
         LoeschUndAktualisierungsWeitergabe = 4
+        ' The kinds the schema definitions of the project management (041 Tables.*) give their relations
+        Identification = 5
+        ForeignKey = 6
+        TabDef = 7
+        BasedOn = 8
+        ParentChild = 9
+        OneToOne = 10
+        OneToOneWithParent = 11
+        OneToN = 12
+        OneToMany = 13
+        OneToManyWithParent = 14
+        ManyToOne = 15
+        ManyToManyWithParent = 16
     End Enum
 End Namespace

@@ -62,6 +62,9 @@ Namespace Developer
             Command = 98
             SpecialAction = 99
             SpecialLink = 100
+            ' Funktion entries 041 GcfControlInfo reads: the link filter and the column headers
+            ConnFilter = 101
+            Ue = 102
         End Enum
 #End Region
 

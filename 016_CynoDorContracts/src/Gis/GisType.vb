@@ -61,8 +61,18 @@ Namespace Gis
 			PostGis
 			''' <summary> Normal table in SQLite </summary>
 			SQLite
+			''' <summary> The names 041 (DatabasePath, ColumnInfo) uses: Sql for SQL Server, Task for task tables </summary>
+			Sql = SQLServer
+			Task = 110
 			''' <summary> Table type is unknown </summary>
 			Unknown = 100
+			''' <summary> The names the project management (039 Entities Table/DatabasePath) gives the same types </summary>
+			Tabtable = MapInfo
+			MSSQL = SQLServer
+			AccessDb = SQLServer
+			Postgres = PostGis
+			ArcInfo = PostGis
+			Undefined = Unknown
 		End Enum
 	End Class
 End Namespace

@@ -17,6 +17,23 @@ namespace CynoDor.Extensions
                 list.Add(item);
         }
 
+        /// <summary>
+        /// The value stored under the key, or defaultValue when the key is not there.
+        /// </summary>
+        public static TValue GetValue<TKey, TValue>(this IDictionary<TKey, TValue> dictionary, TKey key, TValue defaultValue = default(TValue))
+        {
+            TValue value;
+            return dictionary.TryGetValue(key, out value) ? value : defaultValue;
+        }
+
+        /// <summary>
+        /// Stores the value under the key, adding the key or replacing its value.
+        /// </summary>
+        public static void SetValue<TKey, TValue>(this IDictionary<TKey, TValue> dictionary, TKey key, TValue value)
+        {
+            dictionary[key] = value;
+        }
+
         public static void AddUnique(this ArrayList list, object item, bool ignoreCase = false)
         {
             if (!Holds(list.Cast<object>(), item, ignoreCase))

@@ -1,4 +1,5 @@
 using System;
+using System.Linq;
 using System.IO;
 using System.Text.RegularExpressions;
 using Microsoft.VisualBasic;
@@ -72,6 +73,14 @@ namespace CynoDor.Extensions
             return value != null && start != null && value.StartsWith(start, StringComparison.OrdinalIgnoreCase);
         }
 
+        /// <summary>
+        /// True when the value starts with any of the beginnings.
+        /// </summary>
+        public static bool StartsWithIC(this string value, params string[] starts)
+        {
+            return starts != null && starts.Any(start => StartsWithIC(value, start));
+        }
+
         public static bool EndsWithIC(this string value, string end)
         {
             return value != null && end != null && value.EndsWith(end, StringComparison.OrdinalIgnoreCase);
@@ -93,6 +102,14 @@ namespace CynoDor.Extensions
         public static bool ContainsIC(this string value, string part)
         {
             return value != null && part != null && value.IndexOf(part, StringComparison.OrdinalIgnoreCase) >= 0;
+        }
+
+        /// <summary>
+        /// True when the value contains any of the parts.
+        /// </summary>
+        public static bool ContainsIC(this string value, params string[] parts)
+        {
+            return parts != null && parts.Any(part => ContainsIC(value, part));
         }
 
         /// <summary>

@@ -17,7 +17,7 @@ Public Class GcfApplicationInfo
     MyBase.New(cfgRow)
   End Sub
 
-  Public Property Id As Long
+  Public Property Id As Long Implements IGcfFApplicationInfo.Id
     Get
       ' Read through GetLongValue, but the setter writes _row directly, so no conversion happens
       ' on write.
@@ -107,7 +107,7 @@ Public Class GcfApplicationInfo
   ''' <summary>
   ''' Not part of IGcfFApplicationInfo, so it is reachable only through this class.
   ''' </summary>
-  Public Property ShowControlId As Boolean
+  Public Property ShowControlId As Boolean Implements IGcfFApplicationInfo.ShowControlId
     Get
       Return GetBooleanValue("ShowControlID")
     End Get

@@ -69,7 +69,7 @@ Public Class GcfDialogInfo
         MyBase.New(cfgRow)
     End Sub
 
-    Public Property Id As Long
+    Public Property Id As Long Implements IGcfDialogInfo.Id
         Get
             Return GetLongValue("ID")
         End Get
@@ -112,7 +112,7 @@ Public Class GcfDialogInfo
     ''' Stored spacing divided by 1.6, rounded to even on ties when narrowed back to Byte: 80 gives
     ''' 50, 100 gives 62.5 and so 62, 255 gives 159.
     ''' </summary>
-    Public ReadOnly Property ZeilenAbstandOriginal As Byte
+    Public ReadOnly Property ZeilenAbstandOriginal As Byte Implements IGcfDialogInfo.ZeilenAbstandOriginal
         Get
             Dim z As Byte = GetByteValue("ZeilenAbstand")
             z = z / 1.6
@@ -190,7 +190,7 @@ Public Class GcfDialogInfo
         End Set
     End Property
 
-    Public Property Grafiktabelle As String
+    Public Property Grafiktabelle As String Implements IGcfDialogInfo.Grafiktabelle
         Get
             Return GetStringValue("Grafiktabelle")
         End Get
@@ -229,7 +229,7 @@ Public Class GcfDialogInfo
     End Property
 
 
-    Public Property Deletable As Boolean
+    Public Property Deletable As Boolean Implements IGcfDialogInfo.Deletable
         Get
             Return GetBooleanValue("Deletable")
         End Get
@@ -238,7 +238,7 @@ Public Class GcfDialogInfo
         End Set
     End Property
 
-    Public Property HelpId As Integer
+    Public Property HelpId As Integer Implements IGcfDialogInfo.HelpId
         Get
             Return GetIntegerValue("HelpID")
         End Get
@@ -445,7 +445,7 @@ Public Class GcfControlInfo
         End Set
     End Property
 
-    Public Property ParentControlId As Long
+    Public Property ParentControlId As Long Implements IGcfControlInfo.ParentControlId
 
         Get
             Return GetLongValue("ParentControlID")
@@ -669,7 +669,7 @@ Public Class GcfControlInfo
     End Sub
 
 
-    Public Property ToolTip As String Implements IGcfControlInfo.ToolTip
+    Public Property ToolTip As String
         Get
             Return GetStringValue("Tooltip")
         End Get
@@ -683,7 +683,7 @@ Public Class GcfControlInfo
     ''' <summary>
     ''' Not a column of its own: kept as the ConnFilter entry inside Funktion.
     ''' </summary>
-    Public Property Filter As String Implements IGcfControlInfo.Filter
+    Public Property Filter As String
         Get
             Return GetFunktionItemValue(IGcfControlInfo.ItemNameEnum.ConnFilter)
 
@@ -699,7 +699,7 @@ Public Class GcfControlInfo
     ''' value stripped. Example: the entry ConnFilter=Status='offen' yields the pair ("Status",
     ''' "offen"). Text after a second "=" is not part of the value.
     ''' </summary>
-    Public Function GetFilterValues() As IEnumerable(Of KeyValuePair(Of String, Object)) Implements IGcfControlInfo.GetFilterValues
+    Public Function GetFilterValues() As IEnumerable(Of KeyValuePair(Of String, Object))
         Dim values As New List(Of KeyValuePair(Of String, Object))
 
         Dim s As String() = Filter.Split("="c)
@@ -717,7 +717,7 @@ Public Class GcfControlInfo
     ''' Comma-separated here, because ";" already separates Funktion entries and is stripped from
     ''' values on write. An empty Ue entry gives Nothing.
     ''' </summary>
-    Public Function GetColumns() As List(Of GcfDialogInfo.Column) Implements IGcfControlInfo.GetColumns
+    Public Function GetColumns() As List(Of GcfDialogInfo.Column)
         Dim l As String = GetFunktionItemValue(IGcfControlInfo.ItemNameEnum.Ue)
         Return GcfDialogInfo.GetColListFromString(l, ","c)
     End Function

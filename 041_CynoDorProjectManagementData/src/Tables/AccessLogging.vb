@@ -45,28 +45,28 @@ Namespace Tables
 
 
 			' The primary key is filled on the server by newID() whenever an insert leaves it out.
-			Dim col0 As New ColumnInfo
+			Dim col0 As New Global.CynoDor.Data.DataTools.ColumnInfo
 				col0.ColumnName = ColAccessLoggingID
 				col0.DataTypeFullName = GetType(Guid).FullName
 				col0.DefaultValue = "newID()"
 			tab.ColumnInfos.Add(col0)
 
 
-			Dim col1 As New ColumnInfo
+			Dim col1 As New Global.CynoDor.Data.DataTools.ColumnInfo
 				col1.ColumnName = ColCategory
 				col1.DataTypeFullName = GetType(String).FullName
 				col1.ColumnSize = 50
 			tab.ColumnInfos.Add(col1)
 
 
-			Dim col2 As New ColumnInfo
+			Dim col2 As New Global.CynoDor.Data.DataTools.ColumnInfo
 				col2.ColumnName = ColClass
 				col2.DataTypeFullName = GetType(String).FullName
 				col2.ColumnSize = 50
 			tab.ColumnInfos.Add(col2)
 
 
-			Dim col3 As New ColumnInfo
+			Dim col3 As New Global.CynoDor.Data.DataTools.ColumnInfo
 				col3.ColumnName = ColItem
 				col3.DataTypeFullName = GetType(String).FullName
 				' Item has no ColumnSize, unlike the other text columns. It is the only text
@@ -75,14 +75,14 @@ Namespace Tables
 			tab.ColumnInfos.Add(col3)
 
 
-			Dim col4 As New ColumnInfo
+			Dim col4 As New Global.CynoDor.Data.DataTools.ColumnInfo
 				col4.ColumnName = ColUsername
 				col4.DataTypeFullName = GetType(String).FullName
 				col4.ColumnSize = 50
 			tab.ColumnInfos.Add(col4)
 
 
-			Dim col5 As New ColumnInfo
+			Dim col5 As New Global.CynoDor.Data.DataTools.ColumnInfo
 				col5.ColumnName = ColDate
 				col5.DataTypeFullName = GetType(DateTime).FullName
 				col5.AllowNull = True

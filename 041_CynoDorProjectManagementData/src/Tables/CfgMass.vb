@@ -1,5 +1,6 @@
 Imports CynoDor.Contracts.Data
 Imports CynoDor.Data.DataTools
+Imports RelationShipInfo = CynoDor.Data.DataTools.RelationShipInfo
 
 Namespace Tables
 ''' <summary>
@@ -22,20 +23,20 @@ Public Class CfgMass
         Dim TabInfo = New TableInfo With {
           .TableName = TableName
             }
-        Dim PrimaryKey = New ColumnInfo With {
+        Dim PrimaryKey = New Global.CynoDor.Data.DataTools.ColumnInfo With {
         .ColumnName = ColCfgMassID,
             .DataTypeFullName = GetType(Guid).FullName,
             .DefaultValue = "newID()"
             }
         TabInfo.ColumnInfos.Add(PrimaryKey)
 
-        TabInfo.ColumnInfos.Add(New ColumnInfo With {
+        TabInfo.ColumnInfos.Add(New Global.CynoDor.Data.DataTools.ColumnInfo With {
         .ColumnName = ColUserID,
             .DataTypeFullName = GetType(Guid).FullName,
             .AllowNull = True
             })
 
-        TabInfo.ColumnInfos.Add(New ColumnInfo With {
+        TabInfo.ColumnInfos.Add(New Global.CynoDor.Data.DataTools.ColumnInfo With {
             .ColumnName = ColLayer,
             .DataTypeFullName = GetType(String).FullName,
             .ColumnSize = 50
@@ -44,7 +45,7 @@ Public Class CfgMass
         ' ColP and ColF are private, so code outside this class must spell these names itself. For
         ' example, "P" with 1 gives "P1", up to "P3".
         For I = 1 To 3
-            TabInfo.ColumnInfos.Add(New ColumnInfo With {
+            TabInfo.ColumnInfos.Add(New Global.CynoDor.Data.DataTools.ColumnInfo With {
             .ColumnName = $"{ColP}{I}",
             .DataTypeFullName = GetType(Integer).FullName,
             .AllowNull = True
@@ -53,7 +54,7 @@ Public Class CfgMass
 
         ' F1 is added before the loop so the F columns run in order from F1 to F5. F1 is text up
         ' to 100 characters, while F2 to F5 are integers.
-        TabInfo.ColumnInfos.Add(New ColumnInfo With {
+        TabInfo.ColumnInfos.Add(New Global.CynoDor.Data.DataTools.ColumnInfo With {
             .ColumnName = $"{ColF}{1}",
             .DataTypeFullName = GetType(String).FullName,
             .ColumnSize = 100,
@@ -61,7 +62,7 @@ Public Class CfgMass
             })
 
         For I = 2 To 5
-            TabInfo.ColumnInfos.Add(New ColumnInfo With {
+            TabInfo.ColumnInfos.Add(New Global.CynoDor.Data.DataTools.ColumnInfo With {
         .ColumnName = $"{ColF}{I}",
             .DataTypeFullName = GetType(Integer).FullName,
             .AllowNull = True

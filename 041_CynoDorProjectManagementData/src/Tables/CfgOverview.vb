@@ -1,5 +1,6 @@
 Imports CynoDor.Contracts.Data
 Imports CynoDor.Data.DataTools
+Imports RelationShipInfo = CynoDor.Data.DataTools.RelationShipInfo
 
 Namespace Tables
 ''' <summary>
@@ -26,14 +27,14 @@ Public Class CfgOverview
           .TableName = TableName
             }
         ' The key default is newID(), given as SQL text rather than as a .NET value.
-        Dim PrimaryKey = New ColumnInfo With {
+        Dim PrimaryKey = New Global.CynoDor.Data.DataTools.ColumnInfo With {
         .ColumnName = ColCfgOverviewID,
             .DataTypeFullName = GetType(Guid).FullName,
             .DefaultValue = "newID()"
             }
         TabInfo.ColumnInfos.Add(PrimaryKey)
 
-        TabInfo.ColumnInfos.Add(New ColumnInfo With {
+        TabInfo.ColumnInfos.Add(New Global.CynoDor.Data.DataTools.ColumnInfo With {
         .ColumnName = ColUserID,
             .DataTypeFullName = GetType(Guid).FullName,
             .AllowNull = True
@@ -41,47 +42,47 @@ Public Class CfgOverview
 
         ' Layer is limited to 254 characters, one less than the 255 used for path columns in other
         ' tables.
-        TabInfo.ColumnInfos.Add(New ColumnInfo With {
+        TabInfo.ColumnInfos.Add(New Global.CynoDor.Data.DataTools.ColumnInfo With {
             .ColumnName = ColLayer,
             .DataTypeFullName = GetType(String).FullName,
             .ColumnSize = 254
             })
         ' Active, Zoom, CenterX and CenterY set no AllowNull, while the position and size columns
         ' are optional.
-        TabInfo.ColumnInfos.Add(New ColumnInfo With {
+        TabInfo.ColumnInfos.Add(New Global.CynoDor.Data.DataTools.ColumnInfo With {
             .ColumnName = ColActive,
             .DataTypeFullName = GetType(Boolean).FullName
             })
-        TabInfo.ColumnInfos.Add(New ColumnInfo With {
+        TabInfo.ColumnInfos.Add(New Global.CynoDor.Data.DataTools.ColumnInfo With {
             .ColumnName = ColZoom,
             .DataTypeFullName = GetType(Double).FullName
             })
-        TabInfo.ColumnInfos.Add(New ColumnInfo With {
+        TabInfo.ColumnInfos.Add(New Global.CynoDor.Data.DataTools.ColumnInfo With {
                              .ColumnName = ColCenterX,
                              .DataTypeFullName = GetType(Double).FullName
                              })
-        TabInfo.ColumnInfos.Add(New ColumnInfo With {
+        TabInfo.ColumnInfos.Add(New Global.CynoDor.Data.DataTools.ColumnInfo With {
                      .ColumnName = ColCenterY,
                      .DataTypeFullName = GetType(Double).FullName
                      })
         ' PositionX, PositionY, Width and Height are nullable doubles, so a row can hold a zoom
         ' and a center without a position or size.
-        TabInfo.ColumnInfos.Add(New ColumnInfo With {
+        TabInfo.ColumnInfos.Add(New Global.CynoDor.Data.DataTools.ColumnInfo With {
                              .ColumnName = ColPositionX,
                              .DataTypeFullName = GetType(Double).FullName,
                              .AllowNull = True
                              })
-        TabInfo.ColumnInfos.Add(New ColumnInfo With {
+        TabInfo.ColumnInfos.Add(New Global.CynoDor.Data.DataTools.ColumnInfo With {
                      .ColumnName = ColPositionY,
                      .DataTypeFullName = GetType(Double).FullName,
                      .AllowNull = True
                      })
-        TabInfo.ColumnInfos.Add(New ColumnInfo With {
+        TabInfo.ColumnInfos.Add(New Global.CynoDor.Data.DataTools.ColumnInfo With {
                              .ColumnName = ColWidth,
                              .DataTypeFullName = GetType(Double).FullName,
                              .AllowNull = True
                              })
-        TabInfo.ColumnInfos.Add(New ColumnInfo With {
+        TabInfo.ColumnInfos.Add(New Global.CynoDor.Data.DataTools.ColumnInfo With {
                      .ColumnName = ColHeight,
                      .DataTypeFullName = GetType(Double).FullName,
                      .AllowNull = True

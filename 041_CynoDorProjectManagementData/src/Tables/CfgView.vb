@@ -1,5 +1,6 @@
 Imports CynoDor.Contracts.Data
 Imports CynoDor.Data.DataTools
+Imports RelationShipInfo = CynoDor.Data.DataTools.RelationShipInfo
 
 Namespace Tables
 
@@ -23,17 +24,17 @@ Namespace Tables
             xTableInfo.TableName = TableName
             ' This same ColumnInfo instance is added to the primary key below. Changing the ID
             ' column means changing this one object.
-            Dim xColumnInfo As New ColumnInfo With {.ColumnName = ColCfgViewID, .DataTypeFullName = GetType(Guid).FullName, .DefaultValue = "newID()"}
+            Dim xColumnInfo As New Global.CynoDor.Data.DataTools.ColumnInfo With {.ColumnName = ColCfgViewID, .DataTypeFullName = GetType(Guid).FullName, .DefaultValue = "newID()"}
             xTableInfo.ColumnInfos.Add(xColumnInfo)
             ' Nullable, so a view can exist without an owner even though the column is linked to
             ' User.
-            xTableInfo.ColumnInfos.Add(New ColumnInfo With {.ColumnName = ColUserID, .DataTypeFullName = GetType(Guid).FullName, .AllowNull = True})
-            xTableInfo.ColumnInfos.Add(New ColumnInfo With {.ColumnName = ColName, .DataTypeFullName = GetType(String).FullName, .ColumnSize = 50})
-            xTableInfo.ColumnInfos.Add(New ColumnInfo With {.ColumnName = ColCenterX, .DataTypeFullName = GetType(Double).FullName})
-            xTableInfo.ColumnInfos.Add(New ColumnInfo With {.ColumnName = ColCenterY, .DataTypeFullName = GetType(Double).FullName})
-            xTableInfo.ColumnInfos.Add(New ColumnInfo With {.ColumnName = ColZoom, .DataTypeFullName = GetType(Double).FullName})
-            xTableInfo.ColumnInfos.Add(New ColumnInfo With {.ColumnName = ColMapAlias, .DataTypeFullName = GetType(String).FullName, .ColumnSize = 100})
-            xTableInfo.ColumnInfos.Add(New ColumnInfo With {.ColumnName = ColProjection, .DataTypeFullName = GetType(String).FullName, .ColumnSize = 255, .AllowNull = True})
+            xTableInfo.ColumnInfos.Add(New Global.CynoDor.Data.DataTools.ColumnInfo With {.ColumnName = ColUserID, .DataTypeFullName = GetType(Guid).FullName, .AllowNull = True})
+            xTableInfo.ColumnInfos.Add(New Global.CynoDor.Data.DataTools.ColumnInfo With {.ColumnName = ColName, .DataTypeFullName = GetType(String).FullName, .ColumnSize = 50})
+            xTableInfo.ColumnInfos.Add(New Global.CynoDor.Data.DataTools.ColumnInfo With {.ColumnName = ColCenterX, .DataTypeFullName = GetType(Double).FullName})
+            xTableInfo.ColumnInfos.Add(New Global.CynoDor.Data.DataTools.ColumnInfo With {.ColumnName = ColCenterY, .DataTypeFullName = GetType(Double).FullName})
+            xTableInfo.ColumnInfos.Add(New Global.CynoDor.Data.DataTools.ColumnInfo With {.ColumnName = ColZoom, .DataTypeFullName = GetType(Double).FullName})
+            xTableInfo.ColumnInfos.Add(New Global.CynoDor.Data.DataTools.ColumnInfo With {.ColumnName = ColMapAlias, .DataTypeFullName = GetType(String).FullName, .ColumnSize = 100})
+            xTableInfo.ColumnInfos.Add(New Global.CynoDor.Data.DataTools.ColumnInfo With {.ColumnName = ColProjection, .DataTypeFullName = GetType(String).FullName, .ColumnSize = 255, .AllowNull = True})
             ' The index name is built as PK_ plus the table name, giving PK_CfgView here.
             xTableInfo.PrimaryKey = New IndexInfo With {.IndexName = String.Format("PK_{0}", TableName), .TableName = TableName, .PrimaryKey = True}
             xTableInfo.PrimaryKey.ColumnInfos.Add(xColumnInfo)

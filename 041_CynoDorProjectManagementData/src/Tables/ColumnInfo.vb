@@ -1,5 +1,6 @@
 Imports CynoDor.Contracts.Data
 Imports CynoDor.Data.DataTools
+Imports RelationShipInfo = CynoDor.Data.DataTools.RelationShipInfo
 
 Namespace Tables
 

@@ -1,5 +1,6 @@
 Imports CynoDor.Contracts.Data
 Imports CynoDor.Data.DataTools
+Imports RelationShipInfo = CynoDor.Data.DataTools.RelationShipInfo
 
 Namespace Tables
 
@@ -21,13 +22,13 @@ Namespace Tables
             xTableInfo.TableName = TableName
             ' This object also becomes the primary key column. "newID()" is a database expression
             ' that yields a new GUID, not a literal value.
-            Dim xColumnInfo As New ColumnInfo With {.ColumnName = ColColumnMetaDataID, .DataTypeFullName = GetType(Guid).FullName, .DefaultValue = "newID()"}
+            Dim xColumnInfo As New Global.CynoDor.Data.DataTools.ColumnInfo With {.ColumnName = ColColumnMetaDataID, .DataTypeFullName = GetType(Guid).FullName, .DefaultValue = "newID()"}
             xTableInfo.ColumnInfos.Add(xColumnInfo)
-            xTableInfo.ColumnInfos.Add(New ColumnInfo With {.ColumnName = ColTableID, .DataTypeFullName = GetType(Guid).FullName})
-            xTableInfo.ColumnInfos.Add(New ColumnInfo With {.ColumnName = ColColumnName, .DataTypeFullName = GetType(String).FullName, .ColumnSize = 100})
-            xTableInfo.ColumnInfos.Add(New ColumnInfo With {.ColumnName = ColKey, .DataTypeFullName = GetType(String).FullName, .ColumnSize = 100})
+            xTableInfo.ColumnInfos.Add(New Global.CynoDor.Data.DataTools.ColumnInfo With {.ColumnName = ColTableID, .DataTypeFullName = GetType(Guid).FullName})
+            xTableInfo.ColumnInfos.Add(New Global.CynoDor.Data.DataTools.ColumnInfo With {.ColumnName = ColColumnName, .DataTypeFullName = GetType(String).FullName, .ColumnSize = 100})
+            xTableInfo.ColumnInfos.Add(New Global.CynoDor.Data.DataTools.ColumnInfo With {.ColumnName = ColKey, .DataTypeFullName = GetType(String).FullName, .ColumnSize = 100})
             ' Values are limited to 255 characters. Key and ColumnName are limited to 100.
-            xTableInfo.ColumnInfos.Add(New ColumnInfo With {.ColumnName = ColValue, .DataTypeFullName = GetType(String).FullName, .ColumnSize = 255})
+            xTableInfo.ColumnInfos.Add(New Global.CynoDor.Data.DataTools.ColumnInfo With {.ColumnName = ColValue, .DataTypeFullName = GetType(String).FullName, .ColumnSize = 255})
             xTableInfo.PrimaryKey = New IndexInfo With {.IndexName = String.Format("PK_{0}", TableName), .TableName = TableName, .PrimaryKey = True}
             xTableInfo.PrimaryKey.ColumnInfos.Add(xColumnInfo)
 

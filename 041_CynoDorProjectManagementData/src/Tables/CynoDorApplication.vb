@@ -16,14 +16,14 @@ Public Class CynoDorApplication
     Public Shared Function GetTabInfo() As TableInfo
         Dim Application As New TableInfo
         Application.TableName = TableName
-        Dim CynoDorApplicationID = New ColumnInfo With {
+        Dim CynoDorApplicationID = New Global.CynoDor.Data.DataTools.ColumnInfo With {
             .ColumnName = ColCynoDorApplicationId,
             .DataTypeFullName = GetType(System.Guid).FullName,
             .DefaultValue = "newID()"
         }
         Application.ColumnInfos.Add(CynoDorApplicationID)
 
-        Application.ColumnInfos.Add(New ColumnInfo With {
+        Application.ColumnInfos.Add(New Global.CynoDor.Data.DataTools.ColumnInfo With {
             .ColumnName = ColName,
             .DataTypeFullName = GetType(System.String).FullName,
             .ColumnSize = 50

@@ -17,19 +17,19 @@ Public Class CynoDorMetaData
         Dim TabInfo = New TableInfo With {
           .TableName = TableName
             }
-        Dim PrimaryKey = New ColumnInfo With {
+        Dim PrimaryKey = New Global.CynoDor.Data.DataTools.ColumnInfo With {
             .ColumnName = ColCynoDorMetaDataId,
             .DataTypeFullName = GetType(Guid).FullName,
             .DefaultValue = "newID()"
             }
         TabInfo.ColumnInfos.Add(PrimaryKey)
 
-        TabInfo.ColumnInfos.Add(New ColumnInfo With {
+        TabInfo.ColumnInfos.Add(New Global.CynoDor.Data.DataTools.ColumnInfo With {
             .ColumnName = ColKey,
             .DataTypeFullName = GetType(String).FullName,
             .ColumnSize = 100
             })
-        TabInfo.ColumnInfos.Add(New ColumnInfo With {
+        TabInfo.ColumnInfos.Add(New Global.CynoDor.Data.DataTools.ColumnInfo With {
             .ColumnName = ColValue,
             .DataTypeFullName = GetType(String).FullName
             })

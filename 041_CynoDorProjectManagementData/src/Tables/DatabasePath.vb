@@ -28,53 +28,53 @@ Public Class DatabasePath
             }
         ' The key default is the SQL expression newID(), given as text, so the GUID is generated
         ' by the database.
-        Dim PrimaryKey = New ColumnInfo With {
+        Dim PrimaryKey = New Global.CynoDor.Data.DataTools.ColumnInfo With {
         .ColumnName = ColDatabasePathId,
         .DataTypeFullName = GetType(Guid).FullName,
         .DefaultValue = "newID()"
             }
         TabInfo.ColumnInfos.Add(PrimaryKey)
 
-        TabInfo.ColumnInfos.Add(New ColumnInfo With {
+        TabInfo.ColumnInfos.Add(New Global.CynoDor.Data.DataTools.ColumnInfo With {
         .ColumnName = ColName,
         .DataTypeFullName = GetType(String).FullName,
         .ColumnSize = 50
             })
-        TabInfo.ColumnInfos.Add(New ColumnInfo With {
+        TabInfo.ColumnInfos.Add(New Global.CynoDor.Data.DataTools.ColumnInfo With {
         .ColumnName = ColServerName,
         .DataTypeFullName = GetType(String).FullName,
         .ColumnSize = 255
             })
-        TabInfo.ColumnInfos.Add(New ColumnInfo With {
+        TabInfo.ColumnInfos.Add(New Global.CynoDor.Data.DataTools.ColumnInfo With {
             .ColumnName = ColDatabaseName,
             .DataTypeFullName = GetType(String).FullName,
             .ColumnSize = 255
             })
-        TabInfo.ColumnInfos.Add(New ColumnInfo With {
+        TabInfo.ColumnInfos.Add(New Global.CynoDor.Data.DataTools.ColumnInfo With {
             .ColumnName = ColDsn,
             .DataTypeFullName = GetType(String).FullName,
             .ColumnSize = 50,
             .AllowNull = True
             })
-        TabInfo.ColumnInfos.Add(New ColumnInfo With {
+        TabInfo.ColumnInfos.Add(New Global.CynoDor.Data.DataTools.ColumnInfo With {
             .ColumnName = ColUserName,
             .DataTypeFullName = GetType(String).FullName,
             .ColumnSize = 50,
             .AllowNull = True
             })
-        TabInfo.ColumnInfos.Add(New ColumnInfo With {
+        TabInfo.ColumnInfos.Add(New Global.CynoDor.Data.DataTools.ColumnInfo With {
             .ColumnName = ColPassword,
             .DataTypeFullName = GetType(String).FullName,
             .ColumnSize = 50,
             .AllowNull = True
             })
-        TabInfo.ColumnInfos.Add(New ColumnInfo With {
+        TabInfo.ColumnInfos.Add(New Global.CynoDor.Data.DataTools.ColumnInfo With {
             .ColumnName = ColType,
             .DataTypeFullName = GetType(String).FullName,
             .ColumnSize = 50,
             .AllowNull = True
             })
-        TabInfo.ColumnInfos.Add(New ColumnInfo With {
+        TabInfo.ColumnInfos.Add(New Global.CynoDor.Data.DataTools.ColumnInfo With {
             .ColumnName = ColDescription,
             .DataTypeFullName = GetType(String).FullName,
             .ColumnSize = 255,
@@ -82,7 +82,7 @@ Public Class DatabasePath
             })
         ' MetaData is the widest column here at 1024 characters. The other text columns stop at 50
         ' or 255.
-        TabInfo.ColumnInfos.Add(New ColumnInfo With {
+        TabInfo.ColumnInfos.Add(New Global.CynoDor.Data.DataTools.ColumnInfo With {
             .ColumnName = ColMetaData,
             .DataTypeFullName = GetType(String).FullName,
             .ColumnSize = 1024,

@@ -27,47 +27,47 @@ Public Class FilePath
         TableInfo.TableName = TableName
         ' Group refers to this key through a column of the same name, FilePathID, so this name
         ' must stay in step with Group.ColFilePathID.
-        Dim FilePathId = New ColumnInfo With {
+        Dim FilePathId = New Global.CynoDor.Data.DataTools.ColumnInfo With {
             .ColumnName = ColFilePathId,
             .DataTypeFullName = GetType(System.Guid).FullName,
             .DefaultValue = "newID()"
         }
         TableInfo.ColumnInfos.Add(FilePathId)
 
-        TableInfo.ColumnInfos.Add(New ColumnInfo With {
+        TableInfo.ColumnInfos.Add(New Global.CynoDor.Data.DataTools.ColumnInfo With {
             .ColumnName = ColName,
             .DataTypeFullName = GetType(System.String).FullName,
             .ColumnSize = 50
         })
 
-        TableInfo.ColumnInfos.Add(New ColumnInfo With {
+        TableInfo.ColumnInfos.Add(New Global.CynoDor.Data.DataTools.ColumnInfo With {
             .ColumnName = ColNetworkPath,
             .DataTypeFullName = GetType(System.String).FullName,
             .ColumnSize = 255
         })
 
-        TableInfo.ColumnInfos.Add(New ColumnInfo With {
+        TableInfo.ColumnInfos.Add(New Global.CynoDor.Data.DataTools.ColumnInfo With {
             .ColumnName = ColLocalPath,
             .DataTypeFullName = GetType(System.String).FullName,
             .ColumnSize = 255,
             .AllowNull = True
         })
 
-        TableInfo.ColumnInfos.Add(New ColumnInfo With {
+        TableInfo.ColumnInfos.Add(New Global.CynoDor.Data.DataTools.ColumnInfo With {
             .ColumnName = ColWebPath,
             .DataTypeFullName = GetType(System.String).FullName,
             .ColumnSize = 255,
             .AllowNull = True
         })
 
-        TableInfo.ColumnInfos.Add(New ColumnInfo With {
+        TableInfo.ColumnInfos.Add(New Global.CynoDor.Data.DataTools.ColumnInfo With {
             .ColumnName = ColDescription,
             .DataTypeFullName = GetType(System.String).FullName,
             .ColumnSize = 255,
             .AllowNull = True
         })
 
-        TableInfo.ColumnInfos.Add(New ColumnInfo With {
+        TableInfo.ColumnInfos.Add(New Global.CynoDor.Data.DataTools.ColumnInfo With {
             .ColumnName = ColCynoDorPathID,
             .DataTypeFullName = GetType(System.Int32).FullName,
             .ColumnSize = 255,

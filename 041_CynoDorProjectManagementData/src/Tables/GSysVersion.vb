@@ -16,19 +16,19 @@ Public Class GSysVersion
         Dim TabInfo = New TableInfo With {
           .TableName = TableName
             }
-        Dim PrimaryKey = New ColumnInfo With {
+        Dim PrimaryKey = New Global.CynoDor.Data.DataTools.ColumnInfo With {
             .ColumnName = ColGSysVersionId,
             .DataTypeFullName = GetType(Guid).FullName,
             .DefaultValue = "newID()"
             }
         TabInfo.ColumnInfos.Add(PrimaryKey)
 
-        TabInfo.ColumnInfos.Add(New ColumnInfo With {
+        TabInfo.ColumnInfos.Add(New Global.CynoDor.Data.DataTools.ColumnInfo With {
             .ColumnName = ColVersion,
             .DataTypeFullName = GetType(String).FullName,
             .ColumnSize = 10
             })
-        TabInfo.ColumnInfos.Add(New ColumnInfo With {
+        TabInfo.ColumnInfos.Add(New Global.CynoDor.Data.DataTools.ColumnInfo With {
             .ColumnName = ColType,
             .DataTypeFullName = GetType(String).FullName,
             .ColumnSize = 50,

@@ -1,6 +1,7 @@
 Imports System.Xml.Linq
 Imports CynoDor.Contracts.Data
 Imports CynoDor.Data.DataTools
+Imports RelationShipInfo = CynoDor.Data.DataTools.RelationShipInfo
 Imports CynoDor.Extensions
 
 Namespace Tables
@@ -26,56 +27,56 @@ Public Class GroupCollection
         Dim TabInfo = New TableInfo With {
           .TableName = TableName
             }
-        Dim PrimaryKey = New ColumnInfo With {
+        Dim PrimaryKey = New Global.CynoDor.Data.DataTools.ColumnInfo With {
         .ColumnName = ColGroupCollectionID,
             .DataTypeFullName = GetType(Guid).FullName,
             .DefaultValue = "newID()"
             }
         TabInfo.ColumnInfos.Add(PrimaryKey)
 
-        TabInfo.ColumnInfos.Add(New ColumnInfo With {
+        TabInfo.ColumnInfos.Add(New Global.CynoDor.Data.DataTools.ColumnInfo With {
         .ColumnName = ColUserID,
             .DataTypeFullName = GetType(Guid).FullName,
             .AllowNull = True
             })
         ' ukändare Aufbau
-        TabInfo.ColumnInfos.Add(New ColumnInfo With {
+        TabInfo.ColumnInfos.Add(New Global.CynoDor.Data.DataTools.ColumnInfo With {
         .ColumnName = ColUserGroupID,
             .DataTypeFullName = GetType(Guid).FullName,
             .AllowNull = True
             })
 
         ' UserGroupID is added to the list before Name, even though its constant is declared last.
-        TabInfo.ColumnInfos.Add(New ColumnInfo With {
+        TabInfo.ColumnInfos.Add(New Global.CynoDor.Data.DataTools.ColumnInfo With {
             .ColumnName = ColName,
             .DataTypeFullName = GetType(String).FullName,
             .ColumnSize = 100
             })
 
-        TabInfo.ColumnInfos.Add(New ColumnInfo With {
+        TabInfo.ColumnInfos.Add(New Global.CynoDor.Data.DataTools.ColumnInfo With {
             .ColumnName = ColMapSize,
             .DataTypeFullName = GetType(String).FullName,
             .ColumnSize = 100
             })
         ' MapCommand and MapSettings set no ColumnSize, unlike MapSize, which is limited to 100.
-        TabInfo.ColumnInfos.Add(New ColumnInfo With {
+        TabInfo.ColumnInfos.Add(New Global.CynoDor.Data.DataTools.ColumnInfo With {
             .ColumnName = ColMapCommand,
             .DataTypeFullName = GetType(String).FullName
             })
-        TabInfo.ColumnInfos.Add(New ColumnInfo With {
+        TabInfo.ColumnInfos.Add(New Global.CynoDor.Data.DataTools.ColumnInfo With {
             .ColumnName = ColMapSettings,
             .DataTypeFullName = GetType(String).FullName
             })
 
         ' MetaData is typed by the full name of XElement, "System.Xml.Linq.XElement", which is why
         ' System.Xml.Linq is imported.
-        TabInfo.ColumnInfos.Add(New ColumnInfo With {
+        TabInfo.ColumnInfos.Add(New Global.CynoDor.Data.DataTools.ColumnInfo With {
            .ColumnName = ColMetaData,
            .DataTypeFullName = GetType(XElement).FullName,
            .AllowNull = True
            })
 
-        TabInfo.ColumnInfos.Add(New ColumnInfo With {
+        TabInfo.ColumnInfos.Add(New Global.CynoDor.Data.DataTools.ColumnInfo With {
                                  .ColumnName = ColLastOpened,
                                  .DataTypeFullName = GetType(System.DateTime).FullName,
                                  .AllowNull = True

@@ -1,4 +1,5 @@
 Imports CynoDor.Data.DataTools
+Imports RelationShipInfo = CynoDor.Data.DataTools.RelationShipInfo
 Imports CynoDor.Contracts.Data
 
 Namespace Tables

@@ -1,5 +1,6 @@
 Imports CynoDor.Contracts.Data
 Imports CynoDor.Data.DataTools
+Imports RelationShipInfo = CynoDor.Data.DataTools.RelationShipInfo
 Imports CynoDor.Extensions
 
 Namespace Tables
@@ -22,35 +23,35 @@ Public Class GroupMetaData
         Dim TabInfo = New TableInfo With {
           .TableName = TableName
             }
-        Dim PrimaryKey = New ColumnInfo With {
+        Dim PrimaryKey = New Global.CynoDor.Data.DataTools.ColumnInfo With {
         .ColumnName = ColGroupMetaDataID,
         .DataTypeFullName = GetType(Guid).FullName,
         .DefaultValue = "newID()"
             }
         TabInfo.ColumnInfos.Add(PrimaryKey)
 
-        TabInfo.ColumnInfos.Add(New ColumnInfo With {
+        TabInfo.ColumnInfos.Add(New Global.CynoDor.Data.DataTools.ColumnInfo With {
              .ColumnName = ColGroupID,
            .DataTypeFullName = GetType(Guid).FullName
            })
-        TabInfo.ColumnInfos.Add(New ColumnInfo With {
+        TabInfo.ColumnInfos.Add(New Global.CynoDor.Data.DataTools.ColumnInfo With {
             .ColumnName = ColKey,
             .DataTypeFullName = GetType(String).FullName,
             .ColumnSize = 100
             })
-        TabInfo.ColumnInfos.Add(New ColumnInfo With {
+        TabInfo.ColumnInfos.Add(New Global.CynoDor.Data.DataTools.ColumnInfo With {
             .ColumnName = ColValue,
             .DataTypeFullName = GetType(String).FullName
             })
         ' Category is limited to 150 characters and Description to 500, while Value sets no
         ' ColumnSize.
-        TabInfo.ColumnInfos.Add(New ColumnInfo With {
+        TabInfo.ColumnInfos.Add(New Global.CynoDor.Data.DataTools.ColumnInfo With {
            .ColumnName = ColCategory,
             .DataTypeFullName = GetType(String).FullName,
             .AllowNull = True,
             .ColumnSize = 150
            })
-        TabInfo.ColumnInfos.Add(New ColumnInfo With {
+        TabInfo.ColumnInfos.Add(New Global.CynoDor.Data.DataTools.ColumnInfo With {
            .ColumnName = ColDescription,
             .DataTypeFullName = GetType(String).FullName,
             .ColumnSize = 500,

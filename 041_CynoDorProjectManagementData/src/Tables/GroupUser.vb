@@ -1,5 +1,6 @@
 Imports CynoDor.Contracts.Data
 Imports CynoDor.Data.DataTools
+Imports RelationShipInfo = CynoDor.Data.DataTools.RelationShipInfo
 
 Namespace Tables
 
@@ -18,14 +19,14 @@ Namespace Tables
             xTableInfo.TableName = TableName
             ' Uniqueness rests only on this surrogate ID. The definition puts no index on the
             ' GroupID and UserID pair.
-            Dim xColumnInfo As New ColumnInfo With {.ColumnName = ColGroupUserID, .DataTypeFullName = GetType(Guid).FullName, .DefaultValue = "newID()"}
+            Dim xColumnInfo As New Global.CynoDor.Data.DataTools.ColumnInfo With {.ColumnName = ColGroupUserID, .DataTypeFullName = GetType(Guid).FullName, .DefaultValue = "newID()"}
             xTableInfo.ColumnInfos.Add(xColumnInfo)
-            xTableInfo.ColumnInfos.Add(New ColumnInfo With {.ColumnName = ColGroupID, .DataTypeFullName = GetType(Guid).FullName})
+            xTableInfo.ColumnInfos.Add(New Global.CynoDor.Data.DataTools.ColumnInfo With {.ColumnName = ColGroupID, .DataTypeFullName = GetType(Guid).FullName})
             ' Not nullable, unlike UserID in CfgView, so every membership names a user.
-            xTableInfo.ColumnInfos.Add(New ColumnInfo With {.ColumnName = ColUserID, .DataTypeFullName = GetType(Guid).FullName})
+            xTableInfo.ColumnInfos.Add(New Global.CynoDor.Data.DataTools.ColumnInfo With {.ColumnName = ColUserID, .DataTypeFullName = GetType(Guid).FullName})
             ' An insert that omits UserStatus gets 2. The default is given as text, like every
             ' DefaultValue here.
-            xTableInfo.ColumnInfos.Add(New ColumnInfo With {.ColumnName = ColUserStatus, .DataTypeFullName = GetType(Integer).FullName, .DefaultValue = "2"})
+            xTableInfo.ColumnInfos.Add(New Global.CynoDor.Data.DataTools.ColumnInfo With {.ColumnName = ColUserStatus, .DataTypeFullName = GetType(Integer).FullName, .DefaultValue = "2"})
             xTableInfo.PrimaryKey = New IndexInfo With {.IndexName = String.Format("PK_{0}", TableName), .TableName = TableName, .PrimaryKey = True}
             xTableInfo.PrimaryKey.ColumnInfos.Add(xColumnInfo)
 

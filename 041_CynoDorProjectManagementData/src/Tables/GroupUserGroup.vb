@@ -1,5 +1,6 @@
 Imports CynoDor.Contracts.Data
 Imports CynoDor.Data.DataTools
+Imports RelationShipInfo = CynoDor.Data.DataTools.RelationShipInfo
 
 Namespace Tables
 
@@ -19,13 +20,13 @@ Namespace Tables
             xTableInfo.TableName = TableName
             ' Uniqueness rests only on this surrogate ID. The definition puts no index on the
             ' GroupID and UserGroupID pair.
-            Dim xColumnInfo As New ColumnInfo With {.ColumnName = ColGroupUserGroupID, .DataTypeFullName = GetType(Guid).FullName, .DefaultValue = "newID()"}
+            Dim xColumnInfo As New Global.CynoDor.Data.DataTools.ColumnInfo With {.ColumnName = ColGroupUserGroupID, .DataTypeFullName = GetType(Guid).FullName, .DefaultValue = "newID()"}
             xTableInfo.ColumnInfos.Add(xColumnInfo)
-            xTableInfo.ColumnInfos.Add(New ColumnInfo With {.ColumnName = ColGroupID, .DataTypeFullName = GetType(Guid).FullName})
-            xTableInfo.ColumnInfos.Add(New ColumnInfo With {.ColumnName = ColUserGroupID, .DataTypeFullName = GetType(Guid).FullName})
+            xTableInfo.ColumnInfos.Add(New Global.CynoDor.Data.DataTools.ColumnInfo With {.ColumnName = ColGroupID, .DataTypeFullName = GetType(Guid).FullName})
+            xTableInfo.ColumnInfos.Add(New Global.CynoDor.Data.DataTools.ColumnInfo With {.ColumnName = ColUserGroupID, .DataTypeFullName = GetType(Guid).FullName})
             ' The default of 2 matches UserStatus in GroupUser. Keep the two in step if either
             ' changes.
-            xTableInfo.ColumnInfos.Add(New ColumnInfo With {.ColumnName = ColUserStatus, .DataTypeFullName = GetType(Integer).FullName, .DefaultValue = "2"})
+            xTableInfo.ColumnInfos.Add(New Global.CynoDor.Data.DataTools.ColumnInfo With {.ColumnName = ColUserStatus, .DataTypeFullName = GetType(Integer).FullName, .DefaultValue = "2"})
             xTableInfo.PrimaryKey = New IndexInfo With {.IndexName = String.Format("PK_{0}", TableName), .TableName = TableName, .PrimaryKey = True}
             xTableInfo.PrimaryKey.ColumnInfos.Add(xColumnInfo)
 

@@ -1,5 +1,6 @@
 Imports CynoDor.Contracts.Data
 Imports CynoDor.Data.DataTools
+Imports RelationShipInfo = CynoDor.Data.DataTools.RelationShipInfo
 
 Namespace Tables
 
@@ -17,10 +18,10 @@ Namespace Tables
             xTableInfo.TableName = TableName
             ' Uniqueness rests only on this surrogate ID. The definition puts no index on the
             ' MacroID and UserGroupID pair.
-            Dim xColumnInfo As New ColumnInfo With {.ColumnName = ColMacroUserGroupID, .DataTypeFullName = GetType(Guid).FullName, .DefaultValue = "newID()"}
+            Dim xColumnInfo As New Global.CynoDor.Data.DataTools.ColumnInfo With {.ColumnName = ColMacroUserGroupID, .DataTypeFullName = GetType(Guid).FullName, .DefaultValue = "newID()"}
             xTableInfo.ColumnInfos.Add(xColumnInfo)
-            xTableInfo.ColumnInfos.Add(New ColumnInfo With {.ColumnName = ColMacroID, .DataTypeFullName = GetType(Guid).FullName})
-            xTableInfo.ColumnInfos.Add(New ColumnInfo With {.ColumnName = ColUserGroupID, .DataTypeFullName = GetType(Guid).FullName})
+            xTableInfo.ColumnInfos.Add(New Global.CynoDor.Data.DataTools.ColumnInfo With {.ColumnName = ColMacroID, .DataTypeFullName = GetType(Guid).FullName})
+            xTableInfo.ColumnInfos.Add(New Global.CynoDor.Data.DataTools.ColumnInfo With {.ColumnName = ColUserGroupID, .DataTypeFullName = GetType(Guid).FullName})
             xTableInfo.PrimaryKey = New IndexInfo With {.IndexName = String.Format("PK_{0}", TableName), .TableName = TableName, .PrimaryKey = True}
             xTableInfo.PrimaryKey.ColumnInfos.Add(xColumnInfo)
 

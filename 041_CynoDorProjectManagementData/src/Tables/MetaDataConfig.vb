@@ -26,20 +26,20 @@ Namespace Tables
         Public Shared Function GetTabInfo() As TableInfo
             Dim xTableInfo As New TableInfo
             xTableInfo.TableName = TableName
-            Dim xColumnInfo As New ColumnInfo With {.ColumnName = ColMetaDataConfigId, .DataTypeFullName = GetType(Guid).FullName, .DefaultValue = "newID()"}
+            Dim xColumnInfo As New Global.CynoDor.Data.DataTools.ColumnInfo With {.ColumnName = ColMetaDataConfigId, .DataTypeFullName = GetType(Guid).FullName, .DefaultValue = "newID()"}
             xTableInfo.ColumnInfos.Add(xColumnInfo)
-            xTableInfo.ColumnInfos.Add(New ColumnInfo With {.ColumnName = ColTyp, .DataTypeFullName = GetType(String).FullName, .ColumnSize = 100})
-            xTableInfo.ColumnInfos.Add(New ColumnInfo With {.ColumnName = ColName, .DataTypeFullName = GetType(String).FullName, .ColumnSize = 100})
-            xTableInfo.ColumnInfos.Add(New ColumnInfo With {.ColumnName = ColDataType, .DataTypeFullName = GetType(String).FullName, .ColumnSize = 100})
+            xTableInfo.ColumnInfos.Add(New Global.CynoDor.Data.DataTools.ColumnInfo With {.ColumnName = ColTyp, .DataTypeFullName = GetType(String).FullName, .ColumnSize = 100})
+            xTableInfo.ColumnInfos.Add(New Global.CynoDor.Data.DataTools.ColumnInfo With {.ColumnName = ColName, .DataTypeFullName = GetType(String).FullName, .ColumnSize = 100})
+            xTableInfo.ColumnInfos.Add(New Global.CynoDor.Data.DataTools.ColumnInfo With {.ColumnName = ColDataType, .DataTypeFullName = GetType(String).FullName, .ColumnSize = 100})
             ' Description and Values allow up to 500 characters, the widest columns in this table.
-            xTableInfo.ColumnInfos.Add(New ColumnInfo With {.ColumnName = ColDescription, .DataTypeFullName = GetType(String).FullName, .ColumnSize = 500})
-            xTableInfo.ColumnInfos.Add(New ColumnInfo With {.ColumnName = ColDefaultValue, .DataTypeFullName = GetType(String).FullName, .ColumnSize = 100})
-            xTableInfo.ColumnInfos.Add(New ColumnInfo With {.ColumnName = ColValues, .DataTypeFullName = GetType(String).FullName, .ColumnSize = 500})
+            xTableInfo.ColumnInfos.Add(New Global.CynoDor.Data.DataTools.ColumnInfo With {.ColumnName = ColDescription, .DataTypeFullName = GetType(String).FullName, .ColumnSize = 500})
+            xTableInfo.ColumnInfos.Add(New Global.CynoDor.Data.DataTools.ColumnInfo With {.ColumnName = ColDefaultValue, .DataTypeFullName = GetType(String).FullName, .ColumnSize = 100})
+            xTableInfo.ColumnInfos.Add(New Global.CynoDor.Data.DataTools.ColumnInfo With {.ColumnName = ColValues, .DataTypeFullName = GetType(String).FullName, .ColumnSize = 500})
             ' The Boolean default is written as the text "0", which means false.
-            xTableInfo.ColumnInfos.Add(New ColumnInfo With {.ColumnName = ColHide, .DataTypeFullName = GetType(Boolean).FullName, .DefaultValue = "0"})
+            xTableInfo.ColumnInfos.Add(New Global.CynoDor.Data.DataTools.ColumnInfo With {.ColumnName = ColHide, .DataTypeFullName = GetType(Boolean).FullName, .DefaultValue = "0"})
             ' The default is a single space, not an empty string, so rows inserted without
             ' Category hold one blank character.
-            xTableInfo.ColumnInfos.Add(New ColumnInfo With {.ColumnName = ColCategory, .DataTypeFullName = GetType(String).FullName, .DefaultValue = " ", .ColumnSize = 150})
+            xTableInfo.ColumnInfos.Add(New Global.CynoDor.Data.DataTools.ColumnInfo With {.ColumnName = ColCategory, .DataTypeFullName = GetType(String).FullName, .DefaultValue = " ", .ColumnSize = 150})
             xTableInfo.PrimaryKey = New IndexInfo With {.IndexName = String.Format("PK_{0}", TableName), .TableName = TableName, .PrimaryKey = True}
             xTableInfo.PrimaryKey.ColumnInfos.Add(xColumnInfo)
 

@@ -1,5 +1,6 @@
 Imports CynoDor.Contracts.Data
 Imports CynoDor.Data.DataTools
+Imports RelationShipInfo = CynoDor.Data.DataTools.RelationShipInfo
 
 Namespace Tables
 
@@ -20,19 +21,19 @@ Namespace Tables
         Public Shared Function GetTabInfo() As TableInfo
             Dim xTableInfo As New TableInfo
             xTableInfo.TableName = TableName
-            Dim xColumnInfo As New ColumnInfo With {.ColumnName = ColStaticLabelID, .DataTypeFullName = GetType(Guid).FullName, .DefaultValue = "newID()"}
+            Dim xColumnInfo As New Global.CynoDor.Data.DataTools.ColumnInfo With {.ColumnName = ColStaticLabelID, .DataTypeFullName = GetType(Guid).FullName, .DefaultValue = "newID()"}
             xTableInfo.ColumnInfos.Add(xColumnInfo)
-            xTableInfo.ColumnInfos.Add(New ColumnInfo With {.ColumnName = ColGroupID, .DataTypeFullName = GetType(Guid).FullName})
+            xTableInfo.ColumnInfos.Add(New Global.CynoDor.Data.DataTools.ColumnInfo With {.ColumnName = ColGroupID, .DataTypeFullName = GetType(Guid).FullName})
             ' MapLayer is limited to 32 characters, the same as DataText.
-            xTableInfo.ColumnInfos.Add(New ColumnInfo With {.ColumnName = ColMapLayer, .DataTypeFullName = GetType(String).FullName, .ColumnSize = 32})
+            xTableInfo.ColumnInfos.Add(New Global.CynoDor.Data.DataTools.ColumnInfo With {.ColumnName = ColMapLayer, .DataTypeFullName = GetType(String).FullName, .ColumnSize = 32})
             ' Sort is nullable, so any ordering by it must handle rows that have no value.
-            xTableInfo.ColumnInfos.Add(New ColumnInfo With {.ColumnName = ColSort, .DataTypeFullName = GetType(Integer).FullName, .AllowNull = True})
-            xTableInfo.ColumnInfos.Add(New ColumnInfo With {.ColumnName = ColDataText, .DataTypeFullName = GetType(String).FullName, .ColumnSize = 32, .AllowNull = True}) '(Alias)
-            xTableInfo.ColumnInfos.Add(New ColumnInfo With {.ColumnName = ColDataMax, .DataTypeFullName = GetType(Integer).FullName, .AllowNull = True}) '(Anzahl Themen im Haupteil gezeigt)
+            xTableInfo.ColumnInfos.Add(New Global.CynoDor.Data.DataTools.ColumnInfo With {.ColumnName = ColSort, .DataTypeFullName = GetType(Integer).FullName, .AllowNull = True})
+            xTableInfo.ColumnInfos.Add(New Global.CynoDor.Data.DataTools.ColumnInfo With {.ColumnName = ColDataText, .DataTypeFullName = GetType(String).FullName, .ColumnSize = 32, .AllowNull = True}) '(Alias)
+            xTableInfo.ColumnInfos.Add(New Global.CynoDor.Data.DataTools.ColumnInfo With {.ColumnName = ColDataMax, .DataTypeFullName = GetType(Integer).FullName, .AllowNull = True}) '(Anzahl Themen im Haupteil gezeigt)
             ' The 255-character limit bounds the whole stored text, not each entry in it.
-            xTableInfo.ColumnInfos.Add(New ColumnInfo With {.ColumnName = ColDataSelect, .DataTypeFullName = GetType(String).FullName, .ColumnSize = 255, .AllowNull = True}) '(Themen als Array)
+            xTableInfo.ColumnInfos.Add(New Global.CynoDor.Data.DataTools.ColumnInfo With {.ColumnName = ColDataSelect, .DataTypeFullName = GetType(String).FullName, .ColumnSize = 255, .AllowNull = True}) '(Themen als Array)
             ' A nullable Boolean, so the column has three states: true, false and no value.
-            xTableInfo.ColumnInfos.Add(New ColumnInfo With {.ColumnName = ColDataShow, .DataTypeFullName = GetType(Boolean).FullName, .AllowNull = True}) '(von Benutzer sichtbar)
+            xTableInfo.ColumnInfos.Add(New Global.CynoDor.Data.DataTools.ColumnInfo With {.ColumnName = ColDataShow, .DataTypeFullName = GetType(Boolean).FullName, .AllowNull = True}) '(von Benutzer sichtbar)
             xTableInfo.PrimaryKey = New IndexInfo With {.IndexName = String.Format("PK_{0}", TableName), .TableName = TableName, .PrimaryKey = True}
             xTableInfo.PrimaryKey.ColumnInfos.Add(xColumnInfo)
 

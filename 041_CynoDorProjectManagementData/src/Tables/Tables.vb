@@ -1,4 +1,5 @@
 Imports CynoDor.Data.DataTools
+Imports RelationShipInfo = CynoDor.Data.DataTools.RelationShipInfo
 Imports System.Xml.Linq
 Imports CynoDor.Contracts.Data
 
@@ -24,12 +25,12 @@ Namespace Tables
                 ' The default is given as database expression text. A row inserted without an ID
                 ' gets one from the database's newID(). The column is kept in a variable because
                 ' the primary key below must refer to this same instance.
-                Dim recycleBinTableIdColumn As New ColumnInfo With {.ColumnName = ColRecycleBinTableID, .DataTypeFullName = GetType(Guid).FullName, .DefaultValue = "newID()"}
+                Dim recycleBinTableIdColumn As New Global.CynoDor.Data.DataTools.ColumnInfo With {.ColumnName = ColRecycleBinTableID, .DataTypeFullName = GetType(Guid).FullName, .DefaultValue = "newID()"}
                 .ColumnInfos.Add(recycleBinTableIdColumn)
-                .ColumnInfos.Add(New ColumnInfo With {.ColumnName = ColName, .DataTypeFullName = GetType(String).FullName, .ColumnSize = 100})
+                .ColumnInfos.Add(New Global.CynoDor.Data.DataTools.ColumnInfo With {.ColumnName = ColName, .DataTypeFullName = GetType(String).FullName, .ColumnSize = 100})
                 ' Required XML, unlike MetaData below, which may be null.
-                .ColumnInfos.Add(New ColumnInfo With {.ColumnName = ColColumnInfo, .DataTypeFullName = GetType(XElement).FullName})
-                .ColumnInfos.Add(New ColumnInfo With {.ColumnName = ColMetaData, .DataTypeFullName = GetType(XElement).FullName, .AllowNull = True})
+                .ColumnInfos.Add(New Global.CynoDor.Data.DataTools.ColumnInfo With {.ColumnName = ColColumnInfo, .DataTypeFullName = GetType(XElement).FullName})
+                .ColumnInfos.Add(New Global.CynoDor.Data.DataTools.ColumnInfo With {.ColumnName = ColMetaData, .DataTypeFullName = GetType(XElement).FullName, .AllowNull = True})
 
                 ' The index name is derived from the table name, giving "PK_RecycleBinTable" here.
                 ' Renaming the table renames its key index too.
@@ -68,17 +69,17 @@ Namespace Tables
 
                 ' Unlike the Guid keys of the other tables, no default value is declared here.
                 ' Nothing in this definition supplies a SyncID for a new row.
-                Dim syncIdColumn As New ColumnInfo With {.ColumnName = ColSyncID, .DataTypeFullName = GetType(Integer).FullName}
+                Dim syncIdColumn As New Global.CynoDor.Data.DataTools.ColumnInfo With {.ColumnName = ColSyncID, .DataTypeFullName = GetType(Integer).FullName}
                 .ColumnInfos.Add(syncIdColumn)
-                .ColumnInfos.Add(New ColumnInfo With {.ColumnName = ColExportDate, .DataTypeFullName = GetType(DateTime).FullName, .AllowNull = True})
+                .ColumnInfos.Add(New Global.CynoDor.Data.DataTools.ColumnInfo With {.ColumnName = ColExportDate, .DataTypeFullName = GetType(DateTime).FullName, .AllowNull = True})
                 ' Five characters fit a time written as hours and minutes, such as "14:30". Adding
                 ' seconds would not fit.
-                .ColumnInfos.Add(New ColumnInfo With {.ColumnName = ColExportTime, .DataTypeFullName = GetType(String).FullName, .ColumnSize = 5, .AllowNull = True})
-                .ColumnInfos.Add(New ColumnInfo With {.ColumnName = ColFolder, .DataTypeFullName = GetType(String).FullName, .ColumnSize = 254, .AllowNull = True})
-                .ColumnInfos.Add(New ColumnInfo With {.ColumnName = ColDescription, .DataTypeFullName = GetType(String).FullName, .ColumnSize = 254, .AllowNull = True})
-                .ColumnInfos.Add(New ColumnInfo With {.ColumnName = ColGroup, .DataTypeFullName = GetType(String).FullName, .ColumnSize = 50, .AllowNull = True})
-                .ColumnInfos.Add(New ColumnInfo With {.ColumnName = ColUserName, .DataTypeFullName = GetType(String).FullName, .ColumnSize = 50, .AllowNull = True})
-                .ColumnInfos.Add(New ColumnInfo With {.ColumnName = ColImportDate, .DataTypeFullName = GetType(DateTime).FullName, .AllowNull = True})
+                .ColumnInfos.Add(New Global.CynoDor.Data.DataTools.ColumnInfo With {.ColumnName = ColExportTime, .DataTypeFullName = GetType(String).FullName, .ColumnSize = 5, .AllowNull = True})
+                .ColumnInfos.Add(New Global.CynoDor.Data.DataTools.ColumnInfo With {.ColumnName = ColFolder, .DataTypeFullName = GetType(String).FullName, .ColumnSize = 254, .AllowNull = True})
+                .ColumnInfos.Add(New Global.CynoDor.Data.DataTools.ColumnInfo With {.ColumnName = ColDescription, .DataTypeFullName = GetType(String).FullName, .ColumnSize = 254, .AllowNull = True})
+                .ColumnInfos.Add(New Global.CynoDor.Data.DataTools.ColumnInfo With {.ColumnName = ColGroup, .DataTypeFullName = GetType(String).FullName, .ColumnSize = 50, .AllowNull = True})
+                .ColumnInfos.Add(New Global.CynoDor.Data.DataTools.ColumnInfo With {.ColumnName = ColUserName, .DataTypeFullName = GetType(String).FullName, .ColumnSize = 50, .AllowNull = True})
+                .ColumnInfos.Add(New Global.CynoDor.Data.DataTools.ColumnInfo With {.ColumnName = ColImportDate, .DataTypeFullName = GetType(DateTime).FullName, .AllowNull = True})
 
                 .PrimaryKey = New IndexInfo With {.IndexName = String.Format("PK_{0}", TableName), .TableName = TableName, .PrimaryKey = True}
                 .PrimaryKey.ColumnInfos.Add(syncIdColumn)
@@ -106,15 +107,15 @@ Namespace Tables
 
         Public Shared Shadows Function GetTabInfo() As TableInfo
             Dim ti As New TableInfo
-            Dim userAddressDataConfigIdColumn As ColumnInfo
+            Dim userAddressDataConfigIdColumn As Global.CynoDor.Data.DataTools.ColumnInfo
             With ti
                 .TableName = TableName
 
-                userAddressDataConfigIdColumn = New ColumnInfo With {.ColumnName = ColUserAddressDataConfigId, .DataTypeFullName = GetType(Guid).FullName, .DefaultValue = "newID()"}
+                userAddressDataConfigIdColumn = New Global.CynoDor.Data.DataTools.ColumnInfo With {.ColumnName = ColUserAddressDataConfigId, .DataTypeFullName = GetType(Guid).FullName, .DefaultValue = "newID()"}
                 .ColumnInfos.Add(userAddressDataConfigIdColumn)
-                .ColumnInfos.Add(New ColumnInfo With {.ColumnName = ColId, .DataTypeFullName = GetType(Integer).FullName})
-                .ColumnInfos.Add(New ColumnInfo With {.ColumnName = ColName, .DataTypeFullName = GetType(String).FullName, .ColumnSize = 50})
-                .ColumnInfos.Add(New ColumnInfo With {.ColumnName = ColDefault, .DataTypeFullName = GetType(Boolean).FullName})
+                .ColumnInfos.Add(New Global.CynoDor.Data.DataTools.ColumnInfo With {.ColumnName = ColId, .DataTypeFullName = GetType(Integer).FullName})
+                .ColumnInfos.Add(New Global.CynoDor.Data.DataTools.ColumnInfo With {.ColumnName = ColName, .DataTypeFullName = GetType(String).FullName, .ColumnSize = 50})
+                .ColumnInfos.Add(New Global.CynoDor.Data.DataTools.ColumnInfo With {.ColumnName = ColDefault, .DataTypeFullName = GetType(Boolean).FullName})
 
                 .PrimaryKey = New IndexInfo With {.IndexName = String.Format("PK_{0}", TableName), .TableName = TableName, .PrimaryKey = True}
                 .PrimaryKey.ColumnInfos.Add(userAddressDataConfigIdColumn)
@@ -136,14 +137,14 @@ Namespace Tables
 
         Public Shared Shadows Function GetTabInfo() As TableInfo
             Dim ti As New TableInfo
-            Dim userInterfaceIdColumn As ColumnInfo
+            Dim userInterfaceIdColumn As Global.CynoDor.Data.DataTools.ColumnInfo
             With ti
                 .TableName = TableName
 
-                userInterfaceIdColumn = New ColumnInfo With {.ColumnName = ColUserInterfaceId, .DataTypeFullName = GetType(Guid).FullName, .DefaultValue = "newID()"}
+                userInterfaceIdColumn = New Global.CynoDor.Data.DataTools.ColumnInfo With {.ColumnName = ColUserInterfaceId, .DataTypeFullName = GetType(Guid).FullName, .DefaultValue = "newID()"}
                 .ColumnInfos.Add(userInterfaceIdColumn)
-                .ColumnInfos.Add(New ColumnInfo With {.ColumnName = ColName, .DataTypeFullName = GetType(String).FullName, .ColumnSize = 100})
-                .ColumnInfos.Add(New ColumnInfo With {.ColumnName = ColItemID, .DataTypeFullName = GetType(Integer).FullName})
+                .ColumnInfos.Add(New Global.CynoDor.Data.DataTools.ColumnInfo With {.ColumnName = ColName, .DataTypeFullName = GetType(String).FullName, .ColumnSize = 100})
+                .ColumnInfos.Add(New Global.CynoDor.Data.DataTools.ColumnInfo With {.ColumnName = ColItemID, .DataTypeFullName = GetType(Integer).FullName})
 
                 .PrimaryKey = New IndexInfo With {.IndexName = String.Format("PK_{0}", TableName), .TableName = TableName, .PrimaryKey = True}
                 .PrimaryKey.ColumnInfos.Add(userInterfaceIdColumn)
@@ -170,20 +171,20 @@ Namespace Tables
 
         Public Shared Shadows Function GetTabInfo() As TableInfo
             Dim ti As New TableInfo
-            Dim userMetaDataIdColumn As ColumnInfo
+            Dim userMetaDataIdColumn As Global.CynoDor.Data.DataTools.ColumnInfo
 
             With ti
                 .TableName = TableName
 
-                userMetaDataIdColumn = New ColumnInfo With {.ColumnName = ColUserMetaDataID, .DataTypeFullName = GetType(Guid).FullName, .DefaultValue = "newID()"}
+                userMetaDataIdColumn = New Global.CynoDor.Data.DataTools.ColumnInfo With {.ColumnName = ColUserMetaDataID, .DataTypeFullName = GetType(Guid).FullName, .DefaultValue = "newID()"}
                 .ColumnInfos.Add(userMetaDataIdColumn)
                 ' UserID has no default and may not be null, so every metadata row must name a
                 ' user.
-                .ColumnInfos.Add(New ColumnInfo With {.ColumnName = ColUserID, .DataTypeFullName = GetType(Guid).FullName})
-                .ColumnInfos.Add(New ColumnInfo With {.ColumnName = ColCategory, .DataTypeFullName = GetType(String).FullName, .AllowNull = True, .ColumnSize = 150})
-                .ColumnInfos.Add(New ColumnInfo With {.ColumnName = ColKey, .DataTypeFullName = GetType(String).FullName, .ColumnSize = 100})
-                .ColumnInfos.Add(New ColumnInfo With {.ColumnName = ColValue, .DataTypeFullName = GetType(String).FullName})
-                .ColumnInfos.Add(New ColumnInfo With {.ColumnName = ColDescription, .DataTypeFullName = GetType(String).FullName, .ColumnSize = 500, .AllowNull = True})
+                .ColumnInfos.Add(New Global.CynoDor.Data.DataTools.ColumnInfo With {.ColumnName = ColUserID, .DataTypeFullName = GetType(Guid).FullName})
+                .ColumnInfos.Add(New Global.CynoDor.Data.DataTools.ColumnInfo With {.ColumnName = ColCategory, .DataTypeFullName = GetType(String).FullName, .AllowNull = True, .ColumnSize = 150})
+                .ColumnInfos.Add(New Global.CynoDor.Data.DataTools.ColumnInfo With {.ColumnName = ColKey, .DataTypeFullName = GetType(String).FullName, .ColumnSize = 100})
+                .ColumnInfos.Add(New Global.CynoDor.Data.DataTools.ColumnInfo With {.ColumnName = ColValue, .DataTypeFullName = GetType(String).FullName})
+                .ColumnInfos.Add(New Global.CynoDor.Data.DataTools.ColumnInfo With {.ColumnName = ColDescription, .DataTypeFullName = GetType(String).FullName, .ColumnSize = 500, .AllowNull = True})
 
                 .PrimaryKey = New IndexInfo With {.IndexName = String.Format("PK_{0}", TableName), .TableName = TableName, .PrimaryKey = True}
                 .PrimaryKey.ColumnInfos.Add(userMetaDataIdColumn)
@@ -217,15 +218,15 @@ Namespace Tables
 
         Public Shared Shadows Function GetTabInfo() As TableInfo
             Dim ti As New TableInfo
-            Dim userUserGroupIdColumn As ColumnInfo
+            Dim userUserGroupIdColumn As Global.CynoDor.Data.DataTools.ColumnInfo
 
             With ti
                 .TableName = TableName
 
-                userUserGroupIdColumn = New ColumnInfo With {.ColumnName = ColUserUserGroupId, .DataTypeFullName = GetType(Guid).FullName, .DefaultValue = "newID()"}
+                userUserGroupIdColumn = New Global.CynoDor.Data.DataTools.ColumnInfo With {.ColumnName = ColUserUserGroupId, .DataTypeFullName = GetType(Guid).FullName, .DefaultValue = "newID()"}
                 .ColumnInfos.Add(userUserGroupIdColumn)
-                .ColumnInfos.Add(New ColumnInfo With {.ColumnName = ColUserID, .DataTypeFullName = GetType(Guid).FullName})
-                .ColumnInfos.Add(New ColumnInfo With {.ColumnName = ColUserGroupID, .DataTypeFullName = GetType(Guid).FullName})
+                .ColumnInfos.Add(New Global.CynoDor.Data.DataTools.ColumnInfo With {.ColumnName = ColUserID, .DataTypeFullName = GetType(Guid).FullName})
+                .ColumnInfos.Add(New Global.CynoDor.Data.DataTools.ColumnInfo With {.ColumnName = ColUserGroupID, .DataTypeFullName = GetType(Guid).FullName})
 
                 .PrimaryKey = New IndexInfo With {.IndexName = String.Format("PK_{0}", TableName), .TableName = TableName, .PrimaryKey = True}
                 .PrimaryKey.ColumnInfos.Add(userUserGroupIdColumn)
@@ -269,16 +270,16 @@ Namespace Tables
 
         Public Shared Shadows Function GetTabInfo() As TableInfo
             Dim ti As New TableInfo
-            Dim userGroupIdColumn As ColumnInfo
+            Dim userGroupIdColumn As Global.CynoDor.Data.DataTools.ColumnInfo
 
             With ti
                 .TableName = TableName
 
 
-                userGroupIdColumn = New ColumnInfo With {.ColumnName = ColUserGroupId, .DataTypeFullName = GetType(Guid).FullName, .DefaultValue = "newID()"}
+                userGroupIdColumn = New Global.CynoDor.Data.DataTools.ColumnInfo With {.ColumnName = ColUserGroupId, .DataTypeFullName = GetType(Guid).FullName, .DefaultValue = "newID()"}
                 .ColumnInfos.Add(userGroupIdColumn)
-                .ColumnInfos.Add(New ColumnInfo With {.ColumnName = ColName, .DataTypeFullName = GetType(String).FullName, .ColumnSize = 50})
-                .ColumnInfos.Add(New ColumnInfo With {.ColumnName = ColDescription, .DataTypeFullName = GetType(String).FullName, .ColumnSize = 255, .AllowNull = True})
+                .ColumnInfos.Add(New Global.CynoDor.Data.DataTools.ColumnInfo With {.ColumnName = ColName, .DataTypeFullName = GetType(String).FullName, .ColumnSize = 50})
+                .ColumnInfos.Add(New Global.CynoDor.Data.DataTools.ColumnInfo With {.ColumnName = ColDescription, .DataTypeFullName = GetType(String).FullName, .ColumnSize = 255, .AllowNull = True})
 
                 .PrimaryKey = New IndexInfo With {.IndexName = String.Format("PK_{0}", TableName), .TableName = TableName, .PrimaryKey = True}
                 .PrimaryKey.ColumnInfos.Add(userGroupIdColumn)
@@ -311,27 +312,27 @@ Namespace Tables
         Public Shared Shadows Function GetTabInfo() As TableInfo
             Dim ti As New TableInfo
 
-            Dim userIdColumn As ColumnInfo
+            Dim userIdColumn As Global.CynoDor.Data.DataTools.ColumnInfo
 
             With ti
                 .TableName = TableName
 
-                userIdColumn = New ColumnInfo With {.ColumnName = ColUserId, .DataTypeFullName = GetType(Guid).FullName, .DefaultValue = "newID()"}
+                userIdColumn = New Global.CynoDor.Data.DataTools.ColumnInfo With {.ColumnName = ColUserId, .DataTypeFullName = GetType(Guid).FullName, .DefaultValue = "newID()"}
                 .ColumnInfos.Add(userIdColumn)
-                .ColumnInfos.Add(New ColumnInfo With {.ColumnName = ColName, .DataTypeFullName = GetType(String).FullName, .ColumnSize = 50})
-                .ColumnInfos.Add(New ColumnInfo With {.ColumnName = ColPassword, .DataTypeFullName = GetType(String).FullName, .ColumnSize = 50})
-                .ColumnInfos.Add(New ColumnInfo With {.ColumnName = ColAdmin, .DataTypeFullName = GetType(Boolean).FullName})
-                .ColumnInfos.Add(New ColumnInfo With {.ColumnName = ColProject, .DataTypeFullName = GetType(Boolean).FullName})
-                .ColumnInfos.Add(New ColumnInfo With {.ColumnName = ColCity, .DataTypeFullName = GetType(Boolean).FullName})
-                .ColumnInfos.Add(New ColumnInfo With {.ColumnName = ColInternetCity, .DataTypeFullName = GetType(Boolean).FullName})
-                .ColumnInfos.Add(New ColumnInfo With {.ColumnName = ColDescription, .DataTypeFullName = GetType(String).FullName, .ColumnSize = 255, .AllowNull = True})
+                .ColumnInfos.Add(New Global.CynoDor.Data.DataTools.ColumnInfo With {.ColumnName = ColName, .DataTypeFullName = GetType(String).FullName, .ColumnSize = 50})
+                .ColumnInfos.Add(New Global.CynoDor.Data.DataTools.ColumnInfo With {.ColumnName = ColPassword, .DataTypeFullName = GetType(String).FullName, .ColumnSize = 50})
+                .ColumnInfos.Add(New Global.CynoDor.Data.DataTools.ColumnInfo With {.ColumnName = ColAdmin, .DataTypeFullName = GetType(Boolean).FullName})
+                .ColumnInfos.Add(New Global.CynoDor.Data.DataTools.ColumnInfo With {.ColumnName = ColProject, .DataTypeFullName = GetType(Boolean).FullName})
+                .ColumnInfos.Add(New Global.CynoDor.Data.DataTools.ColumnInfo With {.ColumnName = ColCity, .DataTypeFullName = GetType(Boolean).FullName})
+                .ColumnInfos.Add(New Global.CynoDor.Data.DataTools.ColumnInfo With {.ColumnName = ColInternetCity, .DataTypeFullName = GetType(Boolean).FullName})
+                .ColumnInfos.Add(New Global.CynoDor.Data.DataTools.ColumnInfo With {.ColumnName = ColDescription, .DataTypeFullName = GetType(String).FullName, .ColumnSize = 255, .AllowNull = True})
 
                 ' Adds twenty optional address columns named by appending the counter to the
                 ' private prefix, so i = 1 gives "AddressColumn1" and i = 20 gives
                 ' "AddressColumn20". Each holds up to 70 characters. Code outside this class has
                 ' to build the same names itself, because the prefix constant is private.
                 For i As Integer = 1 To 20
-                    .ColumnInfos.Add(New ColumnInfo With {.ColumnName = String.Format("{0}{1}", ColAddressColumn, i), .DataTypeFullName = GetType(String).FullName, .ColumnSize = 70, .AllowNull = True})
+                    .ColumnInfos.Add(New Global.CynoDor.Data.DataTools.ColumnInfo With {.ColumnName = String.Format("{0}{1}", ColAddressColumn, i), .DataTypeFullName = GetType(String).FullName, .ColumnSize = 70, .AllowNull = True})
                 Next i
 
                 ' Unlike the other tables, the key index comes from a factory method, and
@@ -359,19 +360,19 @@ Namespace Tables
 
         Public Shared Shadows Function GetTabInfo() As TableInfo
             Dim ti As New TableInfo
-            Dim userAppDataIdColumn As ColumnInfo
+            Dim userAppDataIdColumn As Global.CynoDor.Data.DataTools.ColumnInfo
 
             With ti
                 .TableName = TableName
 
-                userAppDataIdColumn = New ColumnInfo With {.ColumnName = ColUserAppDataId, .DataTypeFullName = GetType(Guid).FullName, .DefaultValue = "newID()"}
+                userAppDataIdColumn = New Global.CynoDor.Data.DataTools.ColumnInfo With {.ColumnName = ColUserAppDataId, .DataTypeFullName = GetType(Guid).FullName, .DefaultValue = "newID()"}
                 .ColumnInfos.Add(userAppDataIdColumn)
-                .ColumnInfos.Add(New ColumnInfo With {.ColumnName = ColUserId, .DataTypeFullName = GetType(Guid).FullName})
-                .ColumnInfos.Add(New ColumnInfo With {.ColumnName = ColCynoDorApplicationId, .DataTypeFullName = GetType(Guid).FullName})
+                .ColumnInfos.Add(New Global.CynoDor.Data.DataTools.ColumnInfo With {.ColumnName = ColUserId, .DataTypeFullName = GetType(Guid).FullName})
+                .ColumnInfos.Add(New Global.CynoDor.Data.DataTools.ColumnInfo With {.ColumnName = ColCynoDorApplicationId, .DataTypeFullName = GetType(Guid).FullName})
                 ' Keys are capped at 30 characters, while Value below is given Integer.MaxValue as
                 ' its size.
-                .ColumnInfos.Add(New ColumnInfo With {.ColumnName = ColKey, .DataTypeFullName = GetType(String).FullName, .ColumnSize = 30})
-                .ColumnInfos.Add(New ColumnInfo With {.ColumnName = ColValue, .DataTypeFullName = GetType(String).FullName, .ColumnSize = Integer.MaxValue})
+                .ColumnInfos.Add(New Global.CynoDor.Data.DataTools.ColumnInfo With {.ColumnName = ColKey, .DataTypeFullName = GetType(String).FullName, .ColumnSize = 30})
+                .ColumnInfos.Add(New Global.CynoDor.Data.DataTools.ColumnInfo With {.ColumnName = ColValue, .DataTypeFullName = GetType(String).FullName, .ColumnSize = Integer.MaxValue})
 
                 .PrimaryKey = New IndexInfo With {.IndexName = String.Format("PK_{0}", TableName), .TableName = TableName, .PrimaryKey = True}
                 .PrimaryKey.ColumnInfos.Add(userAppDataIdColumn)

@@ -48,6 +48,14 @@ Namespace Data.Tables
     ''' display text, not a value.
     ''' </summary>
     Enum LinkVerbindung
+      ' The link kinds of the developer configuration's Link table as 041 Config.Tables.GcfLink parses them by name
+      ÜberTab = 15
+      VerbindungÜber = 16
+      ExterneVerknüpfung = 17
+      Verknüpfungsverweis = 18
+      Rating = 19
+      List = 20
+      Einzellink = 21
       <Description("=")>
       Join = 0
       <Description("Mehrfachverküpfung")>

@@ -38,23 +38,23 @@ Namespace Config.Tables
 			Dim tabinfo As New TableInfo With {.TableName = TableName}
 
 			' ColId
-			tabinfo.ColumnInfos.Add(New ColumnInfo() With {.ColumnName = ColId, .DataTypeFullName = GetType(Integer).FullName})
+			tabinfo.ColumnInfos.Add(New Global.CynoDor.Data.DataTools.ColumnInfo() With {.ColumnName = ColId, .DataTypeFullName = GetType(Integer).FullName})
 			' ColTab1
-			tabinfo.ColumnInfos.Add(New ColumnInfo() With {.ColumnName = ColTab1, .DataTypeFullName = GetType(String).FullName, .ColumnSize = 50})
+			tabinfo.ColumnInfos.Add(New Global.CynoDor.Data.DataTools.ColumnInfo() With {.ColumnName = ColTab1, .DataTypeFullName = GetType(String).FullName, .ColumnSize = 50})
 			' ColLink1
-			tabinfo.ColumnInfos.Add(New ColumnInfo() With {.ColumnName = ColLink1, .DataTypeFullName = GetType(String).FullName, .ColumnSize = 50})
+			tabinfo.ColumnInfos.Add(New Global.CynoDor.Data.DataTools.ColumnInfo() With {.ColumnName = ColLink1, .DataTypeFullName = GetType(String).FullName, .ColumnSize = 50})
 			' ColTab2
-			tabinfo.ColumnInfos.Add(New ColumnInfo() With {.ColumnName = ColTab2, .DataTypeFullName = GetType(String).FullName, .ColumnSize = 50})
+			tabinfo.ColumnInfos.Add(New Global.CynoDor.Data.DataTools.ColumnInfo() With {.ColumnName = ColTab2, .DataTypeFullName = GetType(String).FullName, .ColumnSize = 50})
 			' ColLink2
-			tabinfo.ColumnInfos.Add(New ColumnInfo() With {.ColumnName = ColLink2, .DataTypeFullName = GetType(String).FullName, .ColumnSize = 50})
+			tabinfo.ColumnInfos.Add(New Global.CynoDor.Data.DataTools.ColumnInfo() With {.ColumnName = ColLink2, .DataTypeFullName = GetType(String).FullName, .ColumnSize = 50})
 			' ColVerbindung
-			tabinfo.ColumnInfos.Add(New ColumnInfo() With {.ColumnName = ColVerbindung, .DataTypeFullName = GetType(String).FullName, .ColumnSize = 50})
+			tabinfo.ColumnInfos.Add(New Global.CynoDor.Data.DataTools.ColumnInfo() With {.ColumnName = ColVerbindung, .DataTypeFullName = GetType(String).FullName, .ColumnSize = 50})
 			' ColInterlink
-			tabinfo.ColumnInfos.Add(New ColumnInfo() With {.ColumnName = ColInterlink, .DataTypeFullName = GetType(String).FullName, .ColumnSize = 50})
+			tabinfo.ColumnInfos.Add(New Global.CynoDor.Data.DataTools.ColumnInfo() With {.ColumnName = ColInterlink, .DataTypeFullName = GetType(String).FullName, .ColumnSize = 50})
 			' ColLinktyp
-			tabinfo.ColumnInfos.Add(New ColumnInfo() With {.ColumnName = ColLinktyp, .DataTypeFullName = GetType(String).FullName, .ColumnSize = 50})
+			tabinfo.ColumnInfos.Add(New Global.CynoDor.Data.DataTools.ColumnInfo() With {.ColumnName = ColLinktyp, .DataTypeFullName = GetType(String).FullName, .ColumnSize = 50})
 			' ColKeineLoeschweitergabe
-			tabinfo.ColumnInfos.Add(New ColumnInfo() With {.ColumnName = ColKeineLoeschweitergabe, .DataTypeFullName = GetType(Boolean).FullName})
+			tabinfo.ColumnInfos.Add(New Global.CynoDor.Data.DataTools.ColumnInfo() With {.ColumnName = ColKeineLoeschweitergabe, .DataTypeFullName = GetType(Boolean).FullName})
 
 			Return tabinfo
 		End Function
