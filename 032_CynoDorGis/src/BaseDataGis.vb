@@ -56,7 +56,7 @@ Public MustInherit Class BaseDataGis
 
 #Region "Interface IGisData"
 
-  Public ReadOnly Property TempPath() As String Implements IGisData.TempPath
+  Public ReadOnly Property TempPath() As String
     Get
       Return Project.Contracts.Globals.Info.TempPath
     End Get
@@ -64,7 +64,12 @@ Public MustInherit Class BaseDataGis
 
   Public ReadOnly Property RowId() As String = "rowid" Implements IGisData.RowId
 
-  Public Overridable ReadOnly Property DefaultSelectionTableName() As String = "Selection"
+  Public Overridable ReadOnly Property DefaultSelectionTableName() As String = "Selection" Implements IGisData.DefaultSelectionTableName
+
+  ''' <summary>Is GIS initialized? (a plain flag, as 031's BaseCommonGis)</summary>
+  Public Property IsInitialized As Boolean Implements IGisCommon.IsInitialized
+
+  Public MustOverride Function HandleQuotes(val As String) As String Implements IGisCommon.HandleQuotes
 
   Public MustOverride ReadOnly Property GisId() As Integer Implements IGisData.GisId
   Public MustOverride ReadOnly Property GisType() As IGis.GisType Implements IGisData.GisType
@@ -179,45 +184,45 @@ Public MustInherit Class BaseDataGis
 #Region " Virtual legacy "
   'NOTE: For the interface implementation the baseTable parameter is omitted
 
-  Public Overridable Function Execute(command As String, baseTable As String, Optional showErrMsg As Boolean = True) As Boolean
+  Public Overridable Function Execute(command As String, baseTable As String, Optional showErrMsg As Boolean = True) As Boolean Implements IGisData.Execute
     ' Legacy overload that drops baseTable and calls the interface member.
     Return Execute(command, showErrMsg)
   End Function
 
-  Public Overridable Function ExecuteScalar(command As String, baseTable As String, Optional showErrMsg As Boolean = True) As String
+  Public Overridable Function ExecuteScalar(command As String, baseTable As String, Optional showErrMsg As Boolean = True) As String Implements IGisData.ExecuteScalar
     Return ExecuteScalar(command, showErrMsg)
   End Function
 
   ''' <summary>
   ''' The legacy members in this region throw unless a back end overrides them.
   ''' </summary>
-  Public Overridable Function CreateSelectionMiFromTable(tableName As String, baseTableName As String) As Boolean
+  Public Overridable Function CreateSelectionMiFromTable(tableName As String, baseTableName As String) As Boolean Implements IGisData.CreateSelectionMiFromTable
     Throw New NotImplementedException()
   End Function
 
-  Public Overridable Function CreateSelectionMiFromTable(tableName As String, keyCol As String, indList As ArrayList) As Boolean
+  Public Overridable Function CreateSelectionMiFromTable(tableName As String, keyCol As String, indList As ArrayList) As Boolean Implements IGisData.CreateSelectionMiFromTable
     Throw New NotImplementedException()
   End Function
 
-  Public Overridable Function CreateTempTableFromSelection(resultTab As String, selectionName As String) As IGisData.ITable
+  Public Overridable Function CreateTempTableFromSelection(resultTab As String, selectionName As String) As IGisData.ITable Implements IGisData.CreateTempTableFromSelection
     Throw New NotImplementedException("CreateTempTableFromSelection")
   End Function
 
-  Public Overridable Function CreateTempTableFromDataTable(resultTab As String, baseTableName As String, resultTabDt As DataTable) As IGisData.ITable
+  Public Overridable Function CreateTempTableFromDataTable(resultTab As String, baseTableName As String, resultTabDt As DataTable) As IGisData.ITable Implements IGisData.CreateTempTableFromDataTable
     Throw New NotImplementedException("CreateTempTableFromDataTable")
   End Function
 
-  Public Overridable Function CreateTempTableFromDataTable(resultTab As String, baseTableName As String, resultTabDt As DataTable, intermediateTab As String) As IGisData.ITable
+  Public Overridable Function CreateTempTableFromDataTable(resultTab As String, baseTableName As String, resultTabDt As DataTable, intermediateTab As String) As IGisData.ITable Implements IGisData.CreateTempTableFromDataTable
     Throw New NotImplementedException("CreateTempTableFromDataTable")
   End Function
 
-  Public Overridable Function CreateTableFromDataTable(resultTab As String, resultTabDt As DataTable) As IGisData.ITable
+  Public Overridable Function CreateTableFromDataTable(resultTab As String, resultTabDt As DataTable) As IGisData.ITable Implements IGisData.CreateTableFromDataTable
     Throw New NotImplementedException()
   End Function
 
 #Region " Temp./Hidden Selection "
 
-  Public Overridable Sub CopySelection()
+  Public Overridable Sub CopySelection() Implements IGisData.CopySelection
 
   End Sub
 
@@ -403,15 +408,15 @@ Public MustInherit Class BaseDataGis
       End Get
     End Property
 
-    Public Overridable Sub ExportCsv(csvFileName As String)
+    Public Overridable Sub ExportCsv(csvFileName As String) Implements IGisData.ITable.ExportCsv
       Throw New NotImplementedException("TableInfo.ExportCSV(csvFileName)")
     End Sub
 
-    Public Overridable Function ToXml(columnNames As List(Of String)) As Xml.Linq.XElement
+    Public Overridable Function ToXml(columnNames As List(Of String)) As Xml.Linq.XElement Implements IGisData.ITable.ToXml
       Throw New NotImplementedException("TableInfo.ToXml(columnNames)")
     End Function
 
-    Public Overridable Function ToDataTable(columnNames As List(Of String)) As DataTable
+    Public Overridable Function ToDataTable(columnNames As List(Of String)) As DataTable Implements IGisData.ITable.ToDataTable
       Throw New NotImplementedException("TableInfo.ToDataTable(columnNames)")
     End Function
 
@@ -528,7 +533,7 @@ Public MustInherit Class BaseDataGis
       End Get
     End Property
 
-    Public Overridable Sub Refresh()
+    Public Overridable Sub Refresh() Implements IGisData.ITable.Refresh
     End Sub
 
     Public Overridable Sub Rollback() Implements IGisData.ITable.Rollback
@@ -539,7 +544,7 @@ Public MustInherit Class BaseDataGis
       Throw New NotImplementedException("SaveAsDbmsTable")
     End Function
 
-    Public Overridable Function SaveAsDbmsTable(baseTableName As String, destinationTableName As String, dbmsId As Integer, dbmsConnId As Integer, ByRef message As String) As Boolean Implements IGisData.ITable.SaveAsDbmsTable
+    Public Overridable Function SaveAsDbmsTable(baseTableName As String, destinationTableName As String, dbmsId As Integer, dbmsConnId As Integer, ByRef message As String) As Boolean
       Throw New NotImplementedException("SaveAsDbmsTable")
     End Function
 

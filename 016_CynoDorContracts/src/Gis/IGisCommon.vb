@@ -11,5 +11,10 @@ Namespace Gis
 
         Function HandleQuotes(ByVal val As String) As String
 
+        ''' <summary>
+        ''' Is GIS initialized? Both GIS layer versions (031 BaseCommonGis, 032 Common) implement it.
+        ''' </summary>
+        Property IsInitialized As Boolean
+
     End Interface
 End Namespace

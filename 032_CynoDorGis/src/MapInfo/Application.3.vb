@@ -4,8 +4,17 @@ Imports System.Runtime.InteropServices
 Imports System.Text
 Imports CynoDor.Contracts.Gis
 Imports CynoDor.Contracts.Gis.Geometry
-Imports CynoDor.Contracts.Gis.IGisApplication
-Imports CynoDor.Contracts.Gis.IGisApplication.IMapper
+' (VB imports no interface: its nested types the file uses are imported by alias)
+Imports IMapper = CynoDor.Contracts.Gis.IGisApplication.IMapper
+Imports ITables = CynoDor.Contracts.Gis.IGisApplication.ITables
+Imports IWindow = CynoDor.Contracts.Gis.IGisApplication.IWindow
+Imports IWindows = CynoDor.Contracts.Gis.IGisApplication.IWindows
+Imports MenuItem = CynoDor.Contracts.Gis.IGisApplication.MenuItem
+Imports MenuItemTyp = CynoDor.Contracts.Gis.IGisApplication.MenuItemTyp
+Imports IGroupLayer = CynoDor.Contracts.Gis.IGisApplication.IMapper.IGroupLayer
+Imports IGroupLayers = CynoDor.Contracts.Gis.IGisApplication.IMapper.IGroupLayers
+Imports ILayer = CynoDor.Contracts.Gis.IGisApplication.IMapper.ILayer
+Imports ILayers = CynoDor.Contracts.Gis.IGisApplication.IMapper.ILayers
 Imports CynoDor.Extensions
 Imports CynoDor.Interop.MI17
 Imports CynoDor.Shared
@@ -15,6 +24,25 @@ Imports CynoDor.Shared.Settings
 Namespace MapInfo
     Partial Public Class Application
         Inherits BaseApplicationGis
+
+        ' Fields and constructors as Application.2.vb / Application.vb held them (those copies stay out of the build).
+        Private _cynodorApplicationName As String
+        Private _windowsInfo As WindowsInfo
+        Private _winInfo As WindowInfo
+        Private _tblsInfo As TablesInfo
+        Private _maperInfo As MapperInfo
+        Private _MiCommonGis As Common
+
+        Public Sub New()
+            _MiCommonGis = New Common
+        End Sub
+
+        ''' <summary>
+        ''' In-process MapInfo Pro (031): every call below goes through the Common wrapper over it.
+        ''' </summary>
+        Public Sub New(ByVal mapInfoApplication As Global.MapInfo.Types.IMapInfoPro)
+            _MiCommonGis = New Common(mapInfoApplication)
+        End Sub
 
         Public ReadOnly Property ApplicationPath As String
             Get
@@ -971,6 +999,36 @@ Namespace MapInfo
         Partial Friend Class MapperInfo
             Inherits BaseMapperInfo
 
+            ' Label enums as 031 (LayerInfo.vb) holds them.
+            Private Enum LableLineTypes As Byte
+                [Simple] = 0
+                Fancy = 1
+                [ASIS] = 2
+            End Enum
+            Private Enum LableLinePositions As Byte
+                AboveLeft = 0
+                AboveCenter = 1
+                AboveRight = 2
+                CenteredLeft = 3
+                [Centered] = 4
+                CenteredRight = 5
+                BelowLeft = 6
+                BelowCenter = 7
+                BelowRight = 8
+            End Enum
+
+            Private Enum LabelVisibility As Byte
+                VisibilityOff = 0
+                VisibilityOn = 1
+                VisibilityZoom = 2
+            End Enum
+
+            Private Enum LabelOrientations As Byte
+                Curved = 2
+                Straight = 0
+                BestAuto = 1
+            End Enum
+
             Private _name As String
             Private _id As Integer
 
@@ -1651,7 +1709,7 @@ Namespace MapInfo
                     End Get
                 End Property
 
-                Public Function Names() As List(Of String)
+                Public Function Names() As List(Of String) Implements IGroupLayers.Names
                     Dim _names As New List(Of String)
 
                     For i = 1 To Me.Count

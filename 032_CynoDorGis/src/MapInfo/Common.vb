@@ -1,7 +1,7 @@
 Option Explicit On
 Option Strict On
 
-Imports MapInfo.Interop
+Imports CynoDor.Interop.MI17
 Imports CynoDor.Contracts.Gis
 Imports CynoDor.Project.Contracts
 Imports CynoDor.Shared.Error
@@ -54,7 +54,16 @@ Namespace MapInfo
             Init()
 
         End Sub
-        Public ReadOnly Property ApplicationPath As String Implements IGisCommon.ApplicationPath
+
+        ''' <summary>
+        ''' In-process MapInfo Pro (031): MapBasic goes through its .NET API instead of COM.
+        ''' </summary>
+        Public Sub New(miPro As Global.MapInfo.Types.IMapInfoPro)
+            Mi = New MiProApplication(miPro)
+        End Sub
+
+        Public Property IsInitialized As Boolean Implements IGisCommon.IsInitialized
+        Public ReadOnly Property ApplicationPath As String
             Get
                 Return IO.Path.GetDirectoryName(Mi.FullName)
             End Get
@@ -69,7 +78,9 @@ Namespace MapInfo
         Private Shared Function GetMapInfoObject(progId As String, Optional miVersion As Integer? = Nothing) As MapInfoApplication
 
             Dim mex64 As String = If(Environment.Is64BitProcess, If(miVersion.HasValue, "x64", ".x64"), "")
-            Return CType(GetObject(Nothing, $"{progId}{mex64}{If(miVersion.HasValue, $".{miVersion}", "")}"), MapInfoApplication)
+            ' Mono's VB runtime has no running object table (GetObject fails there); its CreateObject finds the class by ProgId.
+            Dim fullProgId As String = $"{progId}{mex64}{If(miVersion.HasValue, $".{miVersion}", "")}"
+            Return CType(If(Type.GetType("Mono.Runtime") Is Nothing, GetObject(Nothing, fullProgId), CreateObject(fullProgId)), MapInfoApplication)
 
         End Function
 
@@ -134,12 +145,12 @@ Namespace MapInfo
         End Sub
 
 
-        Public ReadOnly Property Name As String Implements IGisCommon.Name
+        Public ReadOnly Property Name As String
             Get
                 Return Mi.Name
             End Get
         End Property
-        Public ReadOnly Property Version As String Implements IGisCommon.Version
+        Public ReadOnly Property Version As String
             Get
                 ' Example: Version "1950" gives 19.5, shown as "19.5". CDbl and Format follow the
                 ' current culture, so a decimal comma is turned back into a dot.
@@ -148,7 +159,7 @@ Namespace MapInfo
         End Property
 
 
-        Public ReadOnly Property FullVersion As String Implements IGisCommon.FullVersion
+        Public ReadOnly Property FullVersion As String
             Get
                 Return $"{MiFullVersion} Build {MiBuildNumber}"
             End Get
@@ -167,13 +178,13 @@ Namespace MapInfo
             End Get
         End Property
 
-        Public ReadOnly Property LastErrorCode As Integer Implements IGisCommon.LastErrorCode
+        Public ReadOnly Property LastErrorCode As Integer
             Get
                 Return Mi.LastErrorCode
             End Get
         End Property
 
-        Public ReadOnly Property LastErrorMessage As String Implements IGisCommon.LastErrorMessage
+        Public ReadOnly Property LastErrorMessage As String
             Get
                 Return Mi.LastErrorMessage
             End Get
@@ -183,7 +194,7 @@ Namespace MapInfo
         ''' A new list is built on every read. Names are reduced to the lowercased file name without
         ''' path or extension, e.g. "C:\Tools\Abc.MBX" gives "abc".
         ''' </summary>
-        Public ReadOnly Property RunningApplications As List(Of String) Implements IGisCommon.RunningApplications
+        Public ReadOnly Property RunningApplications As List(Of String)
             Get
                 _runningApplications = New List(Of String)
 
@@ -197,7 +208,7 @@ Namespace MapInfo
             End Get
         End Property
 
-        Public ReadOnly Property GetMI() As MapInfoApplication Implements IGisCommon.GetMI
+        Public ReadOnly Property GetMI() As MapInfoApplication
             Get
                 Return Mi
             End Get
@@ -268,7 +279,7 @@ Namespace MapInfo
         ''' </summary>
         ''' <param name="s">MapInfo string value</param>
         ''' <returns>Integer</returns>
-        Public Function CastStringToInteger(s As String) As Integer Implements IGisCommon.CastStringToInteger
+        Public Function CastStringToInteger(s As String) As Integer
             Try
                 ' Val reads only the leading number and always uses "." as decimal point, e.g.
                 ' "12abc" gives 12. Values outside the Integer range make CInt fail, which gives
@@ -284,7 +295,7 @@ Namespace MapInfo
         ''' </summary>
         ''' <param name="s">MapInfo string value</param>
         ''' <returns>Long-Wert</returns>
-        Public Function CastStringToLong(s As String) As Long Implements IGisCommon.CastStringToLong
+        Public Function CastStringToLong(s As String) As Long
             Try
                 Return CLng(Val(s))
             Catch ex As Exception
@@ -297,7 +308,7 @@ Namespace MapInfo
         ''' </summary>
         ''' <param name="s">MapInfo string value</param>
         ''' <returns>double</returns>
-        Public Function CastStringToDouble(s As String) As Double Implements IGisCommon.CastStringToDouble
+        Public Function CastStringToDouble(s As String) As Double
             Try
                 ' "3.5" gives 3.5, but "3,5" gives 3, because Val stops at the comma.
                 Return Val(s)
@@ -311,7 +322,7 @@ Namespace MapInfo
         ''' </summary>
         ''' <param name="value">MapInfo datum value</param>
         ''' <returns>string for datum SQL expression</returns>
-        Public Function ConvertStringToDate(value As String) As String Implements IGisCommon.ConvertStringToDate
+        Public Function ConvertStringToDate(value As String) As String
             Return MiEval($"StringtoDate({HandleQuotes(value)})", False)
         End Function
 
@@ -320,7 +331,7 @@ Namespace MapInfo
         ''' </summary>
         ''' <param name="d">double Zahl</param>
         ''' <returns>string file formats</returns>
-        Public Function CastDoubleToString(d As Double) As String Implements IGisCommon.CastDoubleToString
+        Public Function CastDoubleToString(d As Double) As String
             ' Swaps "." and "," through the "--" placeholder so the two replacements do not
             ' collide. The result depends on the current culture: "1234.5" becomes "1234,5" and
             ' "1234,5" becomes "1234.5".
@@ -396,7 +407,7 @@ Namespace MapInfo
 
         End Function
 
-        Public Function ExportWorkspace(fName As String, windowId As Integer) As Boolean Implements IGisCommon.ExportWorkspace
+        Public Function ExportWorkspace(fName As String, windowId As Integer) As Boolean
             ' Calls Mi.Do directly, so errors reach the caller unconverted and unlogged. Returns
             ' True or throws.
             Mi.Do($"Save MWS Window ({windowId}) DEFAULT {windowId} AS {HandleQuotes(fName)}")
@@ -406,7 +417,7 @@ Namespace MapInfo
         ''' <summary>
         ''' Entfernt Abfragetabellen, die durch Erstellen von Index bzw. beim Ausfüllen entstehen
         ''' </summary>
-        Public Sub CloseQueryTab() Implements IGisCommon.CloseQueryTab
+        Public Sub CloseQueryTab()
             Dim nr As String = MiEval(String.Format(CmdSelInfo, 2), True)
             ' Only a non-empty name from SelectionInfo is examined.
             If Not nr.IsEmpty Then
@@ -421,7 +432,7 @@ Namespace MapInfo
         ''' <summary>
         ''' Remove from the MapBasic  All Query/Temp Tables
         ''' </summary>
-        Public Sub CloseQuerysAndTempTables() Implements IGisCommon.CloseQuerysAndTempTables
+        Public Sub CloseQuerysAndTempTables()
             ' Counts down because closing a table renumbers the tables after it; counting up would
             ' skip some.
             For i = Integer.Parse(MiEval("Numtables()", False)) To 1 Step -1
@@ -435,7 +446,7 @@ Namespace MapInfo
             Next i
         End Sub
 
-        Public Sub CloseQuerys() Implements IGisCommon.CloseQuerys
+        Public Sub CloseQuerys()
             For i = Integer.Parse(MiEval("Numtables()", False)) To 1 Step -1
                 Dim tabname As String = MiEval(String.Format(CmdTabInfo, i, 1))
                 If MiEval(String.Format(CmdTabInfo, tabname, 7), False).ToBool Then _
@@ -450,7 +461,7 @@ Namespace MapInfo
         ''' <param name="command">Basic-Komando (ohne Zeilenumbrüche)</param>
         ''' <param name="showErrMsg">Setzt sich ein Fehler ein, dass passiert, wenn der Wert auf True gesetzt wird</param>
         ''' <returns>Flag, ob Anweisung(en) erfolgreich mit MiDo durchgeführt wurden</returns>
-        Public Function Execute(command As String, Optional showErrMsg As Boolean = True) As Boolean Implements IGisCommon.Execute
+        Public Function Execute(command As String, Optional showErrMsg As Boolean = True) As Boolean
             Return MiDo(command, showErrMsg)
         End Function
         ''' <summary>
@@ -459,7 +470,7 @@ Namespace MapInfo
         ''' <param name="command">Basic-Komando (ohne Zeilenumbrüche)</param>
         ''' <param name="showErrMsg">Setzt sich ein Fehler ein, dass passiert, wenn der Wert auf True gesetzt wird</param>
         ''' <returns>Auslesewert ohne Konversion, als String</returns>
-        Public Function ExecuteScalar(command As String, Optional showErrMsg As Boolean = True) As String Implements IGisCommon.ExecuteScalar
+        Public Function ExecuteScalar(command As String, Optional showErrMsg As Boolean = True) As String
             Try
                 ' The result always goes into the fixed table TmpScalar, so two overlapping calls
                 ' use the same table. showErrMsg affects only the read; a failing command always
@@ -504,7 +515,7 @@ Namespace MapInfo
         ''' Setzt die SetBounds-Eigenschaft der Tabelle, damit der Tab nur in dem bestimmten Bereich angezeigt wird. 
         ''' </summary>
         ''' <param name="tblName"></param>
-        Public Sub SetTableBounds(tblName As String) Implements IGisCommon.SetTableBounds
+        Public Sub SetTableBounds(tblName As String)
 
             Try
                 ' The text from TableInfo attribute 29 is run as a Set statement. Any failure
@@ -520,7 +531,7 @@ Namespace MapInfo
         ''' Setzt als Distanzeinheit in mapInfo
         ''' </summary>
         ''' <param name="unit">m,ft,Mile,Lk,km,in,ch,rd,yd</param>
-        Public Sub SetDistanceUnit(Optional unit As String = "m") Implements IGisCommon.SetDistanceUnit
+        Public Sub SetDistanceUnit(Optional unit As String = "m")
             Try
                 ' Errors, such as an unknown unit, are ignored.
                 MiDo($"Set Distance Units {HandleQuotes(unit)}")
@@ -532,7 +543,7 @@ Namespace MapInfo
         ''' Ruft eine Menuefunktion anhand des ID auf.
         ''' </summary>
         ''' <param name="id"></param>
-        Public Sub RunMenuCommandId(id As Integer) Implements IGisCommon.RunMenuCommandId
+        Public Sub RunMenuCommandId(id As Integer)
             ' Mi.Do directly, so errors are thrown unconverted.
             Mi.Do($"Run Menu Command ID {id}")
         End Sub

@@ -3,12 +3,20 @@ Imports System.Text
 Imports CynoDor.Contracts.Data
 Imports CynoDor.Contracts.Data.Tables
 Imports CynoDor.Contracts.Gis
-Imports CynoDor.Contracts.Gis.IGisData
-Imports CynoDor.Contracts.Gis.IGisData.ITable
+' (VB imports no interface: its nested types the file uses are imported by alias)
+Imports CreateTempTableLinkCols = CynoDor.Contracts.Gis.IGisData.CreateTempTableLinkCols
+Imports DbExpression = CynoDor.Contracts.Gis.IGisData.DbExpression
+Imports ISelection = CynoDor.Contracts.Gis.IGisData.ISelection
+Imports DbmsOpenType = CynoDor.Contracts.Gis.IGisData.ITable.DbmsOpenType
+Imports ConvertObjects = CynoDor.Contracts.Gis.IGisData.ITable.ConvertObjects
+Imports IColumns = CynoDor.Contracts.Gis.IGisData.ITable.IColumns
+Imports IRows = CynoDor.Contracts.Gis.IGisData.ITable.IRows
 Imports CynoDor.Data.SQLite
 Imports CynoDor.Extensions
 Imports CynoDor.Shared.Tools
 Imports Microsoft.VisualBasic.FileIO
+Imports ITable = CynoDor.Contracts.Gis.IGisData.ITable
+Imports IColumn = CynoDor.Contracts.Gis.IGisData.ITable.IColumn
 
 Namespace MapInfo
 
@@ -67,7 +75,28 @@ Namespace MapInfo
             End Get
         End Property
 
-        Private ReadOnly Property MiCommonGis As Common = New Common()
+        Private ReadOnly Property MiCommonGis As Common
+
+        Public Sub New()
+            MiCommonGis = New Common()
+        End Sub
+
+        ''' <summary>
+        ''' In-process MapInfo Pro (031; 040 Globals builds it so): MapBasic goes through its .NET API.
+        ''' </summary>
+        Public Sub New(miPro As Global.MapInfo.Types.IMapInfoPro)
+            MiCommonGis = New Common(miPro)
+        End Sub
+
+        ''' <summary>
+        ''' Column position and MapInfo type of a column read into a DataTable (from Data.vb, a Structure here:
+        ''' CreateDataTable fills the array elements in place after ReDim).
+        ''' </summary>
+        Private Structure MiColDef
+            Public Property Index As Integer
+            Public Property ColType As Integer
+            Public Property Length As Integer
+        End Structure
 
         ''' <summary>
         ''' Enthält die Nummer des letzten aufgetretenen Fehlers
@@ -1457,6 +1486,16 @@ Namespace MapInfo
                     Return IGis.TableType.Native_Tab
                 End Get
             End Property
+
+            ''' <summary>
+            ''' TableInfo(, 3) (TAB_INFO_TYPE): 2 is a query (result) table.
+            ''' </summary>
+            Public Enum TabInfoType
+                Base = 1
+                Result = 2
+                View = 3
+                TAB_INFO_READONLY = 5
+            End Enum
 
             Public ReadOnly Property TabType As TabInfoType
                 Get

@@ -1,7 +1,9 @@
 Imports CynoDor.Contracts.Gis
 Imports CynoDor.Contracts.Gis.IGis
-Imports CynoDor.Contracts.Gis.IGisData
-Imports CynoDor.Contracts.Data.Tables.ILink
+' (VB imports no interface: its nested types the file uses are imported by alias)
+Imports ITable = CynoDor.Contracts.Gis.IGisData.ITable
+Imports LinkInfo = CynoDor.Contracts.Data.Tables.ILink.LinkInfo
+Imports LinkVerbindung = CynoDor.Contracts.Data.Tables.ILink.LinkVerbindung
 Imports CynoDor.Project.Contracts
 Imports CynoDor.Contracts
 Imports CynoDor.Extensions

@@ -4,9 +4,15 @@ Imports System.Text.RegularExpressions
 Imports CynoDor.Contracts.Data
 Imports CynoDor.Contracts.Data.Tables
 Imports CynoDor.Contracts.Gis
-Imports CynoDor.Contracts.Gis.IGisData
-Imports CynoDor.Contracts.Gis.IGisData.ITable.IColumn
-Imports CynoDor.Contracts.Gis.IGisData.ITable
+' (VB imports no interface: its nested types the file uses are imported by alias)
+Imports CreateTempTableLinkCols = CynoDor.Contracts.Gis.IGisData.CreateTempTableLinkCols
+Imports DbExpression = CynoDor.Contracts.Gis.IGisData.DbExpression
+Imports ISelection = CynoDor.Contracts.Gis.IGisData.ISelection
+Imports ColDataType = CynoDor.Contracts.Gis.IGisData.ITable.IColumn.ColDataType
+Imports IColumns = CynoDor.Contracts.Gis.IGisData.ITable.IColumns
+Imports IRows = CynoDor.Contracts.Gis.IGisData.ITable.IRows
+Imports ITable = CynoDor.Contracts.Gis.IGisData.ITable
+Imports IColumn = CynoDor.Contracts.Gis.IGisData.ITable.IColumn
 
 Imports CynoDor.Data.Access
 Imports CynoDor.Data.PostgreSQL

@@ -12,10 +12,10 @@ Namespace Global.CynoDor.Extensions
 Public Module GisExtensions
 
     <System.Runtime.CompilerServices.Extension>
-    Public Function ToMiDataGis(dataGis As IGisData) As MapInfo.Data
-        Dim miDataGis As MapInfo.Data = TryCast(dataGis, MapInfo.Data)
+    Public Function ToMiDataGis(dataGis As IGisData) As Gis.MapInfo.Data
+        Dim miDataGis As Gis.MapInfo.Data = TryCast(dataGis, Gis.MapInfo.Data)
 
-        ' A Mix source is not a MapInfo.Data itself, so its inner MiDataGis is returned instead.
+        ' A Mix source is not a Gis.MapInfo.Data itself, so its inner MiDataGis is returned instead.
         ' Any other source gives Nothing.
         Return If(miDataGis.IsNotNull(), miDataGis, If(TryCast(dataGis, Mix.Data)?.MiDataGis, Nothing))
     End Function
@@ -26,8 +26,8 @@ Public Module GisExtensions
     End Function
 
     <System.Runtime.CompilerServices.Extension>
-    Public Function ToMiTable(tableInfo As IGisData.ITable) As MapInfo.Data.TableInfo
-        Return TryCast(tableInfo, MapInfo.Data.TableInfo)
+    Public Function ToMiTable(tableInfo As IGisData.ITable) As Gis.MapInfo.Data.TableInfo
+        Return TryCast(tableInfo, Gis.MapInfo.Data.TableInfo)
     End Function
 
     <System.Runtime.CompilerServices.Extension>
