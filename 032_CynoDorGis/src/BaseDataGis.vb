@@ -280,7 +280,7 @@ Public MustInherit Class BaseDataGis
     Private _HasChanged As Boolean = False
     Private _HasDeletedRows As Boolean = False
     Private _ReadOnly As Boolean = False
-    Private _Schema As String = String.Empty
+    Protected _Schema As String = String.Empty
 
 #End Region
 

@@ -30,6 +30,9 @@ Namespace Gis
 			PostGis
 			''' <summary> Use only SQLite </summary>
 			SQLite
+		    ' Names the GIS layer (031/032) uses
+		    Mi = MapInfo
+		    MixDataGis = MapInfoMix
 		End Enum
 
 		''' <summary> Defines GisProjection </summary>
@@ -47,6 +50,12 @@ Namespace Gis
 			Gk3
 			''' <summary> Erstezt 4 </summary>
 			Gk4
+		    ' Names the GIS layer (031/032) uses
+		    Keine = NichtWeltMeter
+		    Gauss_Krüger_D_r_zone3 = Gk1
+		    Gauss_Krüger_D_r_zone4 = Gk2
+		    Gauss_Krüger_D_r_zone5 = Gk3
+		    Gauss_Krüger_D_r_zone6 = Gk4
 		End Enum
 
 		''' <summary> Determines the type of a Table </summary>
@@ -63,6 +72,16 @@ Namespace Gis
 			SQLite
 			''' <summary> Table type is unknown </summary>
 			Unknown = 100
+		    ' Names the GIS layer (031/032) uses
+		    Mi = MapInfo
+		    PostgreSql = PostGis
+		    Native_Tab = MapInfo
+		    Db = 101
+		    DbTable = 101
+		    Base = 102
+		    BasisTable = 102
+		    View = 103
+		    IImportExport = 104
 		End Enum
 	End Class
 End Namespace

@@ -784,6 +784,10 @@ Namespace Gis
                     ''' </summary>
                     ''' <remarks></remarks>
                     Value = 3
+                    ' Names the GIS layer (031/032) uses
+                    Aus = Off
+                    Grafik = Graphic
+                    Wert = Value
                 End Enum
                 ''' <summary>
                 ''' Klasse für die Verknüpfung von Tabellen und Grafiken
@@ -838,6 +842,10 @@ Namespace Gis
                     ''' </summary>
                     ''' <remarks></remarks>
                     TILESERVER
+                    ' Names the GIS layer (031/032) uses
+                    VektorLayer = Normal
+                    Kosmetik = Cosmetic
+                    Bild = Image
                 End Enum
 
             End Interface
@@ -1137,6 +1145,22 @@ Namespace Gis
                 ''' </summary>
                 Unknown = 99
 
+                ' Names the GIS layer (031/032) uses
+                Kartenfenster = Map
+                Legendefenster = Legend
+                Browserfenster = Browser
+                Kartenlayoutfenster = Layout
+                Diagrammfenster = Graph
+                Statistikfenster = Statistics
+                Grafikfenster = 100
+                Ausdruckfenster = 101
+                BitmapKartenfenster = 102
+                Vektorkartenfenster = 103
+                Datenbank_Layer = 104
+                GML_Layer = 105
+                WMS_Layer = 106
+                WFS_Layer = 107
+                UrlBasicMap = 108
             End Enum
 
 
@@ -1353,6 +1377,10 @@ Namespace Gis
             ''' Nicht definiert
             ''' </summary>
             Undefined = 99
+            ' Names the GIS layer (031/032) uses
+            Linie = Seperator
+            Modul = Makro
+            Dialog = FileCard
         End Enum
 
 #End Region

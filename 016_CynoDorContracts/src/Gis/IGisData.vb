@@ -159,6 +159,10 @@ Namespace Gis
             Concat
             BoolTrue
             BoolFalse
+            ' Names the GIS layer (031/032) uses
+            Length = Len
+            Maximum = Max
+            Minumum = Min
         End Enum
 
         Interface ISelection
@@ -233,6 +237,11 @@ Namespace Gis
                 Direct
                 DirectWithCache
                 NoOpen
+                ' Names the GIS layer (031/032) uses
+                Tab = Link
+                Server = Direct
+                CachedView = DirectWithCache
+                View = NoOpen
             End Enum
 
             ''' <summary>
@@ -242,12 +251,16 @@ Namespace Gis
                 NoCollisopn
                 ApplyUpdates
                 DiscardUpdates
+                ' Names the GIS layer (031/032) uses
+                FileOnly = NoCollisopn
             End Enum
 
             Enum ConvertObjects
                 [On]
                 [Off]
                 Interactive
+                ' Names the GIS layer (031/032) uses
+                RefVisible = Interactive
             End Enum
 
             '----------------------------------------------------
@@ -345,6 +358,28 @@ Namespace Gis
                     DbTypeTime
                     <Description("datetime")>
                     DbTypeDateTime
+                    ' Names the GIS layer (031/032) uses
+                    caDtText = DbTypeString
+                    caDtDecimal = DbTypedBaseDecimal
+                    caDtInteger = DbTypeInt
+                    caDtSmallInteger = DbTypeSmallInt
+                    caDtDate = DbTypeDate
+                    caDtLogical = DbTypeBoolean
+                    caDtGraphic = DbTypeFeatureGeometry
+                    caDtFloat = DbTypeDouble
+                    caDtTime = DbTypeTime
+                    caDtDateTime = DbTypeDateTime
+                    [String] = DbTypeString
+                    [Decimal] = DbTypedBaseDecimal
+                    [Double] = DbTypeDouble
+                    [Integer] = DbTypeInt
+                    [Long] = 100
+                    [Date] = DbTypeDate
+                    [DateTime] = DbTypeDateTime
+                    [Boolean] = DbTypeBoolean
+                    Geometry = DbTypeFeatureGeometry
+                    BinaryObject = DbTypeBinary
+                    Undefined = 101
                 End Enum
 
                 Function ExecuteScalarAggregateString(funktion As AggregateFunction) As String

@@ -24,6 +24,7 @@ Imports CynoDor.Shared.Settings
 Namespace MapInfo
     Partial Public Class Application
         Inherits BaseApplicationGis
+        Private _currentMapAlias As String
 
         ' Fields and constructors as Application.2.vb / Application.vb held them (those copies stay out of the build).
         Private _cynodorApplicationName As String
@@ -726,6 +727,8 @@ Namespace MapInfo
 
         Private Class WindowInfo
             Inherits BaseWindowInfo
+            Private _winId As Object
+            Private _winNum As Object
 
             Private ReadOnly Property MiAppGis As Application
 
@@ -998,6 +1001,13 @@ Namespace MapInfo
         ''' </summary>
         Partial Friend Class MapperInfo
             Inherits BaseMapperInfo
+            Private _enhanced As Boolean
+            Private _enhancedSet As Object
+            Private _groupLayer As Object
+            Private _groupLayers As IGroupLayers
+            Private _layer As Object
+            Private _layers As ILayers
+            Private _title As String
 
             ' Label enums as 031 (LayerInfo.vb) holds them.
             Private Enum LableLineTypes As Byte

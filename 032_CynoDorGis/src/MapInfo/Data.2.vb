@@ -22,6 +22,7 @@ Namespace MapInfo
 
     Partial Public Class Data
         Inherits BaseDataGis
+        Private _selInfo As Object
 
 #Region "Properties"
 
@@ -1360,6 +1361,9 @@ Namespace MapInfo
 
         Partial Public Class TableInfo
             Inherits BaseDataGis.BaseTableInfo
+            Private _colInfo As Object
+            Private _colsInfo As Object
+            Private _rowsInfo As Object
 
             ''' <summary>
             ''' A TableInfo is only a name plus the owning Data object. Every property asks MapInfo
@@ -2887,6 +2891,8 @@ Namespace MapInfo
             ''' </summary>
             Protected Class ColumnInfo
                 Inherits BaseDataGis.BaseTableInfo.BaseColumnInfo
+                Private _index As Integer
+                Private _name As String
 
                 Public Sub New(ByVal table As TableInfo, ByVal dataGis As Data)
                     MyBase.New(table, dataGis)
@@ -3429,6 +3435,7 @@ Namespace MapInfo
 
             Protected Class ColumnsInfo
                 Inherits BaseDataGis.BaseTableInfo.BaseColumnsInfo
+                Private _table As Object
 
                 Public Sub New(table As TableInfo, dataGis As Data)
                     _table = table
@@ -3493,6 +3500,7 @@ Namespace MapInfo
 
             Protected Class RowsInfo
                 Inherits BaseDataGis.BaseTableInfo.BaseRowsInfo
+                Private _table As ITable
 
                 Public Sub New(table As TableInfo, dataGis As Data)
                     _table = table

@@ -729,7 +729,7 @@ Public Class Data
         'Einmal vorher hier die Execute command ausführen
         Dim success As Boolean
 
-        For Each gis In TableManager.GetGisList.Where(Function(g) g.GetTableType.IsDb)
+        For Each gis As IGisData In TableManager.GetGisList.Where(Function(g) g.GetTableType.IsDb)
             Try
                 success = gis.Execute(FixCommand(command), showErrMsg)
                 Return success
@@ -770,7 +770,7 @@ Public Class Data
     Public Overrides Function ExecuteScalar(ByVal command As String, Optional showErrMsg As Boolean = True) As String
         Globals.Info.Protocol.Write(New CynoDor.[Shared].[Error].Base.Info(New Exception($"MixDataGis.ExecuteScalar is Obsolete! Command: {command}")))
 
-        For Each gis In TableManager.GetGisList.Where(Function(g) g.GetTableType.IsDb)
+        For Each gis As IGisData In TableManager.GetGisList.Where(Function(g) g.GetTableType.IsDb)
             Try
                 Return gis.ExecuteScalar(FixCommand(command), showErrMsg)
             Catch ex As Exception

@@ -29,13 +29,23 @@ Imports CynoDor.Contracts
 
 Namespace Oracle
 Partial Public Class Data : Inherits BaseDataGis
+	Private _selInfo As SelectionInfo
 
 	Private Class TableInfo : Inherits BaseTableInfo
 
 		Private _colsInfo As ColumnsInfo
 		Private _rowsInfo As RowsInfo
+		Private _colInfo As ColumnInfo
+		Private _Name As String
+		Private _userTableName As String
+		Private _mappable As Boolean?
+		Private _mappableColumn As String
+		Private _temporary As Boolean?
+		Private _dtSchema As DataTable
 
 		Private Class ColumnInfo : Inherits BaseColumnInfo
+			Private _Index As Integer
+			Private _name As String
 			''' <summary>
 			''' One helper view per session, e.g. SessionId "4821" gives "tmpGetFunctionValue_4821",
 			''' so sessions do not overwrite each other's view.

@@ -715,6 +715,8 @@ Namespace SQLServer
 
 		Private Class SelectionInfo
 			Inherits BaseSelectionInfo
+      Private _name As String
+      Private _selectionBaseTable As Object
 
 			Private ReadOnly _DbDataGis As Data
 
@@ -792,6 +794,7 @@ Namespace SQLServer
 
 		Private Class TableInfo
 			Inherits BaseTableInfo
+      Private _Name As String
 
 			Private _colsInfo As ColumnsInfo
 			Private _rowsInfo As RowsInfo
@@ -976,6 +979,7 @@ Namespace SQLServer
 
 			Private Class ColumnInfo
 				Inherits BaseColumnInfo
+       Private _name As String
 
 				Public Sub New(table As TableInfo, dataGis As Data)
 					MyBase.New(table, dataGis)

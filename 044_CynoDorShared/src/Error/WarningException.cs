@@ -14,5 +14,13 @@ namespace CynoDor.Shared.Error
 		{
 		}
 
+		/// <summary>
+		///  Warning with its error number (as CynoDor.Gis throws them).
+		/// </summary>
+		public WarningException(string message, int errorNumber) : base(message)
+		{
+			ErrorNumber = errorNumber;
+		}
+
 	}
 }

@@ -66,6 +66,30 @@ Namespace Data.Tables
       Base = 7
       <Description("überlappt")>
       Overlaps = 8
+        ' Names the GIS layer (031/032) uses
+        Tabellen_Verbindung = Join
+        Tabellarisch = Join
+        EqualValue = Join
+        StrengGleich = Join
+        Tabellen_Ueberlappung = Intersects
+        Überlappen = Intersects
+        Überlappen_oder_zu_Teil = Overlaps
+        SchnittN = Intersects
+        SchnittS = Intersects
+        SchnittX = Intersects
+        KreuztNur = Intersects
+        UeberschneidetAnteilAnAll = Intersects
+        UeberschneidetAnteilAnAll1 = Intersects
+        CONTAINSVerbindung = Contains
+        EnthaltenIn = Within
+        WITHINVerbindung = Within
+        Teilobjekt_von = Within
+        EnthaltAnteilFlaeche = Contains
+        Sammelt_Teilobjekt = Contains
+        AlleDS = Base
+        Auswahlhilfe = 100
+        ObjectLink = 101
+        [Nothing] = 102
     End Enum
     ''' <summary>
     ''' Flags values combine bitwise. None (0) means no flag is set, and new members need distinct

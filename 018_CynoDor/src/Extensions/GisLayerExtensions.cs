@@ -1,0 +1,50 @@
+using System.Collections.Generic;
+using System.Data;
+using System.Linq;
+
+namespace CynoDor.Extensions
+{
+    /// <summary>
+    /// Dictionary, DataTable, DataSet and list helpers CynoDor.Gis (032) calls and no part holds.
+    /// </summary>
+    public static class GisLayerExtensions
+    {
+        /// <summary>The value of the key, or the type's default when the key is missing.</summary>
+        public static TValue GetValue<TKey, TValue>(this IDictionary<TKey, TValue> dict, TKey key)
+        {
+            return dict.TryGetValue(key, out var value) ? value : default(TValue);
+        }
+
+        /// <summary>Adds the key or replaces its value.</summary>
+        public static void SetValue<TKey, TValue>(this IDictionary<TKey, TValue> dict, TKey key, TValue value)
+        {
+            dict[key] = value;
+        }
+
+        /// <summary>Removes the column when the table has it; returns the table.</summary>
+        public static DataTable RemoveColumn(this DataTable dt, string columnName)
+        {
+            if (dt != null && dt.Columns.Contains(columnName)) dt.Columns.Remove(columnName);
+            return dt;
+        }
+
+        /// <summary>Makes the column the table's primary key; returns the table.</summary>
+        public static DataTable SetPrimaryKey(this DataTable dt, string columnName)
+        {
+            dt.PrimaryKey = new[] { dt.Columns[columnName] };
+            return dt;
+        }
+
+        /// <summary>Adds the table to the set (a copy when it belongs to another set).</summary>
+        public static void AddDataTable(this DataSet ds, DataTable dt)
+        {
+            ds.Tables.Add(dt.DataSet == null ? dt : dt.Copy());
+        }
+
+        /// <summary>A new list in reverse order.</summary>
+        public static List<T> Reversed<T>(this IEnumerable<T> list)
+        {
+            return list.Reverse().ToList();
+        }
+    }
+}
