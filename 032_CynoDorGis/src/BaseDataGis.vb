@@ -437,11 +437,11 @@ Public MustInherit Class BaseDataGis
     ''' <summary>
     ''' ToList throws an ArgumentNullException for a null array.
     ''' </summary>
-    Public Function GetDataTable(colList As String()) As DataTable Implements IGisData.ITable.GetDataTable
+    Public Function GetDataTable(ParamArray colList As String()) As DataTable Implements IGisData.ITable.GetDataTable
       Return GetDataTable(colList.ToList)
     End Function
 
-    Public Function GetDataTable(startRowId As Integer, endRowId As Integer, colList As String()) As DataTable Implements IGisData.ITable.GetDataTable
+    Public Function GetDataTable(startRowId As Integer, endRowId As Integer, ParamArray colList As String()) As DataTable Implements IGisData.ITable.GetDataTable
       Return GetDataTable(startRowId, endRowId, colList.ToList)
     End Function
 

@@ -804,6 +804,13 @@ Namespace Gis
                 ''' <summary>
                 ''' Beschreibt die Art einer Kartebene. <see cref="ILayer"/>
                 ''' </summary>
+                ''' <summary>
+                ''' LayerInfo() attribute numbers (MapBasic), as the GIS layer (032) asks for them.
+                ''' </summary>
+                Enum LayerSubInfo
+                    LayerName = 1
+                End Enum
+
                 Enum LayerTyp
                     ''' <summary>
                     ''' Normale Tabelle

@@ -434,11 +434,11 @@ Namespace Gis
             Function Column(index As Integer) As IColumn
 
             Function GetDataTable() As DataTable
-            Function GetDataTable(colList As String()) As DataTable
+            Function GetDataTable(ParamArray colList As String()) As DataTable
             Function GetDataTable(colList As List(Of String)) As DataTable
             Function GetDataTable(colList As List(Of String), sqlWhere As String) As DataTable
             Function GetDataTable(startRowId As Integer, endRowId As Integer) As DataTable
-            Function GetDataTable(startRowId As Integer, endRowId As Integer, colList As String()) As DataTable
+            Function GetDataTable(startRowId As Integer, endRowId As Integer, ParamArray colList As String()) As DataTable
             Function GetDataTable(startRowId As Integer, endRowId As Integer, colList As List(Of String)) As DataTable
             Function GetDataTable(startRowId As Integer, endRowId As Integer, colList As List(Of String), sqlWhere As String) As DataTable
 

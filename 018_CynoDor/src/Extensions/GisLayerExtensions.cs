@@ -1,3 +1,4 @@
+using System;
 using System.Collections.Generic;
 using System.Data;
 using System.Linq;
@@ -39,6 +40,14 @@ namespace CynoDor.Extensions
         public static void AddDataTable(this DataSet ds, DataTable dt)
         {
             ds.Tables.Add(dt.DataSet == null ? dt : dt.Copy());
+        }
+
+        /// <summary>The field as text; with throwError an empty (DBNull) field throws instead of giving "".</summary>
+        public static string GetString(this DataRow row, string field, bool throwError)
+        {
+            if (throwError && row.IsNull(field))
+                throw new ArgumentException("Field " + field + " has no value.", nameof(field));
+            return row.GetString(field);
         }
 
         /// <summary>A new list in reverse order.</summary>

@@ -98,7 +98,7 @@ Partial Public Class Data : Inherits BaseDataGis
 						' the fallback when the value cannot be converted.
 						Dim tbl As ITable = DbDataGis.TableManager.GetBaseTable(Table.Name, True)
 						Dim sqlCol As String = String.Format("SELECT DATA_SCALE FROM ALL_TAB_COLUMNS WHERE TABLE_NAME = '{0}' AND OWNER = '{1}' AND COLUMN_NAME = '{2}'", tbl.UserTableName, tbl.Schema, Name)
-						decP = DbDataGis.DbObject.ExecuteScalar(sqlCol).ConvertToInt(-1)
+						decP = ObjectExtensions.ConvertToInt(DbDataGis.DbObject.ExecuteScalar(sqlCol), -1)
 
 					End If
 					Return decP
@@ -151,7 +151,7 @@ Partial Public Class Data : Inherits BaseDataGis
 					End Select
 					Dim tbl As ITable = DbDataGis.TableManager.GetBaseTable(Table.Name, True)
 					Dim sqlCol As String = String.Format("SELECT {0} FROM ALL_TAB_COLUMNS WHERE TABLE_NAME = '{1}' AND OWNER = '{2}' AND COLUMN_NAME = '{3}'", ColumnName, tbl.UserTableName, tbl.Schema, Name)
-					Return DbDataGis.DbObject.ExecuteScalar(sqlCol).ConvertToInt(-1)
+					Return ObjectExtensions.ConvertToInt(DbDataGis.DbObject.ExecuteScalar(sqlCol), -1)
 				End Get
 			End Property
 			Public Overrides Function ExecuteScalarAggregateDouble(ByVal funktion As IColumn.AggregateFunction) As Double
@@ -360,7 +360,7 @@ Partial Public Class Data : Inherits BaseDataGis
 			Public Overrides ReadOnly Property Count As Integer
 				Get
 					' Runs COUNT(*) on every read.
-					Return DbDataGis.DbObject.ExecuteScalar(String.Format("SELECT COUNT(*) FROM {0}", Table.NameSql)).ConvertToInt(-1)
+					Return ObjectExtensions.ConvertToInt(DbDataGis.DbObject.ExecuteScalar(String.Format("SELECT COUNT(*) FROM {0}", Table.NameSql)), -1)
 				End Get
 			End Property
 			Public Overrides ReadOnly Property Table As ITable
@@ -385,8 +385,8 @@ Partial Public Class Data : Inherits BaseDataGis
 		Public Overrides ReadOnly Property CoordSysString As String
 			Get
 				' A table missing from the map catalog yields "CoordSys " with nothing after it.
-				Dim key As String = DbDataGis.DbObject.ExecuteScalar("SELECT COORDINATESYSTEM FROM MAPINFO.MAPINFO_MAPCATALOG Where TABLENAME = '" _
-												& UserTableName & "' AND OWNERNAME = '" & Schema & "'").ConvertToString("")
+				Dim key As String = ObjectExtensions.ConvertToString(DbDataGis.DbObject.ExecuteScalar("SELECT COORDINATESYSTEM FROM MAPINFO.MAPINFO_MAPCATALOG Where TABLENAME = '" _
+												& UserTableName & "' AND OWNERNAME = '" & Schema & "'"), "")
 				Return String.Format("CoordSys {0}", key)
 			End Get
 		End Property
@@ -394,8 +394,8 @@ Partial Public Class Data : Inherits BaseDataGis
 			Get
 				' Cached until MakeMappable or RemoveMappable clears it.
 				If _mappable Is Nothing Then
-					_mappable = DbDataGis.DbObject.ExecuteScalar("SELECT COUNT(*) FROM MAPINFO.MAPINFO_MAPCATALOG WHERE TABLENAME = '" _
-													& UserTableName & "' AND OWNERNAME = '" & Schema & "'").ConvertToInt(-1) > 0
+					_mappable = ObjectExtensions.ConvertToInt(DbDataGis.DbObject.ExecuteScalar("SELECT COUNT(*) FROM MAPINFO.MAPINFO_MAPCATALOG WHERE TABLENAME = '" _
+													& UserTableName & "' AND OWNERNAME = '" & Schema & "'"), -1) > 0
 				End If
 				Return _mappable.GetValueOrDefault()
 			End Get
@@ -406,7 +406,7 @@ Partial Public Class Data : Inherits BaseDataGis
 				' queried again on each read.
 				If _mappableColumn.IsEmpty Then
 					_mappableColumn =
-						DbDataGis.DbObject.ExecuteScalar(String.Format("SELECT SPATIALCOLUMN FROM MapInfo.MAPINFO_MAPCATALOG WHERE TABLENAME = '{0}' AND OWNERNAME = '{1}'", UserTableName, Schema)).ConvertToString("")
+						ObjectExtensions.ConvertToString(DbDataGis.DbObject.ExecuteScalar(String.Format("SELECT SPATIALCOLUMN FROM MapInfo.MAPINFO_MAPCATALOG WHERE TABLENAME = '{0}' AND OWNERNAME = '{1}'", UserTableName, Schema)), "")
 				End If
 				Return _mappableColumn
 			End Get
@@ -805,11 +805,11 @@ Partial Public Class Data : Inherits BaseDataGis
 
 			Dim sql As String
 			' Deletes run only when a count finds entries; the function always returns True.
-			If DbDataGis.DbObject.ExecuteScalar(String.Format("SELECT COUNT(*) FROM MAPINFO.MAPINFO_MAPCATALOG WHERE TABLENAME = '{0}' AND OWNERNAME = '{1}'", UserTableName, Schema)).ConvertToInt(-1) > 0 Then
+			If ObjectExtensions.ConvertToInt(DbDataGis.DbObject.ExecuteScalar(String.Format("SELECT COUNT(*) FROM MAPINFO.MAPINFO_MAPCATALOG WHERE TABLENAME = '{0}' AND OWNERNAME = '{1}'", UserTableName, Schema)), -1) > 0 Then
 				sql = String.Format("DELETE FROM MAPINFO.MAPINFO_MAPCATALOG WHERE TABLENAME = '{0}' AND OWNERNAME = '{1}'", UserTableName, Schema)
 				DbDataGis.Execute(sql)
 			End If
-			If DbDataGis.DbObject.ExecuteScalar(String.Format("SELECT COUNT(*) FROM ALL_SDO_GEOM_METADATA WHERE TABLE_NAME = '{0}' AND OWNER = '{1}'", UserTableName, Schema)).ConvertToInt(-1) > 0 Then
+			If ObjectExtensions.ConvertToInt(DbDataGis.DbObject.ExecuteScalar(String.Format("SELECT COUNT(*) FROM ALL_SDO_GEOM_METADATA WHERE TABLE_NAME = '{0}' AND OWNER = '{1}'", UserTableName, Schema)), -1) > 0 Then
 				If Schema.IsEqual(DbDataGis.DbObject.DbSet.UserName, True) Then
 					DbDataGis.Execute(String.Format("DELETE FROM USER_SDO_GEOM_METADATA WHERE TABLE_NAME = '{0}'", UserTableName))
 				Else
@@ -925,7 +925,7 @@ Partial Public Class Data : Inherits BaseDataGis
 		End Property
 		Public Overrides ReadOnly Property RowCount As Integer
 			Get
-				Return DbDataGis.DbObject.ExecuteScalar(String.Format("SELECT COUNT(*) FROM {0}", DbDataGis.Table(Name).NameSql)).ConvertToInt(-1)
+				Return ObjectExtensions.ConvertToInt(DbDataGis.DbObject.ExecuteScalar(String.Format("SELECT COUNT(*) FROM {0}", DbDataGis.Table(Name).NameSql)), -1)
 			End Get
 		End Property
 		Public Overrides ReadOnly Property Data As DataTable
@@ -1010,7 +1010,7 @@ Partial Public Class Data : Inherits BaseDataGis
 	End Function
 	Public Overrides Function ExecuteScalar(ByVal command As String, Optional ByVal showErrMsg As Boolean = True) As String
 		Try
-			Return DbObject.ExecuteScalar(FixSqlCommand(command)).ConvertToString("")
+			Return ObjectExtensions.ConvertToString(DbObject.ExecuteScalar(FixSqlCommand(command)), "")
 		Catch ex As Exception
 			' With showErrMsg False an error yields "", which looks the same as a NULL result.
 			If showErrMsg Then Throw Else Return ""
@@ -1049,7 +1049,7 @@ Partial Public Class Data : Inherits BaseDataGis
 		Dim primaryKeyCol As String = srcTab.PrimaryKeyColumn
 		' index is the zero-based row position and is turned into the primary key value of that
 		' row.
-		Dim primaryKeyVal As String = srcTab.GetRawValue(primaryKeyCol, index).ConvertToString("")
+		Dim primaryKeyVal As String = ObjectExtensions.ConvertToString(srcTab.GetRawValue(primaryKeyCol, index), "")
 		Return CreateTempTable(sourceTab, resultTab, primaryKeyCol, primaryKeyVal, True)
 	End Function
 	Public Overrides Function CreateTempTable(ByVal sourceTab As String, ByVal resultTab As String, ByVal sqlWhere As String) As ITable
@@ -1461,7 +1461,7 @@ Partial Public Class Data : Inherits BaseDataGis
 		' The new row is found by the first key/value pair only.
 		Dim sqlVal As String = String.Format("SELECT {0} FROM {1} a WHERE a.{2} = {3} AND ROWNUM = 1 ORDER BY {4} DESC",
 											 pk.NameSql, srcTab.NameSql, srcTab.Column(keyValues(0).Key).NameSql, HandleQuotes(keyValues(0).Value.ToString()), pk.NameSql)
-		Dim pkVal As String = DbObject.ExecuteScalar(sqlVal).ConvertToString("")
+		Dim pkVal As String = ObjectExtensions.ConvertToString(DbObject.ExecuteScalar(sqlVal), "")
 
 		Return CreateTempTable(sourceTab, resultTab, pk.Name, pkVal, True)
 
