@@ -82,6 +82,13 @@ Namespace Gis
 		    BasisTable = 102
 		    View = 103
 		    IImportExport = 104
+			''' <summary> The names the project management (039 Entities Table/DatabasePath) gives the same types </summary>
+			Tabtable = MapInfo
+			MSSQL = SQLServer
+			AccessDb = SQLServer
+			Postgres = PostGis
+			ArcInfo = PostGis
+			Undefined = Unknown
 		End Enum
 	End Class
 End Namespace
