@@ -84,9 +84,16 @@ namespace CynoDor.Project.Contracts
 
         /// <summary>
         /// Vier Buchstaben/Ziffern aus dem SHA-1 von Rechner und Benutzer: gleich für dieselbe Anmeldung.
+        /// Eine Anwendung kann ihre eigene setzen (CynoDor.Gis Mix.Data setzt die Session seiner Daten).
         /// </summary>
-        public string SessionId => new string(Convert.ToBase64String(new SHA1CryptoServiceProvider()
-            .ComputeHash(Encoding.UTF8.GetBytes(ComputerName + Environment.UserName))).Where(char.IsLetterOrDigit).Take(4).ToArray()).ToUpper();
+        public string SessionId
+        {
+            get => _sessionId ?? new string(Convert.ToBase64String(new SHA1CryptoServiceProvider()
+                .ComputeHash(Encoding.UTF8.GetBytes(ComputerName + Environment.UserName))).Where(char.IsLetterOrDigit).Take(4).ToArray()).ToUpper();
+            set => _sessionId = value;
+        }
+
+        private string _sessionId;
 
         private UserSettings _userSettings;
         public UserSettings UserSettings => _userSettings ?? (_userSettings = new UserSettings(Path.Combine(

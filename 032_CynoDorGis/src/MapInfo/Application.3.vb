@@ -279,7 +279,7 @@ Namespace MapInfo
             Const MIN_TAB_SCALE_UNTIL_490 As Double = 20
             Const MIN_TAB_SCALE As Double = 1
             Dim scale As String = "0"
-            Dim tempSelectionTabDataName As String = Path.Combine(Globals.TempPath, "tmpShowSelection.TAB")
+            Dim tempSelectionTabDataName As String = Path.Combine(Globals.Info.TempPath, "tmpShowSelection.TAB")
             Try
                 Dim tabName = MiEval($"SelectionInfo({1})")
                 Dim numRecs As Integer = MiEval($"SelectionInfo({3})")
@@ -429,7 +429,7 @@ Namespace MapInfo
                 End If
                 Return True
             Catch ex As Exception
-                Globals.Protocol.Write(ex)
+                Globals.Info.Protocol.Write(ex)
             End Try
         End Function
 

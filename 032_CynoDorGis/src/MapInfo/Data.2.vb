@@ -1445,7 +1445,7 @@ Namespace MapInfo
                             End If
                             Return result
                         Catch ex As Exception
-                            Protocol.Write(New Exception(query, ex))
+                            Globals.Info.Protocol.Write(New Exception(query, ex))
                             If notDone Then
                                 System.Threading.Thread.Sleep(25) ' Setzen des tmpTableChecker kann fehlschlagen, wenn CynoDor das Objekt nutzt bzw. MapInfo noch mit dem Objekt arbeitet. Durch das warten ist es sehr  wahrscheinlich das es beim 2. Versuch gegen muss.
                             Else
@@ -2394,7 +2394,7 @@ Namespace MapInfo
                         ' workaround with odbc, because the limitation of SQLServer2000-Database by fdo-provider in MapInfo 9.5
                         Dim dsn = New CynoDor.Data.Odbc(tableParams.DbmsConnSettings).CreateDsnEntries
                         If dsn.IsNotEmpty Then
-                            Protocol.Write(New Exception(dsn))
+                            Globals.Info.Protocol.Write(New Exception(dsn))
                         End If
                         Dim sp = If(tableParams.DbmsConnSettings.UserName.IsNotEmpty,
                                     $"UID={tableParams.DbmsConnSettings.UserName};PWD={tableParams.DbmsConnSettings.Password}",

@@ -829,7 +829,7 @@ Public Class MiWorkspaceParser
         Public Property LayerNumberMI As Integer
         Public Property Shade As Shade
         Public Property Content As String Implements Interfaces.IContentEntity.Content
-        Public ReadOnly Property Name As String Implements Interfaces.IEntity.Name
+        Public ReadOnly Property Name As String Implements Interfaces.INamedEntity.Name
             Get
                 ' Shade must be set before Name is read.
                 Return $"{LayerName} - {Shade.ColumnExpression}"
@@ -839,7 +839,7 @@ Public Class MiWorkspaceParser
             Return Name
         End Function
 
-        Public ReadOnly Property Id As Guid Implements Interfaces.IEntity.Id
+        Public ReadOnly Property Id As Guid Implements Interfaces.INamedEntity.Id
     End Class
 
 #End Region

@@ -47,6 +47,14 @@ namespace CynoDor.Shared.Error.Base
 			}
 		}
 
+		/// <summary>
+		/// Writes the exception's message (CynoDor.Gis notes warnings so).
+		/// </summary>
+		public void Write(Exception ex, string category)
+		{
+			this.Write(ex.Message, category);
+		}
+
 		public virtual void Write(string message, string category = null)
 		{
 			WriteLogEntry(message, category);
