@@ -1386,8 +1386,8 @@ Namespace Gis
             Undefined = 99
             ' Names the GIS layer (031/032) uses
             Linie = Seperator
-            Modul = Makro
-            Dialog = FileCard
+            Modul = 100
+            Dialog = 101
         End Enum
 
 #End Region

@@ -1,7 +1,7 @@
 Imports System.Runtime.CompilerServices
 Imports MapInfo.Types
 
-Namespace Extensions
+Namespace Global.CynoDor.Extensions
 Public Module MiProExtensions
 
     <Extension>

@@ -66,30 +66,30 @@ Namespace Data.Tables
       Base = 7
       <Description("überlappt")>
       Overlaps = 8
-        ' Names the GIS layer (031/032) uses
-        Tabellen_Verbindung = Join
-        Tabellarisch = Join
-        EqualValue = Join
-        StrengGleich = Join
-        Tabellen_Ueberlappung = Intersects
-        Überlappen = Intersects
-        Überlappen_oder_zu_Teil = Overlaps
-        SchnittN = Intersects
-        SchnittS = Intersects
-        SchnittX = Intersects
-        KreuztNur = Intersects
-        UeberschneidetAnteilAnAll = Intersects
-        UeberschneidetAnteilAnAll1 = Intersects
-        CONTAINSVerbindung = Contains
-        EnthaltenIn = Within
-        WITHINVerbindung = Within
-        Teilobjekt_von = Within
-        EnthaltAnteilFlaeche = Contains
-        Sammelt_Teilobjekt = Contains
-        AlleDS = Base
-        Auswahlhilfe = 100
-        ObjectLink = 101
-        [Nothing] = 102
+        ' Link kinds the GIS layer (031/032) uses by these names (each its own query)
+        Tabellen_Verbindung = 100
+        Tabellarisch = 101
+        EqualValue = 102
+        StrengGleich = 103
+        Tabellen_Ueberlappung = 104
+        Überlappen = 105
+        Überlappen_oder_zu_Teil = 106
+        SchnittN = 107
+        SchnittS = 108
+        SchnittX = 109
+        KreuztNur = 110
+        UeberschneidetAnteilAnAll = 111
+        UeberschneidetAnteilAnAll1 = 112
+        CONTAINSVerbindung = 113
+        EnthaltenIn = 114
+        WITHINVerbindung = 115
+        Teilobjekt_von = 116
+        EnthaltAnteilFlaeche = 117
+        Sammelt_Teilobjekt = 118
+        AlleDS = 119
+        Auswahlhilfe = 120
+        ObjectLink = 121
+        [Nothing] = 122
       ' The link kinds of the developer configuration's Link table (039 Config.Tables.ConfigLink parses them by name).
       Auf = 9
       Interlink = 10
