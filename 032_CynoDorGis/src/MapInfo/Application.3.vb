@@ -727,8 +727,8 @@ Namespace MapInfo
 
         Private Class WindowInfo
             Inherits BaseWindowInfo
-            Private _winId As Object
-            Private _winNum As Object
+            Private _winId As String
+            Private _winNum As Integer
 
             Private ReadOnly Property MiAppGis As Application
 
@@ -1002,10 +1002,10 @@ Namespace MapInfo
         Partial Friend Class MapperInfo
             Inherits BaseMapperInfo
             Private _enhanced As Boolean
-            Private _enhancedSet As Object
-            Private _groupLayer As Object
+            Private _enhancedSet As Boolean
+            Private _groupLayer As GroupLayerInfo
             Private _groupLayers As IGroupLayers
-            Private _layer As Object
+            Private _layer As LayerInfo
             Private _layers As ILayers
             Private _title As String
 

@@ -22,7 +22,7 @@ Namespace MapInfo
 
     Partial Public Class Data
         Inherits BaseDataGis
-        Private _selInfo As Object
+        Private _selInfo As SelectionInfo
 
 #Region "Properties"
 
@@ -1361,9 +1361,9 @@ Namespace MapInfo
 
         Partial Public Class TableInfo
             Inherits BaseDataGis.BaseTableInfo
-            Private _colInfo As Object
-            Private _colsInfo As Object
-            Private _rowsInfo As Object
+            Private _colInfo As ColumnInfo
+            Private _colsInfo As ColumnsInfo
+            Private _rowsInfo As RowsInfo
 
             ''' <summary>
             ''' A TableInfo is only a name plus the owning Data object. Every property asks MapInfo
@@ -3435,7 +3435,7 @@ Namespace MapInfo
 
             Protected Class ColumnsInfo
                 Inherits BaseDataGis.BaseTableInfo.BaseColumnsInfo
-                Private _table As Object
+                Private _table As TableInfo
 
                 Public Sub New(table As TableInfo, dataGis As Data)
                     _table = table

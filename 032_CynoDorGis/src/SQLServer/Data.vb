@@ -716,7 +716,7 @@ Namespace SQLServer
 		Private Class SelectionInfo
 			Inherits BaseSelectionInfo
       Private _name As String
-      Private _selectionBaseTable As Object
+      Private _selectionBaseTable As String
 
 			Private ReadOnly _DbDataGis As Data
 
