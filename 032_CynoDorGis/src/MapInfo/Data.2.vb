@@ -3,17 +3,26 @@ Imports System.Text
 Imports CynoDor.Contracts.Data
 Imports CynoDor.Contracts.Data.Tables
 Imports CynoDor.Contracts.Gis
-Imports CynoDor.Contracts.Gis.IGisData
-Imports CynoDor.Contracts.Gis.IGisData.ITable
+' (VB imports no interface: its nested types the file uses are imported by alias)
+Imports CreateTempTableLinkCols = CynoDor.Contracts.Gis.IGisData.CreateTempTableLinkCols
+Imports DbExpression = CynoDor.Contracts.Gis.IGisData.DbExpression
+Imports ISelection = CynoDor.Contracts.Gis.IGisData.ISelection
+Imports DbmsOpenType = CynoDor.Contracts.Gis.IGisData.ITable.DbmsOpenType
+Imports ConvertObjects = CynoDor.Contracts.Gis.IGisData.ITable.ConvertObjects
+Imports IColumns = CynoDor.Contracts.Gis.IGisData.ITable.IColumns
+Imports IRows = CynoDor.Contracts.Gis.IGisData.ITable.IRows
 Imports CynoDor.Data.SQLite
 Imports CynoDor.Extensions
 Imports CynoDor.Shared.Tools
 Imports Microsoft.VisualBasic.FileIO
+Imports ITable = CynoDor.Contracts.Gis.IGisData.ITable
+Imports IColumn = CynoDor.Contracts.Gis.IGisData.ITable.IColumn
 
 Namespace MapInfo
 
     Partial Public Class Data
         Inherits BaseDataGis
+        Private _selInfo As SelectionInfo
 
 #Region "Properties"
 
@@ -67,7 +76,28 @@ Namespace MapInfo
             End Get
         End Property
 
-        Private ReadOnly Property MiCommonGis As Common = New Common()
+        Private ReadOnly Property MiCommonGis As Common
+
+        Public Sub New()
+            MiCommonGis = New Common()
+        End Sub
+
+        ''' <summary>
+        ''' In-process MapInfo Pro (031; 040 Globals builds it so): MapBasic goes through its .NET API.
+        ''' </summary>
+        Public Sub New(miPro As Global.MapInfo.Types.IMapInfoPro)
+            MiCommonGis = New Common(miPro)
+        End Sub
+
+        ''' <summary>
+        ''' Column position and MapInfo type of a column read into a DataTable (from Data.vb, a Structure here:
+        ''' CreateDataTable fills the array elements in place after ReDim).
+        ''' </summary>
+        Private Structure MiColDef
+            Public Property Index As Integer
+            Public Property ColType As Integer
+            Public Property Length As Integer
+        End Structure
 
         ''' <summary>
         ''' Enthält die Nummer des letzten aufgetretenen Fehlers
@@ -1331,6 +1361,9 @@ Namespace MapInfo
 
         Partial Public Class TableInfo
             Inherits BaseDataGis.BaseTableInfo
+            Private _colInfo As ColumnInfo
+            Private _colsInfo As ColumnsInfo
+            Private _rowsInfo As RowsInfo
 
             ''' <summary>
             ''' A TableInfo is only a name plus the owning Data object. Every property asks MapInfo
@@ -1412,7 +1445,7 @@ Namespace MapInfo
                             End If
                             Return result
                         Catch ex As Exception
-                            Protocol.Write(New Exception(query, ex))
+                            Globals.Info.Protocol.Write(New Exception(query, ex))
                             If notDone Then
                                 System.Threading.Thread.Sleep(25) ' Setzen des tmpTableChecker kann fehlschlagen, wenn CynoDor das Objekt nutzt bzw. MapInfo noch mit dem Objekt arbeitet. Durch das warten ist es sehr  wahrscheinlich das es beim 2. Versuch gegen muss.
                             Else
@@ -1457,6 +1490,16 @@ Namespace MapInfo
                     Return IGis.TableType.Native_Tab
                 End Get
             End Property
+
+            ''' <summary>
+            ''' TableInfo(, 3) (TAB_INFO_TYPE): 2 is a query (result) table.
+            ''' </summary>
+            Public Enum TabInfoType
+                Base = 1
+                Result = 2
+                View = 3
+                TAB_INFO_READONLY = 5
+            End Enum
 
             Public ReadOnly Property TabType As TabInfoType
                 Get
@@ -2351,7 +2394,7 @@ Namespace MapInfo
                         ' workaround with odbc, because the limitation of SQLServer2000-Database by fdo-provider in MapInfo 9.5
                         Dim dsn = New CynoDor.Data.Odbc(tableParams.DbmsConnSettings).CreateDsnEntries
                         If dsn.IsNotEmpty Then
-                            Protocol.Write(New Exception(dsn))
+                            Globals.Info.Protocol.Write(New Exception(dsn))
                         End If
                         Dim sp = If(tableParams.DbmsConnSettings.UserName.IsNotEmpty,
                                     $"UID={tableParams.DbmsConnSettings.UserName};PWD={tableParams.DbmsConnSettings.Password}",
@@ -2848,6 +2891,8 @@ Namespace MapInfo
             ''' </summary>
             Protected Class ColumnInfo
                 Inherits BaseDataGis.BaseTableInfo.BaseColumnInfo
+                Private _index As Integer
+                Private _name As String
 
                 Public Sub New(ByVal table As TableInfo, ByVal dataGis As Data)
                     MyBase.New(table, dataGis)
@@ -3390,6 +3435,7 @@ Namespace MapInfo
 
             Protected Class ColumnsInfo
                 Inherits BaseDataGis.BaseTableInfo.BaseColumnsInfo
+                Private _table As TableInfo
 
                 Public Sub New(table As TableInfo, dataGis As Data)
                     _table = table
@@ -3454,6 +3500,7 @@ Namespace MapInfo
 
             Protected Class RowsInfo
                 Inherits BaseDataGis.BaseTableInfo.BaseRowsInfo
+                Private _table As ITable
 
                 Public Sub New(table As TableInfo, dataGis As Data)
                     _table = table
