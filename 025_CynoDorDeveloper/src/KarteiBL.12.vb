@@ -46,11 +46,6 @@ Partial Public Class KarteiBL
         Public NewKeyValue As String
     End Structure
 
-    Public Structure ControlInputMask
-        Public DataType As Type
-        Public InputMask As String
-    End Structure
-
     Public Structure DropTableInfo
         Public MainTabKeyColName As String
         Public LinkTabName As String
@@ -72,11 +67,6 @@ Partial Public Class KarteiBL
         Public DataTbl As DataTable
         Public SourceSelName As String
     End Structure
-
-    Public Enum ShowInMapType As Byte
-        CurrentRecord
-        AllRecords
-    End Enum
 
     Private Enum DialogBoxHandlerType As Byte
         GetSubKarteiBL

@@ -26,7 +26,6 @@ Partial Public Class KarteiBL : Implements IKarteiBl
     Public Event DisableNoDialogOpenUpdate As IKarteiBl.DisableNoDialogOpenUpdateEventHandler Implements IKarteiBl.DisableNoDialogOpenUpdate
     Public Event NewSubObjectExecute As IKarteiBl.NewSubObjectExecuteEventHandler Implements IKarteiBl.NewSubObjectExecute
     Public Event NewAutoKeyValueSet As IKarteiBl.NewAutoKeyValueSetEventHandler Implements IKarteiBl.NewAutoKeyValueSet
-    Public Event AfterDialogDataRefreshed As IKarteiBl.AfterDialogDataRefreshedEventHandler Implements IKarteiBl.AfterDialogDataRefreshed
 
 #End Region
 
@@ -104,9 +103,9 @@ Partial Public Class KarteiBL : Implements IKarteiBl
 #Region "Selectionen"
 
     Friend Property ParentSelNameManager As SelectionManager
-    Public ReadOnly Property SelectionNameManager As SelectionManager Implements IKarteiBl.SelectionNameManager
+    Public ReadOnly Property SelectionNameManager As New SelectionManager Implements IKarteiBl.SelectionNameManager
 
-    Friend ReadOnly Property FunctionSelNameManager As SelectionManager
+    Friend ReadOnly Property FunctionSelNameManager As New SelectionManager
 
 
 #End Region

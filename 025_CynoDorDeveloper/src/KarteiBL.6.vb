@@ -23,8 +23,6 @@ Partial Public Class KarteiBL
 
 #Region "Member"
 
-	Private _SelectionNameManager As New SelectionManager
-	Private _FunctionSelNameManager As New SelectionManager
 
 #End Region
 

@@ -21,9 +21,6 @@ Partial Public Class KarteiBL
 
 #Region "Events"
 
-    Public Event CheckBoxExecute As IKarteiBl.CheckBoxExecuteEventHandler Implements IKarteiBl.CheckBoxExecute ' Linker Ctrl., zB. HeaderBar
-    Public Event BeforeSetDataValue As IKarteiBl.BeforeSetDataValueEventHandler Implements IKarteiBl.BeforeSetDataValue ' Linker Ctrl., zB. HeaderBar
-    Public Event BeforeSetTableDataValue As IKarteiBl.BeforeSetTableDataValueEventHandler Implements IKarteiBl.BeforeSetTableDataValue ' Linker Ctrl., zB. HeaderBar
 
 #End Region
 

@@ -24,40 +24,27 @@ Partial Public Class KarteiBL : Implements IKarteiBl
 
     Private _pkName As String
 
-    Public Event DataPositionChanged(ByVal datapos As Integer, ByVal objectchanged As Boolean)
-
-
-    Public Event ShowPicture(ByVal caption As String, ByVal filename As String, ByVal linkData As LinkDesc)
-
-    Public Event RefreshData()
-    Public Event SaveInnerDialog()
-    Public Event SaveOuterDialog()
-    Public Event CleanUpInnerDialog()
-    Public Event RefreshInnerDialog()
-    Public Event AddNewDialogBoxValue(ByVal DBV As DialogBoxValue) Implements IKarteiBl.AddNewDialogBoxValue
-    Public Event ShowSubDialog(ByVal subDlgInfo As GcfDialogInfo)
-
-    Public Event SetControlReadOnlyEvent(ByVal ctrlName As String, ByVal [readOnly] As Boolean)
-    Public Event SetControlVisibleEvent(ByVal ctrlName As String, ByVal visible As Boolean)
-    Public Event SetControlFocusEvent(ByVal ctrlName As String, ByVal focus As Boolean)
-
-    Public Event SetDialogTitle(ByVal text As String)
-    Public Event CloseDialog()
-
-    Public Event RunMapBasicAutokartei(structureName As String)
-    Public Event AlterTabBoxPageTitleEvent(pageIndex As Integer, textA As String, textB As String, highLight As Boolean)
-
-
-    Public Event YesOrNoDialog(caption As String, yesText As String, noText As String, msg As String, answer As Boolean)
-
-    Public Event GetLinkInfos()
-
-    Public Event DataHasChanged()
-
-    Public Event ShowPrimKeyDlg(dlgInfo As GcfDialogInfo, selection As GSelection, ByVal isPKLegend As Boolean)
-    Public Event ShowMessage(msg As String, caption As String, bPositive As Boolean)
-
-    Public Event RefreshSubSelection()
+    Public Event DataPositionChanged As DataPositionChangedEventHandler
+    Public Event ShowPicture As ShowPictureEventHandler
+    Public Event RefreshData As RefreshDataEventHandler
+    Public Event SaveInnerDialog As SaveInnerDialogEventHandler
+    Public Event SaveOuterDialog As SaveOuterDialogEventHandler
+    Public Event CleanUpInnerDialog As CleanUpInnerDialogEventHandler
+    Public Event RefreshInnerDialog As RefreshInnerDialogEventHandler
+    Public Event ShowSubDialog As ShowSubDialogEventHandler
+    Public Event SetControlReadOnlyEvent As SetControlReadOnlyEventEventHandler
+    Public Event SetControlVisibleEvent As SetControlVisibleEventEventHandler
+    Public Event SetControlFocusEvent As SetControlFocusEventEventHandler
+    Public Event SetDialogTitle As SetDialogTitleEventHandler
+    Public Event CloseDialog As CloseDialogEventHandler
+    Public Event RunMapBasicAutokartei As RunMapBasicAutokarteiEventHandler
+    Public Event AlterTabBoxPageTitleEvent As AlterTabBoxPageTitleEventEventHandler
+    Public Event YesOrNoDialog As YesOrNoDialogEventHandler
+    Public Event GetLinkInfos As GetLinkInfosEventHandler
+    Public Event DataHasChanged As DataHasChangedEventHandler
+    Public Event ShowPrimKeyDlg As ShowPrimKeyDlgEventHandler
+    Public Event ShowMessage As ShowMessageEventHandler
+    Public Event RefreshSubSelection As RefreshSubSelectionEventHandler
     ''' <summary>
     ''' The name of the temporary table whose presence marks a subdialog selection.
     ''' </summary>
@@ -336,47 +323,11 @@ Partial Public Class KarteiBL : Implements IKarteiBl
 
     Private _dataPosition As Integer
 
-    Public Event CheckBoxExecute(dialogInfo As GcfDialogInfo, selection As GSelection) Implements IKarteiBl.CheckBoxExecute
-
-    Public Event DialogOK(SelectionTableName As String, DlgInfo As GcfDialogInfo) Implements IKarteiBl.DialogOK
-
-    Public Event DisableNoDialogOpenUpdate(dlgInfo As GcfDialogInfo) Implements IKarteiBl.DisableNoDialogOpenUpdate
-
-    Friend Event NewSubObjectExecute(dlginfo As GcfDialogInfo, control As GcfControlInfo, selectionTableName As String, selection As GSelection) Implements IKarteiBl.NewSubObjectExecute
-
-    Friend Event NewAutoKeyValueSet(dlginfo As GcfDialogInfo) Implements IKarteiBl.NewAutoKeyValueSet
-
-    Public Event AfterDialogDataRefreshed() Implements IKarteiBl.AfterDialogDataRefreshed
-
-    ''' <summary>
-    ''' fin is ByRef so a handler can stop the dialog from opening.
-    ''' </summary>
-    Public Event BeforeDialogOpen(ByRef fin As Boolean) Implements IKarteiBl.BeforeDialogOpen
-    Public Event AfterDialogOpen(dialogPos As Integer) Implements IKarteiBl.AfterDialogOpen
-    Public Event AfterDialogSet(dialogPos As Integer) Implements IKarteiBl.AfterDialogSet
-    Public Event BeforeDialogSet(dialogPos As Integer) Implements IKarteiBl.BeforeDialogSet
-    Public Event BeforeObjectDelete(dlginfo As GcfDialogInfo, selTableName As String) Implements IKarteiBl.BeforeObjectDelete
-    Public Event BeforeDataApplied(dialogPos As Integer, ByVal NowToFromDatabase As Boolean) Implements IKarteiBl.BeforeDataApplied
-    Public Event AfterDataApplied(addLink As Boolean, newDataPos As Integer) Implements IKarteiBl.AfterDataApplied
-    ''' <summary>
-    ''' selectSubtable is ByRef, so handlers can change whether subtables are selected.
-    ''' </summary>
-    Public Event BeforeSubDataSelectionsCreated(ByRef selectSubtable As Boolean) Implements IKarteiBl.BeforeSubDataSelectionsCreated
-    ''' <summary>
-    ''' triggerReloadFromDB is ByRef, so handlers can request a reload from the database.
-    ''' </summary>
-    Public Event AfterSelectionsCreated(ByRef triggerReloadFromDB As Boolean) Implements IKarteiBl.AfterSelectionsCreated
-    Friend Event AfterSetDataValue(dialogPos As Integer, ByVal ctr As IControlBL, dataValue As Object) Implements IKarteiBl.AfterSetDataValue
-    Friend Event AfterSetTableDataValue(dialogPos As Integer, ByVal ctr As IControlBL, dataValue As Object) Implements IKarteiBl.AfterSetTableDataValue
-    Public Event BeforeSetDataValue(dialogPos As Integer, ByVal ctr As IControlBL, dataValue As Object) Implements IKarteiBl.BeforeSetDataValue
-    Public Event BeforeSetTableDataValue(dialogPos As Integer, ByVal ctr As IControlBL, dataValue As Object) Implements IKarteiBl.BeforeSetTableDataValue
-    Public Event AfterDialogClosed(killDLL As Boolean) Implements IKarteiBl.AfterDialogClosed
-    Public Event SpecialButtonExecute(dlginfo As GcfDialogInfo) Implements IKarteiBl.SpecialButtonExecute
-    Public Event SpecialButtonGetCaption(dlgInfo As GcfDialogInfo1, ByRef caption As String, finished As Boolean) Implements CynoDor.Contracts.Developer.IKarteiBl.SpecialButtonGetCaption
-    Public Event SpecialButtonGetEnabled(dlgInfo As GcfDialogInfo1, ByRef enabled As Boolean, finished As Boolean) Implements CynoDor.Contracts.Developer.IKarteiBl.SpecialButtonGetEnabled
-    Public Event SpecialSelectExecute(dlgInfo As GcfDialogInfo) Implements IKarteiBl.SpecialSelectExecute
-    Public Event SpecialSelectGetNachTab(dlgInfo As GcfDialogInfo, ByRef nachtab As String) Implements IKarteiBl.SpecialSelectGetNachTab
-    Public Event SpecialSelectGetVonTab(dlgInfo As GcfDialogInfo, ByRef vonTab As String) Implements IKarteiBl.SpecialSelectGetVonTab
+    Public Event SpecialButtonGetCaption As IKarteiBl.SpecialButtonGetCaptionEventHandler Implements IKarteiBl.SpecialButtonGetCaption
+    Public Event SpecialButtonGetEnabled As IKarteiBl.SpecialButtonGetEnabledEventHandler Implements IKarteiBl.SpecialButtonGetEnabled
+    Public Event SpecialSelectExecute As IKarteiBl.SpecialSelectExecuteEventHandler Implements IKarteiBl.SpecialSelectExecute
+    Public Event SpecialSelectGetNachTab As IKarteiBl.SpecialSelectGetNachTabEventHandler Implements IKarteiBl.SpecialSelectGetNachTab
+    Public Event SpecialSelectGetVonTab As IKarteiBl.SpecialSelectGetVonTabEventHandler Implements IKarteiBl.SpecialSelectGetVonTab
 
 
     Private _dialogButtonControlInfo As GcfControlInfo

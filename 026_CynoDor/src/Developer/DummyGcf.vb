@@ -2,7 +2,7 @@ Imports CynoDor.Data.Access
 Imports CynoDor.Shared
 Imports System.IO
 
-Namespace Developer
+Namespace Global.CynoDor.Developer
     ''' <summary>
     ''' Builds a sample configuration file in the temp folder the first time Gcf is read, then
     ''' serves the same instance. Nothing here deletes the file afterwards.

@@ -1,7 +1,7 @@
 Imports CynoDor.Data
 Imports CynoDor.Contracts.Data.Tables
 
-Namespace Developer
+Namespace Global.CynoDor.Developer
 
 ''' <summary>
 ''' Records history rows. Rows are either queued and written together with one commit, or written

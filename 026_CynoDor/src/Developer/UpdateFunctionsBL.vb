@@ -13,7 +13,7 @@ Imports CynoDor.Res
 Imports CynoDor.Shared.Error
 Imports CynoDor.Shared.Tools
 
-Namespace Developer
+Namespace Global.CynoDor.Developer
     ''' <summary>
     ''' Evaluates the configured functions and default values of a form and writes only changed
     ''' columns. Every table it touches is either committed together or rolled back together.

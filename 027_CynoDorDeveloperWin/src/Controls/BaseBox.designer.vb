@@ -1,4 +1,4 @@
-Namespace Controls
+Namespace Win.Controls
 <Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
 Partial Class BaseBox
     Inherits CynoDor.Developer.Win.Controls.BaseLabeled

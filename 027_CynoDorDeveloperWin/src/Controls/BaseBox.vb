@@ -3,7 +3,7 @@ Imports CynoDor.Contracts
 Imports CynoDor.Win.Controls
 Imports CynoDor.Contracts.Developer
 
-Namespace Controls
+Namespace Win.Controls
 Partial Friend Class BaseBox
     Inherits BaseLabeled
 

@@ -3,7 +3,7 @@ Imports System.ComponentModel
 Imports CynoDor.Win.Controls
 Imports System.Drawing
 
-Namespace Controls
+Namespace Win.Controls
 Friend Class BaseButton
     Inherits BaseControl
 

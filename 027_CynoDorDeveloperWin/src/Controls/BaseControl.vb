@@ -3,7 +3,7 @@ Imports System.Drawing
 Imports CynoDor.Shared
 Imports CynoDor.Contracts.Developer
 
-Namespace Controls
+Namespace Win.Controls
 ''' <summary>
 ''' BaseControl
 ''' </summary>

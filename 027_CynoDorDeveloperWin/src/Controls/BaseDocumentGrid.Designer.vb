@@ -1,6 +1,6 @@
 Imports CynoDor.Win.Controls
 
-Namespace Controls
+Namespace Win.Controls
 <Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
 Partial Class BaseDocumentGrid
     Inherits BaseGrid

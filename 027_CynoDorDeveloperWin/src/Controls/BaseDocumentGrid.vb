@@ -9,7 +9,7 @@ Imports CynoDor.Data.DataTools
 Imports CynoDor.Resources.Resources
 Imports MessageBox = CynoDor.Win.Dialogs.MessageBox
 
-Namespace Controls
+Namespace Win.Controls
 Public Class BaseDocumentGrid
     Inherits BaseGrid
 

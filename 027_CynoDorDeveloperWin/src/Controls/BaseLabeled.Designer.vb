@@ -1,4 +1,4 @@
-Namespace Controls
+Namespace Win.Controls
 <Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()>
 Partial Class BaseLabeled
     Inherits CynoDor.Developer.Win.Controls.BaseControl

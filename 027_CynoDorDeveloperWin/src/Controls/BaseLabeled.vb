@@ -1,7 +1,7 @@
 Imports Infragistics.Win.UltraWinMaskedEdit
 Imports Infragistics.Win.UltraWinEditors
 
-Namespace Controls
+Namespace Win.Controls
 ''' <summary>
 ''' Abstrakte Klasse bei der ein Windows Forms Control von einem Label beschriftet wird.
 ''' </summary>

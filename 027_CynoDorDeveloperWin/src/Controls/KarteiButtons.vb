@@ -6,7 +6,7 @@ Imports CynoDor.Contracts.Developer
 Imports CynoDor.Win.Controls
 #End Region
 
-Namespace Controls
+Namespace Win.Controls
 
 Friend Class KarteiButtons
 

@@ -2,7 +2,7 @@ Imports CynoDor.Developer.Kanal
 Imports CynoDor.Contracts.Developer
 Imports CynoDor.Shared
 
-Namespace Controls
+Namespace Win.Controls
 ''' <summary>
 ''' UserControl KarteiContainer.
 ''' Managed den ganzen sichtbaren Bereich des Fensters.

@@ -1,4 +1,4 @@
-Namespace Controls
+Namespace Win.Controls
 Partial Friend Class TabBoxPage
     Inherits Infragistics.Win.UltraWinTabControl.UltraTabPageControl
     Implements IDeveloperContainerControl

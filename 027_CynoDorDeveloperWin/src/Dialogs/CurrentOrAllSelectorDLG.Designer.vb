@@ -1,4 +1,4 @@
-Namespace Dialogs
+Namespace Win.Dialogs
 Partial Class CurrentOrAllSelectorDLG
     Inherits System.Windows.Forms.Form
 

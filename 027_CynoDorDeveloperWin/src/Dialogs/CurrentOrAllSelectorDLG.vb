@@ -1,4 +1,4 @@
-Namespace Dialogs
+Namespace Win.Dialogs
 
 Public Class CurrentOrAllSelectorDLG
     Friend Sub New()

@@ -1,4 +1,4 @@
-Namespace Dialogs
+Namespace Win.Dialogs
 Partial Class InfoDialog
 #Region " Vom Windows Form-Designer generierter Code "
 

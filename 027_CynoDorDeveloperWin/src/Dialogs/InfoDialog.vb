@@ -3,7 +3,7 @@ Imports CynoDor.Resources
 Imports CynoDor.Shared.Tools
 Imports CynoDor.Win.Dialogs
 
-Namespace Dialogs
+Namespace Win.Dialogs
 Friend Class InfoDialog
   Inherits BaseDLG
 

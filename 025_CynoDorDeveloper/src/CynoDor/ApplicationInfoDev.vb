@@ -1,0 +1,148 @@
+Imports CynoDor.Contracts.Developer
+Imports CynoDor.Contracts.Gis
+Imports CynoDor.Project.ManagementData
+Imports MapInfo.Types
+
+Namespace Global.CynoDor
+
+    ''' <summary>
+    ''' Application context of the record card ("Kartei"): the project-management Globals (040: settings, data store,
+    ''' logging, the GIS objects over the MapInfo session) plus what the card asks of its program (application name,
+    ''' configuration file and ids of a table, query columns, plug-ins by name, licence check).
+    ''' </summary>
+    Public Class ApplicationInfoDev
+        Inherits CynoDor.Project.Management.Shared.Globals
+
+        Protected Shared _info As ApplicationInfoDev
+
+        Public Sub New(miPro As IMapInfoPro, mbApplication As IMapBasicApplication)
+            MyBase.New(miPro, mbApplication)
+            _info = Me
+        End Sub
+
+        ''' <summary>
+        ''' Sets up the context over the MapInfo session (the program does this once at start).
+        ''' </summary>
+        Public Shared Sub Init(miPro As IMapInfoPro, mbApplication As IMapBasicApplication)
+            _info = New ApplicationInfoDev(miPro, mbApplication)
+        End Sub
+
+        Public Shared ReadOnly Property GetInfo As ApplicationInfoDev
+            Get
+                Return GetInfoDev
+            End Get
+        End Property
+
+        Public Shared ReadOnly Property GetInfoDev As ApplicationInfoDev
+            Get
+                Return _info
+            End Get
+        End Property
+
+        Private _appName As String
+
+        ''' <summary>
+        ''' Name of the card application (the GCF's AppName); "CynoDor" until the program sets one.
+        ''' </summary>
+        Public Property AppName As String
+            Get
+                Return If(String.IsNullOrEmpty(_appName), AppInfo.AppName, _appName)
+            End Get
+            Set(value As String)
+                _appName = value
+            End Set
+        End Property
+
+        ''' <summary>
+        ''' The table of the loaded groups with this name (name, alias or file name without extension).
+        ''' </summary>
+        Public Function GetTable(tableName As String) As Table
+            For Each grp In AppInfo.Groups
+                For Each tbl In grp.Table
+                    If String.Equals(tbl.NameInternal, tableName, StringComparison.OrdinalIgnoreCase) OrElse
+                       String.Equals(tbl.AliasInternal, tableName, StringComparison.OrdinalIgnoreCase) OrElse
+                       String.Equals(IO.Path.GetFileNameWithoutExtension(If(tbl.FileName, "")), tableName, StringComparison.OrdinalIgnoreCase) Then
+                        Return tbl
+                    End If
+                Next
+            Next
+            Return Nothing
+        End Function
+
+        Public Function GetTableId(tableName As String) As Guid
+            Dim tbl = GetTable(tableName)
+            Return If(tbl Is Nothing, Guid.Empty, tbl.TableID)
+        End Function
+
+        Public Function GetGroupId(tableName As String) As Guid
+            Dim tbl = GetTable(tableName)
+            Return If(tbl Is Nothing OrElse tbl.Group Is Nothing, Guid.Empty, tbl.Group.GroupID)
+        End Function
+
+        ''' <summary>
+        ''' The GCF file of the group that holds the table ("" when none), relative names under AppPath.
+        ''' </summary>
+        Public Function GetConfigFile(tableName As String) As String
+            Dim tbl = GetTable(tableName)
+            If tbl Is Nothing OrElse tbl.Group Is Nothing OrElse String.IsNullOrEmpty(tbl.Group.ConfigFileName) Then Return ""
+            Return GetGcfPath(tbl.Group.ConfigFileName)
+        End Function
+
+        Public Function GetGcfPath(cfgFile As String) As String
+            If String.IsNullOrEmpty(cfgFile) OrElse IO.Path.IsPathRooted(cfgFile) Then Return cfgFile
+            Return IO.Path.Combine(AppPath, cfgFile)
+        End Function
+
+        ''' <summary>
+        ''' User status of the table: 1 = full rights, 3 and more = read only.
+        ''' </summary>
+        Public Function GetUserStatus(tableName As String) As Integer
+            Dim tbl = GetTable(tableName)
+            If tbl IsNot Nothing AndAlso tbl.ReadOnly.GetValueOrDefault Then Return 3
+            Return 1
+        End Function
+
+        ''' <summary>
+        ''' Column list for the DBMS query of a table (the columns 040 keeps for it), "*" when none are kept.
+        ''' </summary>
+        Public Function GetQueryColumns(tableName As String, withAutoColumns As Boolean) As String
+            Dim tbl = GetTable(tableName)
+            If tbl Is Nothing OrElse tbl.ColumnInfo Is Nothing OrElse tbl.ColumnInfo.Count = 0 Then Return "*"
+            Return String.Join(",", tbl.ColumnInfo.Select(Function(c) c.Name))
+        End Function
+
+        ''' <summary>
+        ''' The built-in plug-in of this name ("Kanal", "Alkis", ...): the class *PlugIn/*Plugin whose namespace ends with
+        ''' the name, in the loaded CynoDor assemblies; Nothing when none fits.
+        ''' </summary>
+        Public Overridable Function GetPlugIn(plugInName As String) As IPlugIn
+            If String.IsNullOrEmpty(plugInName) Then Return Nothing
+            For Each asm In AppDomain.CurrentDomain.GetAssemblies().Where(Function(a) a.GetName().Name.StartsWith("CynoDor", StringComparison.OrdinalIgnoreCase))
+                Dim types As Type()
+                Try
+                    types = asm.GetTypes()
+                Catch ex As Reflection.ReflectionTypeLoadException
+                    types = ex.Types.Where(Function(t) t IsNot Nothing).ToArray()
+                End Try
+                For Each t In types
+                    If Not t.IsAbstract AndAlso GetType(IPlugIn).IsAssignableFrom(t) AndAlso t.Namespace IsNot Nothing AndAlso
+                       t.Namespace.EndsWith("." & plugInName, StringComparison.OrdinalIgnoreCase) Then
+                        Return DirectCast(Activator.CreateInstance(t), IPlugIn)
+                    End If
+                Next
+            Next
+            Return Nothing
+        End Function
+
+        ''' <summary>
+        ''' The licence of a (sub-)configuration's application, checked by 040's LicenseBL (it throws when there is none
+        ''' or it has expired).
+        ''' </summary>
+        Public Overridable Sub CheckLicense(gcf As IGcfInfo)
+            Dim licBl As New CynoDor.Project.Management.Shared.License.LicenseBL()
+            licBl.CheckLicense(gcf.AppName, Nothing, False, False)
+        End Sub
+
+    End Class
+
+End Namespace
