@@ -16,12 +16,12 @@ Imports CynoDor.[Shared].[Error]
 Imports CynoDor.[Shared].Tools
 Imports CynoDor.SharedUI.ViewModel
 Public NotInheritable Class ApplicationInfo
-    Implements IAppInfo
+    Implements IAppInfo, [Error].ILogger
 
     Private Shared _applicationInfo As ApplicationInfo
     Private ReadOnly _creationTime As Date
     Private ReadOnly _instanceId As String
-    Public ReadOnly Property AppName As String = "CynoDor"
+    Public ReadOnly Property AppName As String = "CynoDor" Implements IAppInfo.AppName
 
     Private Sub New()
 
@@ -116,7 +116,7 @@ Public NotInheritable Class ApplicationInfo
 
     Public ReadOnly Property SystemInfos As String
         Get
-            Dim osInfo As OsInfo = New OsInfo()
+            Dim osInfo As CynoDor.[Shared].OsInfo = New CynoDor.[Shared].OsInfo()
             Dim asm As Reflection.Assembly = Tools.AssemblyInfo.GetExecutingAssembly
             Return $" Systeminformationen:{Environment.NewLine} Assembly Name:     {asm.GetName2}{Environment.NewLine} Assembly Version:     {asm.GetFileVersion}{Environment.NewLine} Betriebssystem:     {osInfo.Caption}{Environment.NewLine}" _
                    & $" Betriebssystemversion:     {osInfo.Version}{Environment.NewLine} CynoDor Datenbankversion:     {DbVersionString}{Environment.NewLine} Anwendungspfad:     {AppPath}{Environment.NewLine}"
@@ -124,7 +124,7 @@ Public NotInheritable Class ApplicationInfo
     End Property
 
     Private _appPath As String
-    Public Property AppPath As String Implements IAppInfo.AppPath
+    Public Property AppPath As String
 
         Get
             If _appPath.IsNull() Then
@@ -185,7 +185,7 @@ Public NotInheritable Class ApplicationInfo
         End Get
     End Property
     Private _logPath As String
-    Public ReadOnly Property LogPath As String Implements [Error].ILogger.LogPath
+    Public ReadOnly Property LogPath As String Implements IAppInfo.LogPath, [Error].ILogger.LogPath
         Get
             If _logPath.IsNull Then
                 Try
@@ -354,12 +354,17 @@ Public NotInheritable Class ApplicationInfo
     End Property
 
     ''' <summary>
-    ''' Default property: DbConfig can be reached through the instance itself. It returns the
+    ''' Default property: DbConfig can be reached through the instance itself (Item). It returns the
     ''' entry named by CynoDorManagementName.
     ''' </summary>
-    Default Public ReadOnly Property DbConfig(Optional createNewSetting As Boolean = False) As ManagementConfiguration
+    Public ReadOnly Property DbConfig(Optional createNewSetting As Boolean = False) As ManagementConfiguration
         Get
             Return Config(CynoDorManagementName, createNewSetting)
+        End Get
+    End Property
+    Default Public ReadOnly Property Item(createNewSetting As Boolean) As ManagementConfiguration
+        Get
+            Return DbConfig(createNewSetting)
         End Get
     End Property
     Private _cynoDorManagementName As String
@@ -443,7 +448,7 @@ Public NotInheritable Class ApplicationInfo
     ''' <summary>
     ''' Order: signed-in user, then last user from the INI, then the Windows account.
     ''' </summary>
-    Public ReadOnly Property UserName As String
+    Public ReadOnly Property UserName As String Implements IAppInfo.UserName
         Get
             If User.IsNotNull Then
                 Return User.Name
@@ -534,7 +539,7 @@ Public NotInheritable Class ApplicationInfo
     Private _protocol As Protocol
     Public ReadOnly Property Protocol As Protocol
         Get
-            If IsNull(_protocol) Then
+            If ObjectExtensions.IsNull(_protocol) Then
                 _protocol = New Protocol(Me)
             End If
             Return _protocol
@@ -544,7 +549,7 @@ Public NotInheritable Class ApplicationInfo
     Private _message As Message
     Public ReadOnly Property Message As Message
         Get
-            If IsNull(_message) Then
+            If ObjectExtensions.IsNull(_message) Then
                 _message = New Message(Me)
             End If
             Return _message
@@ -716,7 +721,7 @@ Public NotInheritable Class ApplicationInfo
     ''' <summary>
     ''' Captured once, when the instance is created.
     ''' </summary>
-    Public ReadOnly Property ComputerName As String = Environment.MachineName
+    Public ReadOnly Property ComputerName As String = Environment.MachineName Implements IAppInfo.ComputerName
     Public ReadOnly Property ClientUserName As String = Environment.UserName
 
 

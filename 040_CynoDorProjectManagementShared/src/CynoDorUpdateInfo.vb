@@ -47,6 +47,19 @@ Public Class CynoDorUpdateInfo
         metaDataStore.SaveChanges()
     End Sub
 
+    ''' <summary>
+    ''' The info as XML without declaration (RefreshServiceInfo reads it back from ASCII bytes).
+    ''' </summary>
+    Private Function GetXmlFromInfo() As String
+        Dim serializer = New XmlSerializer(GetType(CynoDor.UpdateBaseLib.Model.UpdateServiceInfo), GetType(CynoDor.UpdateBaseLib.Model.UpdateServiceInfo).GetNestedTypes)
+        Using writer As New IO.StringWriter()
+            Using xmlWriter = System.Xml.XmlWriter.Create(writer, New System.Xml.XmlWriterSettings With {.OmitXmlDeclaration = True})
+                serializer.Serialize(xmlWriter, _Info)
+            End Using
+            Return writer.ToString()
+        End Using
+    End Function
+
     Public Overrides Sub RefreshServiceInfo()
         Using metaDataStore = New CynoDor_ProjektManagementDataStore(ApplicationInfo.GetInfo.CynoDorConfigConnectionInfo.EntityConnectionString)
 

@@ -152,7 +152,7 @@ Public Class GroupInitBL
 
                                 ' Every column of a matching table is marked, not only those the
                                 ' dialog uses.
-                                For Each add In dialogTable.ColumnInfo
+                                For Each add As ColumnInfo In dialogTable.ColumnInfo
                                     Dim colBl = New ColumnInfoBL(bl.DataStore)
                                     colBl.UpdateColumnInfoIsForSearchDialog(add, True)
                                 Next

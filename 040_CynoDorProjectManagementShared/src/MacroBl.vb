@@ -54,7 +54,7 @@ Public Class MacroBL
 	Public Shared Function GetMacroText(ByVal macro As Macro, ByVal appGis As CynoDor.Contracts.Gis.IGisApplication) As String
 		' Loads the linked file path first, so the check below sees whether the macro points
 		' to a file.
-		macro.FilePathReference.LazyLoad(Of FilePath)()
+		macro.FilePathReference.LazyLoad()
 
 		If macro.FilePath Is Nothing Then
 			If macro.Type = MacroTypeEnum.MultiSql Then
@@ -128,7 +128,7 @@ Public Class MacroBL
 
 	Private Shared Sub ExecuteMacro(ByVal macro As Macro, ByVal appGis As CynoDor.Contracts.Gis.IGisApplication)
 
-		macro.FilePathReference.LazyLoad(Of FilePath)()
+		macro.FilePathReference.LazyLoad()
 
 		If macro.FilePath Is Nothing Then
 
@@ -252,7 +252,7 @@ Public Class MacroBL
 			Using db = ApplicationInfo.GetInfo.ProjektManagementDataStoreBL
 				For Each groupId In groupIds
 					Dim group = db.GetGroup(groupId)
-					group.GroupMacro.LazyLoad(Of GroupMacro)()
+					group.GroupMacro.LazyLoad()
 					' Only macros marked IsAutoStart run. They run group by group, in the
 					' order GetGroupMacroList returns them.
 					Dim macros = GetGroupMacroList(group, usr.UserID).Where(Function(macro1) macro1.IsAutoStart)

@@ -90,7 +90,7 @@ Partial Public Class ProjektManagementDataStoreBL
         DeleteObject(groupCollection)
 
         ' When saveChanges is False, nothing is persisted until the caller saves.
-        If saveChanges Then SaveChanges()
+        If saveChanges Then Me.SaveChanges()
 
     End Sub
 
@@ -208,7 +208,7 @@ Partial Public Class ProjektManagementDataStoreBL
         targetGroupCollection.MetaData = groupCollection.MetaData
 
 
-        For Each group In groups
+        For Each group As Group In groups
 
             Dim targetGroup = GetGroup(group.GroupID)
 

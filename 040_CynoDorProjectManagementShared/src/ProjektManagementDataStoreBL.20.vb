@@ -3,7 +3,7 @@ Imports System.Security.Cryptography
 Imports System.Text
 Imports System.Text.RegularExpressions
 Imports CynoDor.Common
-Imports xModels = CynoDor.Project.Management.[Shared].Model
+Imports xModels = CynoDor.Project.Management.DbConfig.Model
 
 Imports CynoDor.Extensions
 Imports CynoDor.UpdateBase.Lib
@@ -22,7 +22,7 @@ Partial Public Class ProjektManagementDataStoreBL
         If ApplicationInfo.GetInfo.UserSettings.UseMultiCynoDorManagement Then
             ' In multi-management mode, the configuration is reloaded when the selected management
             ' differs from the loaded shared one.
-            If ApplicationInfo.GetInfo.[Shared].IsNotNull AndAlso ApplicationInfo.GetInfo.UserSettings.CynoDorManagement <> ApplicationInfo.GetInfo.[Shared].Name Then
+            If ApplicationInfo.GetInfo.DbConfig.IsNotNull AndAlso ApplicationInfo.GetInfo.UserSettings.CynoDorManagement <> ApplicationInfo.GetInfo.DbConfig.Name Then
                 ApplicationInfo.GetInfo.RefreshConfig()
             End If
         End If
@@ -51,17 +51,17 @@ Partial Public Class ProjektManagementDataStoreBL
                 ' Keeps the configured server name so each instance-name attempt can put it back.
                 ' Each replacement then starts from the original name, not from the previous
                 ' attempt.
-                Dim sName As String = .[Shared].Server
+                Dim sName As String = .DbConfig.Server
 
-                timeoutZwischenspeichern = .[Shared].ConnectTimeout
+                timeoutZwischenspeichern = .DbConfig.ConnectTimeout
                 ' A short 5-second timeout keeps each failing attempt from waiting the full
                 ' configured timeout. The configured value is put back when every attempt fails.
-                .[Shared].ConnectTimeout = 5
+                .DbConfig.ConnectTimeout = 5
 
                 '' 1. Versuch --> Standardea
-                If Not ret.Value AndAlso Not .[Shared].IntegratedSecurity Then
+                If Not ret.Value AndAlso Not .DbConfig.IntegratedSecurity Then
                     Try
-                        .[Shared].IntegratedSecurity = True
+                        .DbConfig.IntegratedSecurity = True
                         .RefreshConnection()
 
                         DirectCast(.ProjektManagementDataStore, Objects.ObjectContext).Connection.Open()
@@ -70,7 +70,7 @@ Partial Public Class ProjektManagementDataStoreBL
                     Catch
                         ' Resetting this lets the later Windows sign-in attempts run, since their
                         ' guard checks that integrated security is off.
-                        .[Shared].IntegratedSecurity = False
+                        .DbConfig.IntegratedSecurity = False
                         .RefreshConnection()
                     End Try
                 End If
@@ -80,29 +80,29 @@ Partial Public Class ProjektManagementDataStoreBL
                 If Not ret.Value Then
                     Try
                         ' For example, "HOST\CynoDor" becomes "HOST\SQLEXPRESS".
-                        .[Shared].Server = .[Shared].Server.Replace("\CynoDor", "\SQLEXPRESS")
+                        .DbConfig.Server = .DbConfig.Server.Replace("\CynoDor", "\SQLEXPRESS")
                         .RefreshConnection()
 
                         DirectCast(.ProjektManagementDataStore, Objects.ObjectContext).Connection.Open()
                         ret.Value = True
                         configConnectionInfoFound = True
                     Catch
-                        .[Shared].Server = sName
+                        .DbConfig.Server = sName
                         .RefreshConnection()
                     End Try
                 End If
 
                 '' 2. Versuch --> Standardea
-                If Not ret.Value AndAlso Not .[Shared].IntegratedSecurity Then
+                If Not ret.Value AndAlso Not .DbConfig.IntegratedSecurity Then
                     Try
-                        .[Shared].IntegratedSecurity = True
+                        .DbConfig.IntegratedSecurity = True
                         .RefreshConnection()
 
                         DirectCast(.ProjektManagementDataStore, Objects.ObjectContext).Connection.Open()
                         ret.Value = True
                         configConnectionInfoFound = True
                     Catch
-                        .[Shared].IntegratedSecurity = False
+                        .DbConfig.IntegratedSecurity = False
                         .RefreshConnection()
                     End Try
                 End If
@@ -113,29 +113,29 @@ Partial Public Class ProjektManagementDataStoreBL
                     Try
                         ' For example, "HOST\CynoDor" becomes "HOST". Without a "\CynoDor"
                         ' suffix, the name stays unchanged.
-                        .[Shared].Server = .[Shared].Server.Replace("\CynoDor", "")
+                        .DbConfig.Server = .DbConfig.Server.Replace("\CynoDor", "")
                         .RefreshConnection()
 
                         DirectCast(.ProjektManagementDataStore, Objects.ObjectContext).Connection.Open()
                         ret.Value = True
                         configConnectionInfoFound = True
                     Catch
-                        .[Shared].Server = sName
+                        .DbConfig.Server = sName
                         .RefreshConnection()
                     End Try
                 End If
 
                 '' 2. Versuch --> Standardea
-                If Not ret.Value AndAlso Not .[Shared].IntegratedSecurity Then
+                If Not ret.Value AndAlso Not .DbConfig.IntegratedSecurity Then
                     Try
-                        .[Shared].IntegratedSecurity = True
+                        .DbConfig.IntegratedSecurity = True
                         .RefreshConnection()
 
                         DirectCast(.ProjektManagementDataStore, Objects.ObjectContext).Connection.Open()
                         ret.Value = True
                         configConnectionInfoFound = True
                     Catch
-                        .[Shared].IntegratedSecurity = False
+                        .DbConfig.IntegratedSecurity = False
                         .RefreshConnection()
                     End Try
                 End If
@@ -145,7 +145,7 @@ Partial Public Class ProjektManagementDataStoreBL
                 If Not ret.Value Then
                     Dim msg = $"Es konnte keine Verbindung zum CynoDor Management aufgebaut werden.{Environment.NewLine}Bitte überprüfen Sie die Verbindungsparameter."
                     Helper.MessageBoxWarning(msg)
-                    .[Shared].ConnectTimeout = timeoutZwischenspeichern
+                    .DbConfig.ConnectTimeout = timeoutZwischenspeichern
                     DirectCast(.ProjektManagementDataStore, Objects.ObjectContext).Connection.Close()
                     ' Reloads the configuration to drop the server and sign-in changes made by the
                     ' attempts.

@@ -1,5 +1,7 @@
 Imports CynoDor.Project.ManagementData
 Imports System.Text.RegularExpressions
+Imports Group = CynoDor.Project.ManagementData.Group
+Imports GroupCollection = CynoDor.Project.ManagementData.GroupCollection
 Imports CynoDor.Project.Management.Shared.Extensions.ManagementDataExtensions
 Imports CynoDor.Project.Management.Shared.Extensions.ManagementDataSortExtensions
 

@@ -15,7 +15,7 @@ Partial Public Class ProjektManagementDataStoreBL
         ' A missing link is ignored; with savechanges False the delete stays pending.
         If (userUserGroup IsNot Nothing) Then
             DataStore.DeleteObject(userUserGroup)
-            If savechanges Then SaveChanges()
+            If savechanges Then Me.SaveChanges()
         End If
     End Sub
     Public Function GetGroupUserGroupStatus(userid As Guid, groupid As Guid) As Integer

@@ -134,7 +134,7 @@ Partial Public Class ProjektManagementDataStoreBL
   Public Function GroupContainsTables(ByVal grplist As List(Of Group)) As Boolean
     Dim res = True
     If grplist.Count > 0 Then
-      For Each group In grplist
+      For Each group As Group In grplist
         Dim tbls = GetTables(group)
         ' GetTables returns Nothing when a group has no tables, so a non-Nothing result means at
         ' least one table.

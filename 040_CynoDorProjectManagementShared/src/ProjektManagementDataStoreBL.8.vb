@@ -135,6 +135,10 @@ Partial Public Class ProjektManagementDataStoreBL
         DataStore.AddToTableStyle(tableStyle)
     End Sub
 
+    Public Function GetTableStyle(table As Table, user As User) As TableStyle
+        Return (From ts In DataStore.TableStyle Where ts.Table.TableID = table.TableID AndAlso ts.User.UserID = user.UserID).FirstOrDefault
+    End Function
+
     Public Sub MergeTableStyle(table As Table, user As User, style As XElement)
         Dim tblStyle = GetTableStyle(table, user)
         If tblStyle IsNot Nothing Then

@@ -127,7 +127,7 @@ Partial Public Class ProjektManagementDataStoreBL
     Public Sub AddUserInterfaceItem(ByVal userInterfaceName As String, ByVal itemId As Integer)
         Dim usrIntEntries As IEnumerable(Of UserInterface) = GetUserInterfaceItems(userInterfaceName)
         ' Adds the pair of name and item only once; an existing pair is left as it is.
-        If (From ui In usrIntEntries Where ui.DatabaseItem = itemId).Any = False Then
+        If (From ui In usrIntEntries Where ui.ItemID = itemId).Any = False Then
             Dim userInterfaceEntry As UserInterface = UserInterface.CreateUserInterface(Guid.NewGuid(), userInterfaceName, itemId)
             Me.DataStore.AddToUserInterface(userInterfaceEntry)
         End If
@@ -135,7 +135,7 @@ Partial Public Class ProjektManagementDataStoreBL
 
     Public Sub DeleteUserInterfaceItem(ByVal userInterfaceName As String, ByVal itemId As Integer)
         ' Removes every entry with this item, duplicates included.
-        Dim usrIntEntries As IEnumerable(Of UserInterface) = From ui In GetUserInterfaceItems(userInterfaceName) Where ui.DatabaseItem = itemId
+        Dim usrIntEntries As IEnumerable(Of UserInterface) = From ui In GetUserInterfaceItems(userInterfaceName) Where ui.ItemID = itemId
         For Each usrIntEntry In usrIntEntries
             Me.DataStore.DeleteObject(usrIntEntry)
         Next

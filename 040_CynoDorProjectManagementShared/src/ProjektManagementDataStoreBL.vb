@@ -136,6 +136,10 @@ Partial Public Class ProjektManagementDataStoreBL
         SetCynoDorMetaData(key.ToString, value, autoSave)
     End Sub
 
+    Public Sub SetCynoDorMetaData(key As CynoDorMetaDataKey, value As Object, Optional autoSave As Boolean = False)
+        SetCynoDorMetaData(key.ToString, value.ToString, autoSave)
+    End Sub
+
     Public Sub SetCynoDorMetaData(key As String, value As String, Optional autoSave As Boolean = False)
         ' An existing row is updated only when its value differs, so an unchanged value leaves
         ' the property untouched.

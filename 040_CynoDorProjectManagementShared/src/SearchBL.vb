@@ -354,7 +354,7 @@ Public Class SearchBL
 
         With table
 
-            Return New Types.Search.TableBase With {.Name = .DisplayName, .Schema = .Schema, .Label = .DisplayName, .Id = .TableID}
+            Return New Types.Search.TableBase With {.Name = table.DisplayName, .Schema = table.Schema, .Label = table.DisplayName, .Id = table.TableID}
 
         End With
 

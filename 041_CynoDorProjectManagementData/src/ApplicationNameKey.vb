@@ -5,4 +5,8 @@ Public Enum ApplicationNameKey
 	[Project]
 	[City]
 	[All]
+	' Names 040 (CynoDor.Project.Management.Shared) uses.
+	Standard
+	ApplicationType
+	MultiSQLEditor
 End Enum

@@ -9,4 +9,16 @@ Public Enum ApplicationTypeEnum 'Sehr ähnlich zu CynoDorAppType.
 	CynoDorCityFloating
 	CynoDorManagement
 	InternetCity
+	' Names 040 (CynoDor.Project.Management.Shared) uses.
+	ProjectCS
+	ProjectMono
+	CityCS
+	CityMono
+	City_VM
+	Desktop_RDP
+	Desktop_VM
+	ESF_VM
+	ManagementSetting
+	Transfer
+	Undefined = Unknown
 End Enum

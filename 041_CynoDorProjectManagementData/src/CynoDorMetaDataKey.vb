@@ -50,4 +50,13 @@ Public Enum CynoDorMetaDataKey
 	EMailUser
 	EMailPassword
 	EMailFrom
+	' Names 040 (CynoDor.Project.Management.Shared) uses.
+	Customer
+	CynoDorLockMessage
+	DbUpdate
+	ProxySetting
+	ProxyServer
+	ProxyUseCredentials
+	ProxyCredentialUserName
+	ProxyCredentialPassword
 End Enum

@@ -54,4 +54,6 @@ Public Enum GroupMetaDataKey
 
 	#End Region
 
+	' Names 040 (CynoDor.Project.Management.Shared) uses.
+	Ribbon_Tab
 End Enum

@@ -5,4 +5,11 @@ Public Enum GroupUserState
 	Modify = 1
 	Write
 	Read
+	' Names 040 (CynoDor.Project.Management.Shared) uses.
+	[ReadOnly] = Read
+	NoRight
+	Incomplete
+	Unlicensed
+	UserApplied
+	DisabledLoggedIn
 End Enum

@@ -23,4 +23,14 @@ Public Enum MacroTypeEnum As Short
 	Window
 	<ComponentModel.Description("Text-Label")>
 	TextLabel
+	<ComponentModel.Description("Suchmaske")>
+	SelectFrame
+	' Names 040 (CynoDor.Project.Management.Shared) uses; the same type under its other name where one is.
+	SearchData = Search
+	Suche = Search
+	View = NamedView
+	WindowSet = Window
+	Display = [Style]
+	LayerStyle = [Style]
+	SQL = MultiSQL
 End Enum

@@ -12,4 +12,6 @@ Public Enum MetaDataTable
 	CynoDor
 	IC
 	DatabasePath
+	' Names 040 (CynoDor.Project.Management.Shared) uses.
+	UserMetaData
 End Enum

@@ -103,4 +103,11 @@ Public Enum TableMetaDataKey
 
 	#End Region
 
+	' Names 040 (CynoDor.Project.Management.Shared) uses.
+	AllowEdit
+	DisplayInMapInfo
+	DustbinFunctionEnabled
+	IsControlTable
+	UserDisplayWindow
+	UserRemoveWindow
 End Enum

@@ -10,4 +10,7 @@ Public Enum TableRelationLoadingOptions
 	''' Die Relationen werden als Grundlage für die Makrogenerierung verwendet
 	''' </summary>
 	RelationWithMacros = 1
+	' Names 040 (CynoDor.Project.Management.Shared) uses.
+	None = RelationOnly
+	WithMacro = RelationWithMacros
 End Enum

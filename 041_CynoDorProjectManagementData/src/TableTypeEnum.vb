@@ -6,4 +6,8 @@ Public Enum TableTypeEnum
 	Database
 	FilesystemOnly
 	NoSelection
+	Undefined
+	' Names 040 (CynoDor.Project.Management.Shared) uses.
+	DB = Database
+	File = Filesystem
 End Enum

@@ -20,4 +20,17 @@ Public Enum UserAppDataKey
 		UseWindowsLogin
 		UserAliasName
 		ArchivingFolder
+	' Names 040 (CynoDor.Project.Management.Shared) uses.
+	AnonymousLogon
+	CityComputerName
+	CityMonoVector
+	IsAllowedForXML
+	LastUsed
+	MasterPassword
+	MonoVector
+	UserID
+	User_AliasName
+	User_ApplicationType
+	User_SaveOnClose
+	User_Standard_GroupCollection
 End Enum

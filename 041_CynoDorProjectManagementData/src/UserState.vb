@@ -4,4 +4,11 @@
 Public Enum UserState
 	Sachbearbeiter = 2
 	Auskunft
+	' Names 040 (CynoDor.Project.Management.Shared) uses.
+	[ReadOnly] = Auskunft
+	Admin
+	Developer
+	Locked
+	ProjectManagerFrozen
+	UserDeactivated
 End Enum

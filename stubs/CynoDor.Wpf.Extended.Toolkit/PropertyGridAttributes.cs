@@ -15,7 +15,7 @@ namespace Xceed.Wpf.Toolkit.PropertyGrid.Attributes
         public int Order { get; }
     }
 
-    [AttributeUsage(AttributeTargets.Property)]
+    [AttributeUsage(AttributeTargets.Property | AttributeTargets.Class)]
     public class ExpandableObjectAttribute : Attribute
     {
     }

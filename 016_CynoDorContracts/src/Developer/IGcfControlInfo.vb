@@ -66,6 +66,9 @@ Namespace Developer
             ' Funktion entries 041 GcfControlInfo reads: the link filter and the column headers
             ConnFilter = 101
             Ue = 102
+            ' Funktion entries 040 GroupInitBL reads: the attribute list's function name and link
+            ItemFunctionName = 103
+            ItemName = 104
         End Enum
 #End Region
 

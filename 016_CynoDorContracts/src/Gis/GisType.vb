@@ -92,6 +92,10 @@ Namespace Gis
 			Postgres = PostGis
 			ArcInfo = PostGis
 			Undefined = Unknown
+			''' <summary> The names 040 (ManagementDataExtensions, StyleBL, GroupInitBL) uses: file tables, shape files </summary>
+			Native = MapInfo
+			File = MapInfo
+			ESRIShape = 105
 		End Enum
 	End Class
 End Namespace

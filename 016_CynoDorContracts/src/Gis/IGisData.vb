@@ -241,6 +241,8 @@ Namespace Gis
                 Tab = Link
                 Server = Direct
                 CachedView = DirectWithCache
+                ' Name 040 (StyleBL) uses
+                Live = Direct
                 View = NoOpen
             End Enum
 

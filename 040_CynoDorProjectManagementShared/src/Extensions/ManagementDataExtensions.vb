@@ -4,6 +4,8 @@ Imports CynoDor.Project.ManagementData
 Imports CynoDor.Project.Management.[Shared].Types.Search
 Imports CynoDor.Project.Management.[Shared].Serializer
 Imports System.Text.RegularExpressions
+Imports Group = CynoDor.Project.ManagementData.Group
+Imports GroupCollection = CynoDor.Project.ManagementData.GroupCollection
 Imports CynoDor.Data
 Imports CynoDor.Data.PostgreSQL
 Imports CynoDor.Contracts.Data
@@ -75,7 +77,7 @@ Namespace Extensions
         Public Function GetGroupFolders(groups As IEnumerable(Of Group)) As List(Of GroupFolder)
             Dim groupFolders As List(Of GroupFolder) = New List(Of GroupFolder)()
 
-            For Each group In groups
+            For Each group As Group In groups
                 group.GroupFolderReference.LazyLoad()
                 If group.GroupFolder.IsNotNull Then
 
@@ -102,7 +104,7 @@ Namespace Extensions
         Public Function GetTables(groups As IEnumerable(Of Group)) As List(Of Table)
             Dim tables As List(Of Table) = New List(Of Table)()
 
-            For Each group In groups
+            For Each group As Group In groups
                 group.Table.LazyLoad()
                 tables.AddRange(group.Table.ToList())
             Next

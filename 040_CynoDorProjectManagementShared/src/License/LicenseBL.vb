@@ -356,13 +356,13 @@ Namespace License
 
             Dim message As String = $"Es sind keine freien Voll-Lizenzen für die Anwendung {appName.Highlight} verfügbar.{Environment.NewLine}Möchten Sie eine Auskunfts-Lizenz nutzen?"
 
-            Return Helper.MessageBoxYesNo(message, Nothing, TaskDialog.TaskDialogIcon.Question) = MessageBoxResult.Yes
+            Return Helper.MessageBoxYesNo(message, title:=Nothing, icon:=TaskDialog.TaskDialogIcon.Question) = MessageBoxResult.Yes
         End Function
 
         Private Function AskForFullLicense(appName As String) As Boolean
             Dim message As String = $"Es sind keine freien Auskunfts-Lizenzen für die Anwendung {appName.Highlight} verfügbar.{Environment.NewLine}Möchten Sie eine Voll-Lizenz nutzen?"
 
-            Return Helper.MessageBoxYesNo(message, Nothing, TaskDialog.TaskDialogIcon.Question) = MessageBoxResult.Yes
+            Return Helper.MessageBoxYesNo(message, title:=Nothing, icon:=TaskDialog.TaskDialogIcon.Question) = MessageBoxResult.Yes
         End Function
 
         Private Sub CheckLicenseExpires(licenseInfo As AppLicense, appName As String)

@@ -19,7 +19,7 @@ Namespace License
     Private ReadOnly Property ObjectContext() As CynoDor_ProjektManagementDataStore
       Get
         ' The context is created on first use and then reused for all calls on this instance.
-        If IsNull(_objectContext) Then
+        If ObjectExtensions.IsNull(_objectContext) Then
           _objectContext = ApplicationInfo.GetInfo.ProjektManagementDataStore
         End If
 
@@ -34,7 +34,7 @@ Namespace License
     ''' </summary>
     Private ReadOnly Property Database As Db
       Get
-        If IsNull(_database) Then
+        If ObjectExtensions.IsNull(_database) Then
           _database = New Db(ApplicationInfo.GetInfo.CynoDorConfigConnectionInfo)
         End If
 
@@ -104,7 +104,7 @@ Namespace License
       Dim licenses = GetAllLicenses()
       ' Server and catalog are matched without regard to case against the current connection.
       Return (From l In licenses
-              Where (l.ServerName.ToLower = ApplicationInfo.GetInfo.Server.ToLower AndAlso l.Catalog.ToLower = ApplicationInfo.GetInfo.Database.ToLower)
+              Where (l.ServerName.ToLower = ApplicationInfo.GetInfo.DbConfig.Server.ToLower AndAlso l.Catalog.ToLower = ApplicationInfo.GetInfo.DbConfig.Database.ToLower)
               Select l).ToList
     End Function
 

@@ -46,7 +46,7 @@ Namespace Serializer
 		''' nothing is cached.
 		''' </summary>
 		<XmlIgnore>
-		Public ReadOnly Property CurrentConfig(ByVal managementName As String, ByVal createNewSetting As Boolean) As ManagementConfiguration
+		Default Public ReadOnly Property CurrentConfig(ByVal managementName As String, ByVal createNewSetting As Boolean) As ManagementConfiguration
 			Get
 				If _currentConfig Is Nothing Then
 					If ManagementConfigurations.IsNull Then

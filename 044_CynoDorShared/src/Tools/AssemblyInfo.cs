@@ -2,7 +2,7 @@ using System.Reflection;
 
 namespace CynoDor.Shared.Tools
 {
-    internal class AssemblyInfo
+    public class AssemblyInfo
     {
         public static Assembly GetEntryAssembly()
         {
