@@ -63,6 +63,10 @@ Public NotInheritable Class ApplicationInfo
             If _applicationInfo.IsNull() Then
 
                 _applicationInfo = New ApplicationInfo()
+                ' The update library (009) writes through this application's Debug and Protocol.
+                Dim updateLibLog As New UpdateLibLog(_applicationInfo)
+                Global.CynoDor.UpdateBaseLib.Globals.GetInfo.Debug = updateLibLog
+                Global.CynoDor.UpdateBaseLib.Globals.GetInfo.Protocol = updateLibLog
                 ' Capture the system proxy before SetDefaultWebProxy replaces it.
                 ' SetDefaultWebProxy falls back to this value when the database has no proxy,
                 ' so reversing these two lines would make that fallback restore the database
@@ -788,7 +792,7 @@ Public NotInheritable Class ApplicationInfo
 
     Public ReadOnly Property LicenseServerProjektManagementDataStoreBL As ProjektManagementDataStoreBL
         Get
-            Return New ProjektManagementDataStoreBL(New CynoDor_ProjektManagementDataStore(LicenseServerConfigConnectionInfo.ConnectionString))
+            Return New ProjektManagementDataStoreBL(New CynoDor_ProjektManagementDataStore(LicenseServerConfigConnectionInfo.EntityConnectionString))
         End Get
     End Property
 

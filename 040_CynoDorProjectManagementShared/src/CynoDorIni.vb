@@ -85,7 +85,7 @@ Public Class CynoDorIni
             Return Ini.GetString("Allgemein", "CynoDorDir", "")
         End Get
         Set(ByVal value As String)
-            Ini.WriteString("Allgemein", "CynoDorDir", "")
+            Ini.WriteString("Allgemein", "CynoDorDir", value)
         End Set
     End Property
 
@@ -94,7 +94,7 @@ Public Class CynoDorIni
             Return Ini.GetString("Allgemein", "ReportPfad", "")
         End Get
         Set(ByVal value As String)
-            Ini.WriteString("Allgemein", "ReportPfad", "")
+            Ini.WriteString("Allgemein", "ReportPfad", value)
         End Set
     End Property
 
@@ -103,7 +103,7 @@ Public Class CynoDorIni
             Return Ini.GetString("ClipExport", "DestinationPath", "")
         End Get
         Set(ByVal value As String)
-            Ini.WriteString("ClipExport", "DestinationPath", "")
+            Ini.WriteString("ClipExport", "DestinationPath", value)
         End Set
     End Property
 
@@ -116,7 +116,7 @@ Public Class CynoDorIni
             Return retStr
         End Get
         Set(ByVal value As String)
-            Ini.WriteString("CountrySettings", "Sprache", "")
+            Ini.WriteString("CountrySettings", "Sprache", value)
         End Set
     End Property
 

@@ -90,7 +90,7 @@ Public Class Gcf
 						_dataSet.ReadXmlSchema(Assembly.GetExecutingAssembly().GetManifestResourceStream("CynoDor.Project.Management.Shared.gcx.xsd"))
 						_dataSet.ReadXml(FileName)
 
-					Case ConfigType.Gcf
+					Case ConfigType.Gcf, ConfigType.Cfg
 						Dim settings As AccSettings = New AccSettings(FileName)
 						Dim db As AccDatabase = New AccDatabase(settings)
 						_dataSet = db.GetDataSet()
