@@ -10,7 +10,7 @@ namespace CynoDor.Extensions
     /// </summary>
     public static class GisLayerExtensions
     {
-        // GetValue/SetValue of a dictionary: CollectionExtensions holds them.
+        // GetValue/SetValue on dictionaries: CollectionExtensions holds them.
 
         /// <summary>Removes the column when the table has it; returns the table.</summary>
         public static DataTable RemoveColumn(this DataTable dt, string columnName)
