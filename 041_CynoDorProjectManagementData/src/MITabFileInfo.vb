@@ -106,13 +106,14 @@ Public Class MITabFileInfo
             If dataType = "char" OrElse dataType = "Char" Then
                 Integer.TryParse(Helpers.StripBrackets(p(2)), length)
             ElseIf dataType = "decimal" OrElse dataType = "Decimal" Then
-                Integer.TryParse(Helpers.StripBrackets(p(2)), length)
-                If p.Length > 3 Then
+                ' "Wert Decimal (10,2) ;" and "Wert Decimal (10, 2) ;" give length 10 and 2 places.
+                Integer.TryParse(Helpers.StripBrackets(p(2)).Split(","c)(0), length)
+                If p.Length > 3 AndAlso Not p(2).Contains(",") Then
                     Integer.TryParse(p(3), decimalPlaces)
 
                 ElseIf p(2).Contains(",") Then
                     Dim split = line.Split(","c)
-                    Integer.TryParse(Helpers.StripBrackets(split(1)), decimalPlaces)
+                    Integer.TryParse(Helpers.StripBrackets(split(1)).Trim(" "c, ";"c), decimalPlaces)
                 Else
                     Fehler.Protocol.Write(New Exception($"Ungültiges Format {line.Highlight}"))
                 End If

@@ -1,7 +1,11 @@
 Imports System.Data.Entity.Core.EntityClient
 Imports System.Data.Entity.Core.Metadata.Edm
 Imports System.Data.Entity.Core.Objects
+Imports System.IO
+Imports CynoDor.Contracts.Data
+Imports CynoDor.Contracts.Data.Tables
 Imports CynoDor.Project.ManagementData
+Imports CynoDor.Project.ManagementData.Config.Tables
 
 ''' <summary>
 ''' 041 CynoDor.Project.ManagementData: the EF model (metadata, SQL of every entity set and function import, composed
@@ -63,6 +67,113 @@ Public Class Part041_ManagementDataTests
         End Using
       Next
     End Using
+  End Sub
+
+  ''' <summary>Type "1", "2", "3" of a stored database path gives the settings of SQL Server, Oracle, PostgreSQL.</summary>
+  <Theory>
+  <InlineData("1", "CynoDor.Data.SqlServer.SqlSettings", "sa", False)>
+  <InlineData("2", "CynoDor.Data.Oracle.OraSettings", "/", True)>
+  <InlineData("3", "CynoDor.Data.PostgreSQL.PgSettings", "gis", False)>
+  Public Sub DatabasePath_ToDbSettings_PerDbms(type As String, settingsType As String, user As String, integrated As Boolean)
+    Dim dbPath = DatabasePath.CreateDatabasePath(Guid.NewGuid(), "Kataster", "127.0.0.1", "kataster")
+    dbPath.Type = type
+    dbPath.MetaData = "Schema=geo;Port=5433"
+    dbPath.UserName = user
+    If Not integrated Then dbPath.PasswordDecrypt = "geheim"
+    Dim settings = dbPath.ToDbSettings()
+    Assert.Equal(settingsType, settings.GetType().FullName)
+    Assert.Equal(integrated, settings.IntegratedSecurity)
+    Assert.Equal(If(integrated, "", "geheim"), settings.Password)
+    Assert.NotEqual("geheim", dbPath.Password)
+    If type = "3" Then
+      Dim pg = CType(settings, CynoDor.Data.PostgreSQL.PgSettings)
+      Assert.Equal(5433, pg.Port)
+      Assert.Equal("geo", pg.Schema)
+      Assert.Equal("kataster", pg.Database)
+    End If
+  End Sub
+
+  <Fact>
+  Public Sub MITabFileInfo_ReadsColumnsTypeAndMappability()
+    Dim dir = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "p041_" & Guid.NewGuid().ToString("N"))).FullName
+    Try
+      Dim tab = Path.Combine(dir, "Flurstueck.TAB")
+      File.WriteAllText(tab, String.Join(vbCrLf, "!table", "!version 300", "!charset WindowsLatin1", "",
+        "Definition Table", "  Type NATIVE Charset ""WindowsLatin1""", "  Fields 3",
+        "    Nummer Char (20) ;", "    Flaeche Decimal (12,2) ;", "    Anzahl Integer ;", ""))
+      Dim cols = MITabFileInfo.GetColumns(tab).ToList()
+      Assert.Equal({"Nummer", "Flaeche", "Anzahl"}, cols.Select(Function(c) c.Name))
+      Assert.Equal({20, 12, 0}, cols.Select(Function(c) c.DataTypeLength))
+      Assert.Equal(2, cols(1).DataTypeDecimalplaces)
+      Assert.Equal({0, 1, 2}, cols.Select(Function(c) c.DefaultOrder))
+      Assert.Equal(MITableType.NATIVE, MITabFileInfo.GetMiTableType(tab))
+      Assert.False(MITabFileInfo.TableIsMappable(tab))
+      File.WriteAllText(Path.Combine(dir, "Flurstueck.map"), "")
+      Assert.True(MITabFileInfo.TableIsMappable(tab))
+    Finally
+      Directory.Delete(dir, True)
+    End Try
+  End Sub
+
+  <Fact>
+  Public Sub TableColumns_SortByOrderAndCompareByName()
+    Dim cols As New TableColumnCollection({New TableColumn With {.Name = "B", .DefaultOrder = 2}, New TableColumn With {.Name = "A", .DefaultOrder = 1}})
+    cols.SortBySeqNo()
+    Assert.Equal({"A", "B"}, {cols(0).Name, cols(1).Name})
+    Assert.True(cols(0).Equals("A"))
+    Assert.True(cols(0).Equals(New TableColumn With {.Name = "A", .DefaultOrder = 9}))
+    Assert.False(cols(0).Equals(cols(1)))
+    Dim infos As New List(Of ColumnInfo) From {New ColumnInfo With {.Name = "y", .SequenceNumber = 5}, New ColumnInfo With {.Name = "x", .SequenceNumber = 3}}
+    infos.Sort(New ColumnInfoComparer())
+    Assert.Equal("x", infos(0).Name)
+  End Sub
+
+  Private Shared Function NewLinks() As GcfLink
+    Dim dt As New DataTable(GcfLink.TableName)
+    For Each ci In GcfLink.GetTabInfo().ColumnInfos
+      dt.Columns.Add(ci.ColumnName, Type.GetType(ci.DataTypeFullName))
+    Next
+    dt.Rows.Add(1, "Strasse", "ID", "Haus", "STR_ID", "Einzellink", "", "", False)
+    dt.Rows.Add(2, "Haus", "ID", "Foto", "HAUS_ID", "Rating", "", "", False)
+    dt.Rows.Add(3, "Foto", "ID", "Notiz", "FOTO_ID", "Gibtsnicht", "", "", False)
+    Return New GcfLink(dt)
+  End Function
+
+  <Fact>
+  Public Sub GcfLink_FindsLinksInBothDirections()
+    Dim links = NewLinks()
+    Assert.True(links.LinkExists("Haus", "Strasse"))
+    Assert.False(links.LinkExists("Strasse", "Foto"))
+    Assert.Equal(2, links.GetLinkId("Foto", "Haus"))
+    Dim forward = links.GetLinkInfos("Strasse", "Haus")(0)
+    Assert.Equal(ILink.LinkVerbindung.Einzellink, forward.Verbindung)
+    Assert.Equal("STR_ID", forward.NachTabKey)
+    ' read backwards, the sides swap and a single link becomes a list
+    Dim back = links.GetLinkInfos("Haus", "Strasse")(0)
+    Assert.Equal(ILink.LinkVerbindung.List, back.Verbindung)
+    Assert.Equal("Haus", back.VonTab)
+    Assert.Equal("STR_ID", back.VonTabKey)
+    Assert.Empty(links.GetForwardLinkInfosList("Haus", "Strasse"))
+    Assert.Throws(Of InvalidExpressionException)(Function() links.GetLinkInfos("Foto", "Notiz"))
+  End Sub
+
+  ''' <summary>Every schema definition in Tables gives the updater a table with its name, columns and key.</summary>
+  <Fact>
+  Public Sub Tables_GetTabInfo_DescribeEachTable()
+    Dim tableTypes = GetType(DatabasePath).Assembly.GetTypes().Where(Function(t) t.Namespace = "CynoDor.Project.ManagementData.Tables" AndAlso t.GetMethod("GetTabInfo", Type.EmptyTypes) IsNot Nothing).ToList()
+    Assert.True(tableTypes.Count >= 35)
+    For Each t In tableTypes
+      Dim info = CType(t.GetMethod("GetTabInfo", Type.EmptyTypes).Invoke(Nothing, Nothing), ITableInfo)
+      Assert.Equal(CStr(t.GetField("TableName").GetValue(Nothing)), info.TableName)
+      Assert.NotEmpty(info.ColumnInfos)
+      Assert.Equal(info.ColumnInfos.Count, info.ColumnInfos.Select(Function(c) c.ColumnName).Distinct().Count())
+      If info.PrimaryKey IsNot Nothing Then Assert.All(info.PrimaryKey.ColumnInfos, Sub(k) Assert.Contains(k, info.ColumnInfos))
+    Next
+    Dim groupUser = Tables.GroupUser.GetTabInfo()
+    Assert.Equal({"Group", "User"}, groupUser.RelationShipInfos.Select(Function(r) r.PrimaryKeyTableName))
+    Dim group = Tables.Group.GetTabInfo()
+    Assert.Contains(group.ColumnInfos, Function(c) c.ColumnName = "ChangedDate" AndAlso c.AllowNull)
+    Assert.Equal(2, group.TriggerInfos.Count)
   End Sub
 
 End Class
