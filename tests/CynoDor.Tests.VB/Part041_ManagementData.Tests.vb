@@ -176,4 +176,24 @@ Public Class Part041_ManagementDataTests
     Assert.Equal(2, group.TriggerInfos.Count)
   End Sub
 
+  ''' <summary>The config dialog row wrapper reads its cells through the ObjectExtensions conversions, nulls as defaults.</summary>
+  <Fact>
+  Public Sub GcfDialogInfo_ReadsRowValues()
+    Dim dt As New DataTable("Dialog")
+    dt.Columns.Add("ID", GetType(Long))
+    dt.Columns.Add("Titel", GetType(String))
+    dt.Columns.Add("ZeilenAbstand", GetType(Byte))
+    dt.Columns.Add("HauptDialog", GetType(Boolean))
+    Dim row = dt.Rows.Add(7L, " Haus ", CByte(80), True)
+    Dim dlg As New Config.GcfDialogInfo(row)
+    Assert.Equal(7L, dlg.Id)
+    Assert.Equal("Haus", dlg.Titel)
+    Assert.Equal(CByte(50), dlg.ZeilenAbstandOriginal)
+    Assert.True(dlg.HauptDialog)
+    Dim empty As New Config.GcfDialogInfo(dt.Rows.Add(DBNull.Value, DBNull.Value, DBNull.Value, DBNull.Value))
+    Assert.Equal(0L, empty.Id)
+    Assert.Equal("", empty.Titel)
+    Assert.False(empty.HauptDialog)
+  End Sub
+
 End Class

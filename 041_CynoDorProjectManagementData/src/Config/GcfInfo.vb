@@ -1,7 +1,6 @@
 Imports CynoDor.Contracts.Developer
 Imports CynoDor.Data
 Imports CynoDor.Data.DataTools
-Imports CynoDor.Shared.ExtensionMethods
 
 Namespace Config
 ''' <summary>
