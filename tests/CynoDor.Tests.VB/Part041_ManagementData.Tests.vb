@@ -196,4 +196,17 @@ Public Class Part041_ManagementDataTests
     Assert.False(empty.HauptDialog)
   End Sub
 
+  ''' <summary>The relationships the navigation properties name are declared: setting one end fills the other.</summary>
+  <Fact>
+  Public Sub Relationships_SetOneEndFillTheOther()
+    Dim grp As New Group, tbl As New Table, rel As New TableRelation, parent As New GroupFolder, child As New GroupFolder
+    tbl.Group = grp
+    Assert.Contains(tbl, grp.Table)
+    rel.DestinationTable = tbl
+    Assert.Contains(rel, tbl.TableRelation1)
+    Assert.Empty(tbl.TableRelation)
+    child.Parent = parent
+    Assert.Contains(child, parent.GroupFolders)
+  End Sub
+
 End Class
