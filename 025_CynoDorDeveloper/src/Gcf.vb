@@ -163,7 +163,7 @@ Public Class Gcf
     End Property
 
 
-    Public ReadOnly Property HasHistory() As Boolean Implements IGcfInfo.HasHistory
+    Public ReadOnly Property HasHistory() As Boolean
         Get
             ' Evaluated once per instance, so later changes to the application row are not seen.
             ' History counts only when a history table is named and HistorieManuell is not set.
@@ -178,7 +178,7 @@ Public Class Gcf
         End Get
     End Property
 
-    Public ReadOnly Property AppName As String Implements IGcfInfo.AppName
+    Public ReadOnly Property AppName As String
         Get
             Dim tmpName As String = GetApplicationInfo.Name
             ' Falls back to the global application name when the configuration has no name.
@@ -186,7 +186,7 @@ Public Class Gcf
             Return tmpName
         End Get
     End Property
-    Public ReadOnly Property UseApplicationLock As Boolean Implements IGcfInfo.UseApplicationLock
+    Public ReadOnly Property UseApplicationLock As Boolean
         Get
             Return True
         End Get
@@ -360,8 +360,7 @@ Public Class Gcf
     End Function
 
 
-    Public Function GetSelectionAndContainerControlInfos(dialogId As Long, parentControlId As Long) As List(Of IGcfControlInfo) _
-        Implements IGcfInfo.GetSelectionAndContainerControlInfos
+    Public Function GetSelectionAndContainerControlInfos(dialogId As Long, parentControlId As Long) As List(Of IGcfControlInfo)
         ' For parentControlId 0, controls with a null ParentControlID count as top level too.
         Dim filter As String = String.Format("{0}={1} And ({2}={3} {4})", "DialogID", dialogId, "ParentControlID", parentControlId, If(parentControlId = 0, String.Format(" Or {0} Is Null", "ParentControlID"), ""))
         ' Restricts the result to document, dialog and link boxes, tab boxes and pages, and group
@@ -376,8 +375,7 @@ Public Class Gcf
     ''' </summary>
     ''' <param name="dialogId">Id des Dialogs im kontext on dem gesucht werden soll</param>
     ''' <param name="parentControlId">Wert des übergeordneten Elements</param>
-    Public Function GetControlInfos(dialogId As Long, parentControlId As Long) As List(Of IGcfControlInfo) _
-        Implements IGcfInfo.GetControlInfos
+    Public Function GetControlInfos(dialogId As Long, parentControlId As Long) As List(Of IGcfControlInfo)
         Return GetControlInfos(String.Format("{0}={1} AND ({2}={3} {4})", "DialogID", dialogId, "ParentControlID", parentControlId, If(parentControlId = 0, String.Format(" Or {0} Is Null", "ParentControlID"), "")))
     End Function
     Public Function GetControlInfosIF(filter As String) As IGcfControlInfo() Implements IGcfInfo.GetControlInfos
@@ -388,7 +386,7 @@ Public Class Gcf
         Return GetControlInfos(filter, False)
     End Function
 
-    Public Function GetGcfPath() As String
+    Public Function GetGcfPath() As String Implements IGcfInfo.GetGcfPath
         Return Path
     End Function
 

@@ -2,8 +2,9 @@ Option Explicit On
 Option Strict On
 
 Imports System.Drawing.Imaging
-Imports CynoDor.Contracts.Data.Tables.ILink
-Imports CynoDor.Contracts.Developer.IGcfControlInfo
+Imports LinkInfo = CynoDor.Contracts.Data.Tables.ILink.LinkInfo
+Imports LinkVerbindung = CynoDor.Contracts.Data.Tables.ILink.LinkVerbindung
+Imports ItemNameEnum = CynoDor.Contracts.Developer.IGcfControlInfo.ItemNameEnum
 Imports CynoDor.Contracts.Gis
 Imports CynoDor.Data
 Imports CynoDor.Project.ManagementData.Config

@@ -27,7 +27,7 @@ Partial Public Class KarteiBL
 	''' Gibt die Höhe des Controls zurück, abhängig vom Eintrag 'Zeilenabstand' aus der Cfg-Datei
 	'''             (Konfig/Einstellungen/Datenblätter/Zeilenabstand)
 	''' </summary>
-	Public Function GetControlHeight(ByVal ctlInfo As GcfControlInfo) As Integer Implements IKarteiBl.GetControlHeight
+	Public Function GetControlHeight(ByVal ctlInfo As GcfControlInfo) As Integer
 		' Only these container-like types are sized from the configured row spacing times
 		' Hoehe. All other types get the fixed single-row height.
 		Select Case ctlInfo.Typ
@@ -300,7 +300,7 @@ Partial Public Class KarteiBL
 			Info.Protocol.Write(ex)
 		End Try
 	End Sub
-	Public Sub AlterTabBoxPageTitle(ByVal ctlInfoTbp As GcfControlInfo, ByVal text As String) Implements IKarteiBl.AlterTabBoxPageTitle
+	Public Sub AlterTabBoxPageTitle(ByVal ctlInfoTbp As GcfControlInfo, ByVal text As String)
 		Dim tbpID As Long = ctlInfoTbp.Id
 		Dim tbID As Long = ctlInfoTbp.ParentControlID
 		' Any control that is not a TabBoxPage, or has no parent tab box, is ignored.
@@ -643,13 +643,13 @@ Partial Public Class KarteiBL
 #End Region
 
 #Region "Print and Export Tables"
-	Public Sub PrintCloseData() Implements IKarteiBl.PrintCloseData
+	Public Sub PrintCloseData()
 		' PrintData must have run first. This closes only the tables listed by that call.
 		For Each tableName As String In _printTables
 			DataGis.Table(tableName).Close()
 		Next
 	End Sub
-	Public Function PrintData(ByVal all As Boolean) As DataTable Implements IKarteiBl.PrintData
+	Public Function PrintData(ByVal all As Boolean) As DataTable
 		Dim sql As String = Nothing
 
 		'1. table

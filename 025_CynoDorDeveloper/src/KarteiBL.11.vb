@@ -1,11 +1,12 @@
 Option Strict On
 Option Explicit On
 
-Imports CynoDor.Contracts.Data.Tables.ILink
+Imports LinkInfo = CynoDor.Contracts.Data.Tables.ILink.LinkInfo
+Imports LinkVerbindung = CynoDor.Contracts.Data.Tables.ILink.LinkVerbindung
 Imports CynoDor.Contracts.Data.Tables
 Imports CynoDor.Contracts.Developer
 Imports CynoDor.Contracts.Gis
-Imports CynoDor.Contracts.Gis.IGisData
+
 Imports CynoDor.Data
 Imports CynoDor.Data.ADO
 Imports CynoDor.Gis
@@ -661,7 +662,7 @@ Partial Public Class KarteiBL
            RaiseEvent ShowPrimKeyDlg(dialogInfo, keyVal)
        End Sub
 
-       Public Sub RaiseAfterDialogClosed() Implements Contracts.Developer.IKarteiBl.RaiseAfterDialogClosed
+       Public Sub RaiseAfterDialogClosed()
            RaiseEvent AfterDialogClosed()
        End Sub
 

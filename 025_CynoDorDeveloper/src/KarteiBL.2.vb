@@ -1,9 +1,11 @@
 Imports CynoDor.Contracts.Developer
 Imports CynoDor.Contracts.Gis
-Imports CynoDor.Contracts.Gis.IGisData
-Imports CynoDor.Contracts.Gis.IGisData.ITable
+Imports ITable = CynoDor.Contracts.Gis.IGisData.ITable
+Imports IColumn = CynoDor.Contracts.Gis.IGisData.IColumn
+
 Imports CynoDor.Contracts.Data.Tables
-Imports CynoDor.Contracts.Data.Tables.ILink
+Imports LinkInfo = CynoDor.Contracts.Data.Tables.ILink.LinkInfo
+Imports LinkVerbindung = CynoDor.Contracts.Data.Tables.ILink.LinkVerbindung
 Imports CynoDor.Objektgestaltung
 Imports CynoDor.Project.Management.Shared
 
@@ -307,7 +309,7 @@ Partial Public Class KarteiBL
 	''' </summary>
 	''' <returns></returns>
 	''' <remarks></remarks>
-	Public Function FetchFirstRecord() As Boolean Implements IKarteiBl.FetchFirstRecord
+	Public Function FetchFirstRecord() As Boolean
            Dim e As New IKarteiBl.SaveDataEventArgs
            e.SenderFunction = IKarteiBl.SenderFunctionEnum.FetchFirstRecord
 		Return FetchRecord(0, e)
@@ -318,7 +320,7 @@ Partial Public Class KarteiBL
 	''' </summary>
 	''' <returns></returns>
 	''' <remarks></remarks>
-	Public Function FetchPrevRecord() As Boolean Implements IKarteiBl.FetchPrevRecord
+	Public Function FetchPrevRecord() As Boolean
            Dim e As New IKarteiBl.SaveDataEventArgs
            e.SenderFunction = IKarteiBl.SenderFunctionEnum.FetchPrevRecord
            Return FetchRecord(DataPosition - 1, e)
@@ -329,7 +331,7 @@ Partial Public Class KarteiBL
 	''' </summary>
 	''' <returns></returns>
        ''' <remarks></remarks>
-       Public Function FetchNextRecord() As Boolean Implements IKarteiBl.FetchNextRecord
+       Public Function FetchNextRecord() As Boolean
            Dim e As New IKarteiBl.SaveDataEventArgs
            e.SenderFunction = IKarteiBl.SenderFunctionEnum.FetchNextRecord
            Return FetchRecord(DataPosition + 1, e)
@@ -340,7 +342,7 @@ Partial Public Class KarteiBL
 	''' </summary>
 	''' <returns></returns>
 	''' <remarks></remarks>
-	Public Function FetchLastRecord() As Boolean Implements IKarteiBl.FetchLastRecord
+	Public Function FetchLastRecord() As Boolean
            Dim e As New IKarteiBl.SaveDataEventArgs
            e.SenderFunction = IKarteiBl.SenderFunctionEnum.FetchLastRecord
            Return FetchRecord(DataCount - 1, e)
@@ -352,7 +354,7 @@ Partial Public Class KarteiBL
 	''' <param name="index"></param>
        ''' <returns></returns>
        ''' <remarks></remarks>
-       Public Function FetchRecord(ByVal index As Integer) As Boolean Implements IKarteiBl.FetchRecord
+       Public Function FetchRecord(ByVal index As Integer) As Boolean
            Return FetchRecord(index, Nothing)
        End Function
 

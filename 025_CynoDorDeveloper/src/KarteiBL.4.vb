@@ -66,7 +66,7 @@ Partial Public Class KarteiBL : Implements IKarteiBl
         End Get
     End Property
 
-    Public ReadOnly Property MiDataGIS As Gis.MapInfo.Data Implements IKarteiBl.MiDataGIS
+    Public ReadOnly Property MiDataGIS As Gis.MapInfo.Data
         Get
             Return MainGis.GisData.ToMiDataGis
         End Get
@@ -78,10 +78,10 @@ Partial Public Class KarteiBL : Implements IKarteiBl
     Public Property MultiEditorBoxBL As MultiEditorBoxBL
     Public Property AppLockSave As Boolean 'Solange der Speicherprozess läuft diese Property auf true stellen
     Public Property AppLockBase As Boolean 'Wird auf True gesetzt, sobald über die Basis gelockt wird
-    Public Property EntryDialogLevel As Integer Implements IKarteiBl.EntryDialogLevel
-    Public Property ObjectHasChanged As Boolean Implements IKarteiBl.ObjectHasChanged
-    Public Property AddNewDialogBoxData As Boolean Implements IKarteiBl.AddNewDialogBoxData
-    Public Property DlgClose As Boolean Implements IKarteiBl.DlgClose
+    Public Property EntryDialogLevel As Integer
+    Public Property ObjectHasChanged As Boolean
+    Public Property AddNewDialogBoxData As Boolean
+    Public Property DlgClose As Boolean
 
 
 #Region "Private Properties"
@@ -103,7 +103,7 @@ Partial Public Class KarteiBL : Implements IKarteiBl
 #Region "Selectionen"
 
     Friend Property ParentSelNameManager As SelectionManager
-    Public ReadOnly Property SelectionNameManager As New SelectionManager Implements IKarteiBl.SelectionNameManager
+    Public ReadOnly Property SelectionNameManager As New SelectionManager
 
     Friend ReadOnly Property FunctionSelNameManager As New SelectionManager
 
@@ -211,7 +211,7 @@ Partial Public Class KarteiBL : Implements IKarteiBl
 
 #End Region
 
-    Public Property DialogLevel As Integer Implements IKarteiBl.DialogLevel
+    Public Property DialogLevel As Integer
 
     Public Property DlgInfo As GcfDialogInfo
 
@@ -230,7 +230,7 @@ Partial Public Class KarteiBL : Implements IKarteiBl
 
 
     ''' <summary> Prüfen, ob die geöffnete EditorBox Bearbeitet, bzw. Lesend Bearbeitet werden kann. </summary>
-    Public ReadOnly Property IsReadOnly As Boolean Implements IKarteiBl.IsReadOnly
+    Public ReadOnly Property IsReadOnly As Boolean
         Get
             With DlgInfo
                 ' Any one condition is enough for read-only: no full license, a read-only
@@ -271,5 +271,11 @@ Partial Public Class KarteiBL : Implements IKarteiBl
 
 
 #End Region
+
+    Private ReadOnly Property IKarteiBl_Globals As IGlobals Implements IKarteiBl.Globals
+        Get
+            Return Globals.Info
+        End Get
+    End Property
 
 End Class

@@ -13,7 +13,7 @@ Imports CynoDor.Extensions
 Imports CynoDor.Project.ManagementData
 Imports CynoDor.Win.Controls
 Imports CynoDor.Developer.Kanal
-Imports CynoDor.Contracts.Data.Tables.ILink
+Imports LinkInfo = CynoDor.Contracts.Data.Tables.ILink.LinkInfo
 Imports CynoDor.Contracts.Developer
 Imports CynoDor.Contracts.Data.IDataGisMain
 Imports CynoDor.Gis.Enums
@@ -37,7 +37,7 @@ Partial Public Class KarteiBL
 		Me.MapId = mapId
 	End Sub
 
-	Public Function Init(cfg As Gcf, gis As CynoDor.Contracts.Gis.IGisMain, dlgLevel As Integer) As Integer Implements IKarteiBl.Init
+	Public Function Init(cfg As Gcf, gis As CynoDor.Contracts.Gis.IGisMain, dlgLevel As Integer) As Integer
 		Info.Debug.Write("", "KarteiBL Init")
 		Return InitBL(cfg, gis, dlgLevel, 0, Nothing)
 	End Function
@@ -55,7 +55,7 @@ Partial Public Class KarteiBL
 
 #Region "Init"
 
-	Public Function GetDialogInfoException(innerException As Exception) As Exception Implements IKarteiBl.GetDialogInfoException
+	Public Function GetDialogInfoException(innerException As Exception) As Exception
 		Dim text As String = ""
 		Try
 			Dim ex As Exception
@@ -98,7 +98,7 @@ Partial Public Class KarteiBL
 
 #Region "Links"
 
-	Public Function GetDialogBoxLinkInfo(ctlInfo As IGcfControlInfo) As LinkInfo() Implements IKarteiBl.GetDialogBoxLinkInfo
+	Public Function GetDialogBoxLinkInfo(ctlInfo As IGcfControlInfo) As LinkInfo()
 		' Val gives 0 for non-numeric text. DialogNr takes precedence over LinkID, and Nothing is
 		' returned when neither is positive.
 		Dim dlgNr As Integer = CInt(Val(ctlInfo.GetFunktionItemValue(IGcfControlInfo.ItemNameEnum.DialogNr)))
@@ -202,7 +202,7 @@ Partial Public Class KarteiBL
 		AllRecords
 	End Enum
 
-	Public Sub ShowInMap(ByVal type As ShowInMapType) Implements IKarteiBl.ShowInMap
+	Public Sub ShowInMap(ByVal type As ShowInMapType)
 		Dim selName As String
 		Select Case type
 			Case ShowInMapType.CurrentRecord
@@ -253,17 +253,17 @@ Partial Public Class KarteiBL
 
 	End Sub
 
-	Public Sub ShowPlus() Implements IKarteiBl.ShowPlus
+	Public Sub ShowPlus()
 		ApplicationGis.ShowPlus()
 	End Sub
 
-	Public Sub ShowMinus() Implements IKarteiBl.ShowMinus
+	Public Sub ShowMinus()
 		ApplicationGis.ShowMinus()
 	End Sub
 
 #End Region
 
-	Public Function GetFontStyle(controlInfo As GcfControlInfo, type As GcfStyleInfo.DeveloperFontStyleType) As GcfStyleInfo.DeveloperFontStyle Implements IKarteiBl.GetFontStyle
+	Public Function GetFontStyle(controlInfo As GcfControlInfo, type As GcfStyleInfo.DeveloperFontStyleType) As GcfStyleInfo.DeveloperFontStyle
 		Dim retval As New GcfStyleInfo.DeveloperFontStyle() With {.Font = SystemFonts.DialogFont, .ForeColor = SystemColors.WindowText}
 
 		If controlInfo.Style <> "" Then
@@ -289,12 +289,12 @@ Partial Public Class KarteiBL
 		Public DataType As Type
 	End Structure
 
-	Public Function GetInputMask(ctlInfo As GcfControlInfo) As ControlInputMask Implements IKarteiBl.GetInputMask
+	Public Function GetInputMask(ctlInfo As GcfControlInfo) As ControlInputMask
 		Return GetInputMask(ctlInfo.Format)
 	End Function
 
 
-	Public Function GetInputMask(inputString As String) As ControlInputMask Implements IKarteiBl.GetInputMask
+	Public Function GetInputMask(inputString As String) As ControlInputMask
 
 		Dim retval As New ControlInputMask
 

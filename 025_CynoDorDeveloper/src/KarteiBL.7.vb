@@ -1,7 +1,8 @@
 Option Explicit On
 
-Imports CynoDor.Contracts.Data.Tables.ILink
-Imports CynoDor.Contracts.Gis.IGisData
+Imports LinkInfo = CynoDor.Contracts.Data.Tables.ILink.LinkInfo
+Imports LinkVerbindung = CynoDor.Contracts.Data.Tables.ILink.LinkVerbindung
+Imports ITable = CynoDor.Contracts.Gis.IGisData.ITable
 Imports CynoDor.Project.ManagementData.Config
 Imports CynoDor.Shared.Error
 Imports CynoDor.Contracts.Developer
@@ -28,7 +29,7 @@ Partial Public Class KarteiBL
 
 #Region "GetDataValue"
 
-    Public Function GetDataValue(ByVal controlInfo As IGcfControlInfo) As Object Implements IKarteiBl.GetDataValue
+    Public Function GetDataValue(ByVal controlInfo As IGcfControlInfo) As Object
         Try
             Select Case controlInfo.Typ
                 Case "Label"
@@ -65,7 +66,7 @@ Partial Public Class KarteiBL
 
 #Region "SetDataValue"
 
-    Public Function SetDataValue(ByVal controlInfo As IGcfControlInfo, ByRef value As String, ByRef exeptionMessage As String) As String Implements IKarteiBl.SetDataValue
+    Public Function SetDataValue(ByVal controlInfo As IGcfControlInfo, ByRef value As String, ByRef exeptionMessage As String) As String
         Select Case controlInfo.Typ
             Case "EditBox", "BrowseBox", "BrowseFileBox", "CheckBox", "DropList", "MultiTextBox"
                 ' In read-only mode no events are raised and the stored value is returned
@@ -104,7 +105,7 @@ Partial Public Class KarteiBL
 #End Region
 
 #Region "SetTableDataValue"
-    Public Function SetTableDataValue(ByVal controlInfo As GcfControlInfo, ByVal valRow As DataRow, ByRef exeptionMessage As String) As String Implements IKarteiBl.SetTableDataValue
+    Public Function SetTableDataValue(ByVal controlInfo As GcfControlInfo, ByVal valRow As DataRow, ByRef exeptionMessage As String) As String
         Dim stopSetValue As Boolean
         ' Cancellation is checked before the control type, so a cancelled call returns Nothing
         ' even for an unsupported type.
@@ -153,7 +154,7 @@ Partial Public Class KarteiBL
     ''' Only the dialog's key column is checked. Nothing is returned when the value is unchanged or
     ''' unique.
     ''' </summary>
-    Public Function CheckPrimaryKey(ByVal ctlInfo As GcfControlInfo, ByVal value As Object) As String Implements IKarteiBl.CheckPrimaryKey
+    Public Function CheckPrimaryKey(ByVal ctlInfo As GcfControlInfo, ByVal value As Object) As String
         Dim dt As DataTable
         Dim originalValue As String
         If DlgInfo.Schluesselspalte = ctlInfo.DbSpalte Then
@@ -257,7 +258,7 @@ Partial Public Class KarteiBL
 
 #Region "GetHeaderValues"
 
-    Public Function GetFirstHeaderValues(ByRef titleColumnName As String, ByRef lfdNrColumnName As String, ByVal nCount As Integer, ByRef existMore As Boolean) As DataTable Implements IKarteiBl.GetFirstHeaderValues
+    Public Function GetFirstHeaderValues(ByRef titleColumnName As String, ByRef lfdNrColumnName As String, ByVal nCount As Integer, ByRef existMore As Boolean) As DataTable
         Dim titleExpression As String
         Dim max As Integer
         Dim dt As DataTable
@@ -298,7 +299,7 @@ Partial Public Class KarteiBL
         Return dt
     End Function
 
-    Public Function GetHeaderValues(ByRef titleColumnName As String, ByRef lfdNrColumnName As String) As DataTable Implements IKarteiBl.GetHeaderValues
+    Public Function GetHeaderValues(ByRef titleColumnName As String, ByRef lfdNrColumnName As String) As DataTable
         ' Passing 0 loads all rows.
         Return GetFirstHeaderValues(titleColumnName, lfdNrColumnName, 0, Nothing)
 
@@ -356,7 +357,7 @@ Partial Public Class KarteiBL
 
 #Region "GetBrowseBoxValues"
 
-    Public Function GetBrowseBoxValues(ByVal controlInfo As GcfControlInfo) As ArrayList Implements IKarteiBl.GetBrowseBoxValues
+    Public Function GetBrowseBoxValues(ByVal controlInfo As GcfControlInfo) As ArrayList
         Dim tab As String = controlInfo.GetFunktionItemValue(IGcfControlInfo.ItemNameEnum.ListTable)
         Dim col As String = controlInfo.GetFunktionItemValue(IGcfControlInfo.ItemNameEnum.ListField)
         ' If either list item is empty, both fall back to the dialog's own table and column.
@@ -370,7 +371,7 @@ Partial Public Class KarteiBL
 
 #Region "GetDropListValues"
 
-    Public Function GetDropListValues(ByVal controlInfo As GcfControlInfo) As IEnumerable(Of ListBoxItem) Implements IKarteiBl.GetDropListValues
+    Public Function GetDropListValues(ByVal controlInfo As GcfControlInfo) As IEnumerable(Of ListBoxItem)
         Dim listid As String = controlInfo.GetFunktionItemValue(IGcfControlInfo.ItemNameEnum.ListId)
         Dim id As Long
         ' An empty or non-numeric ListId leaves id at 0.
@@ -422,7 +423,7 @@ Partial Public Class KarteiBL
         Return info
     End Function
 
-    Public Function GetDropTableValues(ByVal drpInfo As DropTableInfo, ByVal dbSpalte As String, ByVal initKartei As Boolean, ByRef hasAlreadyInit As Boolean) As DataTable Implements IKarteiBl.GetDropTableValues
+    Public Function GetDropTableValues(ByVal drpInfo As DropTableInfo, ByVal dbSpalte As String, ByVal initKartei As Boolean, ByRef hasAlreadyInit As Boolean) As DataTable
         Dim dt As DataTable
         Dim link As LinkInfo
 

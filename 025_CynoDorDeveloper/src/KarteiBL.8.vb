@@ -1,7 +1,9 @@
 Imports CynoDor.Contracts
-Imports CynoDor.Contracts.Data.Tables.ILink
+Imports LinkInfo = CynoDor.Contracts.Data.Tables.ILink.LinkInfo
 Imports CynoDor.Contracts.Developer
-Imports CynoDor.Contracts.Developer.IKarteiBl
+Imports SenderFunctionEnum = CynoDor.Contracts.Developer.IKarteiBl.SenderFunctionEnum
+Imports AddDataEventArgs = CynoDor.Contracts.Developer.IKarteiBl.AddDataEventArgs
+Imports SaveDataEventArgs = CynoDor.Contracts.Developer.IKarteiBl.SaveDataEventArgs
 Imports CynoDor.Contracts.Gis
 Imports CynoDor.Data
 Imports CynoDor.Developer.KarteiControl
@@ -23,7 +25,7 @@ Partial Public Class KarteiBL
     ''' </summary>
     ''' <param name="controlInfo"></param>
     ''' <remarks></remarks>
-    Public Sub AddDialogBoxValue(controlInfo As GcfControlInfo) Implements IKarteiBl.AddDialogBoxValue
+    Public Sub AddDialogBoxValue(controlInfo As GcfControlInfo)
         Dim innerDialogCtrlId As Integer
         '  Speichern in inneren Dialog, falls enthalten
         innerDialogCtrlId = CInt(GetInnerDialogCtrlId(controlInfo.Id))
@@ -106,7 +108,7 @@ Partial Public Class KarteiBL
     ''' <param name="index"></param>
     ''' <param name="currentRow"></param>
     ''' <remarks></remarks>
-    Public Sub EditDialogBoxValue(controlInfo As GcfControlInfo, index As Integer, currentRow As DataRow) Implements IKarteiBl.EditDialogBoxValue
+    Public Sub EditDialogBoxValue(controlInfo As GcfControlInfo, index As Integer, currentRow As DataRow)
         Dim innerDialogCtrlId As Integer
         '  Speichern in inneren Dialog, falls enthalten
         innerDialogCtrlId = CInt(GetInnerDialogCtrlId(controlInfo.Id))
@@ -149,7 +151,7 @@ Partial Public Class KarteiBL
     ''' <param name="index"></param>
     ''' <param name="currentRow">Datensatz für GetSubKarteiBl</param>
     ''' <remarks></remarks>
-    Public Sub DeleteDialogBoxValue(controlInfo As GcfControlInfo, index As Integer, currentRow As DataRow) Implements IKarteiBl.DeleteDialogBoxValue
+    Public Sub DeleteDialogBoxValue(controlInfo As GcfControlInfo, index As Integer, currentRow As DataRow)
         Dim isCancel As Boolean = False
         ' Ansonsten Fehler, wenn vorhanden
         DataGis.Table(TmpSubdlgSelection).Close()
@@ -185,7 +187,7 @@ Partial Public Class KarteiBL
     ''' Wird von Edit- und Deleteknopf benötigt (nicht von DialogHome und DialogEnd-Buttons)
     ''' </remarks>
     Public Sub DialogBoxIndexChanged(controlInfo As GcfControlInfo, index As Integer, ctlIsActive As Boolean,
-                                      currentRow As DataRow) Implements IKarteiBl.DialogBoxIndexChanged
+                                      currentRow As DataRow)
         Dim innerDialogCtrlId As Integer
         '  Speichern in inneren Dialog, falls enthalten
         innerDialogCtrlId = CInt(GetInnerDialogCtrlId(controlInfo.Id))
@@ -208,7 +210,7 @@ Partial Public Class KarteiBL
     ''' <param name="index"></param>
     ''' <param name="currentRow"></param>
     ''' <remarks></remarks>
-    Public Sub SelectInMap(controlInfo As GcfControlInfo, index As Integer, currentRow As DataRow) Implements IKarteiBl.SelectInMap
+    Public Sub SelectInMap(controlInfo As GcfControlInfo, index As Integer, currentRow As DataRow)
         DialogBoxHandler(controlInfo, index, DialogBoxHandlerType.IndexChangedWithSelection, currentRow)
     End Sub
 
@@ -334,7 +336,7 @@ Partial Public Class KarteiBL
 
     Public Function GetDialogBoxValues(controlInfo As GcfControlInfo,
                                        ByRef columns As List(Of GcfDialogInfo.Column),
-                                       reload As Boolean) As DataTable Implements IKarteiBl.GetDialogBoxValues
+                                       reload As Boolean) As DataTable
         ' DataSource setzen, ein bischen ColumnMatrix füllen
         Dim tableCount As Integer
         Dim dataTbl As DataTable = Nothing
@@ -394,7 +396,7 @@ Partial Public Class KarteiBL
     ''' <summary>
     ''' Wird benötigt um neue Dokumente per Doppelklick anzufügen
     ''' </summary>
-    Public Sub AddDocumentBoxValue(controlInfo As GcfControlInfo) Implements IKarteiBl.AddDocumentBoxValue
+    Public Sub AddDocumentBoxValue(controlInfo As GcfControlInfo)
         Dim mainTab As DataTable = GetMainDataTable()
         ' Achtung: Attribut Dokumenteliste befindet sich in Selektions-/KarteiDataSet, aber nicht in Basisdatentabelle[!]
         Dim selName As String = GetSelectionNameControl(controlInfo)
@@ -419,7 +421,7 @@ Partial Public Class KarteiBL
     ''' </summary>
     ''' <param name="controlInfo"></param>
     ''' <returns></returns>
-    Public Function GetDocumentBoxValues(controlInfo As GcfControlInfo, ByRef colList As List(Of GcfDialogInfo.Column)) As DataTable Implements IKarteiBl.GetDocumentBoxValues
+    Public Function GetDocumentBoxValues(controlInfo As GcfControlInfo, ByRef colList As List(Of GcfDialogInfo.Column)) As DataTable
         colList = controlInfo.GetColumns()
 
         Dim selName As String = GetSelectionNameControl(controlInfo)
@@ -478,7 +480,7 @@ Partial Public Class KarteiBL
         Return docuPath
     End Function
 
-    Public Function GetDocumentBoxFile(controlInfo As GcfControlInfo, index As Integer) As String Implements IKarteiBl.GetDocumentBoxFile
+    Public Function GetDocumentBoxFile(controlInfo As GcfControlInfo, index As Integer) As String
         Dim selName As String = GetSelectionNameControl(controlInfo)
         Dim dwList As DataView = KarteiDataSet.Tables(selName).DefaultView
         ' Hinweis: KarteiDataSet.Tables(selTbl).Columns(0).ColumnName erstzen durch nachTable.Column(1).Name
@@ -525,7 +527,7 @@ Partial Public Class KarteiBL
         End If
     End Function
 
-    Public Sub DocumentBoxIndexChanged(controlInfo As GcfControlInfo, index As Integer, ctlIsActive As Boolean) Implements IKarteiBl.DocumentBoxIndexChanged
+    Public Sub DocumentBoxIndexChanged(controlInfo As GcfControlInfo, index As Integer, ctlIsActive As Boolean)
         'Verändern der Imagebox
         Dim pictureBoxId As Integer = CInt(Val(controlInfo.GetFunktionItemValue(IGcfControlInfo.ItemNameEnum.Itm_10)))
         If pictureBoxId > 0 Then
@@ -573,7 +575,7 @@ Partial Public Class KarteiBL
     ''' </summary>
     ''' <param name="ctlInfo"></param>
     ''' <returns></returns>
-    Public Function GetPictureBoxFilePath(ctlInfo As GcfControlInfo) As String Implements IKarteiBl.GetPictureBoxFilePath
+    Public Function GetPictureBoxFilePath(ctlInfo As GcfControlInfo) As String
         ' Only PictureBox controls are allowed. The path is read from row 0 of the current
         ' selection.
         If ctlInfo.Typ <> "PictureBox" Then
@@ -592,7 +594,7 @@ Partial Public Class KarteiBL
     ''' <param name="index"></param>
     ''' <returns></returns>
     ''' <remarks>Lesen ohne Datenbanktreiber</remarks>
-    Public Function GetPictureBoxFilePathFromTable(ctlInfo As GcfControlInfo, tableName As String, index As Integer) As String Implements IKarteiBl.GetPictureBoxFilePathFromTable
+    Public Function GetPictureBoxFilePathFromTable(ctlInfo As GcfControlInfo, tableName As String, index As Integer) As String
         Dim dbCol As String = ""
         ' The current selection uses the control's own DbSpalte column, and other tables use
         ' the column named in Itm_11.
@@ -620,7 +622,7 @@ Partial Public Class KarteiBL
         Return imgPath.Trim
     End Function
 
-    Public Function GetPictureBoxFilePath(ctlInfo As GcfControlInfo, tableName As String, index As Integer) As String Implements IKarteiBl.GetPictureBoxFilePath
+    Public Function GetPictureBoxFilePath(ctlInfo As GcfControlInfo, tableName As String, index As Integer) As String
         ' Unterscheidung zwischen verschiedenen Situationen (GIS):
         ' Wenn in Tabelle eine mappable Tabelle geöffnet ist, die Datenbanksätze zuordnet, zu denen Bildpfade vorhanden sind,
         ' kann direkt auf Datenbank zugegriffen werden (GetRawValue[...]) oder wenn die Selectionsnamen noch bekannt sind
@@ -712,7 +714,7 @@ Partial Public Class KarteiBL
     ''' <param name="controlInfo">Info</param>
     ''' <param name="selname">Selektionsname (nicht Tabellenname) der Tabelle wo die Suchergebnisse stehen</param>
     ''' <returns></returns>
-    Public Function DialogButtonHandler(controlInfo As GcfControlInfo, ByRef selname As String) As KarteiBL Implements IKarteiBl.DialogButtonHandler
+    Public Function DialogButtonHandler(controlInfo As GcfControlInfo, ByRef selname As String) As KarteiBL
         Dim linkInfos As LinkInfo() = GetDialogBoxLinkInfo(controlInfo)
         If linkInfos IsNot Nothing Then
 

@@ -21,7 +21,7 @@ Partial Public Class KarteiBL
 #Region "linkbox"
 
     'gibt DataTable zur aktuellen linkbox-seletion zurück
-    Public Function GetLinkBoxDataTable(controlInfo As Project.ManagementData.Config.GcfControlInfo, ByRef keyColName As String) As DataTable Implements IKarteiBl.GetLinkBoxDataTable
+    Public Function GetLinkBoxDataTable(controlInfo As Project.ManagementData.Config.GcfControlInfo, ByRef keyColName As String) As DataTable
 
         If controlInfo.Typ <> "LinkBox" Then Throw New ArgumentException(String.Format(CynoDor.Resources.Resources.ERR_0038, "LinkBox"), "controlInfo")
 
@@ -64,7 +64,7 @@ Partial Public Class KarteiBL
     End Function
 
     'setzt DataTable von aktueller linkbox-selection auf entsprechende Tabelle
-    Public Sub SetLinkBoxDataTable(controlInfo As Project.ManagementData.Config.GcfControlInfo, dtLinkBox As DataTable) Implements IKarteiBl.SetLinkBoxDataTable
+    Public Sub SetLinkBoxDataTable(controlInfo As Project.ManagementData.Config.GcfControlInfo, dtLinkBox As DataTable)
 
         Dim table As String = SelectionNameManager.GetBaseTableName(dtLinkBox.TableName)
         DataGIS.Table(table).SaveDataTable(dtLinkBox)
@@ -80,14 +80,14 @@ Partial Public Class KarteiBL
 
     'gibt current Value aktuelle Selektion zurück
     'd.h. linkbox-wert im Detail Table)
-    Public Function GetLinkBoxCurrentValue(controlInfo As Project.ManagementData.Config.GcfControlInfo) As Integer Implements IKarteiBl.GetLinkBoxCurrentValue
+    Public Function GetLinkBoxCurrentValue(controlInfo As Project.ManagementData.Config.GcfControlInfo) As Integer
         ' Val yields 0 for an empty or non-numeric cell, so no link gives 0.
         Dim result As Integer = CInt(Val(GetCurrentValue(controlInfo.DbSpalte)))
         Return result
     End Function
 
     'setzt linkbox-wert im HauptTable 
-    Public Sub SetLinkBoxCurrentValue(controlInfo As Project.ManagementData.Config.GcfControlInfo, newValue As Integer, ByRef exeptionMsg As String) Implements IKarteiBl.SetLinkBoxCurrentValue
+    Public Sub SetLinkBoxCurrentValue(controlInfo As Project.ManagementData.Config.GcfControlInfo, newValue As Integer, ByRef exeptionMsg As String)
 
         Dim intOldValue As Integer = GetLinkBoxCurrentValue(controlInfo)
         ' An unchanged value causes no save and no refresh.
@@ -109,7 +109,7 @@ Partial Public Class KarteiBL
     End Sub
 
     'gibt DataTable zur aktuellen linkbox-selection zurück
-    Public Function GetLinkBoxValues(controlInfo As Project.ManagementData.Config.GcfControlInfo) As DataTable Implements IKarteiBl.GetLinkBoxValues
+    Public Function GetLinkBoxValues(controlInfo As Project.ManagementData.Config.GcfControlInfo) As DataTable
 
         CreateSingleControlSelection(controlInfo)
         Dim selName As String = GetSelectionNameControl(controlInfo)
@@ -123,7 +123,7 @@ Partial Public Class KarteiBL
 
     End Function
 
-    Public Function GetTreeBoxDataTable(controlInfo As Project.ManagementData.Config.GcfControlInfo) As DataTable Implements IKarteiBl.GetTreeBoxDataTable
+    Public Function GetTreeBoxDataTable(controlInfo As Project.ManagementData.Config.GcfControlInfo) As DataTable
 
         Dim baseTable As String = controlInfo.GetFunktionItemValue(Contracts.Developer.IGcfControlInfo.ItemNameEnum.TreeBoxBaseTable)
 
@@ -151,7 +151,7 @@ Partial Public Class KarteiBL
 #Region "save / delete / ok "
 
     'Funktion zur Datensatzübernahme 
-    Public Function DataHasChanges(ignoreDeleted As Boolean) As Boolean Implements IKarteiBl.DataHasChanges
+    Public Function DataHasChanges(ignoreDeleted As Boolean) As Boolean
 
         Dim result As Boolean
 
@@ -175,14 +175,14 @@ Partial Public Class KarteiBL
 
     End Function
 
-    Public Sub CommitMaintable() Implements IKarteiBl.CommitMaintable
+    Public Sub CommitMaintable()
         Dim sel = GetCurrentGraphikTableSelectionName
         sel = SelectionNameManager.GetBaseTableName(sel)
         DataGIS.Table(sel).Commit()
     End Sub
 
     'Datensatz in Datenbank speichern
-    Public Sub SaveData(unlock As Boolean, ByRef e As IKarteiBl.SaveDataEventArgs) Implements IKarteiBl.SaveData
+    Public Sub SaveData(unlock As Boolean, ByRef e As IKarteiBl.SaveDataEventArgs)
         Dim hasChanges As Boolean = False
         Dim ex As Exception = Nothing
         ' Read-only dialogs only save the multi editor box; no lock is taken.
@@ -249,13 +249,13 @@ Partial Public Class KarteiBL
         End If
     End Sub
 
-    Public Function MultiEditorBoxHasChanges() As Boolean Implements IKarteiBl.MultiEditorBoxHasChanges
+    Public Function MultiEditorBoxHasChanges() As Boolean
 
         Return MultiEditorBoxBL IsNot Nothing AndAlso MultiEditorBoxBL.DataSetHasChanges()
 
     End Function
 
-    Public Sub MultiEditorBoxSaveChanges() Implements IKarteiBl.MultiEditorBoxSaveChanges
+    Public Sub MultiEditorBoxSaveChanges()
 
         MultiEditorBoxBL.SaveInnerDialog(0)
 
@@ -293,7 +293,7 @@ Partial Public Class KarteiBL
         RaiseEvent SaveOuterDialog()
     End Sub
 
-    Public Sub ApplyData(ByRef e As IKarteiBl.SaveDataEventArgs) Implements IKarteiBl.ApplyData
+    Public Sub ApplyData(ByRef e As IKarteiBl.SaveDataEventArgs)
         ' Saving goes through FetchRecord at the current position.
         FetchRecord(DataPosition, e)
     End Sub
@@ -310,7 +310,7 @@ Partial Public Class KarteiBL
 
     End Sub
 
-    Public Sub DeleteClicked(ByRef cancel As Boolean) Implements IKarteiBl.DeleteClicked
+    Public Sub DeleteClicked(ByRef cancel As Boolean)
         RaiseEvent BeforeObjectDelete(cancel)
         If cancel Then Exit Sub
 
@@ -329,7 +329,7 @@ Partial Public Class KarteiBL
     'alle Änderungen werden übernommen
     'Neuer Satz wird aufgenommen
     '********************************************************
-    Public Sub OkClicked(ByRef cancel As Boolean) Implements IKarteiBl.OkClicked
+    Public Sub OkClicked(ByRef cancel As Boolean)
 
         cancel = False
 
@@ -347,7 +347,7 @@ Partial Public Class KarteiBL
 
     End Sub
 
-    Public Sub ShowHistory() Implements IKarteiBl.ShowHistory
+    Public Sub ShowHistory()
         If HasHistory Then HistoryBL.Show()
     End Sub
 
@@ -390,27 +390,27 @@ Partial Public Class KarteiBL
 
 #Region "specialButton"
 
-    Public Sub RollbackMainTable() Implements IKarteiBl.RollbackMainTable
+    Public Sub RollbackMainTable()
         Dim sel = GetCurrentGraphikTableSelectionName
         sel = SelectionNameManager.GetBaseTableName(sel)
         DataGIS.Table(sel).Rollback()
     End Sub
 
-    Public Function GetSpecialButtonPicIndex(controlInfo As Project.ManagementData.Config.GcfControlInfo) As Integer Implements IKarteiBl.GetSpecialButtonPicIndex
+    Public Function GetSpecialButtonPicIndex(controlInfo As Project.ManagementData.Config.GcfControlInfo) As Integer
         ' A missing or non-numeric index gives 0.
         Dim picIndex As Integer = CInt(Val(controlInfo.GetFunktionItemValue(Contracts.Developer.IGcfControlInfo.ItemNameEnum.SpecialButtonPicIndex)))
 
         Return picIndex
     End Function
 
-    Public Function GetSpecialButtonEnabled(controlInfo As Project.ManagementData.Config.GcfControlInfo) As Boolean Implements IKarteiBl.GetSpecialButtonEnabled
+    Public Function GetSpecialButtonEnabled(controlInfo As Project.ManagementData.Config.GcfControlInfo) As Boolean
         Dim result As Boolean = False
         Dim cmd As String = controlInfo.GetFunktionItemValue(Contracts.Developer.IGcfControlInfo.ItemNameEnum.SpecialButtonExecuteMethod)
         RaiseEvent SpecialButtonGetEnabled(controlInfo, result)
         Return result
     End Function
 
-    Public Function GetSpecialButtonCaption(controlInfo As Project.ManagementData.Config.GcfControlInfo) As String Implements IKarteiBl.GetSpecialButtonCaption
+    Public Function GetSpecialButtonCaption(controlInfo As Project.ManagementData.Config.GcfControlInfo) As String
         Dim caption As String = Nothing
         RaiseEvent SpecialButtonGetCaption(controlInfo, caption)
         ' For a String, = Nothing is also true for "", so an empty caption falls back to Text1.
@@ -420,21 +420,21 @@ Partial Public Class KarteiBL
         Return caption
     End Function
 
-    Public Sub SpecialButtonHandler(controlInfo As Project.ManagementData.Config.GcfControlInfo) Implements IKarteiBl.SpecialButtonHandler
+    Public Sub SpecialButtonHandler(controlInfo As Project.ManagementData.Config.GcfControlInfo)
         RaiseEvent SpecialButtonExecute(controlInfo)
     End Sub
 
-    Public Function GetObjectButtonEnabled() As Boolean Implements IKarteiBl.GetObjectButtonEnabled
+    Public Function GetObjectButtonEnabled() As Boolean
         Return DataGIS.Table(TmpObjectSelection).Open
     End Function
 
-    Public Sub UpdatePufferObject() Implements IKarteiBl.UpdatePufferObject
+    Public Sub UpdatePufferObject()
         Dim sel = GetCurrentGraphikTableSelectionName
         DataGIS.Table(sel).UpdateTableObjectWithFirstSelTabObject(TmpObjectSelection)
         ObjectHasChanged = True
     End Sub
 
-    Public Sub DeletePufferobject() Implements IKarteiBl.DeletePufferobject
+    Public Sub DeletePufferobject()
         ' The base table name is read before the rows are deleted and the table closed; that table
         ' is committed afterwards.
         Dim sel As String = DataGIS.Table(TmpObjectSelection).GetRawValue("Basename", 0)
@@ -443,7 +443,7 @@ Partial Public Class KarteiBL
         DataGIS.Table(sel).Commit()
     End Sub
 
-    Public ReadOnly Property PuffertObjectTabelIsReadonly As Boolean Implements IKarteiBl.PuffertObjectTabelIsReadonly
+    Public ReadOnly Property PuffertObjectTabelIsReadonly As Boolean
         Get
             Return DataGIS.Table(TmpObjectSelection).ReadOnly
         End Get
@@ -453,7 +453,7 @@ Partial Public Class KarteiBL
 
 #Region "CommandButton"
 
-    Public Sub CommandButtonHandler(controlInfo As Project.ManagementData.Config.GcfControlInfo) Implements IKarteiBl.CommandButtonHandler
+    Public Sub CommandButtonHandler(controlInfo As Project.ManagementData.Config.GcfControlInfo)
         ' With SaveData set, the record is saved before and after the command, so the command sees
         ' stored data and its results are reloaded.
         Dim savedata = controlInfo.GetFunktionItemValue(Contracts.Developer.IGcfControlInfo.ItemNameEnum.SaveData).ToBool()
@@ -490,7 +490,7 @@ Partial Public Class KarteiBL
 
 #Region "cleanup"
 
-    Public Sub CleanUp() Implements IKarteiBl.CleanUp
+    Public Sub CleanUp()
 
         ' Temporary selection tables of this dialog and its functions are closed first.
         For Each t In SelectionNameManager.GetTempTableNames
@@ -529,12 +529,12 @@ Partial Public Class KarteiBL
 
 #End Region
 
-    Public Sub FetchfirstcfgAdresse() Implements IKarteiBl.FetchfirstcfgAdresse
+    Public Sub FetchfirstcfgAdresse()
     End Sub
 
 #Region "refresh modified tables"
 
-    Public Sub RefreshModifiedTables(Optional additionalTables As List(Of String) = Nothing) Implements IKarteiBl.RefreshModifiedTables
+    Public Sub RefreshModifiedTables(Optional additionalTables As List(Of String) = Nothing)
         Info.Debug.Write($"RefreshModifiedTables Start", "karteiBL")
 
         Dim modifiedTables = SelectionNameManager.GetModifiedTableNames()
@@ -580,7 +580,7 @@ Partial Public Class KarteiBL
         If ParentSelNameManager IsNot Nothing Then ParentSelNameManager.AddModifiedTable(tableName)
     End Sub
 
-    Public Sub AddModifiedTablesToRefresh(tableNames As List(Of String)) Implements IKarteiBl.AddModifiedTablesToRefresh
+    Public Sub AddModifiedTablesToRefresh(tableNames As List(Of String))
         SelectionNameManager.AddModifiedTables(tableNames)
         If ParentSelNameManager IsNot Nothing Then ParentSelNameManager.AddModifiedTables(tableNames)
     End Sub
@@ -610,16 +610,16 @@ Partial Public Class KarteiBL
 
 #End Region
 
-    Public Sub DialogDataRefreshed() Implements IKarteiBl.DialogDataRefreshed
+    Public Sub DialogDataRefreshed()
 
         RaiseEvent AfterDialogDataRefreshed()
     End Sub
 
-    Public Sub DialogOpened() Implements IKarteiBl.DialogOpened
+    Public Sub DialogOpened()
         RaiseEvent AfterDialogOpen()
     End Sub
 
-    Public Sub DialogClosed() Implements IKarteiBl.DialogClosed
+    Public Sub DialogClosed()
         RaiseEvent AfterDialogClosed()
     End Sub
 

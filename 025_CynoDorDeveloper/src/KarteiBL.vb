@@ -40,11 +40,11 @@ Partial Public Class KarteiBL : Implements IKarteiBl
     Public Event RunMapBasicAutokartei As RunMapBasicAutokarteiEventHandler
     Public Event AlterTabBoxPageTitleEvent As AlterTabBoxPageTitleEventEventHandler
     Public Event YesOrNoDialog As YesOrNoDialogEventHandler
-    Public Event GetLinkInfos As GetLinkInfosEventHandler
+    Friend Event GetLinkInfos As GetLinkInfosEventHandler
     Public Event DataHasChanged As DataHasChangedEventHandler
     Public Event ShowPrimKeyDlg As ShowPrimKeyDlgEventHandler
     Public Event ShowMessage As ShowMessageEventHandler
-    Public Event RefreshSubSelection As RefreshSubSelectionEventHandler
+    Protected Event RefreshSubSelection As RefreshSubSelectionEventHandler
     ''' <summary>
     ''' The name of the temporary table whose presence marks a subdialog selection.
     ''' </summary>

@@ -1,9 +1,9 @@
 Imports System.IO
 Imports CynoDor.Contracts.Data.Tables
 Imports CynoDor.Contracts.Developer
-Imports CynoDor.Contracts.Developer.IGcfDialogInfo
+
 Imports CynoDor.Contracts.Gis
-Imports CynoDor.Contracts.Gis.IGisData
+
 Imports CynoDor.Data
 Imports CynoDor.Data.ADO
 Imports CynoDor.Gis.MapInfo

@@ -46,6 +46,33 @@ namespace Infragistics.Win.UltraWinEditors
 
         public void BeginInit() { }
         public void EndInit() { }
+
+        // The record card (025/027): editor buttons beside the text, their events, the check before leaving the editor.
+        public EditorButtonsCollection ButtonsRight { get; } = new EditorButtonsCollection();
+        public EditorButtonsCollection ButtonsLeft { get; } = new EditorButtonsCollection();
+        public event EventHandler<EditorButtonEventArgs> EditorButtonClick;
+        public event EventHandler<BeforeEditorButtonDropDownEventArgs> BeforeEditorButtonDropDown;
+        public event EventHandler<BeforeExitEditModeEventArgs> BeforeExitEditMode;
+
+        /// <summary>Presses the editor button: a drop-down button drops its control down, any button raises EditorButtonClick.</summary>
+        public void PerformButtonClick(EditorButtonBase button)
+        {
+            if (button is DropDownEditorButton dd)
+            {
+                var args = new BeforeEditorButtonDropDownEventArgs(dd, this);
+                BeforeEditorButtonDropDown?.Invoke(this, args);
+                if (!args.Cancel) dd.DropDown();
+            }
+            EditorButtonClick?.Invoke(this, new EditorButtonEventArgs(button, this));
+        }
+
+        protected override void OnValidating(CancelEventArgs e)
+        {
+            var args = new BeforeExitEditModeEventArgs(false, false);
+            BeforeExitEditMode?.Invoke(this, args);
+            e.Cancel = args.Cancel;
+            base.OnValidating(e);
+        }
     }
 
     public class UltraComboEditor : System.Windows.Forms.ComboBox, ISupportInitialize

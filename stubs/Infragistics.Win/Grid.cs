@@ -452,6 +452,7 @@ namespace Infragistics.Win.UltraWinGrid
         private IEnumerable<DataGridViewRow> DataRows => ((DataGridView)_grid).Rows.Cast<DataGridViewRow>().Where(r => !r.IsNewRow);
         public int Count => DataRows.Count();
         public UltraGridRow this[int index] => _grid.GetRow(((DataGridView)_grid).Rows[index]);
+        public UltraGridRow GetRowWithListIndex(int listIndex) => listIndex >= 0 && listIndex < Count ? this[listIndex] : null;
         public IEnumerator<UltraGridRow> GetEnumerator() => DataRows.Select(_grid.GetRow).ToList().GetEnumerator();
         IEnumerator IEnumerable.GetEnumerator() => GetEnumerator();
     }

@@ -1,4 +1,6 @@
+Imports CynoDor.Contracts
 Imports CynoDor.Contracts.Developer
+Imports CynoDor.Contracts.Developer.PlugIn
 Imports CynoDor.Contracts.Gis
 Imports CynoDor.Project.ManagementData
 Imports MapInfo.Types
@@ -12,6 +14,7 @@ Namespace Global.CynoDor
     ''' </summary>
     Public Class ApplicationInfoDev
         Inherits CynoDor.Project.Management.Shared.Globals
+        Implements IGlobals, IMessage, IProtocol, IDebug
 
         Protected Shared _info As ApplicationInfoDev
 
@@ -138,10 +141,94 @@ Namespace Global.CynoDor
         ''' The licence of a (sub-)configuration's application, checked by 040's LicenseBL (it throws when there is none
         ''' or it has expired).
         ''' </summary>
-        Public Overridable Sub CheckLicense(gcf As IGcfInfo)
+        Public Overridable Sub CheckLicense(gcf As CynoDor.Developer.Gcf)
             Dim licBl As New CynoDor.Project.Management.Shared.License.LicenseBL()
             licBl.CheckLicense(gcf.AppName, Nothing, False, False)
         End Sub
+
+#Region "IGlobals (the contracts' view of the context, for plug-ins)"
+
+        Private ReadOnly Property IGlobals_AppPath As String Implements IGlobals.AppPath
+            Get
+                Return AppPath
+            End Get
+        End Property
+
+        Private ReadOnly Property IGlobals_Message As IMessage Implements IGlobals.Message
+            Get
+                Return Me
+            End Get
+        End Property
+
+        Private ReadOnly Property IGlobals_Protocol As IProtocol Implements IGlobals.Protocol
+            Get
+                Return Me
+            End Get
+        End Property
+
+        Private ReadOnly Property IGlobals_Debug As IDebug Implements IGlobals.Debug
+            Get
+                Return Me
+            End Get
+        End Property
+
+        Private ReadOnly Property IAppInfo_AppName As String Implements IAppInfo.AppName
+            Get
+                Return AppName
+            End Get
+        End Property
+
+        Private ReadOnly Property IAppInfo_AppVersion As String Implements IAppInfo.AppVersion
+            Get
+                Return AppInfo.AppVersion
+            End Get
+        End Property
+
+        Private ReadOnly Property IAppInfo_LogPath As String Implements IAppInfo.LogPath
+            Get
+                Return AppInfo.LogPath
+            End Get
+        End Property
+
+        Private ReadOnly Property IAppInfo_ComputerName As String Implements IAppInfo.ComputerName
+            Get
+                Return ClientComputerName
+            End Get
+        End Property
+
+        Private ReadOnly Property IAppInfo_UserName As String Implements IAppInfo.UserName
+            Get
+                Return UserName
+            End Get
+        End Property
+
+        Private ReadOnly Property IAppInfo_SessionId As String Implements IAppInfo.SessionId
+            Get
+                Return AppInfo.SessionId
+            End Get
+        End Property
+
+        Private Sub IMessage_Show(ex As Exception) Implements IMessage.Show
+            Message.Show(ex)
+        End Sub
+
+        Private Sub IMessage_Show(ex As Exception, hWnd As IntPtr) Implements IMessage.Show
+            Message.Show(ex)
+        End Sub
+
+        Private Sub IProtocol_Write(ex As Exception) Implements IProtocol.Write
+            Protocol.Write(ex)
+        End Sub
+
+        Private Sub IDebug_Write(ex As Exception, Optional category As String = Nothing) Implements IDebug.Write
+            Debug.Write(ex, category)
+        End Sub
+
+        Private Sub IDebug_Write(message As String, Optional category As String = Nothing) Implements IDebug.Write
+            Debug.Write(message, category)
+        End Sub
+
+#End Region
 
     End Class
 

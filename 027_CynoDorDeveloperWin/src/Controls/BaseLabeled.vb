@@ -32,7 +32,7 @@ Partial Friend Class BaseLabeled
   ''' Docks to Fill only when the stored ControlDock item is exactly "Fill". Otherwise the layout
   ''' below sets the size.
   ''' </summary>
-  Sub New(ctlInfo As GcfControlInfo, karteiBL As Project.Management.Shared.KarteiBL)
+  Sub New(ctlInfo As GcfControlInfo, karteiBL As KarteiBL)
     MyBase.New(ctlInfo, karteiBL)
 
     ' Dieser Aufruf ist für den Windows Form-Designer erforderlich.

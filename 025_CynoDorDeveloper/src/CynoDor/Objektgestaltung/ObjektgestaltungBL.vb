@@ -9,7 +9,7 @@ Namespace Global.CynoDor.Objektgestaltung
     Friend Class ObjektgestaltungBL
 
         ''' <summary>Daten und Metadaten</summary>
-        Private ReadOnly _miDataGis As Data
+        Private ReadOnly _miDataGis As CynoDor.Gis.MapInfo.Data
 
         ''' <summary>Added for Compatibility with older LKMS</summary>
         Private ReadOnly _useOldObjektgestalung As Boolean
@@ -37,7 +37,7 @@ Namespace Global.CynoDor.Objektgestaltung
             ' check below raises the warning.
             Select Case gis.GisType
                 Case Contracts.Gis.IGis.GisType.MapInfo
-                    _miDataGis = TryCast(gis, Data)
+                    _miDataGis = TryCast(gis, CynoDor.Gis.MapInfo.Data)
                 Case Contracts.Gis.IGis.GisType.Mix
                     _miDataGis = TryCast(gis, CynoDor.Gis.Mix.Data).MiDataGis
             End Select

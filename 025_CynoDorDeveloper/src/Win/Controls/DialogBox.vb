@@ -9,7 +9,7 @@ Imports Infragistics.Win.UltraWinGrid
 Namespace Win.Controls
 Partial Friend Class DialogBox
     Inherits BaseBox
-    Implements CynoDor.Developer.IDeveloperDataControl
+    Implements CynoDor.IDeveloperDataControl
 
 
 #Region " Properties"
@@ -276,7 +276,7 @@ Partial Friend Class DialogBox
         End Try
     End Sub
 
-    Private Sub IDeveloperDataControl_InitializeData() Implements CynoDor.Developer.IDeveloperDataControl.InitializeData
+    Private Sub IDeveloperDataControl_InitializeData() Implements CynoDor.IDeveloperDataControl.InitializeData
         InitializeData()
     End Sub
 
@@ -307,7 +307,7 @@ Partial Friend Class DialogBox
         Me.DialogGrid.DataSource = Me.Dt
     End Sub
 
-    Private Sub IDeveloperDataControl_ResetData() Implements CynoDor.Developer.IDeveloperDataControl.ResetData
+    Private Sub IDeveloperDataControl_ResetData() Implements CynoDor.IDeveloperDataControl.ResetData
         ResetData()
     End Sub
 
