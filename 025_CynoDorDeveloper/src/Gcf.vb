@@ -582,7 +582,7 @@ Public Class Gcf
                     Dim relTable As DataTable = gisData.CreateTempTable("gmGroupTable", "tmpRelationen", String.Format("{0}={1} ", "GroupId", gisData.HandleQuotes(groupID.ToString))).GetDataTable
 
                     For Each row As DataRow In gcfTable.Rows
-                        Dim tableName As String = row.GetTrimmedRecValueS("TableName")
+                        Dim tableName As String = GetTrimmedRecValueS(row, "TableName")
 
                         relTable.DefaultView.RowFilter = String.Format("{0}={1}", "TableName", Tools.HQ(tableName))
 

@@ -10,4 +10,11 @@ Friend Module Globals
         End Get
     End Property
 
+    ''' <summary>The project-management application info (040) the context is built on.</summary>
+    Friend ReadOnly Property AppInfo As CynoDor.Project.Management.Shared.ApplicationInfo
+        Get
+            Return CynoDor.Project.Management.Shared.ApplicationInfo.GetInfo
+        End Get
+    End Property
+
 End Module

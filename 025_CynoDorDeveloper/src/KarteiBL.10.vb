@@ -203,7 +203,7 @@ Partial Public Class KarteiBL
 	''' <param name="value">'True' = readonly, 'False' = default set in cfg</param>
 	Public Sub SetControlReadOnlyByTrigger(ByVal trigger As Integer, ByVal value As Boolean) Implements IKarteiBl.SetControlReadOnlyByTrigger
 		Dim ctrlInfos As List(Of IGcfControlInfo) = GetControlInfosByTrigger(trigger)
-		If IsNull(ctrlInfos) Then Exit Sub
+		If ObjectExtensions.IsNull(ctrlInfos) Then Exit Sub
 
 		For Each ctrlInfo As IGcfControlInfo In ctrlInfos
 			RaiseEvent SetControlReadOnlyEvent(ctrlInfo.Id, value)
@@ -213,7 +213,7 @@ Partial Public Class KarteiBL
 	''' <param name="value">'True' = readonly, 'False' = default set in cfg</param>
 	Public Sub SetControlReadOnlyByDialogId(ByVal dialogId As Integer, ByVal value As Boolean) Implements IKarteiBl.SetControlReadOnlyByDialogId
 		Dim ctrlInfos As List(Of IGcfControlInfo) = GetControlInfosByDialogId(dialogId)
-		If IsNull(ctrlInfos) Then Exit Sub
+		If ObjectExtensions.IsNull(ctrlInfos) Then Exit Sub
 
 		For Each ctrlInfo As IGcfControlInfo In ctrlInfos
 			RaiseEvent SetControlReadOnlyEvent(ctrlInfo.Id, value)
@@ -236,7 +236,7 @@ Partial Public Class KarteiBL
 	''' <param name="visible">'True' = visible, 'False' = hide</param>
 	Public Sub SetControlVisibleByTrigger(ByVal trigger As Integer, ByVal visible As Boolean) Implements IKarteiBl.SetControlVisibleByTrigger
 		Dim ctrlInfos As List(Of IGcfControlInfo) = GetControlInfosByTrigger(trigger)
-		If IsNull(ctrlInfos) Then Exit Sub
+		If ObjectExtensions.IsNull(ctrlInfos) Then Exit Sub
 
 		For Each ctrlInfo As IGcfControlInfo In ctrlInfos
 			RaiseEvent SetControlVisibleEvent(ctrlInfo.Id, visible)
@@ -473,7 +473,7 @@ Partial Public Class KarteiBL
 					' The cascade goes deeper only if the linked table has a dialog with its
 					' own key column. The same old and new key values are passed on.
 					Dim linkedDlgInfo As GcfDialogInfo = Gcf.GetDialogInfo(forwardLinkedTable)
-					If IsNotNull(linkedDlgInfo) Then
+					If ObjectExtensions.IsNotNull(linkedDlgInfo) Then
 						updInfo.KeyCol = linkedDlgInfo.Schluesselspalte
 						If updInfo.KeyCol <> "" Then
 							UpdateKeyColumnsLoop(updInfo, arrTablesToCommit)
@@ -493,7 +493,7 @@ Partial Public Class KarteiBL
 
 		' KeyColumn
 		Dim tmpTable As IGisData.ITable = DataGis.CreateTempTable(updInfo.TabName, "tmpUpdateKeyCol", updInfo.KeyCol, updInfo.OldKeyValue, True)
-		If IsNotNull(tmpTable) Then
+		If ObjectExtensions.IsNotNull(tmpTable) Then
 			' The table is listed before the update, so a failing update is still rolled back.
 			arrTablesToCommit.Add(updInfo.TabName)
 
@@ -591,7 +591,7 @@ Partial Public Class KarteiBL
 					' The temp table holds the linked rows that match the parent rows in
 					' vonTabTmpName.
 					Dim tmpTable As IGisData.ITable = DataGis.CreateTempTable(vonTabTmpName, tmpTableName, linkInfo)
-					If IsNotNull(tmpTable) Then
+					If ObjectExtensions.IsNotNull(tmpTable) Then
 						' Recursing first lets deeper tables still read the key values in
 						' tmpTableName.
 						DeleteLinkedDataLoop(forwardLinkedTable, tmpTableName, arrTablesToCommit, loopCounter, fromFileCard)

@@ -1,7 +1,7 @@
 Imports CynoDor.Contracts.Developer
 Imports CynoDor.Contracts.Gis
 Imports ITable = CynoDor.Contracts.Gis.IGisData.ITable
-Imports IColumn = CynoDor.Contracts.Gis.IGisData.IColumn
+Imports IColumn = CynoDor.Contracts.Gis.IGisData.ITable.IColumn
 
 Imports CynoDor.Contracts.Data.Tables
 Imports LinkInfo = CynoDor.Contracts.Data.Tables.ILink.LinkInfo
@@ -49,7 +49,7 @@ Partial Public Class KarteiBL
 		If primaryKeys.IsNotNull AndAlso primaryKeys.Any(Function(x) x.Name = primaryKeyCol) Then
 			Return primaryKeyCol 			'aktuelle Tabelle hat Primary key relevant für GCF
 		End If
-			Dim primaryKeyValue As String = maintbl.GetRawValue(primaryKeyCol).ConvertToString
+			Dim primaryKeyValue As String = maintbl.GetRawValue(primaryKeyCol, 0).ConvertToString
            ' A key value of "0" or empty skips the duplicate check, and the column name is still
            ' returned.
            If primaryKeyValue <> "0" AndAlso primaryKeyValue <> "" Then
@@ -150,7 +150,7 @@ Partial Public Class KarteiBL
 					Dim row As DataRow = subDlgDt.NewRow
 					' The new row gets only the link key, taken from the first link's source
 					' column of the current graphic record.
-					Dim pk As String = CStr(DataGis.Table("tmpGrafikSelection").GetRawValue(linkInfos(0).VonTabKey)) ' SelectionTable
+					Dim pk As String = CStr(DataGis.Table("tmpGrafikSelection").GetRawValue(linkInfos(0).VonTabKey, 0)) ' SelectionTable
 					row(linkInfos(0).NachTabKey) = pk
 					subDlgDt.Rows.Add(row)
 					DataGis.Table(DlgInfo.Tabelle).SaveDataTable(subDlgDt)
@@ -215,7 +215,7 @@ Partial Public Class KarteiBL
                        Case CynoDor.Contracts.Gis.IGis.TableType.NOKIS
                            'Copy Selection from NOKIS to tmpKartei Table
                            DataGis.CreateTempTableFromSelection("tmpPrepareMainSelection1")
-                           SelectionNameManager.Add("tmpPrepareMainSelection1")
+                           SelectionNameManager.Add("tmpPrepareMainSelection1", "")
                        Case Else
                            ' The selection's base is NOKIS but this table is not. The rows are
                            ' copied via the key column into the table's own type, and the
@@ -224,12 +224,12 @@ Partial Public Class KarteiBL
                                'Copy Selection from tmpKartei3 Table to tmpKartei Table
                                DataGis.CreateTempTableFromSelection("tmpPrepareMainSelection1", DlgInfo.Schluesselspalte, selTbl.TableType)
                                DataGis.Selection.Set(selTbl.TableType, selTbl.Name)
-                               SelectionNameManager.Add("tmpPrepareMainSelection1")
+                               SelectionNameManager.Add("tmpPrepareMainSelection1", "")
                                SelectionNameManager.Add(DataGis.DefaultSelectionTableName, DlgInfo.Tabelle)
                            Else
                                'Copy Selection from tmpKartei3 Table to tmpKartei Table
                                DataGis.CreateTempTableFromSelection("tmpPrepareMainSelection1")
-                               SelectionNameManager.Add("tmpPrepareMainSelection1")
+                               SelectionNameManager.Add("tmpPrepareMainSelection1", "")
                            End If
                    End Select
 
@@ -244,7 +244,7 @@ Partial Public Class KarteiBL
                                If linkInfos.IsNotNull Then
                                    MainGis.GisData.CreateTempTable("tmpPrepareMainSelection1", "tmpPrepareMainSelection2", linkInfos) 'Aus MainDialog erzeugen
 
-                                   SelectionNameManager.Add("tmpPrepareMainSelection2")
+                                   SelectionNameManager.Add("tmpPrepareMainSelection2", "")
 
                                    If DataGis.Table("tmpPrepareMainSelection2").Rows.Count > 0 Then
                                        'Daten gefunden!
@@ -473,7 +473,7 @@ Partial Public Class KarteiBL
                    ' The key value stays empty when the key column is not part of the current
                    ' record's table.
                    If Not primaryKeyCol.IsEmpty AndAlso dt.Columns.Contains(primaryKeyCol) Then
-                       primaryKeyValue = CStr(tbl.GetRawValue(primaryKeyCol))
+                       primaryKeyValue = CStr(tbl.GetRawValue(primaryKeyCol, 0))
                    End If
                End If
            End If

@@ -48,6 +48,8 @@ Partial Public Class KarteiBL : Implements IKarteiBl
 
 #Region "MapInfo"
 
+    Private _MainGIS As IGisMain
+
     Public ReadOnly Property MainGis As IGisMain Implements IKarteiBl.MainGis
         Get
             Return _MainGIS

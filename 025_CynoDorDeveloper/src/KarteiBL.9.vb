@@ -159,7 +159,7 @@ Partial Public Class KarteiBL
             Dim mainDt = Me.GetMainDatatable()
             ' With ignoreDeleted, a deleted first main row counts as no change, and DataHasChanged
             ' is not raised.
-            If ISNOTNULL(mainDt) AndAlso mainDt.Rows.Count > 0 AndAlso Not mainDt.Rows(0).HasVersion(DataRowVersion.Current) Then
+            If ObjectExtensions.IsNotNull(mainDt) AndAlso mainDt.Rows.Count > 0 AndAlso Not mainDt.Rows(0).HasVersion(DataRowVersion.Current) Then
                 Return False
             End If
         End If

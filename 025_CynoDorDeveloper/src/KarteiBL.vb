@@ -64,10 +64,10 @@ Partial Public Class KarteiBL : Implements IKarteiBl
 
         ' These checks run before the lock is taken and outside the Try, so they are the only
         ' errors that reach the caller as exceptions.
-        If IsNull(gcfParam) Then
+        If ObjectExtensions.IsNull(gcfParam) Then
             Throw New NullReferenceException(String.Format(Resources.Resources.ERR_0022, "GCF"))
         End If
-        If IsNull(gis) Then
+        If ObjectExtensions.IsNull(gis) Then
             Throw New NullReferenceException(String.Format(Resources.Resources.ERR_0022, "GIS"))
         End If
 
@@ -106,7 +106,7 @@ Partial Public Class KarteiBL : Implements IKarteiBl
             Globals.Info.Debug.Write("BEFORE subSelExists", "KarteiBL InitBL")
             ' A subselection only counts when the temporary table exists and a table name was
             ' passed in. Otherwise the map selection drives the dialog.
-            subSelExists = IsNotNull(CynoDor.Extensions.GisExtensions.ToMiDataGis(DataGis).MiCommonGis.GetTable(TmpSubdlgSelection, False)) AndAlso IsNotNull(selectedTableName)
+            subSelExists = DataGis.Table(TmpSubdlgSelection).Open AndAlso ObjectExtensions.IsNotNull(selectedTableName)
             Globals.Info.Debug.Write("AFTER subSelExists", "KarteiBL InitBL")
 
             If Not subSelExists Then
@@ -133,7 +133,7 @@ Partial Public Class KarteiBL : Implements IKarteiBl
 
                             End If
 
-                            If IsNull(DlgInfo) Then
+                            If ObjectExtensions.IsNull(DlgInfo) Then
                                 ' -1 means the user declined. This is distinct from 0 (error) and
                                 ' 1 (opened).
                                 Return -1
@@ -164,10 +164,10 @@ Partial Public Class KarteiBL : Implements IKarteiBl
                     DlgInfo = Gcf.GetDialogInfoByGrafikTable(selectedTableName)
                 End If
 
-                If (IsNull(DlgInfo)) Then
+                If (ObjectExtensions.IsNull(DlgInfo)) Then
                     DlgInfo = Gcf.GetDialogInfoWithCondition(selectedTableName, TmpSubdlgSelection)
 
-                    If IsNull(DlgInfo) Then
+                    If ObjectExtensions.IsNull(DlgInfo) Then
                         'Falls kein dialogInfo gefunden wurde kann es sich um eine Erstellung eines Neuen Objektes handeln, oder das Vorliegen eines falschen Grafikobjektes
                         ' das Subdlg ist für das selektierte Objekt eventuell nicht zuständig.
 
@@ -199,12 +199,12 @@ Partial Public Class KarteiBL : Implements IKarteiBl
                                     selectedTableName = DataGis.Selection.BaseTableName
 
                                     InitObjektgestaltungBL()
-                                    If IsNotNull(ObjektgestaltungBL) Then
+                                    If ObjectExtensions.IsNotNull(ObjektgestaltungBL) Then
                                         ObjektgestaltungBL.SetAutoStyle(DlgInfo.AutoStyleSpalte, selectedTableName, DlgInfo.Tabelle)
                                     End If
 
                                 End If
-                                If IsNull(DlgInfo) Then
+                                If ObjectExtensions.IsNull(DlgInfo) Then
                                     Return -1
                                 End If
                             End If
@@ -234,7 +234,7 @@ Partial Public Class KarteiBL : Implements IKarteiBl
 
             Else
                 DlgInfo = Gcf.GetDialogInfo(dlgId)
-                If IsNull(DlgInfo) Then
+                If ObjectExtensions.IsNull(DlgInfo) Then
                     Throw New WarningException(String.Format(Resources.Resources.WRN_0009, dlgId, Gcf.FileName))
                 End If
             End If
@@ -290,7 +290,7 @@ Partial Public Class KarteiBL : Implements IKarteiBl
             ' The lock stays held when _AppLockBase is set. Otherwise it is released, and any
             ' caught exception is passed along so the lock handler can report it.
             If Not _AppLockBase Then  ' AppLock beenden; Ausnahme: für "Muss-Sperre" BZW. auch die GAnzen Pläne 
-                If IsNull(initErrmsg) Then
+                If ObjectExtensions.IsNull(initErrmsg) Then
                     SetApplicationLock(False, AppLockSender.InitBL)
                 Else
                     SetApplicationLock(False, AppLockSender.InitBL, initErrmsg)

@@ -180,7 +180,7 @@ Public Class MultiEditorGisPickerBL
     End If
 
     Dim tablelistLinks As New List(Of String)
-    For Each g As Group In Globals.AppInfo.Groups.Where(Function(g2) Not String.IsNullOrEmpty(g2.ConfigFileName))
+    For Each g As Project.ManagementData.Group In Globals.AppInfo.Groups.Where(Function(g2) Not String.IsNullOrEmpty(g2.ConfigFileName))
       Dim gcf = g.GetGcf()
       For Each tableName As String In gcf.GetDialogMainTables()
         ' A table named by several groups is tested only once.

@@ -243,7 +243,7 @@ Public Class PrintDataTablePdf
         Dim pdfCell As PdfPCell = New PdfPCell(New Phrase(value, headFont))
         pdfCell.Border = 0
         pdfCell.Colspan = 4
-        pdfCell.BackgroundColor = iTextSharp.text.Color.LIGHT_GRAY
+        pdfCell.BackgroundColor = iTextSharp.text.BaseColor.LightGray
         ' Returns a copy of the configured cell.
         Return New PdfPCell(pdfCell)
     End Function

@@ -110,4 +110,6 @@ Public Enum TableMetaDataKey
 	IsControlTable
 	UserDisplayWindow
 	UserRemoveWindow
+	' Name the record card (025, MultiEditorGisPickerBL) reads: the id of the picked object
+	IdField
 End Enum

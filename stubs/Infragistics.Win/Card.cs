@@ -47,8 +47,15 @@ namespace Infragistics.Win
         public bool CancellingEditOperation { get; }
     }
 
+    /// <summary>UI elements of an editor (the creation filter's view of it).</summary>
+    public class EditorWithTextUIElement : UIElement { public EditorWithTextUIElement() : base((Infragistics.Shared.ISelectableItem)null) { } }
+    public class EditorWithComboUIElement : UIElement { public EditorWithComboUIElement() : base((Infragistics.Shared.ISelectableItem)null) { } }
+    public class DropDownButtonUIElement : UIElement { public DropDownButtonUIElement() : base((Infragistics.Shared.ISelectableItem)null) { } }
+
     public class ValidateCheckStateEventArgs : EventArgs
     {
+        // the record card (025/027)
+        public CheckState NewCheckState { get; set; }
         public ValidateCheckStateEventArgs(CheckState newValue) { NewValue = newValue; }
         public CheckState NewValue { get; }
         public bool Cancel { get; set; }
@@ -76,7 +83,7 @@ namespace Infragistics.Win.UltraWinTabControl
         public bool Visible { get; set; } = true;
         public bool Enabled { get => TabPage.Enabled; set => TabPage.Enabled = value; }
         public int Index => TabControl == null ? -1 : TabControl.Tabs.IndexOf(this);
-        public bool Selected => TabControl != null && TabControl.SelectedTab == this;
+        public bool Selected { get => TabControl != null && TabControl.SelectedTab == this; set { if (value && TabControl != null) TabControl.SelectedTab = this; } }
         public bool Active => Selected;
         public UltraTabPageControl TabPage { get; internal set; }
         public UltraTabControl TabControl { get; internal set; }
@@ -152,6 +159,8 @@ namespace Infragistics.Win.UltraWinTabControl
     /// <summary>Tab control over WinForms' TabControl: UltraTabs, a shared controls page, active tab events.</summary>
     public class UltraTabControl : TabControl, ISupportInitialize
     {
+        // the record card (025/027)
+        public Color BackColorInternal { get => BackColor; set => BackColor = value; }
         private UltraTab _previous;
         private UltraTabSharedControlsPage _shared;
 
@@ -208,6 +217,11 @@ namespace Infragistics.Win.UltraWinTree
     /// <summary>A tree node over WinForms' TreeNode, with a key.</summary>
     public class UltraTreeNode : TreeNode
     {
+        // the record card (025/027)
+        public bool HasNodes => base.Nodes.Count > 0;
+        // the record card (025/027)
+        public bool Visible { get; set; } = true;
+        public void BringIntoView(bool includeChildren) => EnsureVisible();
         public UltraTreeNode() { }
         public UltraTreeNode(string key) { Key = key; Name = key ?? ""; }
         public UltraTreeNode(string key, string text) : this(key) { Text = text; }
@@ -236,8 +250,45 @@ namespace Infragistics.Win.UltraWinTree
         IEnumerator IEnumerable.GetEnumerator() => GetEnumerator();
     }
 
+    public enum ShowExpansionIndicator { Default, Always, Never, CheckOnDisplay, CheckOnExpand }
+    public enum SelectType { Default, None, Single, Extended, SingleAutoDrag, ExtendedAutoDrag }
+
+    public class Override
+    {
+        public SelectType SelectionType { get; set; }
+        public DefaultableBoolean AllowCopy { get; set; }
+        public DefaultableBoolean AllowCut { get; set; }
+        public DefaultableBoolean AllowDelete { get; set; }
+        public DefaultableBoolean AllowPaste { get; set; }
+        public ShowExpansionIndicator ShowExpansionIndicator { get; set; }
+        public Appearance NodeAppearance { get; set; } = new Appearance();
+    }
+
+    public class SelectedNodesCollection : IEnumerable<UltraTreeNode>
+    {
+        private readonly UltraTree _tree;
+        internal SelectedNodesCollection(UltraTree tree) { _tree = tree; }
+        private IEnumerable<UltraTreeNode> Items => _tree.SelectedNode is UltraTreeNode n ? new[] { n } : new UltraTreeNode[0];
+        public int Count => Items.Count();
+        public UltraTreeNode this[int index] => Items.ElementAt(index);
+        public void Clear() => _tree.SelectedNode = null;
+        public IEnumerator<UltraTreeNode> GetEnumerator() => Items.GetEnumerator();
+        IEnumerator IEnumerable.GetEnumerator() => GetEnumerator();
+    }
+
     public class UltraTree : TreeView, ISupportInitialize
     {
+        public Override Override { get; } = new Override();
+        public SelectedNodesCollection SelectedNodes => new SelectedNodesCollection(this);
+        /// <summary>Hit test: the node area at a point (its client area, or the expansion indicator left of the text).</summary>
+        public UIElement UIElement => new UIElement(p =>
+        {
+            var hit = HitTest(p);
+            if (hit.Node == null) return null;
+            if (hit.Location == TreeViewHitTestLocations.PlusMinus) return new ExpansionIndicatorUIElement();
+            var area = new NodeClientAreaUIElement();
+            return new UIElement((Infragistics.Shared.ISelectableItem)null) { Parent = area };
+        });
         public new UltraTreeNodesCollection Nodes => new UltraTreeNodesCollection(base.Nodes);
         public UltraTreeNode ActiveNode { get => SelectedNode as UltraTreeNode; set => SelectedNode = value; }
         public Appearance Appearance { get; set; } = new Appearance();
@@ -298,11 +349,13 @@ namespace Infragistics.Win.UltraWinToolTip
 
 namespace Infragistics.Win.Misc
 {
-    public enum GroupBoxViewStyle { Default, Office2000, OfficeXP, Office2003, Office, XP, VisualStudio, VisualStudio2005, Rectangular }
+    public enum GroupBoxViewStyle { Default, Office2007, Office2000, OfficeXP, Office2003, Office, XP, VisualStudio, VisualStudio2005, Rectangular }
     public enum GroupBoxBorderStyle { Default, None, Rectangular3D, RectangularSolid, HeaderSolid, RectangularInset }
 
     public class UltraGroupBox : System.Windows.Forms.GroupBox, ISupportInitialize
     {
+        // the record card (025/027)
+        public bool SupportThemes { get; set; }
         public GroupBoxViewStyle ViewStyle { get; set; }
         public GroupBoxBorderStyle BorderStyle { get; set; }
         public Appearance ContentAreaAppearance { get; set; } = new Appearance();
@@ -320,6 +373,9 @@ namespace Infragistics.Win.UltraWinMaskedEdit
     /// <summary>Masked editor: the input mask keeps its text; Value is the text (no mask engine).</summary>
     public class UltraMaskedEdit : System.Windows.Forms.TextBox
     {
+        // the record card (025/027)
+        public EmbeddableElementDisplayStyle DisplayStyle { get; set; }
+        public AlphaBlendMode AlphaBlendMode { get; set; }
         public string InputMask { get; set; }
         public EditAsType EditAs { get; set; }
         public MaskMode DataMode { get; set; }
@@ -352,6 +408,9 @@ namespace Infragistics.Win.UltraWinEditors
     /// <summary>An editor button that drops a control down (the control's owner button is found by FromControl).</summary>
     public class DropDownEditorButton : EditorButton
     {
+        // the record card (025/027)
+        public object Editor { get; set; }
+        public bool AutoFocus { get; set; }
         private static readonly Dictionary<Control, DropDownEditorButton> Owners = new Dictionary<Control, DropDownEditorButton>();
         private Control _control;
         public DropDownEditorButton() { }
@@ -412,6 +471,10 @@ namespace Infragistics.Win.UltraWinEditors
 
     public class UltraPictureBox : System.Windows.Forms.PictureBox, ISupportInitialize
     {
+        // the record card (025/027)
+        public Color BorderShadowColor { get; set; }
+        public int BorderShadowDepth { get; set; }
+        public bool DrawBorderShadow { get; set; }
         public Appearance Appearance { get; set; } = new Appearance();
         public UIElementBorderStyle BorderStyle2 { get; set; }
         public ScaleImage ScaleImage { get; set; }
@@ -421,6 +484,11 @@ namespace Infragistics.Win.UltraWinEditors
 
     public class UltraDateTimeEditor : DateTimePicker, ISupportInitialize
     {
+        // the record card (025/027)
+        public bool ReadOnly { get => !Enabled; set => Enabled = !value; }
+        public string MaskInput { get => CustomFormat; set { CustomFormat = value; Format = DateTimePickerFormat.Custom; } }
+        public EmbeddableElementDisplayStyle DisplayStyle { get; set; }
+        public ButtonDisplayStyle DropDownButtonDisplayStyle { get; set; }
         public object Value2 { get => Value; set { if (value is DateTime d) Value = d; } }
         public Appearance Appearance { get; set; } = new Appearance();
         public void BeginInit() { }
@@ -437,6 +505,7 @@ namespace Infragistics.Win.UltraWinGrid
     public enum ColumnStyle { Default, Edit, Image, CheckBox, DropDown, DropDownList, Button }
     public enum ColumnAutoSizeMode { Default, None, VisibleRows, SiblingRowsOnly, AllRowsInBand }
     public enum ViewStyle { SingleBand, MultiBand }
+    public enum UpdateMode { OnRowChange, OnCellChange, OnUpdate, OnRowChangeOrLostFocus, OnCellChangeOrLostFocus }
 
     public class InitializeRowEventArgs : EventArgs
     {
@@ -455,6 +524,8 @@ namespace Infragistics.Win.UltraWinGrid
     /// layout are those of a drop-down UltraGrid bound to the same list.</summary>
     public class UltraCombo : System.Windows.Forms.ComboBox, ISupportInitialize
     {
+        // the record card (025/027)
+        public new Size Padding { get => new Size(base.Padding.Left, base.Padding.Top); set => base.Padding = new Padding(value.Width, value.Height, value.Width, value.Height); }
         private readonly UltraGrid _grid = new UltraGrid();
         private UltraComboStyle _style;
         public new UltraComboStyle DropDownStyle

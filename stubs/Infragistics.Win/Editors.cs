@@ -8,6 +8,12 @@ namespace Infragistics.Win.UltraWinEditors
 {
     public class UltraTextEditor : System.Windows.Forms.TextBox, ISupportInitialize
     {
+        // the record card (025/027)
+        public bool ShowOverflowIndicator { get; set; }
+        // the record card (025/027)
+        public EmbeddableElementDisplayStyle DisplayStyle { get; set; }
+        public object Value { get => Text; set => Text = Convert.ToString(value); }
+        public void CloseEditorButtonDropDowns() { foreach (var b in ButtonsRight) (b as DropDownEditorButton)?.CloseUp(); }
         private Appearance _appearance = new Appearance();
 
         public UltraTextEditor() { _appearance.Changed += AppearanceChanged; }
@@ -77,6 +83,13 @@ namespace Infragistics.Win.UltraWinEditors
 
     public class UltraComboEditor : System.Windows.Forms.ComboBox, ISupportInitialize
     {
+        // the record card (025/027)
+        public bool ReadOnly { get => !Enabled; set => Enabled = !value; }
+        public Appearance Appearance { get; set; } = new Appearance();
+        public Appearance ItemAppearance { get; set; } = new Appearance();
+        public EmbeddableElementDisplayStyle DisplayStyle { get; set; }
+        public ButtonDisplayStyle DropDownButtonDisplayStyle { get; set; }
+        public object Editor => this;
         /// <summary>Completes typed text from the list.</summary>
         public bool AutoComplete
         {

@@ -30,6 +30,8 @@ namespace Infragistics.Win
         public Color ForeColor { get => _foreColor; set { _foreColor = value; OnChanged(); } }
         public object Image { get => _image; set { _image = value; OnChanged(); } }
         public HAlign TextHAlign { get => _textHAlign; set { _textHAlign = value; OnChanged(); } }
+        public FontData FontData { get; } = new FontData();
+        public Alpha ThemedElementAlpha { get; set; }
         public Color BorderColor { get; set; }
         public Color BorderColor3DBase { get; set; }
         public Color BackColor2 { get; set; }
@@ -80,6 +82,17 @@ namespace Infragistics.Win
     }
 
     /// <summary>A part of a control under a point: the selectable item there and the objects it belongs to.</summary>
+    /// <summary>Font settings of an appearance (the record card's styles).</summary>
+    public class FontData
+    {
+        public DefaultableBoolean Bold { get; set; }
+        public DefaultableBoolean Italic { get; set; }
+        public DefaultableBoolean Underline { get; set; }
+        public DefaultableBoolean Strikeout { get; set; }
+        public string Name { get; set; }
+        public float SizeInPoints { get; set; }
+    }
+
     public class UIElement
     {
         private readonly Func<Point, UIElement> _hitTest;
@@ -94,6 +107,27 @@ namespace Infragistics.Win
         public UIElement(Func<Point, UIElement> hitTest) : this((ISelectableItem)null) { _hitTest = hitTest; }
 
         public ISelectableItem SelectableItem { get; }
+
+        // the record card (025/027): the element tree (parent, children, bounds) creation filters and hit tests use
+        public UIElement Parent { get; set; }
+        public System.Collections.Generic.List<UIElement> ChildElements { get; } = new System.Collections.Generic.List<UIElement>();
+        public Rectangle Rect { get; set; }
+        public Rectangle RectInsideBorders => Rect;
+        public UIElement GetAncestor(Type type)
+        {
+            for (var e = Parent; e != null; e = e.Parent) if (type.IsInstanceOfType(e)) return e;
+            return null;
+        }
+        public UIElement GetDescendant(Type type)
+        {
+            foreach (var c in ChildElements)
+            {
+                if (type.IsInstanceOfType(c)) return c;
+                var d = c.GetDescendant(type);
+                if (d != null) return d;
+            }
+            return null;
+        }
 
         /// <summary>The element at a point in the control's coordinates, or Nothing.</summary>
         public UIElement ElementFromPoint(Point point) => _hitTest?.Invoke(point);

@@ -46,6 +46,11 @@ Namespace Controls
             Copy = 34
             Pdf = 35
             Word = 36
+            ' names the record card (025/027) uses for its buttons
+            E16x16Kalander = DropDown
+            Link = Kartei
+            LittleBook = Directory
+            PicAdlgkarteien = Kartei
         End Enum
 
         ''' <summary>

@@ -12,12 +12,19 @@ Namespace Developer
         Enum DockingType As Byte
             Dock = 0
             NoDocked = 1
+            ' Names the record card (025, the newer Developer generation) uses
+            Dockable = Dock
+            None = NoDocked
         End Enum
 
         Enum ReportItemType As Byte
             Template = 0
             Dpi = 1
             Values = 2
+            ' Names the record card (025, the newer Developer generation) uses (report entries, read by name)
+            ReportFile = 3
+            Version = 4
+            ViewerUnload = 5
         End Enum
 #End Region
 

@@ -91,6 +91,16 @@ Public Interface IKarteiBl
         ''' of both event structures.
         ''' </summary>
         SaveOuterDialog = 14
+        ' Names the record card (025, the newer Developer generation) uses
+        ApplyClick = ApplyClicked
+        Delete = DeleteClicked
+        AddNewDialogBoxValue = AddDialogBoxValue
+        CanCloseControl = CloseControl
+        LinkBox = LinkBoxDataChanged
+        DataHasChanged = 15
+        FrmSaveButton = 16
+        InnerDialog = 17
+        SingleFetchRecord = 18
     End Enum
 
     ''' <summary>

@@ -33,6 +33,10 @@ Namespace Gis
 		    ' Names the GIS layer (031/032) uses
 		    Mi = MapInfo
 		    MixDataGis = MapInfoMix
+			' Names the record card (025, the newer Developer generation) uses
+			Mix = MapInfoMix
+			Gds = 7
+			Projekte = 8
 		End Enum
 
 		''' <summary> Defines GisProjection </summary>
@@ -96,6 +100,19 @@ Namespace Gis
 			Native = MapInfo
 			File = MapInfo
 			ESRIShape = 105
+			' Names the record card (025, the newer Developer generation) uses
+			MiTable = MapInfo
+			MapInfoTable = MapInfo
+			MsTable = SQLServer
+			OraTable = Oracle
+			PgTable = PostGis
+			None = Unknown
+			Table = 106
+			Temp = 107
+			Gis = 108
+			NOKIS = 109
+			GIS4W = 111
+			GeoConsult = 112
 		End Enum
 	End Class
 End Namespace

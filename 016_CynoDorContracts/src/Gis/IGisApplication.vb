@@ -901,6 +901,8 @@ Namespace Gis
                     ''' selectable Kartebenen
                     ''' </summary>
                     Selectable
+                    ' Names the record card (025, the newer Developer generation) uses
+                    Editable = 2
                 End Enum
 
                 ''' <summary>

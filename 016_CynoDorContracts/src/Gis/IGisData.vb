@@ -244,6 +244,8 @@ Namespace Gis
                 ' Name 040 (StyleBL) uses
                 Live = Direct
                 View = NoOpen
+                ' Names the record card (025, the newer Developer generation) uses
+                FromStatement = 4
             End Enum
 
             ''' <summary>
@@ -382,6 +384,22 @@ Namespace Gis
                     Geometry = DbTypeFeatureGeometry
                     BinaryObject = DbTypeBinary
                     Undefined = 101
+                    ' Names the record card (025, the newer Developer generation) uses
+                    Int = DbTypeInt
+                    Float = DbTypeDouble
+                    Text = DbTypeString
+                    Time = DbTypeTime
+                    eChar = DbTypeString
+                    eColAlphaNum = DbTypeString
+                    eDecimal = DbTypedBaseDecimal
+                    [Byte] = 102
+                    Label = 103
+                    Memo = 104
+                    eMultiLine = 104
+                    NotImplemented = 105
+                    NotValid = 106
+                    Timestamp = 107
+                    DateTimestampISO = 108
                 End Enum
 
                 Function ExecuteScalarAggregateString(funktion As AggregateFunction) As String

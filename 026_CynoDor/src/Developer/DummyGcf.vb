@@ -31,7 +31,7 @@ Namespace Global.CynoDor.Developer
             Get
                 'Copy Empty GCF File
                 If _dummyGcf Is Nothing Then
-                    _dummyGcf = New Gcf
+                    _dummyGcf = New Gcf(GcfPath)
 
                     ' Saving a new Gcf produces the file, which is then filled through AccDatabase
                     ' and reopened at the end.

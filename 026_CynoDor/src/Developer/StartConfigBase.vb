@@ -1,4 +1,4 @@
-Namespace Developer
+Namespace Global.CynoDor.Developer
 ''' <summary>
 ''' Callback that receives a status text to show.
 ''' </summary>

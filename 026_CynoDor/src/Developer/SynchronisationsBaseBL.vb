@@ -1,4 +1,4 @@
-Namespace Developer
+Namespace Global.CynoDor.Developer
 	Public Class SynchronisationsBaseBL
 		Public Const ConstMetaKey As String = "SyncID"
 
@@ -89,7 +89,7 @@ Namespace Developer
 			''' makes Dictionary.Add throw.
 			''' </summary>
 			Friend Sub New(startTableName As String,
-						   ByRef linkbl As CynoDor.Data.Tables.Gcf.Link,
+						   ByRef linkbl As CynoDor.Project.ManagementData.Config.Tables.GcfLink,
 						   ByRef gis As Contracts.Gis.IGisData,
 						   lookupTables As List(Of String),
 						   importOnlyTabList As List(Of String),
@@ -158,7 +158,7 @@ Namespace Developer
 			End Property
 
 			Private Sub New(tableName As String,
-							ByRef linkbl As CynoDor.Data.Tables.Gcf.Link,
+							ByRef linkbl As CynoDor.Project.ManagementData.Config.Tables.GcfLink,
 							parentTable As String,
 							parentHirarchie As Integer,
 							prefParentSelName As String)
@@ -167,7 +167,7 @@ Namespace Developer
 			End Sub
 
 			Private Sub Init(currTableName As String,
-							 ByRef linkbl As CynoDor.Data.Tables.Gcf.Link,
+							 ByRef linkbl As CynoDor.Project.ManagementData.Config.Tables.GcfLink,
 							 parentTable As String,
 							 parentHirarchie As Integer,
 							 currTableSelName As String)

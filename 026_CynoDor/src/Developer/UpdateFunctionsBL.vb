@@ -180,7 +180,7 @@ Namespace Global.CynoDor.Developer
                 RollBackTables(tablesToCommit)
                 ' An inner DeveloperException keeps the original exception as inner. All other
                 ' errors become a WarningException carrying only the message.
-                If ex.InnerException.IsNotNull() And TypeOf ex.InnerException Is DeveloperException Then
+                If ex.InnerException.IsNotNull() And TypeOf ex.InnerException Is Fehler.DeveloperException Then
                     Throw New Exception(
                         $"{ex.Message}{Environment.NewLine}{"Bitte überprüfen Sie Ihre Funktionen in der GCF."}", ex)
                 Else
@@ -225,7 +225,7 @@ Namespace Global.CynoDor.Developer
             ' For Each over a list of structures yields copies, so setting ColumnName here changes
             ' only this loop variable and never the entry in FunctionList. Only the first entry of
             ' a Temp type for the control is evaluated.
-            For Each info In fi
+            For Each info As FunctionInfoStructure In fi
                 info.ColumnName = GetTempColName(info.CtlId)
 
                 If info.Type = FunctionType.MainWithMainTemp Then
@@ -637,7 +637,7 @@ Namespace Global.CynoDor.Developer
                         ' Errors from a graphic link are logged and do not abort the run. All
                         ' other types throw a DeveloperException, which rolls back every table.
                         ApplicationInfoDev.GetInfo.Protocol.Write(
-                            New DeveloperException(fi.CtlId, ex))
+                            New Fehler.DeveloperException(fi.CtlId, ex))
                     Finally
                         If Not String.IsNullOrEmpty(tmpTable) Then
                             DataGis.Table(tmpTable).Drop()
@@ -659,7 +659,7 @@ Namespace Global.CynoDor.Developer
                             DataGis.Table(fi.VonTabSel).Column(fi.ColumnName).UpdateWithFunction(fi.Funktion)
                         End If
                     Catch ex As Exception
-                        Throw New DeveloperException(fi.CtlId, ex)
+                        Throw New Fehler.DeveloperException(fi.CtlId, ex)
                     Finally
                         If Not String.IsNullOrEmpty(tmpTable) Then
                             DataGis.Table(tmpTable).Drop()
@@ -683,7 +683,7 @@ Namespace Global.CynoDor.Developer
                                 fi.LinkInfos)
                         End If
                     Catch ex As Exception
-                        Throw New DeveloperException(fi.CtlId, ex)
+                        Throw New Fehler.DeveloperException(fi.CtlId, ex)
                     Finally
                         ' Only temp tables are dropped here. A name of any other table type is
                         ' left in place.
@@ -948,7 +948,7 @@ Namespace Global.CynoDor.Developer
             Return _FunctionListInitialized
         End Function
 
-        Private Function GetAllCtlsWithFunctions() As GcfControlInfo()
+        Private Function GetAllCtlsWithFunctions() As List(Of IGcfControlInfo)
             ' In read-only mode only controls without a database column are loaded, so their
             ' functions yield temp values and write nothing.
             If Not KarteiBL.IsReadOnly Then
@@ -964,7 +964,7 @@ Namespace Global.CynoDor.Developer
             End If
         End Function
 
-        Public Function GetAllCtlsWithFunctions(dialogId As Integer) As GcfControlInfo()
+        Public Function GetAllCtlsWithFunctions(dialogId As Integer) As List(Of IGcfControlInfo)
             If Not KarteiBL.IsReadOnly Then
                 Return (
                         KarteiBL.Gcf.GetControlInfos(
@@ -976,7 +976,7 @@ Namespace Global.CynoDor.Developer
             End If
         End Function
 
-        Private Function GetAllCtlsWithDefaultValues() As GcfControlInfo()
+        Private Function GetAllCtlsWithDefaultValues() As List(Of IGcfControlInfo)
             If Not KarteiBL.IsReadOnly Then
                 Return _
                     KarteiBL.Gcf.GetControlInfos(

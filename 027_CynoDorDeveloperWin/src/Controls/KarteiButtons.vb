@@ -180,7 +180,7 @@ Friend Class KarteiButtons
                     Dim dt As DataTable = _karteiBL.PrintData(all)
                     If dt Is Nothing = False Then
 
-                         Dim print As New Controls.PrintDataTablePdf(dt)
+                         Dim print As New PrintDataTablePdf(dt)
                          AddHandler print.GetSubDataSet, AddressOf PrtGetSubDataSet
                          print.Print()
 
@@ -199,7 +199,7 @@ Friend Class KarteiButtons
           ' Control infos for this dialog with Trigger=9000 take precedence. If any exist, only
           ' the first one is started as an external program and the other report paths are
           ' skipped.
-          Dim cntrlInfos As IGcfControlInfo() = _karteiBL.Gcf.GetControlInfos(String.Format("DialogID={0} AND Trigger=9000", _karteiBL.DlgInfo.ID))
+          Dim cntrlInfos As IGcfControlInfo() = _karteiBL.Gcf.GetControlInfos(String.Format("DialogID={0} AND Trigger=9000", _karteiBL.DlgInfo.ID)).ToArray
           If cntrlInfos.IsNotEmpty = True Then
                Try
                     Dim assemblyFile As String = cntrlInfos.First.GetFunktionItemValue(IGcfControlInfo.ItemNameEnum.Funktion)
@@ -265,7 +265,7 @@ Friend Class KarteiButtons
                               ' before the report is built.
                               Application.DoEvents()
 
-                              Dim rep As New Controls.Report(all, reportFullPath, _karteiBL)
+                              Dim rep As New Report(all, reportFullPath, _karteiBL)
                               sourceFile = rep.DbPath
                               reportDocument = rep.ReportDocument
                               Using report As New CynoDor.Win.Dialogs.ReportDLG(reportDocument)
@@ -361,7 +361,7 @@ Friend Class KarteiButtons
                If _karteiBL.ShowInMapAllIsActive = True Then
                     Dim markAll As Boolean
                     If AskActiveOrAll(CynoDor.Resources.Resources.DLG_0234, markAll) Then
-                         If markAll = True Then showInMapType = KarteiBL.ShowInMapType.All
+                         If markAll = True Then showInMapType = KarteiBL.ShowInMapType.AllRecords
                     Else
                          Exit Sub
                     End If

@@ -1,4 +1,4 @@
-Namespace Dialogs
+Namespace Win.Dialogs
 <Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
 Partial Class DocumentDLG
 

@@ -1,7 +1,7 @@
 Imports System.Collections.Generic
 Imports CynoDor.Contracts.Gis
 
-Namespace Dialogs
+Namespace Win.Dialogs
 Partial Public Class DocumentDLG
     Inherits CynoDor.Win.Dialogs.DocumentDLG
 
@@ -26,7 +26,7 @@ Partial Public Class DocumentDLG
     Private _appName As String
     Private ReadOnly Property AppName() As String
         Get
-            If _appName.IsNull Then _appName = ApplicationInfoWin.GetInfoWin.AppName
+            If _appName.IsNull Then _appName = ApplicationInfoDev.GetInfo.AppName
             Return _appName
         End Get
     End Property

@@ -113,7 +113,7 @@ Friend Class InfoDialog
       System.Windows.Forms.Application.DoEvents()
       thread.Join()
     Catch ex As Exception
-      MessageBox.Show(ex.Message, "Fehler", MessageBoxButtons.OK, MessageBoxIcon.Error)
+      CynoDor.Win.Dialogs.MessageBox.Show(ex.Message, "Fehler", MessageBoxButtons.OK, MessageBoxIcon.Error)
     End Try
   End Sub
 

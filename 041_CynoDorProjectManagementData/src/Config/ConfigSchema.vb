@@ -233,6 +233,10 @@ Public Class GcfMetaRelationenInfo
     Synchronisation = 4
     Temporary = 5
     Hide = 6
+      ' Names the record card (025, the newer Developer generation) uses
+      Dateiablagepfad = 7
+      Hauptprimärschlüssel = 8
+      IsKeyColumn = 9
   End Enum
 
   ''' <summary>

@@ -882,6 +882,23 @@ Public Class GcfStyleInfo
         Label = 0
         Editor = 1
         All = 3
+        ' Names the record card (025, the newer Developer generation) uses
+        Allgemein = 4
+        BOX = 5
+        Border = 6
+        BorderShadow = 7
+        Caption = 8
+        Control = 9
+        ControlCaptionTitle = 10
+        DropDownWindow = 11
+        Edit = 12
+        GCF_Controls = 13
+        GroupBoxHeader = 14
+        Header = 15
+        ListBox = 16
+        [Static] = 17
+        Value = 18
+        Worksheet = 19
     End Enum
 
     Sub New(ByRef cfgRow As DataRow)

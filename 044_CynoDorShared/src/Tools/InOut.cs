@@ -131,7 +131,9 @@ namespace CynoDor.Shared.Tools
                 // names 005's DocumentDLG uses
                 Unknow2 = Unknown,
                 Folder = Directory,
-                Hyperlink = Link
+                Hyperlink = Link,
+                // name the record card's document grid (027 BaseDocumentGrid) uses for a missing file
+                NotExists
             }
 
             public string FullName;

@@ -105,6 +105,17 @@ Namespace Data.Tables
       BackCompound = 12
       Gemeinsam = 13
       Nachfahre = 14
+        ' Names the record card (025, the newer Developer generation) uses
+        Connection = 200
+        Direkt = 201
+        Metabeziehung = 202
+        SetReadonly = 203
+        Uebernehmen = 204
+        Undefiniert = 205
+        Vorwärts = 206
+        eTab_0_n = 207
+        eTab_1_n = 208
+        ueber1Tabelle = 209
     End Enum
     ''' <summary>
     ''' Flags values combine bitwise. None (0) means no flag is set, and new members need distinct
@@ -114,6 +125,8 @@ Namespace Data.Tables
     Enum LinkTyp
       None = 0
       NoPrimaryKeyUpdate = 1
+        ' Names the record card (025, the newer Developer generation) uses
+        Intervall = 2
     End Enum
   End Interface
 End Namespace

@@ -226,7 +226,7 @@ Partial Friend Class BrowseBox
                     ' are empty the message stays as it is.
                     retMsgText = retMsgText.Replace(Me.CtlInfo.DbSpalte, label + " (" + Me.CtlInfo.DbSpalte + ")")
                 End If
-                MessageBox.ShowInfo(retMsgText)
+                CynoDor.Win.Dialogs.MessageBox.ShowInfo(retMsgText)
             End If
 
             ' Same fallback as in InitializeData, but it applies whether or not the control is a

@@ -33,7 +33,7 @@ Partial Friend Class DialogBox
             _selectOnRowChange = ctlInfo.GetFunktionItemValue(CynoDor.Contracts.Developer.IGcfControlInfo.ItemNameEnum.xExternDockSelInMap).ConvertTo(Of Boolean)(False)
 
         Catch ex As Exception
-            Throw New DeveloperException(Me.CtlInfo, ex)
+            Throw New Fehler.DeveloperException(Me.CtlInfo, ex)
         End Try
     End Sub
 
@@ -250,7 +250,7 @@ Partial Friend Class DialogBox
                     colbtn.LockedWidth = True
                     colbtn.Hidden = False
                     colbtn.Style = ColumnStyle.Button
-                    colbtn.ButtonDisplayStyle = ButtonDisplayStyle.Always
+                    colbtn.ButtonDisplayStyle = Infragistics.Win.ButtonDisplayStyle.Always
                     colbtn.CellButtonAppearance.BorderAlpha = Infragistics.Win.Alpha.Transparent
                     colbtn.CellButtonAppearance.ThemedElementAlpha = Infragistics.Win.Alpha.Transparent
                     colbtn.CellButtonAppearance.BackColorDisabled = SystemColors.HighlightText
@@ -272,7 +272,7 @@ Partial Friend Class DialogBox
             UpdateCount()
 
         Catch ex As Exception
-            Throw New DeveloperException(CtlInfo, ex)
+            Throw New Fehler.DeveloperException(CtlInfo, ex)
         End Try
     End Sub
 

@@ -23,7 +23,7 @@ Partial Friend Class DialogButton
             button.Appearance.TextHAlign = Infragistics.Win.HAlign.Left
 
         Catch ex As Exception
-            Throw New DeveloperException(Me.CtlInfo, ex)
+            Throw New Fehler.DeveloperException(Me.CtlInfo, ex)
         End Try
 
     End Sub
@@ -58,7 +58,7 @@ Partial Friend Class DialogButton
         Catch ex As WarningException
             Globals.Info.Message.Show(ex)
         Catch ex As Exception
-            Globals.Info.Message.Show(New DeveloperException(CtlInfo, ex))
+            Globals.Info.Message.Show(New Fehler.DeveloperException(CtlInfo, ex))
         Finally
             disKarteiBL = Nothing
             If Not subDlg Is Nothing Then

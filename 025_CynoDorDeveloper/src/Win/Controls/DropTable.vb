@@ -49,7 +49,7 @@ Namespace Win.Controls
                 Throw
 
             Catch ex As Exception
-                Throw New DeveloperException(Me.CtlInfo, ex)
+                Throw New Fehler.DeveloperException(Me.CtlInfo, ex)
 
             End Try
 
@@ -214,7 +214,7 @@ Namespace Win.Controls
                     .Bands(0).Columns("VALUECOL").Hidden = True
 
                     If _dropInfo.DropWidth > ComboBox.Width() Then
-                        ComboBox.DropDownWidth = _dropInfo.DropWidth()
+                        ComboBox.DropDownWidth = _dropInfo.DropWidth
                     End If
 
                     .Bands(0).Override.BorderStyleCell = UIElementBorderStyle.None
@@ -262,7 +262,7 @@ Namespace Win.Controls
                 AddHandler ComboBox.TextChanged, AddressOf ComboBox_TextChanged
 
             Catch ex As Exception
-                Throw New DeveloperException(Me.CtlInfo, ex)
+                Throw New Fehler.DeveloperException(Me.CtlInfo, ex)
 
             End Try
 

@@ -83,13 +83,13 @@ Friend Class InnerDialog
     End Sub
 
     Friend Sub InitializeData() Implements IDeveloperDataControl.InitializeData
-        Debug.Print("InitializeData for " & CtlInfo.Name)
+        Debug.Print("InitializeData for " & CtlInfo.Text1)
 
         KarteiControlContainer1.Controls.Clear()
     End Sub
 
     Friend Sub ResetData() Implements IDeveloperDataControl.ResetData
-        Debug.Print("ResetData for " & CtlInfo.Name)
+        Debug.Print("ResetData for " & CtlInfo.Text1)
     End Sub
 
     ''' <summary>

@@ -349,7 +349,7 @@ Partial Class KarteiControlContainer
         For Each ctl As Control In ctlCollection
             ' If a control implements both interfaces, it is handled only as a data control and
             ' its children are not visited. ResetData follows the same rule.
-            If TypeOf ctl Is Win.Controls.IDeveloperDataControl Then
+            If TypeOf ctl Is IDeveloperDataControl Then
                 Dim DatenCallback As IDeveloperDataControl = CType(ctl, IDeveloperDataControl)
                 DatenCallback.InitializeData()
                 ' Only labels are measured again after their data is loaded. The size can only
@@ -357,8 +357,8 @@ Partial Class KarteiControlContainer
                 If TypeOf DatenCallback Is Label Then
                     Me.SetOptimalSize(ctl)
                 End If
-            ElseIf TypeOf ctl Is Win.Controls.IDeveloperContainerControl Then
-                Dim containerControlCallback As Win.Controls.IDeveloperContainerControl = CType(ctl, Win.Controls.IDeveloperContainerControl)
+            ElseIf TypeOf ctl Is IDeveloperContainerControl Then
+                Dim containerControlCallback As IDeveloperContainerControl = CType(ctl, IDeveloperContainerControl)
                 Me.InitData(containerControlCallback.GetControls)
             End If
         Next
@@ -370,11 +370,11 @@ Partial Class KarteiControlContainer
         Info.Debug.Write(String.Format("BEGIN Count={0}", ctlCollection.Count), "KarteiControlContainer ResetData")
 
         For Each ctl As Control In ctlCollection
-            If TypeOf ctl Is Win.Controls.IDeveloperDataControl Then
-                Dim DatenCallback As Win.Controls.IDeveloperDataControl = CType(ctl, Win.Controls.IDeveloperDataControl)
+            If TypeOf ctl Is IDeveloperDataControl Then
+                Dim DatenCallback As IDeveloperDataControl = CType(ctl, IDeveloperDataControl)
                 DatenCallback.ResetData()
-            ElseIf TypeOf ctl Is Win.Controls.IDeveloperContainerControl Then
-                Dim containerControlCallback As Win.Controls.IDeveloperContainerControl = CType(ctl, Win.Controls.IDeveloperContainerControl)
+            ElseIf TypeOf ctl Is IDeveloperContainerControl Then
+                Dim containerControlCallback As IDeveloperContainerControl = CType(ctl, IDeveloperContainerControl)
                 Me.ResetData(containerControlCallback.GetControls)
             End If
         Next

@@ -55,7 +55,7 @@ Friend Class LinkBox
 
     Private Sub InitializeControl(ByVal lInitButton As Boolean)
         Dim y As Integer = CInt(16)
-        Dim lblValues As Label
+        Dim lblValues As System.Windows.Forms.Label
 
         Dim devValueStyle = GetDevFontStyle(GcfStyleInfo.DeveloperFontStyleType.Value)
 
@@ -75,7 +75,7 @@ Friend Class LinkBox
                 ' adds a second caption with the same name.
                 If Me.GroupBox.Controls.ContainsKey(labelName) Then Me.GroupBox.Controls.RemoveByKey(labelName)
 
-                Dim lblCaption As New Label With {
+                Dim lblCaption As New System.Windows.Forms.Label With {
                     .Name = labelName,
                     .TextAlign = ContentAlignment.MiddleLeft,
                     .Height = CInt(13 * DpiScaleFaktor),
@@ -115,7 +115,7 @@ Friend Class LinkBox
                 If Me.GroupBox.Controls.ContainsKey(labelName) Then
                     lblValues = CType(Me.GroupBox.Controls(labelName), System.Windows.Forms.Label)
                 Else
-                    lblValues = New Label() With {.Name = labelName}
+                    lblValues = New System.Windows.Forms.Label() With {.Name = labelName}
                     If devValueStyle.Typ = GcfStyleInfo.DeveloperFontStyleType.Header OrElse
                        devValueStyle.Typ = GcfStyleInfo.DeveloperFontStyleType.Value Then
                         lblValues.Font = devValueStyle.Font

@@ -355,7 +355,7 @@ Namespace Win.Controls
       KarteiBL.SetTableDataValue(CtlInfo, DrStyle, message)
       ' Only a non-empty message is shown.
       If Not IsNothing(message) AndAlso message <> "" Then
-        Dialogs.MessageBox.ShowInfo(message)
+        CynoDor.Win.Dialogs.MessageBox.ShowInfo(message)
       End If
     End Sub
 
