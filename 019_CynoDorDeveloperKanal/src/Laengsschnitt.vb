@@ -31,7 +31,7 @@ Public Class Laengsschnitt
         Dim params As New List(Of IDatabase.DataParameter)
         Dim Praefix As String = _shaftdatabase.DefaultSchema
         Dim session As String = MixDataGis.SessionId
-        ' The SQL Server names are the defaults. Only PostgresDb overrides the parameter and
+        ' The SQL Server names are the defaults. Only PostGis overrides the parameter and
         ' function names, so every other table type calls the SQL Server procedure.
         Dim paramstartkante As String = "@StartKante"
         Dim paramendkante As String = "@EndKante"
@@ -40,7 +40,7 @@ Public Class Laengsschnitt
         Dim commandname As String = "dbo.KantenStrangverfolgung"
 
         Select Case _shtytable.TableType
-            Case IGis.TableType.PostgresDb
+            Case IGis.TableType.PostGis
                 paramstartkante = "p_startkante"
                 paramendkante = "p_endkante"
                 paramtmppraefix = "p_tmppraefix"

@@ -1,4 +1,4 @@
-Imports CynoDor.Contracts.Data.IDatabase
+Imports DataParameter = CynoDor.Contracts.Data.IDatabase.DataParameter
 Imports CynoDor.Contracts.Gis
 Imports CynoDor.Contracts.Gis.IGis
 Imports CynoDor.Extensions
@@ -30,11 +30,11 @@ Public Class Strangverfolgung
     ' PostgreSQL gets its own function name and parameter names. Every other table type uses the
     ' "@" names and the dbo procedure.
     Select Case table.TableType
-      Case IGis.TableType.PostgreSQL
+      Case IGis.TableType.PostGis
         pKnoten = "p_knoten"
         pInFliess = "p_infliessrichtung"
         pTmpPraefix = "p_tmppraefix"
-        pSessionId = "p_sessionid "
+        pSessionId = "p_sessionid"
         storedProc = "cynodor_kanten_strangverfolgung_gesamt"
         sessionId = sessionId
     End Select

@@ -135,6 +135,8 @@ Namespace Developer
             vdlClick = 167
             xExternDockSelInMap = 168
             ControlDock = 169
+            ' name the Kanal plug-in (019) reads
+            GroovyMacro = 170
         End Enum
 #End Region
 

@@ -246,6 +246,8 @@ Namespace Gis
                 View = NoOpen
                 ' Names the record card (025, the newer Developer generation) uses
                 FromStatement = 4
+                ' name the Kanal tools (019) use: a server table opened linked
+                ServerTab = Link
             End Enum
 
             ''' <summary>

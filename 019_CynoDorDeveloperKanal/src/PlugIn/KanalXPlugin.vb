@@ -52,7 +52,7 @@ Namespace PlugIn
     Class Tables
       Class Kanten
         Public Const Name As String = "Kanten"
-        Public Const ColID As String = "KantenÍD"
+        Public Const ColID As String = "KantenID"
         Public Const ColObjektbezeichnung As String = "Objektbezeichnung"
         Public Const ColTyp As String = "Typ"
         Public Const ColObjektart As String = "Objektart"

@@ -138,6 +138,16 @@ Namespace Global.CynoDor
         End Function
 
         ''' <summary>
+        ''' Opens the table in MapInfo under destTableName (a DBMS table through sqlCmd, saved at destTablePath), or
+        ''' refreshes it when it is open: the mixed data layer's OpenOrRefreshInMi.
+        ''' </summary>
+        Public Function OpenOrRefreshTableInMi(tableName As String, destTableName As String, sqlCmd As String, destTablePath As String) As Boolean
+            Dim mix As Object = MixDataGis
+            mix.OpenOrRefreshInMi(tableName, destTableName, MixDataGis.Table(tableName).TableType, sqlCmd, destTablePath)
+            Return True
+        End Function
+
+        ''' <summary>
         ''' The licence of a (sub-)configuration's application, checked by 040's LicenseBL (it throws when there is none
         ''' or it has expired).
         ''' </summary>
