@@ -53,7 +53,7 @@ Public Class DeveloperKarteiAccelerator
                 gisMain.GisApplication.Execute(String.Format("INSERT INTO {0} (ID) VALUES (1) Commit Table {0}", "StartNET2"), True)
 
                 gisMain.GisApplication.Execute(String.Format("Close Table {0} Interactive Create Table {0} (ID Float) file {1} TYPE NATIVE", gisMain.GisApplication.HandleQuotes("StartNET3"), gisMain.GisApplication.HandleQuotes(filenameTmp3)), True)
-                gisMain.GisApplication.Execute(String.Format("INSERT INTO {0} (ID) VALUES (1) Commit Table {0}", "StartNET2"), True)
+                gisMain.GisApplication.Execute(String.Format("INSERT INTO {0} (ID) VALUES (1) Commit Table {0}", "StartNET3"), True)
                 gisMain.GisApplication.Execute(String.Format("SELECT * FROM {0}", _
                                                          "StartNET1"), True)
                 dummy = New DummyGcf

@@ -1,5 +1,5 @@
 Imports CynoDor.Contracts.Gis
-Imports CynoDor.Developer2.Macro
+Imports CynoDor.Developer.Macro
 Imports CynoDor.Win.Controls
 Imports CynoDor.Extensions
 Imports CynoDor.Project.ManagementData
@@ -165,7 +165,7 @@ Public Class EntryPoints
     ''' <summary>
     ''' Datenkarteikarte öffnen
     ''' </summary>
-    Public Function ShowDeveloperKarteiFromMI(ByVal applicationName As String, ByVal applicationConfigFile As String, ByVal groupId As String, ByVal vollLizenz As Boolean) As Integer
+    Public Function ShowDeveloperKarteiFromMI(ByVal applicationName As String, ByVal applicationConfigFile As String, ByVal groupId As String, ByVal vollLizenz As Boolean, Optional ByVal showInitErrors As Boolean = True) As Integer
 
         Dim gisapp = AppInfoWin.MainGis.GisData
         ' A groupId that does not convert to a Guid becomes Guid.Empty.
@@ -296,7 +296,7 @@ Public Class EntryPoints
         MessageBox.Show(msg)
     End Sub
 
-    Private Sub ShowPrimaryKeyDialog(dlgInfo As Developer.GcfDialogInfo, keyVal As String)
+    Private Sub ShowPrimaryKeyDialog(dlgInfo As Project.ManagementData.Config.GcfDialogInfo, keyVal As String)
         Dim keyDlg = New Developer.Win.Dialogs.PrimaryKeyDLG(dlgInfo, keyVal, AppInfoWin.MainGis)
         ' Any result other than OK throws a WarningException out of the ShowPrimKeyDlg
         ' handler, back to whatever raised the event.
@@ -305,7 +305,7 @@ Public Class EntryPoints
         End If
     End Sub
 
-    Public Function CheckConfigFile(ByVal applicationName As String, ByVal applicationPath As String, ByVal configurationFile As String) As Integer
+    Public Function CheckConfigFile(ByVal applicationName As String, ByVal configurationFile As String, Optional ByVal applicationPath As String = "") As Integer
         Try
             Return AppInfoWin.CheckConfigFile(applicationName, applicationPath, configurationFile)
         Catch ex As Exception
@@ -407,10 +407,10 @@ Public Class EntryPoints
     ''' <summary>
     ''' If the user cancels, chosenTable is left exactly as the caller passed it in.
     ''' </summary>
-    Private Sub DlgGispickerChooseTable(tablelist() As String, ByRef chosenTable As String)
+    Private Sub DlgGispickerChooseTable(tablelist As List(Of String), ByRef chosenTable As String)
         Dim table As String = Nothing
         Dim index = 0
-        Dim ok = Win.Dialogs.ChooseDLG.GetChooseDLG(tablelist, "Wählen Sie die gewünschte Tabelle", "Auswahl", table, index)
+        Dim ok = Win.Dialogs.ChooseDLG.GetChooseDLG(tablelist.ToArray, "Wählen Sie die gewünschte Tabelle", "Auswahl", table, index)
         If Not ok Then
             Return
         End If
@@ -594,7 +594,7 @@ Public Class EntryPoints
 #End Region
 
 #Region "AutomaticCommit"
-    Public Function CommitTable(ByVal tableId As String) As Boolean
+    Public Function CommitTableOrGroup(ByVal tableId As String) As Boolean
         ' An empty tableId returns False before anything is logged.
         If tableId.IsEmpty Then
             Return False
@@ -729,7 +729,7 @@ Public Class EntryPoints
     ''' <param name="closeSelection">Soll die Selektion geschlossen werden?</param>
     Private Sub CloseMiTempTables(closeSelection As Boolean)
         Try
-            Dim miApp = ApplicationInfo.GetInfo.MiApplicationGis
+            Dim miApp = AppInfoWin.MiApplicationGis
 
             For Each tableName In miApp.Tables.GetList(True)
                 Dim tableObj = AppInfoWin.MiDataGis.Table(tableName)

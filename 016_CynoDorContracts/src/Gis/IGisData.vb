@@ -259,6 +259,8 @@ Namespace Gis
                 DiscardUpdates
                 ' Names the GIS layer (031/032) uses
                 FileOnly = NoCollisopn
+                ' name the card program (028) uses: commit on request, no collision handling
+                CommitManual = NoCollisopn
             End Enum
 
             Enum ConvertObjects
@@ -267,6 +269,8 @@ Namespace Gis
                 Interactive
                 ' Names the GIS layer (031/032) uses
                 RefVisible = Interactive
+                ' name the card program (028) uses
+                MergeObjects = [On]
             End Enum
 
             '----------------------------------------------------

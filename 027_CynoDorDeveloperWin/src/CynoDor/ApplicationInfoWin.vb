@@ -39,6 +39,13 @@ Namespace Global.CynoDor
             End Get
         End Property
 
+        ''' <summary>The MapInfo application (tables, windows) of the session.</summary>
+        Public ReadOnly Property MiApplicationGis As CynoDor.Gis.MapInfo.Application
+            Get
+                Return DirectCast(AppGis, CynoDor.Gis.MapInfo.Application)
+            End Get
+        End Property
+
         ''' <summary>
         ''' Nothing falls back to "CynoDor" (the multi-editor cards have no application of their own).
         ''' </summary>
@@ -50,7 +57,7 @@ Namespace Global.CynoDor
         ''' Loads the configuration and checks it against the data (history tables, lock file): 1 when it is usable.
         ''' </summary>
         Public Function CheckConfigFile(applicationName As String, applicationPath As String, configurationFile As String) As Integer
-            If Not IO.File.Exists(configurationFile) Then configurationFile = IO.Path.Combine(applicationPath, configurationFile)
+            If Not IO.File.Exists(configurationFile) Then configurationFile = IO.Path.Combine(If(String.IsNullOrEmpty(applicationPath), AppPath, applicationPath), configurationFile)
             SetAppName(applicationName)
             Dim cfg As New Gcf(configurationFile)
             Return cfg.CheckConfig(DataGis)
