@@ -115,11 +115,18 @@ Namespace Global.CynoDor
         End Function
 
         ''' <summary>
-        ''' The built-in plug-in of this name ("Kanal", "Alkis", ...): the class *PlugIn/*Plugin whose namespace ends with
-        ''' the name, in the loaded CynoDor assemblies; Nothing when none fits.
+        ''' The built-in plug-in of this name ("Kanal", "Alkis", ...): the IPlugIn class named after it (KanalXPlugin,
+        ''' AlkisPlugin) in the CynoDor assemblies beside the card; Nothing when none fits.
         ''' </summary>
         Public Overridable Function GetPlugIn(plugInName As String) As IPlugIn
             If String.IsNullOrEmpty(plugInName) Then Return Nothing
+            Dim dir = IO.Path.GetDirectoryName(GetType(ApplicationInfoDev).Assembly.Location)
+            For Each dll In IO.Directory.GetFiles(dir, "CynoDor.Developer*.dll")
+                Try
+                    Reflection.Assembly.LoadFrom(dll)
+                Catch ex As BadImageFormatException
+                End Try
+            Next
             For Each asm In AppDomain.CurrentDomain.GetAssemblies().Where(Function(a) a.GetName().Name.StartsWith("CynoDor", StringComparison.OrdinalIgnoreCase))
                 Dim types As Type()
                 Try
@@ -128,8 +135,8 @@ Namespace Global.CynoDor
                     types = ex.Types.Where(Function(t) t IsNot Nothing).ToArray()
                 End Try
                 For Each t In types
-                    If Not t.IsAbstract AndAlso GetType(IPlugIn).IsAssignableFrom(t) AndAlso t.Namespace IsNot Nothing AndAlso
-                       t.Namespace.EndsWith("." & plugInName, StringComparison.OrdinalIgnoreCase) Then
+                    If t.IsClass AndAlso Not t.IsAbstract AndAlso GetType(IPlugIn).IsAssignableFrom(t) AndAlso
+                       t.Name.StartsWith(plugInName, StringComparison.OrdinalIgnoreCase) AndAlso t.Name.EndsWith("PlugIn", StringComparison.OrdinalIgnoreCase) Then
                         Return DirectCast(Activator.CreateInstance(t), IPlugIn)
                     End If
                 Next

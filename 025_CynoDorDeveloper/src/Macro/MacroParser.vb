@@ -334,7 +334,7 @@ Namespace Macro
       Dim result As New List(Of String)
       Dim matchCollection As MatchCollection = Regex.Matches(str, regExPattern)
       For Each m As Match In matchCollection
-        If Not result.Contains(m.Value) Then result.Add(m.Value.Trim)
+        If Not result.Contains(m.Value.Trim) Then result.Add(m.Value.Trim)
       Next
 
       Return result
