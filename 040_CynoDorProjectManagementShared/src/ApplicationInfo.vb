@@ -530,8 +530,13 @@ Public NotInheritable Class ApplicationInfo
     Public ReadOnly Property Debug As Debug
         Get
             If _debug.IsNull Then
-                ' The designer gets a Debug with no connection.
-                If ViewModelBase.IsInDesignModeStatic Then
+                ' The designer gets a Debug with no connection. Without WPF (Mono) the check fails: no designer.
+                Dim inDesigner As Boolean
+                Try
+                    inDesigner = ViewModelBase.IsInDesignModeStatic
+                Catch ex As Exception
+                End Try
+                If inDesigner Then
                     _debug = New Debug(CynoDorIni.DebugTypeEnum.None, "")
                 Else
                     Try

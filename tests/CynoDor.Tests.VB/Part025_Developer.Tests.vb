@@ -70,3 +70,48 @@ Public Class Part025_Developer
     End Sub
 
 End Class
+
+''' <summary>
+''' 028's entry points as 042 (MapBasicEntryPoints) calls them, and the card's plug-ins found by name.
+''' </summary>
+Public Class Part028_Developer2
+
+    <Fact>
+    Public Sub CheckConfigFile_AsMapBasicCallsIt_ChecksTheGcxAndWritesItsLockFile()
+        Dim path = Part025_Developer.MakeGcx()
+        Try
+            CynoDor.ApplicationInfoWin.Init(New Global.MapInfo.Types.StandInMapInfoPro(), Nothing)
+            Dim ep As New CynoDor.Developer2.EntryPoints()
+            Assert.Equal(1, ep.CheckConfigFile("Kanal", path))
+            Assert.True(File.Exists(IO.Path.Combine(IO.Path.GetDirectoryName(path), "Kanal.lock")))
+            ' An empty table id commits nothing.
+            Assert.False(ep.CommitTableOrGroup(""))
+        Finally
+            File.Delete(path)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub AccelerateDeveloperKartei_CreatesAndFillsTheThreeWarmUpTables()
+        Global.MapInfo.Application.Start()
+        GetType(CynoDor.Gis.MapInfo.Common).GetField("_Mi", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static)?.SetValue(Nothing, Nothing)
+        Dim ep As New CynoDor.Developer2.EntryPoints()
+        ep.AccelerateDeveloperKartei()
+        Dim sent = Global.MapInfo.Application.Log.Where(Function(l) l.Contains("INSERT INTO")).ToList()
+        Assert.Equal(3, sent.Count)
+        Assert.Contains(sent, Function(l) l.Contains("INSERT INTO StartNET1"))
+        Assert.Contains(sent, Function(l) l.Contains("INSERT INTO StartNET2"))
+        Assert.Contains(sent, Function(l) l.Contains("INSERT INTO StartNET3"))
+    End Sub
+
+    <Theory>
+    <InlineData("Alkis", "AlkisPlugin")>
+    <InlineData("Kanal", "KanalXPlugin")>
+    <InlineData("Gibtsnicht", Nothing)>
+    Public Sub GetPlugIn_FindsTheCardPlugInByItsName(name As String, expected As String)
+        CynoDor.ApplicationInfoDev.Init(New Global.MapInfo.Types.StandInMapInfoPro(), Nothing)
+        Dim plugIn = CynoDor.ApplicationInfoDev.GetInfoDev.GetPlugIn(name)
+        Assert.Equal(expected, plugIn?.GetType().Name)
+    End Sub
+
+End Class

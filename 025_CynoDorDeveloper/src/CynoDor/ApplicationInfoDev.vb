@@ -116,7 +116,7 @@ Namespace Global.CynoDor
 
         ''' <summary>
         ''' The built-in plug-in of this name ("Kanal", "Alkis", ...): the IPlugIn class named after it (KanalXPlugin,
-        ''' AlkisPlugin) in the CynoDor assemblies beside the card; Nothing when none fits.
+        ''' AlkisPlugin) in the CynoDor.Developer* assemblies beside the card; Nothing when none fits.
         ''' </summary>
         Public Overridable Function GetPlugIn(plugInName As String) As IPlugIn
             If String.IsNullOrEmpty(plugInName) Then Return Nothing
@@ -127,7 +127,7 @@ Namespace Global.CynoDor
                 Catch ex As BadImageFormatException
                 End Try
             Next
-            For Each asm In AppDomain.CurrentDomain.GetAssemblies().Where(Function(a) a.GetName().Name.StartsWith("CynoDor", StringComparison.OrdinalIgnoreCase))
+            For Each asm In AppDomain.CurrentDomain.GetAssemblies().Where(Function(a) a.GetName().Name.StartsWith("CynoDor.Developer", StringComparison.OrdinalIgnoreCase))
                 Dim types As Type()
                 Try
                     types = asm.GetTypes()
