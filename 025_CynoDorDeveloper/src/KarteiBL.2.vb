@@ -49,7 +49,7 @@ Partial Public Class KarteiBL
 		If primaryKeys.IsNotNull AndAlso primaryKeys.Any(Function(x) x.Name = primaryKeyCol) Then
 			Return primaryKeyCol 			'aktuelle Tabelle hat Primary key relevant für GCF
 		End If
-			Dim primaryKeyValue As String = maintbl.GetRawValue(primaryKeyCol, 0).ConvertToString
+			Dim primaryKeyValue As String = ObjectExtensions.ConvertToString(maintbl.GetRawValue(primaryKeyCol, 0))
            ' A key value of "0" or empty skips the duplicate check, and the column name is still
            ' returned.
            If primaryKeyValue <> "0" AndAlso primaryKeyValue <> "" Then

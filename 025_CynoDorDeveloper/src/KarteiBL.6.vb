@@ -357,7 +357,7 @@ Partial Public Class KarteiBL
 
 		If Not GetMainDataTable().Rows(0).IsNull(columnName) Then
 			Dim value As Object = GetMainDataTable().Rows(0)(columnName)
-			retval = value.ConvertToString("")
+			retval = ObjectExtensions.ConvertToString(value, "")
 		End If
 
 		Return retval
@@ -374,7 +374,7 @@ Partial Public Class KarteiBL
 		For Each columnName As String In columnNames
 			If Not GetMainDataTable().Rows(0).IsNull(columnName) Then
 				Dim value As Object = GetMainDataTable().Rows(0)(columnName)
-				retval = retval & value.ConvertToString("")
+				retval = retval & ObjectExtensions.ConvertToString(value, "")
 			End If
 		Next
 

@@ -1,3 +1,4 @@
+Imports System.Windows.Forms
 Imports System.IO
 Imports CynoDor.Contracts.Developer
 Imports CynoDor.Developer
@@ -18,18 +19,23 @@ Public Class Part025_Developer
             .Item("Id") = 1 : .Item("Name") = "Kanal" : .Item("Version") = "1.0"
         End With
         Dim dlg = ds.Tables("Dialog").NewRow()
-        dlg("Id") = 1 : dlg("Tabelle") = "Schacht" : dlg("Titel") = "Schacht" : dlg("HauptDialog") = True : dlg("Schluesselspalte") = "ID"
+        dlg("Id") = 1 : dlg("Tabelle") = "Schacht" : dlg("Titel") = "Schacht" : dlg("HauptDialog") = True : dlg("Schluesselspalte") = "ID" : dlg("ZeilenAbstand") = 24 : dlg("SpaltenAbstand") = 10
         ds.Tables("Dialog").Rows.Add(dlg)
         Dim ctl = Sub(id As Integer, typ As String, col As String, funktion As String)
                       Dim r = ds.Tables("Control").NewRow()
                       r("Id") = id : r("DialogId") = 1 : r("ParentControlId") = 0 : r("Typ") = typ : r("Text1") = col : r("DBSpalte") = col
-                      r("Funktion") = funktion : r("Zeile") = id : r("Spalte") = 1 : r("Breite") = 20 : r("Hoehe") = 1
+                      r("Funktion") = funktion : r("Zeile") = id : r("Spalte") = 1 : r("Breite") = 30 : r("Breite1") = 10 : r("Hoehe") = 1
                       ds.Tables("Control").Rows.Add(r)
                   End Sub
         ctl(1, "EditBox", "ID", "")
         ctl(2, "EditBox", "Bezeichnung", "DEFAULTWERT=neu;READONLY=0")
         ctl(3, "CheckBox", "Saniert", "")
-        ctl(4, "DropList", "Material", "LISTTABLE=Material;LISTFIELD=Name")
+        ctl(4, "DropList", "Material", "LISTID=1;WIDTH=100")
+        For Each v In {"Beton", "Steinzeug", "PVC"}
+            Dim lv = ds.Tables("ListValue").NewRow()
+            lv("Id") = ds.Tables("ListValue").Rows.Count + 1 : lv("ListId") = 1 : lv("Value") = v : lv("Sort") = ds.Tables("ListValue").Rows.Count + 1
+            ds.Tables("ListValue").Rows.Add(lv)
+        Next
         Dim path = IO.Path.Combine(IO.Path.GetTempPath(), $"Part025_{Guid.NewGuid():N}.gcx")
         ds.WriteXml(path, XmlWriteMode.IgnoreSchema)
         Return path
@@ -47,10 +53,70 @@ Public Class Part025_Developer
             Assert.Equal({"EditBox", "EditBox", "CheckBox", "DropList"}, controls.Select(Function(c) c.Typ))
             ' The card's Funktion entries are read by the item's name (016 ItemNameEnum, the names of 025).
             Dim drop = gcf.GetControlInfosByTyp(main.ID, "DropList").Single()
-            Assert.Equal("Material", drop.GetFunktionItemValue(IGcfControlInfo.ItemNameEnum.ListTable))
-            Assert.Equal("Name", drop.GetFunktionItemValue(IGcfControlInfo.ItemNameEnum.ListField))
+            Assert.Equal("1", drop.GetFunktionItemValue(IGcfControlInfo.ItemNameEnum.ListId))
             Assert.Equal("neu", controls(1).GetFunktionItemValue(IGcfControlInfo.ItemNameEnum.DefaultWert))
             Assert.Equal(path, DirectCast(gcf, IGcfInfo).GetGcfPath())
+        Finally
+            File.Delete(path)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' The MapInfo stand-in (COM) as MapInfo answers the card: table Schacht with one selected record, the temp
+    ''' tables the card selects into, and the answers to its SelectionInfo/TableInfo/ColumnInfo questions.
+    ''' </summary>
+    Private Shared Function MapInfoWithSelectedSchacht() As CynoDor.Gis.MainGis
+        Global.MapInfo.Application.Start()
+        Dim t As New Global.MapInfo.StandInTable()
+        For Each f In {("ID", 3S), ("Bezeichnung", 1S), ("Saniert", 6S), ("Material", 1S)}
+            t.FieldList.Add(New Global.MapInfo.StandInField With {.Name = f.Item1, .Type = f.Item2, .Width = 20})
+        Next
+        t.RowList.Add(New Dictionary(Of String, String) From {{"ID", "1"}, {"Bezeichnung", "S1"}, {"Saniert", "T"}, {"Material", "Beton"}})
+        For Each name In {"Schacht", "Query1", "tmpKartei_0_1", "tmpKarteiAkt_0_1"}
+            Global.MapInfo.Application.Tables(name) = t
+        Next
+        With Global.MapInfo.Application.EvalValues
+            .Add("SelectionInfo(1)", "Schacht") : .Add("SelectionInfo(2)", "Query1") : .Add("SelectionInfo(3)", "1")
+            .Add("TableInfo(Schacht, 6)", "F") : .Add("TableInfo(Query1, 3)", "1") : .Add("TableInfo(tmpRowCount ,8)", "1")
+            .Add("TableInfo(tmpKarteiAkt_0_1, 4)", "4") : .Add("TableInfo(tmpKarteiAkt_0_1, 6)", "F")
+            .Add("ColumnInfo(Query1,ID,3)", "4") : .Add("ColumnInfo(Schacht,ID,3)", "4") : .Add("ColumnInfo(Schacht,Bezeichnung,3)", "1")
+            .Add("ColumnInfo(tmpKarteiAkt_0_1,ID,3)", "4") : .Add("ColumnInfo(tmpKarteiAkt_0_1,Bezeichnung,3)", "1")
+            ' one record with this key: the primary key check passes
+            .Add("tmpScalar.col1", "1")
+            .Add("tmpGT.col1 & ""@³"" & tmpGT.col2 & ""@³"" & tmpGT.col3 & ""@³"" & tmpGT.col4", "1@³S1@³T@³Beton")
+        End With
+        ' The card's context talks to MapInfo Pro (.NET API); its data layer here goes through COM.
+        CynoDor.ApplicationInfoDev.Init(New Global.MapInfo.Types.StandInMapInfoPro(), Nothing)
+        GetType(CynoDor.Gis.MapInfo.Common).GetField("_Mi", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).SetValue(Nothing, Nothing)
+        Return New CynoDor.Gis.MainGis(New CynoDor.Gis.Mix.Data(New CynoDor.Gis.MapInfo.Data(), "1"), New CynoDor.Gis.MapInfo.Application())
+    End Function
+
+    <Fact>
+    Public Sub Card_OpensTheSelectedRecordWithItsFieldControls()
+        Dim path = MakeGcx()
+        Try
+            Dim gis = MapInfoWithSelectedSchacht()
+            Dim bl As New KarteiBL(True)
+            Assert.Equal(1, bl.Init(New Gcf(path), gis, 0))
+            Assert.Equal("Schacht", bl.DlgInfo.Tabelle)
+            Using dlg As New CynoDor.Developer.Win.Dialogs.KarteiDlg(bl)
+                dlg.InitDlg()
+                dlg.Show()
+                Application.DoEvents()
+                Dim all As New List(Of Control)
+                Dim walk As Action(Of Control) = Sub(c)
+                                                     all.Add(c)
+                                                     For Each cc As Control In c.Controls : walk(cc) : Next
+                                                 End Sub
+                walk(dlg)
+                ' The field controls the .gcx names, bound to the selected record.
+                Assert.Equal({"EditBox", "EditBox", "CheckBox", "DropList"}, all.Select(Function(c) c.GetType()).Where(Function(ty) ty.Namespace = "CynoDor.Developer.Win.Controls" AndAlso {"EditBox", "CheckBox", "DropList"}.Contains(ty.Name)).Select(Function(ty) ty.Name))
+                Assert.Contains(all, Function(c) TypeOf c Is TextBox AndAlso c.Text = "1")
+                Assert.Contains(all, Function(c) c.Text = "S1")
+                Assert.True(all.OfType(Of Global.Infragistics.Win.UltraWinEditors.UltraCheckEditor)().Single().Checked)
+                Assert.Equal("Beton", all.OfType(Of Global.Infragistics.Win.UltraWinEditors.UltraComboEditor)().Single().Text)
+                dlg.Close()
+            End Using
         Finally
             File.Delete(path)
         End Try

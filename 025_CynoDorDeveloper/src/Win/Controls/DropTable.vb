@@ -84,7 +84,7 @@ Namespace Win.Controls
 
             ' A default is applied only to an editable, still-empty field, so a value that is
             ' already stored is never overwritten.
-            If val.IsEmpty OrElse ComboBox.ReadOnly OrElse ComboBox.Value.ConvertToString.IsNotEmpty Then
+            If val.IsEmpty OrElse ComboBox.ReadOnly OrElse ObjectExtensions.ConvertToString(ComboBox.Value).IsNotEmpty Then
                 Exit Sub
             End If
 
