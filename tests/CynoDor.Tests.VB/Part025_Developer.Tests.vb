@@ -81,6 +81,9 @@ Public Class Part025_Developer
             .Add("TableInfo(tmpKarteiAkt_0_1, 4)", "4") : .Add("TableInfo(tmpKarteiAkt_0_1, 6)", "F")
             .Add("ColumnInfo(Query1,ID,3)", "4") : .Add("ColumnInfo(Schacht,ID,3)", "4") : .Add("ColumnInfo(Schacht,Bezeichnung,3)", "1")
             .Add("ColumnInfo(tmpKarteiAkt_0_1,ID,3)", "4") : .Add("ColumnInfo(tmpKarteiAkt_0_1,Bezeichnung,3)", "1")
+            For Each c In {"ID", "Bezeichnung", "Saniert", "Material"}.Select(Function(n, i) (n, i + 1))
+                .Add($"ColumnInfo(tmpKarteiAkt_0_1,COL{c.Item2},1)", c.Item1)
+            Next
             ' one record with this key: the primary key check passes
             .Add("tmpScalar.col1", "1")
             .Add("tmpGT.col1 & ""@³"" & tmpGT.col2 & ""@³"" & tmpGT.col3 & ""@³"" & tmpGT.col4", "1@³S1@³T@³Beton")
@@ -117,6 +120,25 @@ Public Class Part025_Developer
                 Assert.Equal("Beton", all.OfType(Of Global.Infragistics.Win.UltraWinEditors.UltraComboEditor)().Single().Text)
                 dlg.Close()
             End Using
+        Finally
+            File.Delete(path)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub Card_WritesAnEditedValueToTheTableOnApply()
+        Dim path = MakeGcx()
+        Try
+            Dim bl As New KarteiBL(True)
+            Assert.Equal(1, bl.Init(New Gcf(path), MapInfoWithSelectedSchacht(), 0))
+            Global.MapInfo.Application.Log.Clear()
+            Dim msg As String = Nothing
+            bl.SetControlValueByDBSpalte("Bezeichnung", "S2", msg)
+            bl.ApplyData()
+            Dim done = Global.MapInfo.Application.Log.Where(Function(l) l.StartsWith("Do: ") AndAlso Not l.Contains("PROGRESSBARS")).ToList()
+            Dim update = done.FindIndex(Function(l) l.StartsWith("Do: UPDATE tmpKarteiAkt_0_1 SET") AndAlso l.Contains("Bezeichnung=""S2"" WHERE rowid=1"))
+            Assert.True(update >= 0)
+            Assert.True(done.IndexOf("Do: COMMIT Table Schacht Interactive") > update)
         Finally
             File.Delete(path)
         End Try
