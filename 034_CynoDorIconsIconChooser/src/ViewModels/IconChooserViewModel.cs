@@ -16,12 +16,12 @@ using System.Xml.XPath;
 using CynoDor.Gis.MapInfo64;
 using CynoDor.Gis.MapInfo64.Ribbon;
 using CynoDor.Gis.MapInfo64.Serializer;
-using CynoDor.Gis.MapInfo64.Serializer.Enum;
 using CynoDor.Icons.IconChooser.Views;
 using CynoDor.SharedUI.Contracts;
 using CynoDor.SharedUI.Controls.Treeview;
 using CynoDor.SharedUI.Controls.Treeview.ViewModel;
 using CynoDor.SharedUI.ViewModel;
+using ViewHelper = CynoDor.Icons.IconChooser.Views.ViewHelper;
 
 namespace CynoDor.Icons.IconChooser.ViewModels
 {
@@ -987,7 +987,7 @@ namespace CynoDor.Icons.IconChooser.ViewModels
         /// </summary>
         private void SearchHistory_ListChanged()
         {
-            Properties.Settings.Default.IconChooserSearchHistory = SearchHistory.Names;
+            Properties.Settings.Default.IconChooserSearchHistory = SearchHistory.Names.ToArray();
             Properties.Settings.Default.Save();
         }
 

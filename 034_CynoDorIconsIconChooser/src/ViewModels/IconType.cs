@@ -12,6 +12,11 @@ namespace CynoDor.Icons.IconChooser.ViewModels
         [Description("32x32")]
         Large,
         [Description("16x16")]
-        Small
+        Small,
+        /// <summary>
+        /// Shows no icons at all (the chooser's tree stays empty).
+        /// </summary>
+        [Description("")]
+        None
     }
 }

@@ -1,7 +1,6 @@
 using CynoDor.Gis.MapInfo64;
 using CynoDor.Icons.IconChooser.ViewModels;
 using CynoDor.SharedUI.Resources;
-using CynoDor.Windows;
 using System;
 using System.ComponentModel;
 using System.IO;

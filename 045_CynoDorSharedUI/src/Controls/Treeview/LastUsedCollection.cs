@@ -42,6 +42,17 @@ namespace CynoDor.SharedUI.Controls.Treeview
         public IEnumerable<string> Names => this.Select(e => e.Name);
 
         /// <summary>
+        /// Raised after each change of the list (034 saves the names then).
+        /// </summary>
+        public event Action ListChanged;
+
+        protected override void OnCollectionChanged(System.Collections.Specialized.NotifyCollectionChangedEventArgs e)
+        {
+            base.OnCollectionChanged(e);
+            ListChanged?.Invoke();
+        }
+
+        /// <summary>
         /// Puts the entry first; an entry of the same name moves up, the oldest beyond Capacity drops out.
         /// </summary>
         public new void Add(T item)
