@@ -241,7 +241,8 @@ namespace CynoDor.Gis.MapInfo64
             // Gives null when the key is missing; Path.Combine in the callers then throws on that
             // null.
             var environmentDirectory = key?.GetValue("ProgramDirectory").ToString();
-            return environmentDirectory;
+            // Without the registry entry (Mono) the program's setting MapInfoDirectory points at the folder.
+            return environmentDirectory ?? System.Configuration.ConfigurationManager.AppSettings["MapInfoDirectory"];
         }
 
         public static string GetMapInfoExe(int majorVersion = 0)

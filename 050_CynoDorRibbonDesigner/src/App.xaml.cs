@@ -2,7 +2,6 @@ using System;
 using System.Windows;
 using System.Windows.Media;
 using CynoDor.Licensing;
-using CynoDor.Shared.Collections;
 
 namespace CynoDor.RibbonDesigner
 {

@@ -118,13 +118,13 @@ namespace CynoDor.RibbonDesigner
         [ReadOnly(false), Browsable(true), Category("x"), DisplayName("x"), Description("x")]
         public string CursorDLL
         {
-            get { return XmlAsControl.CursorDLL; }
+            get { return XmlAsControl.CursorDll; }
             set
             {
                 // The path is stored in the relative form produced by GetRelativePath, and the
                 // getter returns that stored form. GetFileEditorInitialDirectory expands it again
                 // to a full path.
-                XmlAsControl.CursorDLL = GetRelativePath(value, ".dll");
+                XmlAsControl.CursorDll = GetRelativePath(value, ".dll");
                 RaisePropertyChanged(() => CursorDLL);
             }
         }
@@ -271,7 +271,7 @@ namespace CynoDor.RibbonDesigner
                 }
                 catch
                 {
-                    return MapInfoDrawMode.CustomLine;
+                    return MapInfoDrawMode.Line;
                 }
             }
             set
@@ -293,12 +293,12 @@ namespace CynoDor.RibbonDesigner
                 // True as soon as any requirement differs from its default. This includes
                 // XmlAsControl.Requires, which this class does not expose. A null or empty
                 // RequiresTable counts as no requirement.
-                return ((XmlAsControl.Requires != Control.RequiresEnum.Default) ||
-                        (RequiresWritable != Control.BoolEnum.Default) ||
-                        (RequiresSelection != Control.BoolEnum.Default) ||
+                return ((XmlAsControl.Requires != Control.RequiresEnum.None) ||
+                        (RequiresWritable != Control.BoolEnum.None) ||
+                        (RequiresSelection != Control.BoolEnum.None) ||
                         (!String.IsNullOrEmpty(RequiresTable)) ||
-                        (RequiresFrontWindow != Control.FrontWindowEnum.Default) ||
-                        (RequiresMappable != Control.BoolEnum.Default));
+                        (RequiresFrontWindow != Control.FrontWindowEnum.None) ||
+                        (RequiresMappable != Control.BoolEnum.None));
             }
         }
 
@@ -340,7 +340,7 @@ namespace CynoDor.RibbonDesigner
                     case Control.BoolEnum.False:
                         return Control.BoolEnum.True;
                     default:
-                        return Control.BoolEnum.Default;
+                        return Control.BoolEnum.None;
                 }
             }
             set
@@ -356,7 +356,7 @@ namespace CynoDor.RibbonDesigner
                         XmlAsControl.RequiresReadOnly = Control.BoolEnum.True;
                         break;
                     default:
-                        XmlAsControl.RequiresReadOnly = Control.BoolEnum.Default;
+                        XmlAsControl.RequiresReadOnly = Control.BoolEnum.None;
                         break;
                 }
                 RaisePropertyChanged(() => RequiresWritable);
@@ -464,52 +464,52 @@ namespace CynoDor.RibbonDesigner
         /// </summary>
         bool ShouldSerializeRequiresEditable()
         {
-            return XmlAsControl.RequiresEditable != Control.BoolEnum.Default;
+            return XmlAsControl.RequiresEditable != Control.BoolEnum.None;
         }
 
         void ResetRequiresEditable()
         {
-            XmlAsControl.RequiresEditable = Control.BoolEnum.Default;
+            XmlAsControl.RequiresEditable = Control.BoolEnum.None;
         }
 
         bool ShouldSerializeRequiresMappable()
         {
-            return XmlAsControl.RequiresMappable != Control.BoolEnum.Default;
+            return XmlAsControl.RequiresMappable != Control.BoolEnum.None;
         }
 
         void ResetRequiresMappable()
         {
-            XmlAsControl.RequiresMappable = Control.BoolEnum.Default;
+            XmlAsControl.RequiresMappable = Control.BoolEnum.None;
         }
 
         bool ShouldSerializeRequiresSelection()
         {
-            return XmlAsControl.RequiresSelection != Control.BoolEnum.Default;
+            return XmlAsControl.RequiresSelection != Control.BoolEnum.None;
         }
 
         void ResetRequiresSelection()
         {
-            XmlAsControl.RequiresSelection = Control.BoolEnum.Default;
+            XmlAsControl.RequiresSelection = Control.BoolEnum.None;
         }
 
         bool ShouldSerializeRequiresReadOnly()
         {
-            return XmlAsControl.RequiresReadOnly != Control.BoolEnum.Default;
+            return XmlAsControl.RequiresReadOnly != Control.BoolEnum.None;
         }
 
         void ResetRequiresReadOnly()
         {
-            XmlAsControl.RequiresReadOnly = Control.BoolEnum.Default;
+            XmlAsControl.RequiresReadOnly = Control.BoolEnum.None;
         }
 
         bool ShouldSerializeRequiresFrontWindow()
         {
-            return XmlAsControl.RequiresFrontWindow != Control.FrontWindowEnum.Default;
+            return XmlAsControl.RequiresFrontWindow != Control.FrontWindowEnum.None;
         }
 
         void ResetRequiresFrontWindow()
         {
-            XmlAsControl.RequiresFrontWindow = Control.FrontWindowEnum.Default;
+            XmlAsControl.RequiresFrontWindow = Control.FrontWindowEnum.None;
         }
 
         #endregion
@@ -630,7 +630,7 @@ namespace CynoDor.RibbonDesigner
             // LargeIconName uses the IsLarge rules and also excludes Gallery.
             SetPropertyAppearance(() => LargeIconName,
                 ((!IsMapinfoControl) || (IsMapinfoControl && (IsMapInfoRTresource) && (Application == "MapInfoRT"))) &&
-                !((Type == Control.TypeEnum.Gallery)) &&
+                !((Type == Control.TypeEnum.GalleryControl)) &&
                 (!((Type == Control.TypeEnum.Spinner)) &&
                  !((Type == Control.TypeEnum.EditBox)) &&
                  (UiParent.TypeAsString != Control.TypeEnum.DropDownButton.ToString()) &&
@@ -639,7 +639,7 @@ namespace CynoDor.RibbonDesigner
             // SmallIconName excludes Gallery and Spinner but still allows EditBox.
             SetPropertyAppearance(() => SmallIconName,
                 ((!IsMapinfoControl) || (IsMapinfoControl && (IsMapInfoRTresource) && (Application == "MapInfoRT"))) &&
-                !((Type == Control.TypeEnum.Gallery)) &&
+                !((Type == Control.TypeEnum.GalleryControl)) &&
                 !((Type == Control.TypeEnum.Spinner)), ((StringExtensions.IsEmpty(Name))));
 
             SetPropertyAppearance(() => ToolTipDescription, true,

@@ -144,12 +144,12 @@ namespace CynoDor.RibbonDesigner
 		[Description("x")]
 		public string IconDLL
 		{
-			get { return XmlAsControl.IconDLL; }
+			get { return XmlAsControl.IconDll; }
 			set
 			{
-				if (XmlAsControl.IconDLL == value)
+				if (XmlAsControl.IconDll == value)
 					return;
-				if (XmlAsControl.IconDLL == null)
+				if (XmlAsControl.IconDll == null)
 					return;
 				// Rejects a file the resource reader cannot open before anything is changed. The
 				// message shows only the file name.
@@ -157,7 +157,7 @@ namespace CynoDor.RibbonDesigner
 					throw new Exception(string.Format(TextResources.UiResource.IconChooserErrorDLL, Path.GetFileName(value).Highlight()));
 				// Only the bare name is stored, with no directory and no ".dll". GetFullName adds
 				// the extension back.
-				XmlAsControl.IconDLL = Path.GetFileNameWithoutExtension(GetRelativePath(value, ".dll"));
+				XmlAsControl.IconDll = Path.GetFileNameWithoutExtension(GetRelativePath(value, ".dll"));
 				RaisePropertyChanged(() => IconDLL);
 				// The cached icons, reader, key list and full name all depend on the library, so
 				// they are cleared here and rebuilt lazily from the new value.

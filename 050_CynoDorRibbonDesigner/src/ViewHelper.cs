@@ -5,7 +5,7 @@ using System.Text.RegularExpressions;
 using System.Windows;
 using System.Windows.Input;
 using CynoDor.Gis.MapInfo64.Ribbon;
-using CynoDor.Gis.MapInfo64.Serializer.Control;
+using static CynoDor.Gis.MapInfo64.Serializer.Control;
 using CynoDor.RibbonDesigner.TextResources;
 using CynoDor.Shared.Error;
 using Type = CynoDor.Gis.MapInfo64.Serializer.Control.TypeEnum;
@@ -68,31 +68,31 @@ namespace CynoDor.RibbonDesigner
             {
                 try
                 {
-                    // Several types share one control class; for example, Gallery builds a button
-                    // and MenuItemDropDown builds a menu item. Each "as" cast gives null when the
+                    // Several types share one control class; for example, GalleryItem builds a button
+                    // and ContextMenuItem builds a menu item. Each "as" cast gives null when the
                     // item is not of the expected class.
                     switch (uiChild.Type)
                     {
                         case Type.Button:
-                        case Type.Gallery:
+                        case Type.GalleryItem:
                             return new MiRibbonButton(uiChild as MiUiCommandVI);
-                        case Type.DropDown:
+                        case Type.DropDownButton:
                             return new MiRibbonDropDownButton(uiChild as MiRibbonImageContainerVi);
-                        case Type.PopupSubMenu:
+                        case Type.DropDownMenuGroup:
                             return new MiDropDownMenuGroup(uiChild as MiUiContainerVI);
-                        case Type.MenuItem:
-                        case Type.MenuItemDropDown:
+                        case Type.RibbonMenuItem:
+                        case Type.ContextMenuItem:
                             return new MiRibbonMenuItem(uiChild as MiUiCommandVI);
-                        case Type.MenuItemDropDownClassic:
-                        case Type.MenuItemPopup:
+                        case Type.MenuItemSeparator:
+                        case Type.ContextMenuSeparator:
                             return new MiMenuSeparator(uiChild as MiUiDummyVI);
                         case Type.GalleryControl:
                             return new MiRibbonGalleryControl(uiChild as MiRibbonImageContainerVi);
                         case Type.GalleryGroup:
                             return new MiRibbonGalleryGroup(uiChild as MiUiContainerVI);
-                        case Type.PushButtonPanel:
+                        case Type.RibbonButtonPanel:
                             return new MiRibbonButtonPanel(uiChild as MiUiContainerVI);
-                        case Type.Separator:
+                        case Type.RibbonSeparator:
                             return new MiRibbonSeparator(uiChild as MiUiDummyVI);
                         case Type.SplitButton:
                             return new MiRibbonSplitButton(uiChild as MiRibbonImageContainerVi);

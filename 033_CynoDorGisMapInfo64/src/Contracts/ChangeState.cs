@@ -51,6 +51,8 @@ namespace CynoDor.Gis.MapInfo64.Contracts
         MaxIndex = 45,
         HideInEdition = 46,
         Inline = 47,
-        IsContextual = 48
+        IsContextual = 48,
+        // A change of a property that alters the ribbon's layout (Ribbon Designer, 050: IsLarge).
+        StructurePropertiesChange = 49
     }
 }

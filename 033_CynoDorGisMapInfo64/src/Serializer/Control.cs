@@ -701,7 +701,14 @@ namespace CynoDor.Gis.MapInfo64.Serializer
             [XmlEnum]
             WrapPanel,
             [XmlEnum]
-            RibbonGroup
+            RibbonGroup,
+            // The Ribbon Designer (050) also names these kinds (its overlay groups and edit controls).
+            [XmlEnum]
+            OverlayControlGroup,
+            [XmlEnum]
+            Spinner,
+            [XmlEnum]
+            EditBox
         }
 
         public enum FrontWindowEnum
