@@ -34,7 +34,8 @@ namespace CynoDor.RibbonDesigner
         /// </summary>
         public string GetNamespaceFor(string fileName)
         {
-            return XDocument.Load(fileName).Root?.Name.NamespaceName ?? string.Empty;
+            // Read as text: the serializer writes UTF-8 files whose declaration says utf-16.
+            return XDocument.Parse(File.ReadAllText(fileName)).Root?.Name.NamespaceName ?? string.Empty;
         }
 
         /// <summary>
@@ -67,7 +68,8 @@ namespace CynoDor.RibbonDesigner
             if (fileName.IsNotEmpty())
                 FileName = Path.GetFullPath(fileName);
             Ribbon.VersionRibbonDesigner = typeof(AddInFile).Assembly.GetName().Version.ToString();
-            File.WriteAllText(FileName, Ribbon.Serialize(Namespace.IsEmpty() ? null : Namespace));
+            // The ribbon licence is made for the customer of the designer's licence (none without one).
+            Ribbon.Save(FileName, Licensing.Licensing.CurrentLicense.CustomerId, AddInName, null, Namespace.IsEmpty() ? null : Namespace);
         }
     }
 }
