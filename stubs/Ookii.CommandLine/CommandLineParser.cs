@@ -1,4 +1,4 @@
-// Stand-in for Ookii.CommandLine: parses "-name value", "-name:value", "/name value", positional values, switches
+// Stand-in for Ookii.CommandLine: parses "-name value", "-name:value", "/name value" (Windows), positional values, switches
 // (bool / bool? with no value = true) and "key=value" pairs into a Dictionary<string, string>; names and aliases
 // match case-insensitively; a missing required argument or a bad value throws CommandLineArgumentException.
 using System;
@@ -90,7 +90,8 @@ namespace Ookii.CommandLine
                 var arg = args[i];
                 CommandLineArgument argument;
                 string value = null;
-                if (arg.Length > 1 && (arg[0] == '-' || arg[0] == '/'))
+                // "/name" only where '/' starts no path (Windows).
+                if (arg.Length > 1 && (arg[0] == '-' || (arg[0] == '/' && Path.DirectorySeparatorChar == '\\')))
                 {
                     var name = arg.Substring(1);
                     var colon = name.IndexOf(':');
