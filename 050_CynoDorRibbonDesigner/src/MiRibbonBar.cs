@@ -39,6 +39,7 @@ namespace CynoDor.RibbonDesigner
             {
                 if (ViewHelper.CreateControl(tabVI) is MiRibbonTab tab)
                 {
+                    tab.Worker = this;
                     _bar.Tabs.Add(tab);
                     InitChildren(tab, tabVI as IMiUiParentVI);
                 }
@@ -55,6 +56,8 @@ namespace CynoDor.RibbonDesigner
                 if (child == null)
                     continue;
                 child.RibbonParent = parent;
+                if (child is MiRibbonItem item)
+                    item.Worker = this;
                 parent.RibbonChildren.Add(child);
                 if (child is IMiRibbonParentControl childParent)
                     InitChildren(childParent, childVI as IMiUiParentVI);

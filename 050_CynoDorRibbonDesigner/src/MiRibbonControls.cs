@@ -55,7 +55,7 @@ namespace CynoDor.RibbonDesigner
         }
 
         public MiUiBaseVI ViewItem { get; set; }
-        public MiWorker Worker => null;
+        public MiWorker Worker { get; set; }
         public IMiRibbonParentControl RibbonParent { get; set; }
         public MiUiChildVI ChildViewItem => ViewItem as MiUiChildVI;
         public IList<IMiRibbonChildControl> RibbonChildren { get; }
@@ -95,7 +95,7 @@ namespace CynoDor.RibbonDesigner
         }
 
         public MiUiBaseVI ViewItem { get; set; }
-        public MiWorker Worker => null;
+        public MiWorker Worker { get; set; }
         public IMiRibbonParentControl RibbonParent { get; set; }
         public MiUiChildVI ChildViewItem => ViewItem as MiUiChildVI;
         public IList<IMiRibbonChildControl> RibbonChildren { get; }

@@ -94,6 +94,7 @@ namespace CynoDor.RibbonDesigner
 				Xml.Name = value;
 				RaisePropertyChanged(() => Name);
 				RaisePropertyChanged(() => Header);
+				RaisePropertyChanged(() => NodeInfo);
 			}
 		}
 
