@@ -1,4 +1,5 @@
 using System;
+using System.Diagnostics;
 using System.IO;
 using System.Linq;
 using System.ServiceModel;
@@ -61,12 +62,25 @@ namespace CynoDor.Tests
         public void CheckLicense_RefusesWithoutLicence_FromTheServiceStandIn_AndWithoutService()
         {
             var address = new Uri("http://127.0.0.1:" + new Random().Next(20000, 30000) + "/LicenseService/");
-            using (var host = CynoDor.LicenseService.LicenseService.Start(address))
+            // The stand-in runs in its own process: Mono's WCF service side leaves a completed TransactionScope on
+            // the pool thread, which breaks later tests of this process.
+            var exe = typeof(CynoDor.LicenseService.LicenseService).Assembly.Location;
+            var mono = Type.GetType("Mono.Runtime") != null;
+            var start = new ProcessStartInfo(mono ? "mono" : exe, (mono ? "\"" + exe + "\" " : "") + address)
+                { UseShellExecute = false, RedirectStandardInput = true, RedirectStandardOutput = true };
+            using (var host = Process.Start(start))
+            try
             {
+                host.StandardOutput.ReadLine(); // written once it listens
                 var service = new ChannelFactory<RibbonDesigner.LicenseService.ILicenseService>(new BasicHttpBinding(), new EndpointAddress(address)).CreateChannel();
                 // The service answered (no customer for the key): refused for want of a licence.
                 var refused = Assert.Throws<InfoException>(() => Licensing.Licensing.CheckLicense(service));
                 Assert.Contains(CheckLicenseResultEnum.NoLicense.ToString(), refused.Message);
+            }
+            finally
+            {
+                host.StandardInput.Close();
+                host.WaitForExit(10000);
             }
             // No service configured (the test host has no endpoint "LicenseService.ILicenseService"): refused as well.
             Assert.Throws<InfoException>(() => Licensing.Licensing.CheckLicense(null));
