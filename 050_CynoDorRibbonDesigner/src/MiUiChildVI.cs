@@ -30,10 +30,11 @@ namespace CynoDor.RibbonDesigner
 		}
 
 		/// <summary>
-		/// Position among the parent's children; -1 without a parent.
+		/// Position among the parent's children, set by the collection; a removed item keeps its
+		/// last position (so it can be inserted there again).
 		/// </summary>
 		[Browsable(false)]
-		public int Index => UiParent?.Children.IndexOf(this) ?? -1;
+		public int Index { get; internal set; } = -1;
 
 		[Browsable(false)]
 		public string TypeAsStringWithArticle => Xml is Tab ? "das Register" : Xml is Group ? "die Gruppe" : "das Steuerelement " + TypeAsString;
@@ -155,6 +156,7 @@ namespace CynoDor.RibbonDesigner
 		{
 			base.InsertItem(index, item);
 			item.UiParent = _owner;
+			Renumber();
 			if (_loading)
 				return;
 			var list = XmlList(item.Xml);
@@ -169,8 +171,15 @@ namespace CynoDor.RibbonDesigner
 		{
 			var item = this[index];
 			base.RemoveItem(index);
+			Renumber();
 			XmlList(item.Xml).Remove(item.Xml);
 			MarkChanged(item);
+		}
+
+		void Renumber()
+		{
+			for (var i = 0; i < Count; i++)
+				this[i].Index = i;
 		}
 
 		void MarkChanged(MiUiChildVI item)
