@@ -34,8 +34,7 @@ Public NotInheritable Class ApplicationInfo
             ' overridden, and the exception is swallowed so construction continues. The first
             ' line makes WPF bindings format values with the current culture instead of the
             ' en-US default.
-            System.Windows.FrameworkElement.LanguageProperty.OverrideMetadata(GetType(System.Windows.FrameworkElement), New System.Windows.FrameworkPropertyMetadata(System.Windows.Markup.XmlLanguage.GetLanguage(System.Globalization.CultureInfo.CurrentCulture.IetfLanguageTag)))
-            System.Windows.Controls.ToolTipService.ShowOnDisabledProperty.OverrideMetadata(GetType(System.Windows.FrameworkElement), New System.Windows.FrameworkPropertyMetadata(True))
+            OverrideWpfMetadata()
         Catch ex As Exception
 
         End Try
@@ -49,6 +48,15 @@ Public NotInheritable Class ApplicationInfo
         Catch ex As Exception
             Protocol?.Write(ex)
         End Try
+    End Sub
+
+    ''' <summary>
+    ''' A method of its own, so that where WPF is missing (Mono) the load failure is thrown at the
+    ''' call inside the constructor's Try and swallowed there like any other failure.
+    ''' </summary>
+    Private Shared Sub OverrideWpfMetadata()
+        System.Windows.FrameworkElement.LanguageProperty.OverrideMetadata(GetType(System.Windows.FrameworkElement), New System.Windows.FrameworkPropertyMetadata(System.Windows.Markup.XmlLanguage.GetLanguage(System.Globalization.CultureInfo.CurrentCulture.IetfLanguageTag)))
+        System.Windows.Controls.ToolTipService.ShowOnDisabledProperty.OverrideMetadata(GetType(System.Windows.FrameworkElement), New System.Windows.FrameworkPropertyMetadata(True))
     End Sub
 
     Private Sub WriteDebugInfos()
