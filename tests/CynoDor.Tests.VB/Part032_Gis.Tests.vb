@@ -83,4 +83,62 @@ Public Class Part032_Gis
         Assert.Contains("Do: Set Map Redraw Off", host.Log)
     End Sub
 
+    <Fact>
+    Public Sub Data_OpensDbmsTablesThroughTheConnectionItBuildsFromTheSettings()
+        ComMapInfo()
+        Dim data As New CynoDor.Gis.MapInfo.Data()
+        Dim tabPath = Path.Combine(Path.GetTempPath(), "Haltung.tab")
+
+        Dim pg As New IGisData.ITable.TableParams With {
+            .TableType = IGis.TableType.PostGis, .DbmsOpenType = IGisData.ITable.DbmsOpenType.Link, .NoAddToBaseTableList = True, .Path = tabPath,
+            .DbmsConnSettings = New CynoDor.Data.PostgreSQL.PgSettings("db.local", 5433, "gis", "geheim", "kanal", "public"),
+            .DbmsSchema = "public", .DbmsTable = "haltung", .DbmsQuery = "id, name", .ReadOnly = True}
+        Assert.True(data.Table("Haltung").OpenTable(pg))
+        Dim register = Sent().Single(Function(l) l.StartsWith("Do: Register Table"))
+        Assert.StartsWith("Do: Register Table ""Haltung"" TYPE ODBC TABLE ""Select id, name From """"public"""".""""haltung"""""" CONNECTION ""Driver={PostgreSQL ANSI};Server=db.local;Port=5433;Database=kanal;Uid=gis;Pwd=geheim;SSLmode=disable;", register)
+        Assert.EndsWith($"Toolkit ""ODBC"" Cache Off Autokey ON Versioned Off Workspace """" ParentWorkspace """" Into ""{tabPath}""", register)
+        Assert.Equal($"Do: open table ""{tabPath}"" as ""Haltung"" ReadOnly", Sent().Last())
+
+        Dim ora As New IGisData.ITable.TableParams With {
+            .TableType = IGis.TableType.Oracle, .DbmsOpenType = IGisData.ITable.DbmsOpenType.View, .NoAddToBaseTableList = True, .Path = tabPath,
+            .DbmsConnSettings = New CynoDor.Data.Oracle.OraSettings("orahost/GIS", "scott", "tiger"), .DbmsSchema = "kanal", .DbmsTable = "schacht"}
+        Assert.True(data.Table("Schacht").OpenTable(ora))
+        Assert.Equal($"Do: Server Link Table ""Select * From """"KANAL"""".""""SCHACHT"""""" Using ""SRVR=orahost/GIS;UID=scott;PWD=tiger"" Toolkit ""ORAINET"" Into Schacht File ""{tabPath}""", Sent().Last())
+
+        ' A table MapInfo has open under that name is refused unless CloseIfOpen is set.
+        StandInMapInfo.Tables.Add("Schacht", New Global.MapInfo.StandInTable())
+        Assert.Throws(Of CynoDor.Shared.Error.InfoException)(Function() data.Table("Schacht").OpenTable(ora))
+        ora.CloseIfOpen = True
+        ora.DbmsOpenType = IGisData.ITable.DbmsOpenType.Server
+        Assert.True(data.Table("Schacht").OpenTable(ora))
+        Assert.Equal("Do: Close Table Schacht Interactive", Sent().Last())
+    End Sub
+
+    <Fact>
+    Public Sub Data_TempTablesAndSelection()
+        ComMapInfo()
+        Dim data As New CynoDor.Gis.MapInfo.Data()
+        With StandInMapInfo.EvalValues
+            .Add("ColumnInfo(Schacht,Name,3)", "1")
+            .Add("ColumnInfo(Schacht,Tiefe,3)", "8")
+            .Add("SelectionInfo(1)", "Schacht")
+            .Add("SelectionInfo(2)", "Query3")
+            .Add("SelectionInfo(3)", "4")
+        End With
+
+        data.CreateTempTable("Schacht", "tmpAlle", "")
+        data.CreateTempTable("Schacht", "tmpS1", "Name", "S ""1""", True)
+        data.CreateTempTable("Schacht", "tmpTief", "Tiefe", "2.5", False)
+        data.CreateTempTable("Schacht", "tmpZweite", 1)
+        Assert.Equal({"Do: SELECT * FROM Schacht WHERE rowid INTO tmpAlle NOSELECT",
+                      "Do: SELECT * FROM Schacht WHERE Schacht.Name=""S """"1"""""" INTO tmpS1 NOSELECT",
+                      "Do: SELECT * FROM Schacht WHERE Schacht.Tiefe<>2.5 INTO tmpTief NOSELECT",
+                      "Do: SELECT * FROM Schacht WHERE rowid=2 INTO tmpZweite NOSELECT"},
+                     Sent().Where(Function(l) l.StartsWith("Do: ")))
+
+        Assert.Equal("Schacht", data.Selection.BaseTableName)
+        Assert.Equal("Query3", data.Selection.Name)
+        Assert.Equal(4, data.Selection.RowCount)
+    End Sub
+
 End Class
