@@ -141,4 +141,57 @@ Public Class Part032_Gis
         Assert.Equal(4, data.Selection.RowCount)
     End Sub
 
+    Private Shared Function Env(name As String, value As String) As String
+        Dim v = Environment.GetEnvironmentVariable(name)
+        Return If(String.IsNullOrEmpty(v), value, v)
+    End Function
+
+    Private Shared Function PgGis() As CynoDor.Gis.PostGis.Data
+        Dim settings As New CynoDor.Data.PostgreSQL.PgSettings(Env("PGHOST", "127.0.0.1"), Integer.Parse(Env("PGPORT", "5432")),
+            Env("PGUSER", "cynodor"), Env("PGPASSWORD", "cynodor"), Env("PGDATABASE", "cynodor_test"), "public")
+        Dim gis As New CynoDor.Gis.PostGis.Data(settings, "s032")
+        gis.Execute(File.ReadAllText(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "PostGis", "mapinfo_mapcatalog.sql")))
+        Return gis
+    End Function
+
+    <Fact>
+    Public Sub PostGis_TablesColumnsRowsAndSpatialQuery()
+        Dim gis = PgGis()
+        Dim suffix = Guid.NewGuid().ToString("N").Substring(0, 6)
+        Dim flurName = "t032f" & suffix, schachtName = "t032s" & suffix
+        gis.Execute($"CREATE TABLE public.{flurName} (id integer PRIMARY KEY, name varchar(20), geom geometry(Polygon, 31467))")
+        gis.Execute($"CREATE TABLE public.{schachtName} (id integer PRIMARY KEY, tiefe numeric(5,2), geom geometry(Point, 31467))")
+        Try
+            gis.Execute($"INSERT INTO public.{flurName} VALUES (1, 'Nord', ST_GeomFromText('POLYGON((0 0,10 0,10 10,0 10,0 0))', 31467))")
+            gis.Execute($"INSERT INTO public.{schachtName} VALUES (1, 1.5, ST_GeomFromText('POINT(5 5)', 31467)), (2, 2.25, ST_GeomFromText('POINT(20 5)', 31467)), (3, 3, ST_GeomFromText('POINT(1 9)', 31467))")
+            For Each t In {flurName, schachtName}
+                gis.Execute($"INSERT INTO mapinfo.mapinfo_mapcatalog (spatialtype, tablename, ownername, spatialcolumn, coordinatesystem) VALUES (17.3, '{t}', 'public', 'geom', 'Earth Projection 8, 1000, ""m"", 9, 0, 1, 3500000, 0')")
+                gis.TableManager.AddBaseTable(New TableManager.TableInfo With {.Name = t, .Schema = "public", .DataGis = gis})
+            Next
+
+            Dim schacht = gis.Table(schachtName)
+            Assert.True(schacht.Open)
+            Assert.True(schacht.Mappable)
+            Assert.Equal({"id", "tiefe"}, schacht.Columns.GetList()) ' the geometry column is hidden
+            Assert.Equal("id", schacht.PrimaryKeyColumn)
+            Assert.Equal(3, schacht.Rows.Count)
+            Assert.Equal("2.25", gis.ExecuteScalar($"SELECT tiefe FROM public.{schachtName} WHERE id = 2"))
+
+            ' Schächte in der Flur: a view over ST_INTERSECTS, made mappable like its base table.
+            Dim link As New CynoDor.Contracts.Data.Tables.ILink.LinkInfo With {
+                .VonTab = flurName, .VonTabKey = "geom", .NachTab = schachtName, .NachTabKey = "geom",
+                .Verbindung = CynoDor.Contracts.Data.Tables.ILink.LinkVerbindung.Überlappen_oder_zu_Teil}
+            Dim result = gis.CreateTempTable(flurName, "tmpSchacht", {link}, "id")
+            Assert.Equal("tmpSchacht_s032", result.UserTableName)
+            Assert.Equal({"1", "3"}, result.GetDataTable("id").Rows.Cast(Of DataRow)().Select(Function(r) r("id").ToString()))
+            Assert.True(gis.Table("tmpSchacht").Mappable)
+            gis.Table("tmpSchacht").Drop()
+            Assert.False(gis.Table("tmpSchacht").Open)
+        Finally
+            gis.Execute($"DROP VIEW IF EXISTS public.""tmpSchacht_s032""", False)
+            gis.Execute($"DROP TABLE IF EXISTS public.{flurName}, public.{schachtName}")
+            gis.Execute($"DELETE FROM mapinfo.mapinfo_mapcatalog WHERE tablename IN ('{flurName}', '{schachtName}', 'tmpSchacht_s032')")
+        End Try
+    End Sub
+
 End Class

@@ -130,7 +130,7 @@ Public Class Data
 
     Public Overrides Function ExecuteScalar(command As String, Optional showErrMsg As Boolean = True) As String
         Try
-            Return DbObject.ExecuteScalar(FixSqlCommand(command)).ConvertToString("")
+            Return ObjectExtensions.ConvertToString(DbObject.ExecuteScalar(FixSqlCommand(command)), "")
         Catch ex As Exception
             If showErrMsg Then
                 Throw
@@ -179,7 +179,7 @@ Public Class Data
     Public Overrides Function CreateTempTable(sourceTab As String, resultTab As String, index As Integer) As ITable
         Dim srcTable = Table(sourceTab)
         Dim primKeyCol = srcTable.PrimaryKeyColumn
-        Dim primKey = srcTable.GetRawValue(primKeyCol, index).ConvertToString("")
+        Dim primKey = ObjectExtensions.ConvertToString(srcTable.GetRawValue(primKeyCol, index), "")
         Return CreateTempTable(sourceTab, resultTab, primKeyCol, primKey, True)
     End Function
 
@@ -592,7 +592,7 @@ Public Class Data
         Dim keyCol = srcTable.Column(srcTable.PrimaryKeyColumn)
 
         Dim sqlSelectNewRecordId = $"SELECT TOP 1 {keyCol.NameSql} FROM {srcTable.NameSql} a WHERE a.{srcTable.Column(keyValues(0).Key).NameSql} = {HandleQuotes(keyValues(0).Value.ToString())} ORDER BY {keyCol.NameSql} DESC"
-        Dim newAutoId = DbObject.ExecuteScalar(sqlSelectNewRecordId).ConvertToString("")
+        Dim newAutoId = ObjectExtensions.ConvertToString(DbObject.ExecuteScalar(sqlSelectNewRecordId), "")
 
         Return CreateTempTable(sourceTab, resultTab, keyCol.Name, newAutoId, True)
 
@@ -708,7 +708,7 @@ Public Class Data
 
         Public Overrides ReadOnly Property RowCount() As Integer
             Get
-                Return DbDataGis.DbObject.ExecuteScalar($"SELECT COUNT(*) FROM {DbDataGis.Table(Name).NameSql}").ConvertToInt(-1)
+                Return ObjectExtensions.ConvertToInt(DbDataGis.DbObject.ExecuteScalar($"SELECT COUNT(*) FROM {DbDataGis.Table(Name).NameSql}"), -1)
             End Get
         End Property
 
@@ -780,14 +780,14 @@ Public Class Data
 
         Public Overrides ReadOnly Property CoordSysString() As String
             Get
-                Return $"CoordSys {DbDataGis.DbObject.ExecuteScalar($"SELECT COORDINATESYSTEM FROM MAPINFO.MAPINFO_MAPCATALOG Where UPPER(TABLENAME) = UPPER('{UserTableName}') AND UPPER(OWNERNAME) = UPPER('{Schema}')").ConvertToString("")}"
+                Return $"CoordSys {ObjectExtensions.ConvertToString(DbDataGis.DbObject.ExecuteScalar($"SELECT COORDINATESYSTEM FROM MAPINFO.MAPINFO_MAPCATALOG Where UPPER(TABLENAME) = UPPER('{UserTableName}') AND UPPER(OWNERNAME) = UPPER('{Schema}')"), "")}"
             End Get
         End Property
 
         Public Overrides ReadOnly Property Mappable As Boolean
             Get
                 If Not _mappable.HasValue Then
-                    _mappable = (DbDataGis.DbObject.ExecuteScalar($"SELECT COUNT(*) FROM MAPINFO.MAPINFO_MAPCATALOG WHERE UPPER(TABLENAME) = UPPER('{UserTableName}') AND UPPER(OWNERNAME) = UPPER('{Schema}')").ConvertToInt(-1) > 0)
+                    _mappable = (ObjectExtensions.ConvertToInt(DbDataGis.DbObject.ExecuteScalar($"SELECT COUNT(*) FROM MAPINFO.MAPINFO_MAPCATALOG WHERE UPPER(TABLENAME) = UPPER('{UserTableName}') AND UPPER(OWNERNAME) = UPPER('{Schema}')"), -1) > 0)
                 End If
                 Return _mappable.GetValueOrDefault()
             End Get
@@ -797,8 +797,8 @@ Public Class Data
             Get
                 If _mappableColumn.IsEmpty Then
                     _mappableColumn =
-                        DbDataGis.DbObject.ExecuteScalar(
-                            $"SELECT SPATIALCOLUMN FROM MapInfo.MAPINFO_MAPCATALOG WHERE UPPER(TABLENAME) = UPPER('{UserTableName}') AND UPPER(OWNERNAME) = UPPER('{Schema}')").ConvertToString("")
+                        ObjectExtensions.ConvertToString(DbDataGis.DbObject.ExecuteScalar(
+                            $"SELECT SPATIALCOLUMN FROM MapInfo.MAPINFO_MAPCATALOG WHERE UPPER(TABLENAME) = UPPER('{UserTableName}') AND UPPER(OWNERNAME) = UPPER('{Schema}')"), "")
                 End If
                 Return _mappableColumn
             End Get
@@ -1140,7 +1140,7 @@ Public Class Data
 
                 For i = 0 To dt.Columns.Count - 1
                     If dt.Columns(i).DataType.FullName = GetType(Decimal).FullName Then
-                        If Not drsrc(i).Equals(DBNull.Value) Then dr(i) = drsrc(i).ConvertToDouble(0)
+                        If Not drsrc(i).Equals(DBNull.Value) Then dr(i) = ObjectExtensions.ConvertToDouble(drsrc(i), 0)
                     Else
                         dr(i) = drsrc(i)
                     End If
@@ -1220,7 +1220,7 @@ Public Class Data
 
         Public Overrides Function RemoveMappable() As Boolean
 
-            If DbDataGis.DbObject.ExecuteScalar($"SELECT COUNT(*) FROM MAPINFO.MAPINFO_MAPCATALOG WHERE UPPER(TABLENAME) = '{UserTableName.ToUpper}' AND UPPER(OWNERNAME) = '{Schema.ToUpper}'").ConvertToInt(-1) > 0 Then
+            If ObjectExtensions.ConvertToInt(DbDataGis.DbObject.ExecuteScalar($"SELECT COUNT(*) FROM MAPINFO.MAPINFO_MAPCATALOG WHERE UPPER(TABLENAME) = '{UserTableName.ToUpper}' AND UPPER(OWNERNAME) = '{Schema.ToUpper}'"), -1) > 0 Then
                 DbDataGis.Execute($"DELETE FROM MAPINFO.MAPINFO_MAPCATALOG WHERE UPPER(TABLENAME) = '{UserTableName.ToUpper}' AND UPPER(OWNERNAME) = '{Schema.ToUpper}'")
             End If
 
@@ -1363,7 +1363,7 @@ Public Class Data
                     Dim origTab = DbDataGis.TableManager.GetBaseTable(Table.Name, True)
 
                     Dim sql = $"SELECT numeric_scale FROM information_schema.columns WHERE upper(table_schema) = '{origTab.Schema.ToUpper}' AND upper(table_name) = '{origTab.UserTableName.ToUpper}' and upper(column_name) = '{Name.ToUpper}';"
-                    decimalPlaces = DbDataGis.DbObject.ExecuteScalar(sql).ConvertToInt(-1)
+                    decimalPlaces = ObjectExtensions.ConvertToInt(DbDataGis.DbObject.ExecuteScalar(sql), -1)
 
                     Return decimalPlaces
                 End Get
@@ -1437,7 +1437,7 @@ Public Class Data
                     Dim origTab = DbDataGis.TableManager.GetBaseTable(Table.Name, True)
 
                     Dim sql = $"SELECT {columnInfoToGet} FROM information_schema.columns WHERE upper(table_schema) = '{origTab.Schema.ToUpper}' AND upper(table_name) = '{origTab.UserTableName.ToUpper}' and upper(column_name) = '{Name.ToUpper}';"
-                    Return DbDataGis.DbObject.ExecuteScalar(sql).ConvertToInt(-1)
+                    Return ObjectExtensions.ConvertToInt(DbDataGis.DbObject.ExecuteScalar(sql), -1)
 
                 End Get
             End Property
@@ -1635,7 +1635,7 @@ Public Class Data
 
             Public Overrides ReadOnly Property Count() As Integer
                 Get
-                    Return DbDataGis.DbObject.ExecuteScalar($"SELECT COUNT(*) FROM {Table.NameSql}").ConvertToInt(-1)
+                    Return ObjectExtensions.ConvertToInt(DbDataGis.DbObject.ExecuteScalar($"SELECT COUNT(*) FROM {Table.NameSql}"), -1)
                 End Get
             End Property
 
