@@ -194,4 +194,47 @@ Public Class Part032_Gis
         End Try
     End Sub
 
+    <Fact>
+    Public Sub SqlServerAndOracle_NameTheSessionsTempTablesAndQuoteAsTheirServerReads()
+        Dim sql As New CynoDor.Gis.SQLServer.Data(New CynoDor.Data.SqlServer.SqlSettings("sqlhost", "kanal", "sa", "pw"), "s032")
+        Dim ora As New CynoDor.Gis.Oracle.Data(New CynoDor.Data.Oracle.OraSettings("orahost/GIS", "scott", "tiger"), "s032")
+        sql.TableManager.AddBaseTable(New TableManager.TableInfo With {.Name = "Haltung", .Schema = "dbo", .DataGis = sql})
+
+        Assert.Equal("[dbo].[Haltung]", sql.Table("Haltung", "dbo").NameSql)
+        Assert.False(sql.Table("Haltung", "dbo").Temporary)
+        Dim temp = sql.Table("tmpSel", "dbo")
+        Assert.Equal("[dbo].[tmpSel_s032]", temp.NameSql)
+        Assert.True(temp.Temporary)
+        Assert.Equal("tmpSel", sql.Table("tmpSel_s032", "dbo").Name)
+        Assert.Equal("'O''Neil'", sql.HandleQuotes("O'Neil"))
+
+        Assert.Equal("GIS.TMPSEL_S032", ora.Table("tmpSel", "gis").NameSql)
+        Assert.Equal("SELECT length(name) FROM t", ora.FixSqlCommand("SELECT len(name) FROM t"))
+    End Sub
+
+    <Fact>
+    Public Sub Mix_RoutesEachCommandToTheBackendOfItsBaseTable()
+        ComMapInfo()
+        Dim pg = PgGis()
+        Dim mix As New CynoDor.Gis.Mix.Data(New CynoDor.Gis.MapInfo.Data(), "s032")
+        Dim name = "t032m" & Guid.NewGuid().ToString("N").Substring(0, 6)
+        pg.Execute($"CREATE TABLE public.{name} (id integer PRIMARY KEY, name varchar(20))")
+        Try
+            pg.Execute($"INSERT INTO public.{name} VALUES (1, 'alt')")
+            mix.TableManager.AddBaseTable(New TableManager.TableInfo With {.Name = name, .Schema = "public", .DataGis = pg})
+            mix.TableManager.AddBaseTable(New TableManager.TableInfo With {.Name = "Schacht", .TableType = IGis.TableType.MapInfo})
+
+            ' Database commands get single quotes and the session id; MapInfo's stay as written.
+            Assert.True(mix.Execute($"UPDATE public.{name} SET name = ""neu%SESSIONID%"" WHERE id = 1", name))
+            Assert.Equal("neu_s032", pg.ExecuteScalar($"SELECT name FROM public.{name} WHERE id = 1"))
+            Assert.True(mix.Execute("Update Schacht Set Name = ""neu%SESSIONID%""", "Schacht"))
+            Assert.Equal("Do: Update Schacht Set Name = ""neu%SESSIONID%""", Sent().Last())
+
+            Assert.Equal(IGis.TableType.MapInfo, mix.Table("Schacht").TableType)
+            Assert.Equal(name, mix.Table(name).UserTableName)
+        Finally
+            pg.Execute($"DROP TABLE IF EXISTS public.{name}")
+        End Try
+    End Sub
+
 End Class
