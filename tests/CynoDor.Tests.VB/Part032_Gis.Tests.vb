@@ -237,4 +237,100 @@ Public Class Part032_Gis
         End Try
     End Sub
 
+    Private Const Workspace As String =
+"!Workspace
+!Version  950
+Open Table ""Flur.TAB"" As Flur Interactive
+Open Table ""Hilfe.TAB"" As Hilfe Hide Interactive
+Add Column ""Flur"" (Flaeche Float)From Flur Set To Area(obj, ""sq m"")
+Map From Flur,Wege
+  Position (0.05,0.05) Units ""in""
+  Width 6 Units ""in"" Height 4 Units ""in""
+Set Window FrontWindow() ScrollBars Off Autoscroll On Enhanced On
+Set Map
+  CoordSys Earth Projection 8, 104, ""m"", 9, 0, 0.9996, 500000, 0
+  Zoom 10 Units ""km""
+shade 1 with Nutzung values
+  ""Acker"" Brush (2,16776960,16777215) ,
+  ""Wald"" Brush (2,65280,16777215) Pen (1,2,0)
+  default Brush (1,0,16777215)
+Set Map
+  Layer 1
+    Display Value
+    Selectable Off
+    Label Line None Position Center Pen (1,2,0)
+      With Name
+      Parallel On Auto Off Overlap Off Duplicates On Offset 2
+      Visibility On
+  Layer 2
+    Display Global
+    Global Pen (1,2,0) Brush (2,16777215,16777215)
+    Selectable Off
+    Label Line None Position Above Right Font (""Arial"",0,9,0) Pen (1,2,0)
+      With Name
+      Parallel On Auto On Overlap Off Duplicates On Offset 2
+      Visibility Zoom (0, 5) Units ""km""
+Set Legend
+  Layer 1
+  Display On
+  Shades On
+  Symbols Off
+  Lines Off
+  Count On
+  Title ""Nutzung"" Font (""Arial"",0,9,0)
+  Subtitle auto Font (""Arial"",0,8,0)
+  Ascending On
+  Ranges Font (""Arial"",0,8,0)
+    auto display off ,
+    range ""Acker""  ""Ackerland"" display on ,
+    range ""Wald""  ""Wald"" display off
+"
+
+    <Fact>
+    Public Sub WorkspaceParser_ReadsMapLayersShadesAndLegendsOfAWorkspace()
+        Dim app = ComMapInfo()
+        With StandInMapInfo.EvalValues
+            .Add("LayerInfo(5, 1, 1)", "Flur (Nutzung)")
+            .Add("LayerInfo(5, 2, 1)", "Wege")
+            .Add("LayerInfo(5, 1, 4)", "F")
+        End With
+        Dim worFile = Path.Combine(Path.GetTempPath(), $"t032_{Guid.NewGuid():N}.wor")
+        File.WriteAllText(worFile, Workspace.Replace(vbCrLf, vbLf), Text.Encoding.GetEncoding(1252))
+        Try
+            Dim layers As New List(Of IGisApplication.IMapper.ILayer) From {app.Map(5).Layer(0), app.Map(5).Layer(1)}
+            Dim parser As New CynoDor.Gis.MapInfo.MiWorkspaceParser(worFile, layers)
+
+            Assert.True(parser.IsValid)
+            Assert.Equal("Position (0.05,0.05) Units ""in"" Width 6 Units ""in"" Height 4 Units ""in""", parser.MapSize)
+            Assert.StartsWith("CoordSys Earth Projection 8, 104, ""m"", 9, 0, 0.9996, 500000, 0 Zoom 10 Units ""km"" ", parser.MapSettings)
+            Assert.Equal("Flaeche", parser.TempColumns.Single().Name)
+            Assert.Equal("Flur", parser.TempColumns.Single().TableName)
+
+            Dim layer1 = parser.MapLayer(0), layer2 = parser.MapLayer(1)
+            Assert.Equal(CynoDor.Gis.MapInfo.MiWorkspaceParser.Layerdisplaytype.Value, layer1.Display)
+            Assert.Equal("center", layer1.Position)
+            Assert.Equal("on", layer1.Visibility)
+            Assert.Equal(CynoDor.Gis.MapInfo.MiWorkspaceParser.Layerdisplaytype.Global, layer2.Display)
+            Assert.Equal("pen (1,2,0) brush (2,16777215,16777215)", layer2.GlobalStyle)
+            Assert.Equal("above right", layer2.Position)
+            Assert.Equal("On", layer2.Auto)
+            Assert.Equal("zoom (0, 5) units ""km""", layer2.Visibility)
+
+            Dim shade = parser.Shades.Single()
+            Assert.Equal("Nutzung", shade.ColumnExpression)
+            Assert.Equal({"Acker", "Wald"}, shade.ShadeParts.Select(Function(p) p.ColumnValue))
+            Assert.Equal("Brush (2,16776960,16777215) Pen (1,2,0)", shade.ShadeParts(0).Style)
+            Assert.Equal("Flur ", shade.LayerName)
+            Assert.Equal(1, shade.LayerId)
+
+            Dim legend = parser.Legends.Single()
+            Assert.Equal("Flur (Nutzung)", legend.LegendName)
+            Assert.Equal("""Nutzung"" Font (""Arial"",0,9,0)", legend.Title)
+            Assert.Equal("(""Arial"",0,8,0)", legend.RangesFont)
+            Assert.Equal({"Acker:Ackerland:True", "Wald:Wald:False"}, legend.Ranges.Select(Function(r) $"{r.Shadecolumnvalue}:{r.DisplayValue}:{r.Display}"))
+        Finally
+            File.Delete(worFile)
+        End Try
+    End Sub
+
 End Class

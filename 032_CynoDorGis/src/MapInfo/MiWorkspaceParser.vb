@@ -575,10 +575,11 @@ Public Class MiWorkspaceParser
                 End If
                 line += 1
                 Dim valuesLine = theme(line).Trim.Split(" "c)
-                If valuesLine.Count > 0 AndAlso valuesLine(0).IsEqual("display") Then
+                ' MapInfo writes the keywords capitalized (Display Value, Position Center): they are compared ignoring case.
+                If valuesLine.Count > 0 AndAlso valuesLine(0).IsEqual("display", True) Then
                     Dim displayType = valuesLine(1)
                     Select Case True
-                        Case displayType.IsEqual("global")
+                        Case displayType.IsEqual("global", True)
                             layerinfo.Display = Layerdisplaytype.Global
                             line += 1
                             layerinfo.GlobalStyle = theme(line).Trim
@@ -589,9 +590,9 @@ Public Class MiWorkspaceParser
                             ' not the word as a whole. The style is kept in lower case, so "Global
                             ' Brush (2,255,0)" becomes "brush (2,255,0)".
                             layerinfo.GlobalStyle = layerinfo.GlobalStyle.ToLower.TrimStart("global".ToCharArray).Trim
-                        Case displayType.IsEqual("value")
+                        Case displayType.IsEqual("value", True)
                             layerinfo.Display = Layerdisplaytype.Value
-                        Case displayType.IsEqual("off")
+                        Case displayType.IsEqual("off", True)
                             layerinfo.Display = Layerdisplaytype.Off
                         Case Else
                             layerinfo.Display = Layerdisplaytype.Graphic
@@ -635,22 +636,22 @@ Public Class MiWorkspaceParser
                     Dim lablineparts = theme(line).Split(" "c)
 
                     For linePartcount = 0 To lablineparts.Count - 1
-                        If lablineparts(linePartcount).IsEqual("position") Then
+                        If lablineparts(linePartcount).IsEqual("position", True) Then
                             linePartcount += 1
                             Dim postype = lablineparts(linePartcount).ToLower
                             ' "Position Above Right" gives "above right".
-                            If lablineparts(linePartcount).IsEqual("above") Then
+                            If lablineparts(linePartcount).IsEqual("above", True) Then
                                 postype = "above"
                             End If
-                            If lablineparts(linePartcount).IsEqual("below") Then
+                            If lablineparts(linePartcount).IsEqual("below", True) Then
                                 postype = "below"
                             End If
 
-                            If lablineparts(linePartcount + 1).IsEqual("left") Then
+                            If lablineparts(linePartcount + 1).IsEqual("left", True) Then
                                 linePartcount += 1
                                 postype &= " left"
                             End If
-                            If lablineparts(linePartcount + 1).IsEqual("right") Then
+                            If lablineparts(linePartcount + 1).IsEqual("right", True) Then
                                 linePartcount += 1
                                 postype &= " right"
                             End If
@@ -658,7 +659,7 @@ Public Class MiWorkspaceParser
                             layerinfo.Position = postype
                         End If
 
-                        If lablineparts(linePartcount).IsEqual("font") Then
+                        If lablineparts(linePartcount).IsEqual("font", True) Then
                             linePartcount += 1
                             layerinfo.Font = lablineparts(linePartcount)
                         End If
@@ -673,22 +674,22 @@ Public Class MiWorkspaceParser
                     Dim compline = theme(line).Split(" "c)
 
                     For linePartcount = 0 To compline.Count - 1
-                        If compline(linePartcount).IsEqual("parallel") Then
+                        If compline(linePartcount).IsEqual("parallel", True) Then
                             linePartcount += 1
                             layerinfo.Parallel = compline(linePartcount)
                         End If
 
-                        If compline(linePartcount).IsEqual("follow") Then
+                        If compline(linePartcount).IsEqual("follow", True) Then
                             linePartcount += 1
                             layerinfo.Follow = compline(linePartcount)
                         End If
 
-                        If compline(linePartcount).IsEqual("auto") Then
+                        If compline(linePartcount).IsEqual("auto", True) Then
                             linePartcount += 1
                             layerinfo.Auto = compline(linePartcount)
                         End If
 
-                        If compline(linePartcount).IsEqual("duplicates") Then
+                        If compline(linePartcount).IsEqual("duplicates", True) Then
                             linePartcount += 1
                             layerinfo.Duplicates = compline(linePartcount)
                         End If
