@@ -333,4 +333,110 @@ Set Legend
         End Try
     End Sub
 
+    <Fact>
+    Public Sub WorkspaceExporter_SavesTheWorkspaceWithTheProjectWindowRenamedMeanwhile()
+        Dim app = ComMapInfo()
+        With StandInMapInfo.EvalValues
+            .Add("FrontWindow()", "102")
+            .Add("windowinfo(FrontWindow(), 3)", "1")
+            .Add("NumWindows()", "2")
+            .Add("WindowInfo(1, 13)", "101")
+            .Add("WindowInfo(101, 3)", "1")
+            .Add("WindowInfo(101, 16)", "F")
+            .Add("WindowInfo(101, 1)", "Kanalnetz")
+            .Add("WindowID(1)", "101")
+            .Add("WindowID(2)", "102")
+            .Add("WindowInfo(102,15)", "Map From Flur")
+        End With
+
+        Dim worFile = CynoDor.Gis.MapInfo.MiWorkspaceExporter.ExportWorkspace(app)
+        Assert.Equal(Path.Combine(Project.Contracts.Globals.Info.TempPath, "tmpMapWindow.wor"), worFile)
+        Assert.Equal({"Do: Set Window 101 Title ""workbook""", $"Do: Save Workspace As ""{worFile}""", "Do: Set Window 101 Title ""Kanalnetz"""},
+                     Sent().Where(Function(l) l.StartsWith("Do: ")))
+
+        ' One window: its definition from MapInfo is written as the workspace.
+        CynoDor.Gis.MapInfo.MiWorkspaceExporter.ExportWorkspace(app, 102, False)
+        Assert.Equal("Map From Flur", File.ReadAllText(worFile))
+        File.Delete(worFile)
+    End Sub
+
+    <Fact>
+    Public Sub MetaData_ReadsChangesAndWritesTheMetadataBlockOfATabFile()
+        Dim nl = Environment.NewLine
+        Dim definition = $"!table{nl}!version 300{nl}!charset WindowsLatin1{nl}{nl}Definition Table{nl}  Type NATIVE Charset ""WindowsLatin1""{nl}  Fields 1{nl}    Name Char (20) ;"
+        Dim tabFile = Path.Combine(Path.GetTempPath(), $"t032_{Guid.NewGuid():N}.TAB")
+        File.WriteAllText(tabFile, definition & $"{nl}begin_metadata{nl}""\IsReadOnly"" = ""FALSE""{nl}""\Autor"" = ""Bär""{nl}""\Abfrage"" = ""Name = """"A""""""{nl}end_metadata{nl}",
+                          Text.Encoding.GetEncoding(1252))
+        Try
+            Dim md As New CynoDor.Gis.MI.MetaData(tabFile)
+            Assert.Equal("Bär", md.GetValue("Autor"))
+            Assert.Equal("Name = ""A""", md.GetValue("\Abfrage"))
+
+            md.SetValue("Autor", "Müller")
+            md.SetValue("Bemerkung", "mit ""Anführung""")
+            md.SetValue("IsReadOnly", "TRUE")
+            md.RemoveKey("Abfrage")
+            Assert.True(md.Update())
+
+            Dim reread As New CynoDor.Gis.MI.MetaData(tabFile)
+            Assert.Equal({"IsReadOnly=FALSE", "Autor=Müller", "Bemerkung=mit ""Anführung"""}, reread.GetItems().Select(Function(i) $"{i.Key}={i.Value}"))
+            Assert.True(reread.GetItems()(0).IsReadOnly)
+            Dim written = File.ReadAllText(tabFile, Text.Encoding.GetEncoding(1252))
+            Assert.StartsWith(definition, written)
+            Assert.Contains($"begin_metadata{nl}""\IsReadOnly"" = ""FALSE""{nl}""\Autor"" = ""Müller""{nl}""\Bemerkung"" = ""mit """"Anführung""""""{nl}end_metadata", written)
+        Finally
+            File.Delete(tabFile)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub TableManager_ResolvesTempTablesOfTempTablesToTheirBaseTable()
+        ComMapInfo()
+        Dim mix As New CynoDor.Gis.Mix.Data(New CynoDor.Gis.MapInfo.Data(), "s032")
+        mix.TableManager.AddBaseTable(New TableManager.TableInfo With {.Name = "Schacht", .TableType = IGis.TableType.MapInfo})
+
+        mix.CreateTempTable("Schacht", "tmpTief", "Tiefe > 2")
+        mix.CreateTempTable("tmpTief", "tmpErster", 0)
+        Assert.Equal({"Do: SELECT * FROM Schacht WHERE Tiefe > 2 INTO tmpTief NOSELECT", "Do: SELECT * FROM tmpTief WHERE rowid=1 INTO tmpErster NOSELECT"},
+                     Sent().Where(Function(l) l.StartsWith("Do: ")))
+        Assert.Equal("Schacht", mix.TableManager.GetBaseTable("TMPERSTER", True).Name)
+        Assert.Equal("Schacht", mix.TableManager.GetBaseTable("tmpTief").Name)
+        Assert.Throws(Of CynoDor.Shared.Error.WarningException)(Function() mix.TableManager.GetBaseTable("tmpErster"))
+    End Sub
+
+    <Fact>
+    Public Sub SelectionManager_KeepsOneSelectionTablePerBaseTable()
+        Dim sm As New SelectionManager()
+        sm.Add("selA", "Schacht")
+        sm.Add("selB", "Schacht")
+        Assert.Equal("Schacht", sm.GetBaseTableName("SELB"))
+        Assert.Equal("selA", sm.GetTempTableName("Schacht"))
+        Assert.Equal("unbekannt", sm.GetBaseTableName("unbekannt"))
+
+        sm.Add("selA", "Haltung")
+        Assert.Equal("Haltung", sm.GetBaseTableName("selA"))
+        Assert.False(sm.ContainsBaseTable("Schacht"))
+        sm.Remove("selA")
+        Assert.Equal({"selB"}, sm.GetTempTableNames())
+        Assert.Empty(sm.GetBaseTableNames())
+
+        sm.AddModifiedTable("Schacht")
+        sm.AddModifiedTables(New List(Of String) From {"Schacht", "Haltung"})
+        Assert.Equal({"Schacht", "Haltung"}, sm.GetModifiedTableNames())
+    End Sub
+
+    <Fact>
+    Public Sub GisExtensions_MapBasicKeywordsAndHiddenColumns()
+        Assert.Equal("On Off Off", $"{True.ToOnOff()} {False.ToOnOff()} {CType(Nothing, Boolean?).ToOnOff()}")
+        Assert.Equal("Ja Nein", $"{True.ToJaNein()} {False.ToJaNein()}")
+        Assert.Equal("On Suspended", $"{True.ToOnSuspended()} {False.ToOnSuspended()}")
+
+        Dim dt As New DataTable()
+        For Each c In {"id", "MI_STYLE", "Geom", "RowId", "name", "geoloc.sdo_srid"}
+            dt.Columns.Add(c)
+        Next
+        Assert.Same(dt, dt.RemoveHiddenColumnsFromDataTable())
+        Assert.Equal({"id", "name"}, dt.Columns.Cast(Of DataColumn)().Select(Function(c) c.ColumnName))
+    End Sub
+
 End Class

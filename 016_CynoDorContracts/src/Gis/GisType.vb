@@ -72,14 +72,14 @@ Namespace Gis
 			SQLite
 			''' <summary> Table type is unknown </summary>
 			Unknown = 100
-		    ' Names the GIS layer (031/032) uses
+		    ' Names the GIS layer (031/032) uses; a provider's tables report its own (SQL Server Base, Oracle DbTable, PostGIS BasisTable)
 		    Mi = MapInfo
 		    PostgreSql = PostGis
 		    Native_Tab = MapInfo
 		    Db = 101
-		    DbTable = 101
-		    Base = 102
-		    BasisTable = 102
+		    DbTable = Oracle
+		    Base = SQLServer
+		    BasisTable = PostGis
 		    View = 103
 		    IImportExport = 104
 			''' <summary> The names the project management (039 Entities Table/DatabasePath) gives the same types </summary>
