@@ -661,14 +661,14 @@ Public MustInherit Class BaseDataGis
           ' With the base expression builder this runs SELECT Max(Length(col)) FROM table. It uses
           ' the table's GetExpression, not the provider's, so a back end can change the SQL at
           ' table level.
-          Return Table.ExecuteScalar($"SELECT {Table.GetExpression(IGisData.DbExpression.Max, Table.GetExpression(IGisData.DbExpression.Length, NameSql))} FROM {Table.NameSql}").ConvertToInt()
+          Return Table.ExecuteScalar($"SELECT {Table.GetExpression(IGisData.DbExpression.Max, Table.GetExpression(IGisData.DbExpression.Len, NameSql))} FROM {Table.NameSql}").ConvertToInt()
         End Get
       End Property
 
       Public Overridable Function GetDataWithLength(len As Integer) As String Implements IGisData.ITable.IColumn.GetDataWithLength
         ' len is put into the SQL as a bare number. The result is whatever the table's
         ' ExecuteScalar returns for the query.
-        Return Table.ExecuteScalar($"SELECT {NameSql} FROM {Table.NameSql} WHERE {Table.GetExpression(IGisData.DbExpression.Length, NameSql)} = {len}")
+        Return Table.ExecuteScalar($"SELECT {NameSql} FROM {Table.NameSql} WHERE {Table.GetExpression(IGisData.DbExpression.Len, NameSql)} = {len}")
       End Function
 
       ''' <summary>

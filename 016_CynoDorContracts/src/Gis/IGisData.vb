@@ -159,10 +159,6 @@ Namespace Gis
             Concat
             BoolTrue
             BoolFalse
-            ' Names the GIS layer (031/032) uses
-            Length = Len
-            Maximum = Max
-            Minumum = Min
         End Enum
 
         Interface ISelection
@@ -252,7 +248,7 @@ Namespace Gis
                 ApplyUpdates
                 DiscardUpdates
                 ' Names the GIS layer (031/032) uses
-                FileOnly = NoCollisopn
+                FileOnly = 3
             End Enum
 
             Enum ConvertObjects
@@ -260,7 +256,7 @@ Namespace Gis
                 [Off]
                 Interactive
                 ' Names the GIS layer (031/032) uses
-                RefVisible = Interactive
+                RefVisible = 3
             End Enum
 
             '----------------------------------------------------

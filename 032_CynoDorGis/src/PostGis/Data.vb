@@ -1564,7 +1564,7 @@ Public Class Data
 
             Public Overrides Function GetAutoValue() As String
                 Try
-                    Return (DbDataGis.ExecuteScalar(GetAggregateSql(DbExpression.Maximum)).ConvertToInt(-1) + 1).ToString()
+                    Return (DbDataGis.ExecuteScalar(GetAggregateSql(DbExpression.Max)).ConvertToInt(-1) + 1).ToString()
                 Catch
                     Select Case DataTyp
                         Case ColDataType.Double, ColDataType.Integer, ColDataType.Long
@@ -1594,11 +1594,11 @@ Public Class Data
             End Function
 
             Public Overrides Function GetMaxValue() As String
-                Return DbDataGis.ExecuteScalar(GetAggregateSql(DbExpression.Maximum))
+                Return DbDataGis.ExecuteScalar(GetAggregateSql(DbExpression.Max))
             End Function
 
             Public Overrides Function GetMinValue() As String
-                Return DbDataGis.ExecuteScalar(GetAggregateSql(DbExpression.Minumum))
+                Return DbDataGis.ExecuteScalar(GetAggregateSql(DbExpression.Min))
             End Function
 
             Private Function GetAggregateSql(aggregateFunction As DbExpression) As String
