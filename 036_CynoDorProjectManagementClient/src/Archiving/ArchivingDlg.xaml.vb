@@ -46,14 +46,14 @@ Public Class ArchivingDlg
 
 #Region "Button-Clicks"
 
-    Private Sub btnOK_Click(sender As Object, e As Windows.RoutedEventArgs) Handles btnOK.Click
+    Private Sub btnOK_Click(sender As Object, e As System.Windows.RoutedEventArgs) Handles btnOK.Click
         ' While archiving runs, a second click must not start another archive.
         If Me.ViewModel.IsWorking Then Return
         Me.ViewModel.ArchiveAsync()
     End Sub
 
 
-    Private Sub btnClose_Click(sender As Object, e As Windows.RoutedEventArgs) Handles btnClose.Click
+    Private Sub btnClose_Click(sender As Object, e As System.Windows.RoutedEventArgs) Handles btnClose.Click
         ' Closing is refused while archiving runs.
         If Me.ViewModel.IsWorking Then Return
         Me.DialogResult = False

@@ -64,10 +64,10 @@ Public Class NewFolderDlg
 #Region "KeyUp"
 
     Private Sub TextBox_KeyUp(ByVal sender As Object, ByVal e As System.Windows.Input.KeyEventArgs)
-        If e.Key = Windows.Input.Key.Enter Then 'Eingabe OK
+        If e.Key = System.Windows.Input.Key.Enter Then 'Eingabe OK
             ' With an empty name, Enter does nothing and the dialog stays open.
             If Not String.IsNullOrEmpty(Me.ViewModel.Name) Then Me.ViewModel.ExecuteOkCommand()
-        ElseIf e.Key = Windows.Input.Key.Escape Then  'Eingabe abbrechen
+        ElseIf e.Key = System.Windows.Input.Key.Escape Then  'Eingabe abbrechen
             ' For a modal dialog, setting DialogResult also closes the window.
             Me.DialogResult = False
         End If

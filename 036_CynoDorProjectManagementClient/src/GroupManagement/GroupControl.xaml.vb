@@ -100,7 +100,7 @@ Public Class GroupControl
                 ' SelectionChanged bubbles up from nested selectors such as the data grids, so
                 ' only a tab switch refreshes. Marking it handled keeps an outer tab control from
                 ' reacting as well.
-                If TypeOf e.Source Is Controls.TabControl Then
+                If TypeOf e.Source Is System.Windows.Controls.TabControl Then
                     RefreshTab()
                     e.Handled = True
                 End If

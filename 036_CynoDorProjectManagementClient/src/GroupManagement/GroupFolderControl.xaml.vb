@@ -79,7 +79,7 @@ Public Class GroupFolderControl
             End Select
         End If
     End Sub
-    Private Sub GroupFolderControlLoaded(sender As Object, e As Windows.RoutedEventArgs) Handles Me.Loaded
+    Private Sub GroupFolderControlLoaded(sender As Object, e As System.Windows.RoutedEventArgs) Handles Me.Loaded
         Try
             Me.ViewModel.ViewIsLoaded = True
         Catch ex As Exception

@@ -74,7 +74,7 @@ Public Class GroupManagementControl
 
 #Region "Logik"
 
-    Private Sub GroupManagementControlLoaded(sender As Object, e As Windows.RoutedEventArgs) Handles Me.Loaded
+    Private Sub GroupManagementControlLoaded(sender As Object, e As System.Windows.RoutedEventArgs) Handles Me.Loaded
         GroupTreeView.Focus()
     End Sub
 

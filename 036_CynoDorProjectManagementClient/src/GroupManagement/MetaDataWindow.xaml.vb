@@ -120,7 +120,7 @@ Public Class MetaDataWindow
         End Get
     End Property
 
-    Private Sub btnOk_Click(sender As Object, e As Windows.RoutedEventArgs) Handles btnOK.Click
+    Private Sub btnOk_Click(sender As Object, e As System.Windows.RoutedEventArgs) Handles btnOK.Click
         Try
             If Not IsEdit Then
                 Me.ViewModel.ExecuteAddMetaDataCommand()
@@ -135,7 +135,7 @@ Public Class MetaDataWindow
         End Try
     End Sub
 
-    Private Sub btnClose_Click(sender As Object, e As Windows.RoutedEventArgs) Handles btnClose.Click
+    Private Sub btnClose_Click(sender As Object, e As System.Windows.RoutedEventArgs) Handles btnClose.Click
         Try
             Me.DialogResult = False
             Me.Close()
@@ -177,7 +177,7 @@ Public Class MetaDataWindow
         Me.ViewModel.RefreshValues()
     End Sub
 
-    Private Sub Window_Loaded(sender As Object, e As Windows.RoutedEventArgs)
+    Private Sub Window_Loaded(sender As Object, e As System.Windows.RoutedEventArgs)
         ' Moves keyboard focus to the first focusable control so the user can type right away.
         Me.MoveFocus(New System.Windows.Input.TraversalRequest(System.Windows.Input.FocusNavigationDirection.Next))
     End Sub

@@ -48,7 +48,7 @@ Namespace IconChooser
     Private Shared Sub OnIconIDChanged(d As DependencyObject, e As DependencyPropertyChangedEventArgs)
     End Sub
 
-    Private Sub ImageButton_Click(sender As Object, e As Windows.RoutedEventArgs)
+    Private Sub ImageButton_Click(sender As Object, e As System.Windows.RoutedEventArgs)
       Try
         ' The current ID preselects its button in the dialog. Nothing opens on the blank entry; an
         ' empty or unknown ID preselects no button.

@@ -23,7 +23,7 @@ Public Class ExportFilterDlg
       AddHandler Me.Closing, AddressOf Window_Closing
       Me.DataContext = Me.ViewModel
    End Sub
-   Private Sub btnOK_Click(ByVal sender As Object, ByVal e As Windows.RoutedEventArgs)
+   Private Sub btnOK_Click(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs)
       Me.Close()
    End Sub
 

@@ -76,7 +76,7 @@ Partial Public Class AccessRightsLinkedUser
 
             Dim c = TryCast(d, AccessRightsLinkedUser)
 
-            If Not c.Visibility = Windows.Visibility.Visible Then
+            If Not c.Visibility = System.Windows.Visibility.Visible Then
                 Exit Sub
             End If
 

@@ -12,7 +12,7 @@ Namespace Manager
 ''' override one ignores its calls or values.
 ''' </summary>
 Public Class BaseManagerControl
-    Inherits Controls.UserControl
+    Inherits System.Windows.Controls.UserControl
 
 
     ''' <summary>

@@ -144,8 +144,8 @@ Partial Public Class LinkManagerControl
 
                 ' Delete inside a ComboBox or TextBox edits text instead. The type match is exact,
                 ' so subclasses are not caught.
-                If (e.OriginalSource.GetType() Is GetType(Controls.ComboBox)) Then Return
-                If (e.OriginalSource.GetType() Is GetType(Controls.TextBox)) Then Return
+                If (e.OriginalSource.GetType() Is GetType(System.Windows.Controls.ComboBox)) Then Return
+                If (e.OriginalSource.GetType() Is GetType(System.Windows.Controls.TextBox)) Then Return
 
                 'für mehrfachauswahl
                 Dim selectedItems = LinkGrid.SelectedItems.Cast(Of Object)().

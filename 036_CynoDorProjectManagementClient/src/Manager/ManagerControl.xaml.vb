@@ -36,8 +36,8 @@ Public Class ManagerControl
         End Get
     End Property
 
-    Public WriteOnly Property ContextType As ViewModel.ContextType
-        Set(ByVal value As ViewModel.ContextType)
+    Public WriteOnly Property ContextType As ContextType
+        Set(ByVal value As ContextType)
             For Each itm In Me.ManagerControls
                 itm.ContextType = value
             Next

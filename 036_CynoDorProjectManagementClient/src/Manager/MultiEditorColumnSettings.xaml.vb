@@ -8,7 +8,7 @@ Public Class MultiEditorColumnSettings
     Public Sub New()
         InitializeComponent()
         ' This dialog never offers the hide-in-view option.
-        Me.ColumnSettingsCtrl.ColHideInView.Visibility = Windows.Visibility.Collapsed
+        Me.ColumnSettingsCtrl.ColHideInView.Visibility = System.Windows.Visibility.Collapsed
     End Sub
 
     Public ReadOnly Property ColumnSettings As GroupManagement.ViewModel.ColumnSettingsVM

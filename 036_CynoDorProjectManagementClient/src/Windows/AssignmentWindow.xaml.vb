@@ -2,7 +2,7 @@ Imports System.Windows
 Imports System.Windows.Controls
 Imports System.Windows.Input
 Namespace Windows
-Public Class bd
+Public Class AssignmentWindow
 
 #Region "Constructor"
   Public Sub New(vm As ViewModel.AssignmentWindowVM)

@@ -303,7 +303,7 @@ Namespace GroupManagement.ViewModel
         ''' userNameToReplace.
         ''' </summary>
         Public Function GetItemsForUser(user As User, ByRef groupItems As List(Of GroupTreeViewItem)) As IEnumerable(Of BaseGroupTreeViewItem)
-            groupItems = GroupAndFolderBL.GetGroups(user).OrderBy(Function(g) g.Order).Select(Function(g) New GroupTreeViewItem With {.Group = g, .User = user, .ImgeSourceVisibility = Windows.Visibility.Visible}).ToList()
+            groupItems = GroupAndFolderBL.GetGroups(user).OrderBy(Function(g) g.Order).Select(Function(g) New GroupTreeViewItem With {.Group = g, .User = user, .ImgeSourceVisibility = System.Windows.Visibility.Visible}).ToList()
             For Each groupItem In groupItems
                 groupItem.Group.GroupFolderReference.LazyLoad()
                 groupItem.Group.Table.LazyLoad()

@@ -1,4 +1,3 @@
-Imports System.Text.RegularExpressions
 Imports System.Windows
 Imports CynoDor.Project.Management.Shared
 Imports CynoDor.Shared.Tools

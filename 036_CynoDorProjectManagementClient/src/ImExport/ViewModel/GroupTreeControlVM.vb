@@ -2,6 +2,7 @@ Imports System.Collections.ObjectModel
 Imports CynoDor.Project.Management.Client.ViewModel
 Imports CynoDor.SharedUI.DragDrop
 Imports CynoDor.SharedUI.ViewModel
+Imports BaseTreeViewItem = CynoDor.Project.Management.Client.ViewModel.BaseTreeViewItem
 
 Namespace ImExport.ViewModel
     Public Class GroupTreeControlVM

@@ -238,6 +238,11 @@ Namespace ImExport.Xml
         Public Property Users() As MacroUserGroupUsers
     End Class
 
+    Public Class MacroUserGroupUsers
+        <XmlElement("Users")>
+        Public Property Users As New List(Of MacroUserGroupUser)
+    End Class
+
     Public Class MacroUserGroupUser
         <XmlElement("Name")>
         Public Property Name() As String
@@ -246,6 +251,11 @@ Namespace ImExport.Xml
 #End Region
 
 #Region "MacroUser"
+    Public Class MacroUsers
+        <XmlElement("Users")>
+        Public Property Users As New List(Of MacroUser)
+    End Class
+
     Public Class MacroUser
         <XmlElement("MacroUserId")>
         Public Property MacroUserId As Guid

@@ -1,7 +1,6 @@
 Imports System.Collections.ObjectModel
 Imports System.ComponentModel
 Imports System.IO
-Imports System.Text.RegularExpressions
 Imports System.Windows.Data
 Imports CynoDor.Project.Management.Client.Manager.ViewModel
 Imports CynoDor.Project.Management.Client.ViewModel

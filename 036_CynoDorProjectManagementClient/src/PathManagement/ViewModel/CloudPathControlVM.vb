@@ -12,9 +12,9 @@ Namespace PathManagement.ViewModel
     Private _cloudPaths As ObjectModel.ObservableCollection(Of CloudPathVI)
     Private _selectedCloudPath As CloudPathVI
 
-    Private _addCloudPathCommand As Windows.Input.ICommand
-    Private _deleteCloudPathCommand As Windows.Input.ICommand
-    Private _editCloudPathCommand As Windows.Input.ICommand
+    Private _addCloudPathCommand As System.Windows.Input.ICommand
+    Private _deleteCloudPathCommand As System.Windows.Input.ICommand
+    Private _editCloudPathCommand As System.Windows.Input.ICommand
 
     ''' <summary>
     ''' The handler edits the passed path and sets result to True to accept it. With no handler
@@ -43,7 +43,7 @@ Namespace PathManagement.ViewModel
       End Set
     End Property
 
-    Public ReadOnly Property AddCloudPathCommand As Windows.Input.ICommand
+    Public ReadOnly Property AddCloudPathCommand As System.Windows.Input.ICommand
       Get
         If _addCloudPathCommand.IsNull Then
           _addCloudPathCommand = New SharedUI.Commands.ViewModelCommand(Of CloudPathControlVM)(Me, Function() True, AddressOf ExecuteAddCloudPathCommand)
@@ -69,7 +69,7 @@ Namespace PathManagement.ViewModel
       End Try
     End Sub
 
-    Public ReadOnly Property DeleteCloudPathCommand As Windows.Input.ICommand
+    Public ReadOnly Property DeleteCloudPathCommand As System.Windows.Input.ICommand
       Get
         If _deleteCloudPathCommand.IsNull Then
           _deleteCloudPathCommand = New SharedUI.Commands.ViewModelCommand(Of CloudPathControlVM)(Me, Function() SelectedCloudPath.IsNotNull, AddressOf ExecuteDeleteCloudPathCommand)
@@ -83,7 +83,7 @@ Namespace PathManagement.ViewModel
         ' Checked again because the command can run without its CanExecute being asked first.
         If Me.SelectedCloudPath.IsNull Then Return
         Dim msg = $"Möchten Sie den Eintrag {Me.SelectedCloudPath.Name.Highlight} löschen?"
-        If Helper.MessageBoxYesNo(msg, Nothing, SharedUI.Windows.TaskDialog.TaskDialogIcon.Question) <> Windows.MessageBoxResult.Yes Then Return
+        If Helper.MessageBoxYesNo(msg, Nothing, SharedUI.Windows.TaskDialog.TaskDialogIcon.Question) <> System.Windows.MessageBoxResult.Yes Then Return
 
         Using dataStore = ApplicationInfo.GetInfo.ProjektManagementDataStore
           For Each path In dataStore.CloudPath.Where(Function(p) p.CloudPathID = Me.SelectedCloudPath.CloudPathId)
@@ -105,7 +105,7 @@ Namespace PathManagement.ViewModel
       End Try
     End Sub
 
-    Public ReadOnly Property EditCloudPathCommand As Windows.Input.ICommand
+    Public ReadOnly Property EditCloudPathCommand As System.Windows.Input.ICommand
       Get
         If _editCloudPathCommand.IsNull Then
           _editCloudPathCommand = New SharedUI.Commands.ViewModelCommand(Of CloudPathControlVM)(

@@ -71,7 +71,7 @@ Namespace PathManagement.ViewModel
     Private Property WindowClosed As Boolean = False
 
     Private _okCommand As SharedUi.Commands.ViewModelCommand(Of CloudPathWindowVM)
-    Public ReadOnly Property OkCommand As Windows.Input.ICommand
+    Public ReadOnly Property OkCommand As System.Windows.Input.ICommand
       Get
         If _okCommand Is Nothing Then _okCommand = New SharedUi.Commands.ViewModelCommand(Of CloudPathWindowVM)(Me, AddressOf CanOkExecute, AddressOf OkExecute)
         Return _okCommand
@@ -96,7 +96,7 @@ Namespace PathManagement.ViewModel
     End Function
 
     Private _checkCommand As SharedUi.Commands.ViewModelCommand(Of CloudPathWindowVM)
-    Public ReadOnly Property CheckCommand As Windows.Input.ICommand
+    Public ReadOnly Property CheckCommand As System.Windows.Input.ICommand
       Get
         If _checkCommand Is Nothing Then _checkCommand = New SharedUi.Commands.ViewModelCommand(Of CloudPathWindowVM)(Me, AddressOf CanCheckExecute, AddressOf CheckExecute)
         Return _checkCommand

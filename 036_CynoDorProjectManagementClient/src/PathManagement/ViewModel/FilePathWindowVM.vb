@@ -35,7 +35,7 @@ Namespace PathManagement.ViewModel
     End Property
 
     Private _okCommand As SharedUI.Commands.ViewModelCommand(Of FilePathWindowVM)
-    Public ReadOnly Property OkCommand As Windows.Input.ICommand
+    Public ReadOnly Property OkCommand As System.Windows.Input.ICommand
       Get
         If _okCommand Is Nothing Then _okCommand = New SharedUI.Commands.ViewModelCommand(Of FilePathWindowVM)(Me, AddressOf CanOkExecute, AddressOf OkExecute)
         Return _okCommand

@@ -7,6 +7,7 @@ Imports CynoDor.Project.ManagementData
 Imports CynoDor.Shared
 Imports CynoDor.SharedUI.DragDrop
 Imports CynoDor.SharedUI.ViewModel
+Imports BaseTreeViewItem = CynoDor.Project.Management.Client.ViewModel.BaseTreeViewItem
 Imports System.Windows
 Imports System.Windows.Data
 

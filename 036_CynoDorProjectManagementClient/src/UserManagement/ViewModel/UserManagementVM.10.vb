@@ -364,7 +364,7 @@ Namespace UserManagement.ViewModel
         ''' Returns the dialog result. If the dialog throws, the error is shown and False is
         ''' returned, so callers treat a failure like Cancel.
         ''' </summary>
-        Private Function OpenNewPasswordWindow(ByRef usr As User, Optional mode As NewPasswordWindowVM.Mode = NewPasswordWindowVM.Mode.NewUser) As Boolean?
+        Private Function OpenNewPasswordWindow(ByRef usr As User, Optional mode As NewPasswordWindowVM.Mode = NewPasswordWindowVM.Mode.CreateUser) As Boolean?
 
             Try
                 Dim dlg As New NewPasswordWindow(usr, mode)

@@ -15,10 +15,7 @@ Partial Public Class UserManagementVM
 
 #Region "Interfaces"
 
-    ''' <summary>
-    ''' Replaced as a whole on each refresh, never changed in place.
-    ''' </summary>
-    Public Property Interfaces As IEnumerable(Of String)
+    ' Interfaces: the notifying property stands in UserManagementVM.7.vb.
 
 #End Region
 

@@ -9,6 +9,7 @@ Imports CynoDor.Project.Management.Client.ViewModel
 Imports CynoDor.Project.ManagementData
 Imports CynoDor.Project.Management.Shared
 Imports CynoDor.SharedUI.ViewModel
+Imports BaseTreeViewItem = CynoDor.Project.Management.Client.ViewModel.BaseTreeViewItem
 Imports CynoDor.SharedUI.DragDrop
 Imports CynoDor.Contracts
 

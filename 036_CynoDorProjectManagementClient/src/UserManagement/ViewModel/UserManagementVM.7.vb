@@ -3,6 +3,7 @@ Imports CynoDor.Project.Management.Server.ProjectManagementData
 Imports CynoDor.Project.Management.Client.Controls.FileExplorer.BL
 Imports CynoDor.SharedUI.Commands
 Imports CynoDor.SharedUI.ViewModel
+Imports BaseTreeViewItem = CynoDor.Project.Management.Client.ViewModel.BaseTreeViewItem
 Imports System.Windows.Threading
 Imports System.Windows.Input
 Imports CynoDor.Shared
@@ -22,12 +23,7 @@ Namespace UserManagement.ViewModel
         Implements CynoDor.SharedUI.DragDrop.IDropTarget
 
 #Region "Properties"
-        ''' <summary>
-        ''' This auto-property raises no change notification. Bindings to SelectedItemName,
-        ''' SelectedItemPassword and SelectedItemDescription, which are all derived from it, only
-        ''' update when PropertyChanged is raised for those names.
-        ''' </summary>
-        Public Property SelectedTreeViewItem As BaseTreeViewItem
+        ' SelectedTreeViewItem: the full property with its setter stands in UserManagementVM.5.vb.
         Public Property IsUsergroupSelected As Boolean
             Get
                 Return _isUsergroupSelected

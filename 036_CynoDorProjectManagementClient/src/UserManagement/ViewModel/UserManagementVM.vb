@@ -7,6 +7,7 @@ Imports System.Windows.Data
 Imports CynoDor.Project.Management.Client.ViewModel
 Imports CynoDor.Project.ManagementData
 Imports CynoDor.SharedUI.ViewModel
+Imports BaseTreeViewItem = CynoDor.Project.Management.Client.ViewModel.BaseTreeViewItem
 Imports CynoDor.SharedUI.DragDrop
 Imports CynoDor.Extensions
 Imports CynoDor.Project.ManagementData.ManagementDataExtensions

@@ -8,6 +8,7 @@ Imports CynoDor.Project.Management.Client.Windows.Model
 Imports CynoDor.SharedUI.Commands
 Imports CynoDor.SharedUI.DragDrop
 Imports CynoDor.SharedUI.ViewModel
+Imports BaseTreeViewItem = CynoDor.Project.Management.Client.ViewModel.BaseTreeViewItem
 Imports CynoDor.SharedUI.Contracts
 Imports CynoDor.SharedUI.Tools
 

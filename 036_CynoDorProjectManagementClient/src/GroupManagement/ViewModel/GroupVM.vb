@@ -1,0 +1,12 @@
+Imports CynoDor.Project.ManagementData
+Imports CynoDor.SharedUI.ViewModel
+
+Namespace GroupManagement.ViewModel
+  ''' <summary>
+  ''' View model over one group (settings of the group control).
+  ''' </summary>
+  Public Class GroupVM
+    Inherits ViewModelBase
+
+  End Class
+End Namespace
