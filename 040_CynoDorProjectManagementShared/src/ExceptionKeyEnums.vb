@@ -10,4 +10,10 @@ Public Enum ExceptionKeyEnums
     CityMachineName = 5
     InUseLicense = 6
     CheckLicenceConflicts = 7
+    ' Names 036 (CynoDor.Management) uses.
+    LicenceSelection
+    CityWorkstationCount
+    NameValid
+    NameAlias
+    NameEqualsAlias
 End Enum

@@ -5,4 +5,8 @@ Public Enum ExceptionTypeEnums
     ''' Error is bracketed because it is a Visual Basic keyword.
     ''' </summary>
     [Error] = 2
+    ' Names 036 (CynoDor.Management) uses.
+    None
+    Warning
+    Information
 End Enum

@@ -9,4 +9,11 @@ Public Enum ApplicationNameKey
 	Standard
 	ApplicationType
 	MultiSQLEditor
+	' Names 036 (CynoDor.Management) uses.
+	CynoDorProject
+	CynoDorCity
+	CynoDorStartWindow
+	Management
+	ProjektManagement
+	ProjektManagementCity
 End Enum

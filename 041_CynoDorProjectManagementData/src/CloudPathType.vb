@@ -6,4 +6,7 @@ Imports System.ComponentModel
 Public Enum CloudPathType
 	<Description("FTP")> FTP
 	<Description("FTP (SSL)")> FTP_SSL
+	' Names 036 (CynoDor.Management) uses.
+	Server
+	Library
 End Enum

@@ -22,4 +22,14 @@ Public Enum ColumnMetaDataKey
 
 	IncludeInQuery
 
+	' Names 036 (CynoDor.Management) uses.
+	HasHyperlink
+	HasFileLink
+	HasPictureHeaderLink
+	IsForSearchDialog
+	IsForFileCard
+	IsIncludedInQuery
+	IsForHistogramm
+	DisplayName
+	SequenceNumber
 End Enum

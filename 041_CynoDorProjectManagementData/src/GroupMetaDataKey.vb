@@ -56,4 +56,7 @@ Public Enum GroupMetaDataKey
 
 	' Names 040 (CynoDor.Project.Management.Shared) uses.
 	Ribbon_Tab
+	' Names 036 (CynoDor.Management) uses.
+	RibbonTabText
+	RibbonGroupSearch
 End Enum

@@ -33,4 +33,17 @@ Public Enum MacroTypeEnum As Short
 	Display = [Style]
 	LayerStyle = [Style]
 	SQL = MultiSQL
+	' Names 036 (CynoDor.Management) uses.
+	None = Unknown
+	Undefiniert = Unknown
+	Text = Macro
+	StyleTable = [Style]
+	SearchEditor = Search
+	WindowEditor = Window
+	MacroType_Window = Window
+	MultiTableEdit = MultiEditor
+	MultiTableSQL = MultiSQL
+	MENU = SelectFrame + 1
+	CELLSTYLE = SelectFrame + 2
+	TOPIC = SelectFrame + 3
 End Enum

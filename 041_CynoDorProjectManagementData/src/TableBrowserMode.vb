@@ -7,4 +7,12 @@ Public Enum TableBrowserMode
 	FilePath ' do not use local path
 	FileSave
 	FileOpen
+	' Names 036 (CynoDor.Management) uses.
+	Browse
+	AddFile
+	ExportFile
+	OpenSaveFile
+	Edit
+	Export
+	Import
 End Enum

@@ -110,4 +110,6 @@ Public Enum TableMetaDataKey
 	IsControlTable
 	UserDisplayWindow
 	UserRemoveWindow
+	' Names 036 (CynoDor.Management) uses.
+	TableTitleIcon
 End Enum

@@ -10,4 +10,7 @@ Public Enum TableTypeEnum
 	' Names 040 (CynoDor.Project.Management.Shared) uses.
 	DB = Database
 	File = Filesystem
+	' Names 036 (CynoDor.Management) uses.
+	Sheet = Undefined + 1
+	RASTER = Undefined + 2
 End Enum

@@ -33,4 +33,13 @@ Public Enum UserAppDataKey
 	User_ApplicationType
 	User_SaveOnClose
 	User_Standard_GroupCollection
+	' Names 036 (CynoDor.Management) uses.
+	CityLicenceType
+	CitylicenceMachinename
+	CynoDorProjectRights
+	CynoDorProjectUseAlkis
+	SetLoginMessage
+	UserLicense
+	CityUserLicense
+	Roam
 End Enum

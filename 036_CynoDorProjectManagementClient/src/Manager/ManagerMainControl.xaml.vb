@@ -4,7 +4,7 @@ Public Class ManagerMainControl
     ''' The context type must be set before the refresh so that each control loads in Admin context.
     ''' </summary>
     Private Sub ManagerMainControlLoaded(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles Me.Loaded
-        Me.ManagerControl.ContextType = ViewModel.ContextType.Admin
+        Me.ManagerControl.ContextType = ContextType.Admin
         Me.ManagerControl.RefreshAsync()
     End Sub
 End Class

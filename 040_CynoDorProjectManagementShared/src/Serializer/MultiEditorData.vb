@@ -15,6 +15,9 @@ Namespace Serializer
             <Description("automatisch")> Automatic
             <Description("Fachprogramm")> DeveloperApplication
             <Description("Dokumentenverwaltung")> Documentmanagement
+            ' Names 036 (CynoDor.Management) uses.
+            folder
+            linkfile
         End Enum
 
 #End Region

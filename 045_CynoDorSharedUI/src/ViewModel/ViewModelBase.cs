@@ -19,7 +19,9 @@ namespace CynoDor.SharedUI.ViewModel
         {
             Normal,
             Success,
-            Error
+            Error,
+            // The status 036 (CynoDor.Management) shows for hints.
+            Info
         }
 
         public event PropertyChangedEventHandler PropertyChanged;

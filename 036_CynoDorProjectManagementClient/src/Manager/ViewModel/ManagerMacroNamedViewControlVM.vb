@@ -3,7 +3,6 @@ Imports System.Windows
 Imports System.Windows.Controls
 Imports CynoDor.Project.Management.Shared
 Imports CynoDor.Project.ManagementData
-Imports MapInfo = CynoDor.Gis.MapInfo
 
 
 Namespace Manager.ViewModel
@@ -67,7 +66,7 @@ Namespace Manager.ViewModel
             End If
         End Sub
 
-        Private ReadOnly Property Gis As MapInfo.Application
+        Private ReadOnly Property Gis As Global.CynoDor.Gis.MapInfo.Application
             Get
                 Throw New NotImplementedException()
             End Get

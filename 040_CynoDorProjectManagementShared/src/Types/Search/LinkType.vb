@@ -22,5 +22,17 @@ Namespace Types.Search
         OuterJoin
         LeftJoin
         RightJoin
+        ' Names 036 (CynoDor.Management) uses.
+        SELF_REFERENCING
+        SINGLE_VALUE
+        SPATIAL
+        SPATIAL2
+        POLYGON
+        POLYGON_REVERSE
+        Table
+        List
+        Self
+        BaseRelations
+        Undefined
     End Enum
 End Namespace

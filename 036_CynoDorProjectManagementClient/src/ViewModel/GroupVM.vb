@@ -1,7 +1,7 @@
 Imports CynoDor.Project.ManagementData
 Imports CynoDor.SharedUI.ViewModel
 
-Namespace GroupManagement.ViewModel
+Namespace ViewModel
   ''' <summary>
   ''' View model over one group (settings of the group control).
   ''' </summary>
