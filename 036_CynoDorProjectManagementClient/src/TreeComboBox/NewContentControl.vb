@@ -7,6 +7,11 @@ Namespace TreeComboBox
   Public MustInherit Class NewContentControl
     Inherits UserControl
 
+    ''' <summary>
+    ''' Name proposed for a new folder (numbered when taken).
+    ''' </summary>
+    Protected Const NewFolderName As String = "Neuer Ordner"
+
     Public MustOverride ReadOnly Property Result As Object
 
   End Class

@@ -28,7 +28,7 @@ Namespace TreeComboBox
                 ' Using block, before it is disposed.
                 cntGroupFoldername.Text = [Shared].ProjektManagementDataStoreBL.GetNextFreeName(NewFolderName, AddressOf groupFolderBL.GetGroupFolder)
 
-                Threading.ThreadPool.QueueUserWorkItem(AddressOf SetFocus)
+                System.Threading.ThreadPool.QueueUserWorkItem(AddressOf SetFocus)
 
             End Using
 
@@ -40,7 +40,7 @@ Namespace TreeComboBox
         ''' </summary>
         Private Sub SetFocus(ByVal stateInfo As Object)
 
-            Threading.Thread.Sleep(200)
+            System.Threading.Thread.Sleep(200)
 
             cntGroupFoldername.Dispatcher.Invoke(Sub()
                                                      cntGroupFoldername.SelectAll()

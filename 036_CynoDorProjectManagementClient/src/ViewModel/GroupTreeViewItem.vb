@@ -64,11 +64,11 @@ Public Class GroupTreeViewItem
     Public Overrides Property Order As Integer
         Get
             ' -1 marks a node without a group; setting the order is then ignored.
-            If IsNull(Group) Then Return -1
+            If ObjectExtensions.IsNull(Group) Then Return -1
             Return Group.Order
         End Get
         Set(value As Integer)
-            If IsNotNull(Group) Then
+            If ExtensionFunctions.IsNotNull(Group) Then
                 Group.Order = value
             End If
         End Set
@@ -83,7 +83,7 @@ Public Class GroupTreeViewItem
     Private WithEvents _group As Group
     Public Property Group As Group
         Get
-            If IsNull(_group) Then
+            If ObjectExtensions.IsNull(_group) Then
                 If (GroupCollectionId <> Guid.Empty) Then
                     _group = Nothing
                 End If
@@ -173,7 +173,7 @@ Public Class GroupTreeViewItem
         If Group.GroupFolder Is Nothing Then
             Me.SetIsChecked(value, True)
         Else
-            Me.SetIsChecked(value, IsNotNull(value), True)
+            Me.SetIsChecked(value, ExtensionFunctions.IsNotNull(value), True)
         End If
     End Sub
 
@@ -199,7 +199,7 @@ Public Class GroupTreeViewItem
 
     Public ReadOnly Property GroupExists As Boolean
         Get
-            If CheckGroup Then Return IsNotNull(Group)
+            If CheckGroup Then Return ExtensionFunctions.IsNotNull(Group)
             Return True
         End Get
     End Property
@@ -251,29 +251,29 @@ Public Class GroupTreeViewItem
             If _TableState = TableStateEnum.Unkown Then
                 If CheckGroup Then '(gelöschte gruppen ausgrauen, abfrage solte nur bei änderungen gemacht werden)
                     Using dataStore As ProjektManagementDataStoreBL = ApplicationInfo.GetInfo.ProjektManagementDataStoreBL
-                        If (IsNull(Group)) Then
+                        If (ObjectExtensions.IsNull(Group)) Then
                             _TableState = TableStateEnum.Missing
-                        ElseIf (GroupCollectionId <> Guid.Empty AndAlso IsNotNull(Group)) Then
+                        ElseIf (GroupCollectionId <> Guid.Empty AndAlso ExtensionFunctions.IsNotNull(Group)) Then
                             GroupCollection = dataStore.GetGroupCollection(GroupCollectionId)
-                            If IsNotNull(User) Then
+                            If ExtensionFunctions.IsNotNull(User) Then
                                 Dim grpUser As GroupUser = dataStore.GetGroupUser(User.UserID, Group.GroupID)
-                                If IsNotNull(grpUser) Then
+                                If ExtensionFunctions.IsNotNull(grpUser) Then
                                     _TableState = TableStateEnum.Accessable
                                 Else
 
                                     'hier prüfen ob sich über eine usergroup ein zugriff ergibt
                                     Dim grpUserGroup As GroupUserGroup = dataStore.GetGroupUserGroups(User, Group.GroupID)
-                                    If IsNotNull(grpUserGroup) Then
+                                    If ExtensionFunctions.IsNotNull(grpUserGroup) Then
                                         _TableState = TableStateEnum.Accessable
                                     Else
                                         _TableState = TableStateEnum.NoAccess
                                     End If
                                 End If
                             Else
-                                If IsNotNull(UserGroup) Then
+                                If ExtensionFunctions.IsNotNull(UserGroup) Then
                                     'hier prüfen ob sich über eine usergroup ein zugriff ergibt
                                     Dim grpUserGroup As GroupUserGroup = dataStore.GetGroupUserGroups(UserGroup, Group.GroupID)
-                                    If IsNotNull(grpUserGroup) Then
+                                    If ExtensionFunctions.IsNotNull(grpUserGroup) Then
                                         _TableState = TableStateEnum.Accessable
                                     Else
                                         _TableState = TableStateEnum.NoAccess
@@ -313,7 +313,7 @@ Public Class GroupTreeViewItem
     ''' </summary>
     Public ReadOnly Property CynoDorRootGcfPath As String
         Get
-            If IsNotNull(Group.ConfigFileName) Then
+            If ExtensionFunctions.IsNotNull(Group.ConfigFileName) Then
                 Dim str As String = Group.ConfigFileName
                 Dim fileName As String = Path.GetFileName(Group.ConfigFileName)
                 Dim replaceName As String = str.Replace(fileName, "")
@@ -328,21 +328,21 @@ Public Class GroupTreeViewItem
     Public Overrides Property Name As String
         Get
             If CheckGroup Then
-                If IsNotNull(Group) AndAlso (TableState <> TableStateEnum.NoAccess) Then
+                If ExtensionFunctions.IsNotNull(Group) AndAlso (TableState <> TableStateEnum.NoAccess) Then
                     Return Group.Name
-                ElseIf IsNotNull(Group) AndAlso TableState = TableStateEnum.NoAccess Then
+                ElseIf ExtensionFunctions.IsNotNull(Group) AndAlso TableState = TableStateEnum.NoAccess Then
                     Return Group.Name.Trim & " (Kein Zugriff)"
                 Else
                     Return DelgroupName
                 End If
             Else
-                If (IsNull(Group)) Then Return BaseTreeViewItem.EmptyItemName
+                If (ObjectExtensions.IsNull(Group)) Then Return BaseTreeViewItem.EmptyItemName
                 Return Group.Name
             End If
         End Get
         Set(value As String)
             ' Empty names are ignored.
-            If IsNotNull(Group) And value.IsNotEmpty Then
+            If ExtensionFunctions.IsNotNull(Group) And value.IsNotEmpty Then
                 Group.Name = value
                 RaisePropertyChanged("Name")
             End If
@@ -356,7 +356,7 @@ Public Class GroupTreeViewItem
     End Property
     Public Overrides ReadOnly Property Id As Guid
         Get
-            If IsNull(Group) Then Return Guid.Empty
+            If ObjectExtensions.IsNull(Group) Then Return Guid.Empty
             Return Group.GroupID
         End Get
     End Property
@@ -382,7 +382,7 @@ Public Class GroupTreeViewItem
             Return Group.ConfigFileName
         End Get
         Set(value As String)
-            If IsNotNull(value) Then
+            If ExtensionFunctions.IsNotNull(value) Then
                 value = value.Trim
             End If
 
@@ -440,7 +440,7 @@ Public Class GroupTreeViewItem
     End Property
     Public Overrides ReadOnly Property IsEmptyItem As Boolean
         Get
-            Return IsNull(Group)
+            Return ObjectExtensions.IsNull(Group)
         End Get
     End Property
 
@@ -452,7 +452,7 @@ Public Class GroupTreeViewItem
 
 #Region " Methods "
     Public Overrides Function CanChildMoveUp(item As BaseTreeViewItem) As Boolean
-        If IsNull(item) OrElse IsNull(Children) Then Return False
+        If ObjectExtensions.IsNull(item) OrElse ObjectExtensions.IsNull(Children) Then Return False
         ' Children must be TableTreeViewItem items. Up compares against the lowest Table.Order
         ' among mappable children, while down uses list position.
         If Not DirectCast(item, TableTreeViewItem).Mappable Then Return False
@@ -466,7 +466,7 @@ Public Class GroupTreeViewItem
         End If
     End Function
     Public Overrides Function CanChildMoveDown(item As BaseTreeViewItem) As Boolean
-        If IsNull(item) OrElse IsNull(Children) Then Return False
+        If ObjectExtensions.IsNull(item) OrElse ObjectExtensions.IsNull(Children) Then Return False
         If Not DirectCast(item, TableTreeViewItem).Mappable Then Return False
         Return (Children.IndexOf(item)) < Children.Count - 1
     End Function
@@ -483,7 +483,7 @@ Public Class GroupTreeViewItem
         End If
     End Function
     Public Overrides Function Equals(obj As Object) As Boolean
-        Return IsNotNull(TryCast(obj, GroupTreeViewItem)) AndAlso Equals(DirectCast(obj, GroupTreeViewItem))
+        Return ExtensionFunctions.IsNotNull(TryCast(obj, GroupTreeViewItem)) AndAlso Equals(DirectCast(obj, GroupTreeViewItem))
     End Function
     ''' <summary>
     ''' Orders by group GUID, not by Order.
@@ -551,7 +551,7 @@ Public Class GroupTreeViewItem
         Refreshing = True
         Try
             Dim tblTreeViewItem As TableTreeViewItem = Children.Cast(Of TableTreeViewItem).Where(Function(t) t.IsSelected = True).FirstOrDefault
-            If IsNotNull(tblTreeViewItem) Then
+            If ExtensionFunctions.IsNotNull(tblTreeViewItem) Then
                 Dim newTblTreeViewItem As TableTreeViewItem
                 Try
                     Children.Clear()
@@ -561,7 +561,7 @@ Public Class GroupTreeViewItem
 
                 LoadChildren()
                 newTblTreeViewItem = Children.Cast(Of TableTreeViewItem).Where(Function(t) t.Name = tblTreeViewItem.Name).FirstOrDefault
-                If IsNotNull(newTblTreeViewItem) Then
+                If ExtensionFunctions.IsNotNull(newTblTreeViewItem) Then
                     newTblTreeViewItem.IsSelected = True
                     newTblTreeViewItem.LogMessages = tblTreeViewItem.LogMessages
                 End If
@@ -610,7 +610,7 @@ Public Class GroupTreeViewItem
     ''' and the rest are sorted by Order, then DisplayName.
     ''' </summary>
     Protected Overrides Sub LoadChildren()
-        If (IsNull(Group)) Then Exit Sub
+        If (ObjectExtensions.IsNull(Group)) Then Exit Sub
 
         Dim grpCount As Integer
         Dim neweGrp As Group

@@ -33,7 +33,7 @@ Public Class AssignmentWindow
   Public ReadOnly Property DataChanged As Boolean
     Get
       ' Without a view model there is nothing to have changed, so False is reported.
-      If IsNotNull(ViewModel) Then
+      If ExtensionFunctions.IsNotNull(ViewModel) Then
         Return ViewModel.DataChanged
       Else
         Return False
@@ -47,7 +47,7 @@ Public Class AssignmentWindow
   Private Sub SourceTreeViewSelectedItemChanged(sender As Object, e As RoutedPropertyChangedEventArgs(Of Object))
     Try
       Dim selItem = TryCast(sender, TreeView)
-      If IsNull(selItem) OrElse IsNull(ViewModel) Then Exit Sub
+      If ObjectExtensions.IsNull(selItem) OrElse ObjectExtensions.IsNull(ViewModel) Then Exit Sub
       ' The same selected item goes to both the item and the sub item. A selection that is not a
       ' BaseTreeViewItem sets both to Nothing.
       ViewModel.SelectedSourceItem = TryCast(selItem.SelectedItem, Client.ViewModel.BaseTreeViewItem)
@@ -60,7 +60,7 @@ Public Class AssignmentWindow
   Private Sub TargetTreeViewSelectedItemChanged(sender As Object, e As RoutedPropertyChangedEventArgs(Of Object))
     Try
       Dim selItem = TryCast(sender, TreeView)
-      If IsNull(selItem) OrElse IsNull(ViewModel) Then Exit Sub
+      If ObjectExtensions.IsNull(selItem) OrElse ObjectExtensions.IsNull(ViewModel) Then Exit Sub
       ViewModel.SelectedTargetItem = TryCast(selItem.SelectedItem, Client.ViewModel.BaseTreeViewItem)
       ViewModel.SelectedsubTargetItem = TryCast(selItem.SelectedItem, Client.ViewModel.BaseTreeViewItem)
     Catch ex As Exception
@@ -72,7 +72,7 @@ Public Class AssignmentWindow
     ' OriginalSource is the element actually hit, which may be a part inside a row, so the
     ' enclosing TreeViewItem is looked up from it.
     Dim clickedObject As DependencyObject = TryCast(e.OriginalSource, DependencyObject)
-    If IsNull(clickedObject) Then Exit Sub
+    If ObjectExtensions.IsNull(clickedObject) Then Exit Sub
 
     Dim item As TreeViewItem = clickedObject.FindAnchestor(Of TreeViewItem)()
 
@@ -80,20 +80,20 @@ Public Class AssignmentWindow
 
     ' Double-clicks on empty space or on data that is not a BaseTreeViewItem do nothing.
     Dim bob = TryCast(item.DataContext, Client.ViewModel.BaseTreeViewItem)
-    If IsNull(bob) Then Exit Sub
+    If ObjectExtensions.IsNull(bob) Then Exit Sub
     ViewModel.MoveSelectedSourceToTargetAndRefresh(bob)
   End Sub
 
   Private Sub TargetTreeViewMouseDoubleClick(sender As Object, e As MouseButtonEventArgs)
     Dim clickedObject As DependencyObject = TryCast(e.OriginalSource, DependencyObject)
-    If IsNull(clickedObject) Then Exit Sub
+    If ObjectExtensions.IsNull(clickedObject) Then Exit Sub
 
     Dim item As TreeViewItem = clickedObject.FindAnchestor(Of TreeViewItem)()
 
     If item Is Nothing Then Exit Sub
 
     Dim bob = TryCast(item.DataContext, Client.ViewModel.BaseTreeViewItem)
-    If IsNull(bob) Then Exit Sub
+    If ObjectExtensions.IsNull(bob) Then Exit Sub
     ViewModel.MoveSelectedTargetToSourceAndRefresh(bob)
   End Sub
 

@@ -3,6 +3,7 @@ Imports CynoDor.Project.ManagementData
 Imports CynoDor.Project.Management.Shared
 Imports System.Data.Entity
 Imports CynoDor.Shared.Error
+Imports Message = CynoDor.Project.Management.Client.Fehler.Message
 
 Namespace GroupManagement.ViewModel
   Partial Public Class MetaDataWindowVM

@@ -6,6 +6,7 @@ Imports CynoDor.Project.Management.Client.ViewModel
 Imports CynoDor.Project.Management.Client.Fehler
 Imports CynoDor.Project.ManagementData
 Imports CynoDor.Shared.Error
+Imports Message = CynoDor.Project.Management.Client.Fehler.Message
 
 
 Namespace GroupManagement.ViewModel

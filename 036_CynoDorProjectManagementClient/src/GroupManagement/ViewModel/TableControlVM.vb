@@ -31,7 +31,7 @@ Public Class TableControlVM
             Return _selectedTable
         End Get
         Set(value As TableTreeViewItem)
-            If IsNotNull(_selectedTable) Then
+            If ExtensionFunctions.IsNotNull(_selectedTable) Then
                 RemoveHandler _selectedTable.PropertyChanged, AddressOf Table_PropertyChanged
             End If
             _selectedTable = value
@@ -92,9 +92,9 @@ Public Class TableControlVM
     Dim _changeFileTableCommand As ICommand
     Public ReadOnly Property ChangeFileTableCommand As ICommand
         Get
-            If IsNull(_changeFileTableCommand) Then
+            If ObjectExtensions.IsNull(_changeFileTableCommand) Then
                 ' The command can run only while a table is selected.
-                _changeFileTableCommand = New ViewModelCommand(Of TableControlVM)(Me, Function() IsNotNull(SelectedTable), Sub() ExecuteAddFileTableCommand())
+                _changeFileTableCommand = New ViewModelCommand(Of TableControlVM)(Me, Function() ExtensionFunctions.IsNotNull(SelectedTable), Sub() ExecuteAddFileTableCommand())
             End If
 
             Return _changeFileTableCommand
@@ -104,7 +104,7 @@ Public Class TableControlVM
     Private Sub ExecuteAddFileTableCommand()
         ' Every lookup and change in this command goes through this one store instance.
         Using _projectManagementDataBL As ProjektManagementDataStoreBL = ApplicationInfo.GetInfo().ProjektManagementDataStoreBL
-            If IsNull(SelectedTable) Then
+            If ObjectExtensions.IsNull(SelectedTable) Then
                 Exit Sub
             End If
 
@@ -116,7 +116,7 @@ Public Class TableControlVM
             ' prompt and the option to apply the path to other tables are offered. With none, only
             ' a plain browse is shown.
             Dim anzahlAliasKonflikte = 0
-            If IsNotNull(_projectManagementDataBL.GetConflictTables(group)) Then
+            If ExtensionFunctions.IsNotNull(_projectManagementDataBL.GetConflictTables(group)) Then
                 anzahlAliasKonflikte = _projectManagementDataBL.GetConflictTables(group).Count
             End If
 
@@ -133,12 +133,12 @@ Public Class TableControlVM
                 End If
 
                 Dim tableBrowser As TableBrowser
-                If IsNull(SelectedTable.Table.DatabasePath) Then
+                If ObjectExtensions.IsNull(SelectedTable.Table.DatabasePath) Then
                     tableBrowser = New TableBrowser(TableTypeEnum.File, SelectedTable.Table.FilePath, SelectedTable.Table, "Single")
                 Else
                     tableBrowser = New TableBrowser(TableTypeEnum.Database, SelectedTable.Table.DatabasePath, SelectedTable.Table, "Single")
                 End If
-                If IsNotNull(Owner) Then
+                If ExtensionFunctions.IsNotNull(Owner) Then
                     tableBrowser.Owner = Window.GetWindow(Owner)
                 End If
                 Dim res = tableBrowser.ShowDialog()
@@ -146,7 +146,7 @@ Public Class TableControlVM
                 ' when the dialog did not return False and an item was selected.
                 If Not res Then
                     res = False
-                ElseIf IsNotNull(tableBrowser.SelectedItem) Then
+                ElseIf ExtensionFunctions.IsNotNull(tableBrowser.SelectedItem) Then
                     res = True
                 Else
                     res = False
@@ -155,11 +155,11 @@ Public Class TableControlVM
                 If res Then
                     Dim aliasName = tableBrowser.SelectedItem.Name
 
-                    Dim isDatabaseTable = IsNotNull(tableBrowser.SelectedItem.DatabasePath)
+                    Dim isDatabaseTable = ExtensionFunctions.IsNotNull(tableBrowser.SelectedItem.DatabasePath)
                     If isDatabaseTable Then
                         ' A clash is refused unless the name in use is this table's own alias, so
                         ' reassigning a table to itself is allowed.
-                        If (IsNotNull(_projectManagementDataBL.GetTableByDisplayName(aliasName, group))) And (Not SelectedTable.Table.AliasInternal.IsEqual(aliasName)) Then
+                        If (ExtensionFunctions.IsNotNull(_projectManagementDataBL.GetTableByDisplayName(aliasName, group))) And (Not SelectedTable.Table.AliasInternal.IsEqual(aliasName)) Then
                             Helper.MessageBoxOk($"Die Tabelle {tableBrowser.SelectedItem.Name.Highlight()} ist schon Teil dieser Gruppe und kann nicht erneut hinzugefügt werden.", TaskDialogIcon.Warning)
                             ' Leaving here skips SaveChanges and Refresh, so a refused pick stores
                             ' nothing.
@@ -169,8 +169,8 @@ Public Class TableControlVM
                         ' For file tables a clash needs three things: the display name is already
                         ' used in the group, this table has a file path, and the file names
                         ' (without folders) differ. Picking the same file again passes.
-                        If (IsNotNull(_projectManagementDataBL.GetTableByDisplayName(aliasName, group))) And
-                    (IsNotNull(SelectedTable.Table.FilePath)) And (Path.GetFileName(SelectedTable.Table.FileName) <> Path.GetFileName(tableBrowser.SelectedItem.FileName)) Then
+                        If (ExtensionFunctions.IsNotNull(_projectManagementDataBL.GetTableByDisplayName(aliasName, group))) And
+                    (ExtensionFunctions.IsNotNull(SelectedTable.Table.FilePath)) And (Path.GetFileName(SelectedTable.Table.FileName) <> Path.GetFileName(tableBrowser.SelectedItem.FileName)) Then
                             Helper.MessageBoxOk($"Die Tabelle {tableBrowser.SelectedItem.Name.Highlight()} ist schon Teil dieser Gruppe und kann nicht erneut hinzugefügt werden.", TaskDialogIcon.Warning)
                             Exit Sub
                         End If
@@ -183,9 +183,9 @@ Public Class TableControlVM
 
                     ' Asked only when at least one other conflict remains (count above 1) and the
                     ' selected table was missing. Both branches ask the same question.
-                    If IsNotNull(SelectedTable.Table.FilePath) And (anzahlAliasKonflikte > 1) And (dirtyFlag = True) Then
+                    If ExtensionFunctions.IsNotNull(SelectedTable.Table.FilePath) And (anzahlAliasKonflikte > 1) And (dirtyFlag = True) Then
                         applyToAll = Helper.MessageBoxYesNo(msg) = MessageBoxResult.Yes
-                    ElseIf IsNotNull(SelectedTable.Table.DatabasePath) And (anzahlAliasKonflikte > 1) And (dirtyFlag = True) Then
+                    ElseIf ExtensionFunctions.IsNotNull(SelectedTable.Table.DatabasePath) And (anzahlAliasKonflikte > 1) And (dirtyFlag = True) Then
                         applyToAll = Helper.MessageBoxYesNo(msg) = MessageBoxResult.Yes
                     End If
 
@@ -204,11 +204,11 @@ Public Class TableControlVM
                                     Dim newItem As TableItem = tableBrowser.Items.FirstOrDefault(Function(z) z.Name = i.Name)
 
                                     If Not isDatabaseTable Then
-                                        If IsNull(newItem) Then
+                                        If ObjectExtensions.IsNull(newItem) Then
                                             newItem = tableBrowser.Items.FirstOrDefault(Function(z) Path.GetFileName(z.FileName) = Path.GetFileName(i.TableFileName))
                                         End If
 
-                                        If IsNotNull(newItem) Then
+                                        If ExtensionFunctions.IsNotNull(newItem) Then
                                             ' Persists the new location in the data store before
                                             ' the tree item is updated.
                                             _projectManagementDataBL.ChangeFilePath(i.Table, group, newItem.FilePath, newItem.FileName)
@@ -217,7 +217,7 @@ Public Class TableControlVM
                                             i.IsSelected = True
                                         End If
                                     Else
-                                        If IsNotNull(newItem) Then
+                                        If ExtensionFunctions.IsNotNull(newItem) Then
 
                                             Dim DatabasePath = newItem.DatabasePath
                                             _projectManagementDataBL.ChangeDatabasePath(i.Table, DatabasePath)
@@ -234,18 +234,18 @@ Public Class TableControlVM
                 End If
             Else
                 Dim tableBrowser As TableBrowser
-                If IsNotNull(SelectedTable.Table.FilePath) Then
+                If ExtensionFunctions.IsNotNull(SelectedTable.Table.FilePath) Then
                     tableBrowser = New TableBrowser(SelectedTable.Table, TableTypeEnum.File)
                 Else
                     tableBrowser = New TableBrowser(SelectedTable.Table, TableTypeEnum.Database)
                 End If
-                If IsNotNull(Owner) Then
+                If ExtensionFunctions.IsNotNull(Owner) Then
                     tableBrowser.Owner = Window.GetWindow(Owner)
                 End If
                 Dim res = tableBrowser.ShowDialog()
                 If Not res Then
                     res = False
-                ElseIf IsNotNull(tableBrowser.SelectedItem) Then
+                ElseIf ExtensionFunctions.IsNotNull(tableBrowser.SelectedItem) Then
                     res = True
                 Else
                     res = False
@@ -256,7 +256,7 @@ Public Class TableControlVM
 
                     ' Here a clash only shows the warning. The method still goes on to save and
                     ' refresh.
-                    If (IsNotNull(_projectManagementDataBL.GetTableByDisplayName(aliasName, group))) And (Not SelectedTable.Table.AliasInternal.IsEqual(aliasName)) Then
+                    If (ExtensionFunctions.IsNotNull(_projectManagementDataBL.GetTableByDisplayName(aliasName, group))) And (Not SelectedTable.Table.AliasInternal.IsEqual(aliasName)) Then
                         Helper.MessageBoxOk($"Die Tabelle {tableBrowser.SelectedItem.Name.Highlight()} ist schon Teil dieser Gruppe und kann nicht erneut hinzugefügt werden.", TaskDialogIcon.Warning)
                     Else
                         SelectedTable.SetTableItem(tableBrowser.SelectedItem)
@@ -267,9 +267,9 @@ Public Class TableControlVM
 
             ' Group validity is refreshed from the selected table. All changes are then saved in
             ' one call, before the store is disposed at the end of Using.
-            If IsNotNull(SelectedTable) Then
+            If ExtensionFunctions.IsNotNull(SelectedTable) Then
                 Dim groupTreeViewItem = TryCast(SelectedTable.Parent, GroupTreeViewItem)
-                If IsNotNull(groupTreeViewItem) Then
+                If ExtensionFunctions.IsNotNull(groupTreeViewItem) Then
                     groupTreeViewItem.RefreshIsValid(SelectedTable.TableExists)
                 End If
                 _projectManagementDataBL.SaveChanges()
@@ -294,9 +294,9 @@ Public Class TableControlVM
     ''' </summary>
     Private Sub Table_PropertyChanged(sender As Object, e As PropertyChangedEventArgs)
         Dim item = TryCast(sender, TableTreeViewItem)
-        If IsNull(item) Then
+        If ObjectExtensions.IsNull(item) Then
             Dim vm = TryCast(sender, TableControlVM)
-            If IsNull(vm) Then
+            If ObjectExtensions.IsNull(vm) Then
                 Exit Sub
             End If
             item = vm.SelectedTable

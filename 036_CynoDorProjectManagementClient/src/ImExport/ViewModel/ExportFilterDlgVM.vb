@@ -89,7 +89,7 @@ Namespace ImExport.ViewModel
             Try
 
                 Dim message = $"Möchten Sie den Eintrag {SelectedEntry.Entry.Highlight} löschen?"
-                Dim result = Helper.MessageBoxYesNo(message, Nothing, SharedUI.Windows.TaskDialog.TaskDialogIcon.Warning)
+                Dim result = Helper.MessageBoxYesNo(message, title:=Nothing, SharedUI.Windows.TaskDialog.TaskDialogIcon.Warning)
 
                 ' Only an explicit Yes removes the entry; any other answer leaves the list
                 ' unchanged.

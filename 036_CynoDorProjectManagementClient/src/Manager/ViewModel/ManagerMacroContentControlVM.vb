@@ -75,7 +75,7 @@ Public Class ManagerMacroContentControlVM
                 SaveSelectedMacro(fullPath)
             Else
                 If SelectedMacro.Text.IsNotEmpty Then
-                    If [Shared].Helper.MessageBoxYesNo($"Wollen Sie {SelectedMacro.Macro.Name.Highlight} mit dem Inhalt der Datei {fullPath.Highlight} überschreiben?", Nothing, SharedUI.Windows.TaskDialog.TaskDialogIcon.Warning) = MessageBoxResult.No Then
+                    If [Shared].Helper.MessageBoxYesNo($"Wollen Sie {SelectedMacro.Macro.Name.Highlight} mit dem Inhalt der Datei {fullPath.Highlight} überschreiben?", title:=Nothing, SharedUI.Windows.TaskDialog.TaskDialogIcon.Warning) = MessageBoxResult.No Then
                         Return
                     End If
                 End If
@@ -139,7 +139,7 @@ Public Class ManagerMacroContentControlVM
                         ' If this check throws, the exception is swallowed and the assignment goes
                         ' ahead as if confirmed.
                         If SelectedMacro.Text.IsNotEmpty Then
-                            If [Shared].Helper.MessageBoxYesNo($"Wollen Sie {SelectedMacro.Macro.Name.Highlight} mit dem Inhalt der Datei {fullPath.Highlight} überschreiben?", Nothing, SharedUI.Windows.TaskDialog.TaskDialogIcon.Warning) = MessageBoxResult.No Then
+                            If [Shared].Helper.MessageBoxYesNo($"Wollen Sie {SelectedMacro.Macro.Name.Highlight} mit dem Inhalt der Datei {fullPath.Highlight} überschreiben?", title:=Nothing, SharedUI.Windows.TaskDialog.TaskDialogIcon.Warning) = MessageBoxResult.No Then
                                 Return
                             End If
                         End If
@@ -203,7 +203,7 @@ Public Class ManagerMacroContentControlVM
             If IO.File.Exists(fullPath) Then
                 ' Export writes the text only after confirmation and does not link the file;
                 ' FileName stays unchanged.
-                If [Shared].Helper.MessageBoxYesNo($"Wollen Sie die Datei {fullPath.Highlight} überschreiben?", Nothing, SharedUI.Windows.TaskDialog.TaskDialogIcon.Warning) = MessageBoxResult.No Then
+                If [Shared].Helper.MessageBoxYesNo($"Wollen Sie die Datei {fullPath.Highlight} überschreiben?", title:=Nothing, SharedUI.Windows.TaskDialog.TaskDialogIcon.Warning) = MessageBoxResult.No Then
                     Return
                 End If
             End If
@@ -236,7 +236,7 @@ Public Class ManagerMacroContentControlVM
     End Property
 
     Private Sub ExecuteRemoveMacroFileCommand()
-        If [Shared].Helper.MessageBoxYesNo($"Wollen Sie die Verknüpfung zu der Datei {SelectedMacro.FileName.Highlight} aufheben?", Nothing, SharedUI.Windows.TaskDialog.TaskDialogIcon.Warning) = MessageBoxResult.No Then
+        If [Shared].Helper.MessageBoxYesNo($"Wollen Sie die Verknüpfung zu der Datei {SelectedMacro.FileName.Highlight} aufheben?", title:=Nothing, SharedUI.Windows.TaskDialog.TaskDialogIcon.Warning) = MessageBoxResult.No Then
             Return
         End If
         Dim t As String = ""

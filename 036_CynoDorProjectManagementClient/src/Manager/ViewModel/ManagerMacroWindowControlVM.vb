@@ -291,7 +291,7 @@ Namespace Manager.ViewModel
         Public ReadOnly Property AddAuthorizationCommand As System.Windows.Input.ICommand
             Get
                 ' Created on first access and reused afterwards.
-                If IsNull(_addAuthorizationCommand) Then
+                If ObjectExtensions.IsNull(_addAuthorizationCommand) Then
                     _addAuthorizationCommand = New SharedUI.Commands.ViewModelCommand(Of AccessRightsLinkedUserVM)(Me, Function() True, Sub() ExecuteAddAuthorizationCommand())
                 End If
                 Return _addAuthorizationCommand
@@ -305,7 +305,7 @@ Namespace Manager.ViewModel
         ''' <returns>ICommand-Objekt</returns>
         Public ReadOnly Property RemoveAuthorizationCommand As System.Windows.Input.ICommand
             Get
-                If IsNull(_removeAuthorizationCommand) Then
+                If ObjectExtensions.IsNull(_removeAuthorizationCommand) Then
                     _removeAuthorizationCommand = New SharedUI.Commands.ViewModelCommand(Of AccessRightsLinkedUserVM)(Me, Function() Me.VisibleAuthorizationCommand(), Sub() ExecuteRemoveAuthorizationCommand())
                 End If
                 Return _removeAuthorizationCommand
@@ -339,9 +339,9 @@ Namespace Manager.ViewModel
             Using Accesslayer = New MacroBL(ApplicationInfo.GetInfo.ProjektManagementDataStore)
                 ' If no macro is set, this returns with e.Result left as Nothing, and
                 ' AuthorizationData is then cleared to Nothing.
-                If IsNull(MacroVM) OrElse IsNull(MacroVM.Macro) Then Return
+                If ObjectExtensions.IsNull(MacroVM) OrElse ObjectExtensions.IsNull(MacroVM.Macro) Then Return
                 Dim WorkerMacro = Accesslayer.GetMacro(MacroVM.Macro.MacroID)
-                If IsNull(WorkerMacro) Then Return
+                If ObjectExtensions.IsNull(WorkerMacro) Then Return
                 ' Loads both link collections before they are sorted and iterated.
                 WorkerMacro.MacroUser.LazyLoad : WorkerMacro.MacroUserGroup.LazyLoad
                 Dim data As New List(Of SharedUI.ViewModel.TreeViewItemViewModel)
@@ -399,10 +399,10 @@ Namespace Manager.ViewModel
         Private Sub ExecuteAddAuthorizationCommand()
             Try
                 Dim verwaltung As New Windows.AssignmentWindow(New AssignUserOrUserGroupToMacroVM(MacroVM.Macro))
-                If IsNull(verwaltung) Then
+                If ObjectExtensions.IsNull(verwaltung) Then
                     Return
                 End If
-                If IsNotNull(Me.Owner) Then
+                If ExtensionFunctions.IsNotNull(Me.Owner) Then
                     ' Makes the dialog owned by the window that contains Owner.
                     verwaltung.Owner = Window.GetWindow(Me.Owner)
                 End If

@@ -4,6 +4,7 @@ Imports CynoDor.Project.Management.Shared.Extensions
 Imports CynoDor.Project.Management.Shared.Data.Model
 Imports CynoDor.Project.Management.Shared.Types.Search
 Imports CynoDor.Shared.Error
+Imports Message = CynoDor.Project.Management.Client.Fehler.Message
 Imports CynoDor.SharedUI.Features
 Imports CynoDor.SharedUI.ViewModel
 Imports CynoDor.Project.Management.Client.Fehler

@@ -83,7 +83,7 @@ Namespace PathManagement.ViewModel
         ' Checked again because the command can run without its CanExecute being asked first.
         If Me.SelectedCloudPath.IsNull Then Return
         Dim msg = $"Möchten Sie den Eintrag {Me.SelectedCloudPath.Name.Highlight} löschen?"
-        If Helper.MessageBoxYesNo(msg, Nothing, SharedUI.Windows.TaskDialog.TaskDialogIcon.Question) <> System.Windows.MessageBoxResult.Yes Then Return
+        If Helper.MessageBoxYesNo(msg, title:=Nothing, SharedUI.Windows.TaskDialog.TaskDialogIcon.Question) <> System.Windows.MessageBoxResult.Yes Then Return
 
         Using dataStore = ApplicationInfo.GetInfo.ProjektManagementDataStore
           For Each path In dataStore.CloudPath.Where(Function(p) p.CloudPathID = Me.SelectedCloudPath.CloudPathId)

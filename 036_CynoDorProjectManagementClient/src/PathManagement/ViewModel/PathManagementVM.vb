@@ -8,7 +8,7 @@ Imports CynoDor.Project.Management.Client.PathManagement.View
 Imports CynoDor.Project.Management.Client.ProjectManagement.View
 Imports CynoDor.Project.Management.Shared
 Imports CynoDor.Project.ManagementData
-Imports CynoDor.Shared.Error
+Imports InfoException = CynoDor.Shared.Error.InfoException
 Imports CynoDor.SharedUI.Commands
 Imports CynoDor.SharedUI.ViewModel
 Imports CynoDor.SharedUI.Windows.TaskDialog
@@ -151,7 +151,7 @@ Namespace PathManagement.ViewModel
             Try
                 Dim ControlOPToDelete As FilePath = SelectedFilePath.FilePath
                 If Helper.MessageBoxYesNo(
-                    $"Möchten Sie den Pfad {ControlOPToDelete.Name.Highlight()} löschen?", Nothing, TaskDialogIcon.Question) = MessageBoxResult.Yes Then
+                    $"Möchten Sie den Pfad {ControlOPToDelete.Name.Highlight()} löschen?", title:=Nothing, TaskDialogIcon.Question) = MessageBoxResult.Yes Then
                     Using manDbContext As CynoDor_ProjektManagementDataStore = ApplicationInfo.GetInfo().ProjektManagementDataStore
                         '###### Überprüfen, ob Verweise existieren
                         If manDbContext.Macro.Any(Function(m) m.FilePath.FilePathID.CompareTo(ControlOPToDelete.FilePathID) = 0) Then
@@ -190,7 +190,7 @@ Namespace PathManagement.ViewModel
             Try
                 Dim dbLinkSource As IDbLinkSource = SelectedDatabasePath.DbLinkSource
                 If Helper.MessageBoxYesNo(
-                   $"Möchten Sie den Pfad {dbLinkSource.Name.Highlight()} löschen?", Nothing, TaskDialogIcon.Question) = MessageBoxResult.Yes Then
+                   $"Möchten Sie den Pfad {dbLinkSource.Name.Highlight()} löschen?", title:=Nothing, TaskDialogIcon.Question) = MessageBoxResult.Yes Then
                     ' DirectCast throws if the source is not a DbLinkSourceFromDbPath. The outer
                     ' Catch then shows the error and nothing is deleted.
                     Dim databasePathDeleteId As Guid = DirectCast(dbLinkSource, DbLinkSourceFromDbPath).DatabasePathId

@@ -17,7 +17,7 @@ Namespace UserManagement.ViewModel
 		Public Sub New(gc As ManagementData.GroupCollection, usr As ManagementData.User, usrgrp As ManagementData.UserGroup)
 			' Without a collection nothing is set up, so the window has no titles and no source
 			' data.
-			If IsNull(gc) Then
+			If ObjectExtensions.IsNull(gc) Then
 				Exit Sub
 			End If
 
@@ -93,35 +93,35 @@ Namespace UserManagement.ViewModel
 
 					' The user or user group this screen was opened for is removed from the
 					' choices. The user group wins when both are given.
-					If IsNull(Me.UserGroup) Then
+					If ObjectExtensions.IsNull(Me.UserGroup) Then
 						item = Me.SourceData.FirstOrDefault(Function(i) i.Id = Me.User.UserID)
 					Else
 						item = Me.SourceData.FirstOrDefault(Function(i) i.Id = Me.UserGroup.UserGroupID)
 					End If
 
-					If IsNotNull(item) Then
+					If ExtensionFunctions.IsNotNull(item) Then
 						Me.SourceData.Remove(item)
 						Me.TargetLetterNavigator.TreeViewItems = New SharedUI.Tools.EnumerableWrapper(Of BaseTreeViewItem)(_targetDataView)
 					End If
 
 					' Items already chosen are taken out again after a refresh so they are not
 					' listed twice.
-					If IsNotNull(Me.TargetData) Then
+					If ExtensionFunctions.IsNotNull(Me.TargetData) Then
 						For Each itemVM As BaseTreeViewItem In Me.TargetData
 							Dim itemToDelete As BaseTreeViewItem = Me.SourceData.FirstOrDefault(Function(i) i.Id = itemVM.Id)
 
-							If IsNotNull(itemToDelete) Then
+							If ExtensionFunctions.IsNotNull(itemToDelete) Then
 								Me.SourceData.Remove(itemToDelete)
 								Me.TargetLetterNavigator.TreeViewItems = New SharedUI.Tools.EnumerableWrapper(Of BaseTreeViewItem)(_targetDataView)
 							End If
 						Next
 					End If
 
-					If IsNotNull(itemToSelect) Then
+					If ExtensionFunctions.IsNotNull(itemToSelect) Then
 						' Element das selektiert werden soll
 						Dim prjGrpItem As BaseTreeViewItem = Me.SourceData.FirstOrDefault(Function(i) i.Id = itemToSelect.Id)
 
-						If IsNotNull(prjGrpItem) Then
+						If ExtensionFunctions.IsNotNull(prjGrpItem) Then
 							prjGrpItem.IsSelected = True
 							Me.LetterNavigator.SelectedNode = prjGrpItem
 						End If
@@ -135,14 +135,14 @@ Namespace UserManagement.ViewModel
 		End Sub
 
 		Protected Overrides Sub RefreshTargetData(itemToSelect As BaseTreeViewItem)
-			If IsNotNull(itemToSelect) Then
+			If ExtensionFunctions.IsNotNull(itemToSelect) Then
 				' Element das selektiert werden soll
 				Dim prjGrpItem As BaseTreeViewItem = (From g In Me.TargetData
 													  Where g.Id = itemToSelect.Id
 													  Order By g.Name
 													  Select g).FirstOrDefault()
 
-				If IsNotNull(prjGrpItem) Then
+				If ExtensionFunctions.IsNotNull(prjGrpItem) Then
 					prjGrpItem.IsSelected = True
 					Me.TargetLetterNavigator.SelectedNode = prjGrpItem
 				End If
@@ -169,20 +169,20 @@ Namespace UserManagement.ViewModel
 
 		Protected Overrides Sub MoveSelectedSourceToTarget(itemtoMove As BaseTreeViewItem)
 			' The target list is created on the first move.
-			If IsNull(Me.TargetData) Then
+			If ObjectExtensions.IsNull(Me.TargetData) Then
 				Me.TargetData = New ObjectModel.ObservableCollection(Of BaseTreeViewItem)
 			End If
 
-			If IsNotNull(itemtoMove) Then
+			If ExtensionFunctions.IsNotNull(itemtoMove) Then
 				Me.TargetData.Add(itemtoMove)
 				Me.TargetLetterNavigator.TreeViewItems = New SharedUI.Tools.EnumerableWrapper(Of BaseTreeViewItem)(_targetDataView)
 			End If
-			If IsNotNull(itemtoMove) Then
+			If ExtensionFunctions.IsNotNull(itemtoMove) Then
 				Dim itemToSelect As BaseTreeViewItem = (From g In Me.TargetData
 														Where g.Id = itemtoMove.Id
 														Order By g.Name
 														Select g).FirstOrDefault()
-				If IsNotNull(itemToSelect) Then
+				If ExtensionFunctions.IsNotNull(itemToSelect) Then
 					itemToSelect.IsSelected = True
 					Me.TargetLetterNavigator.SelectedNode = itemToSelect
 				End If
@@ -217,7 +217,7 @@ Namespace UserManagement.ViewModel
 									If groupsOfNichtStatusGroupUser.Count > 0 Then
 										Dim message As String = "Der gewählte Benutzer hat keine Rechte an folgenden Gruppen:" & Environment.NewLine & String.Join(", ", groupsOfNichtStatusGroupUser) & Environment.NewLine & "Soll dem Benutzer an den Gruppen das Leserecht gesetzt werden?"
 
-										Dim res As System.Windows.MessageBoxResult = [Shared].Helper.MessageBoxYesNo(message, Nothing, SharedUI.Windows.TaskDialog.TaskDialogIcon.Warning)
+										Dim res As System.Windows.MessageBoxResult = [Shared].Helper.MessageBoxYesNo(message, title:=Nothing, SharedUI.Windows.TaskDialog.TaskDialogIcon.Warning)
 
 										' Answering No leaves the whole method at once. Nothing is
 										' copied for this or any later recipient and the window
@@ -250,7 +250,7 @@ Namespace UserManagement.ViewModel
 								If groupsOfNichtStatusGroupUserGroup.Count > 0 Then
 									Dim message As String = String.Format("Die Benutzergruppe {0} hat keine Rechte an folgenden Gruppen:{1}{2}{3}Soll der Benutzergruppe an den Gruppen das Leserecht gesetzt werden?", tvi.UserGroup.Name.Highlight(), Environment.NewLine, String.Join(", ", groupsOfNichtStatusGroupUserGroup), Environment.NewLine)
 
-									Dim res As System.Windows.MessageBoxResult = [Shared].Helper.MessageBoxYesNo(message, Nothing, SharedUI.Windows.TaskDialog.TaskDialogIcon.Warning)
+									Dim res As System.Windows.MessageBoxResult = [Shared].Helper.MessageBoxYesNo(message, title:=Nothing, SharedUI.Windows.TaskDialog.TaskDialogIcon.Warning)
 
 									' Unlike the user branch, answering No here still copies the
 									' collection to the user group; only the read rights are left
@@ -280,11 +280,11 @@ Namespace UserManagement.ViewModel
 		End Sub
 
 		Protected Overrides Sub MoveSelectedTargetToSource(itemToMove As BaseTreeViewItem)
-			If IsNull(Me.TargetData) Then
+			If ObjectExtensions.IsNull(Me.TargetData) Then
 				Me.TargetData = New ObjectModel.ObservableCollection(Of BaseTreeViewItem)
 			End If
 
-			If IsNotNull(itemToMove) Then
+			If ExtensionFunctions.IsNotNull(itemToMove) Then
 				Me.SourceData.Add(itemToMove)
 			End If
 
@@ -292,7 +292,7 @@ Namespace UserManagement.ViewModel
 
 			Dim parentNode As SharedUI.ViewModel.TreeViewItemViewModel = itemToMove.Parent
 
-			If IsNull(parentNode) Then
+			If ObjectExtensions.IsNull(parentNode) Then
 				Dim index As Integer = targetView.IndexOf(itemToMove)
 
 				' At least one other item remains, so a neighbour exists to select.
@@ -300,13 +300,13 @@ Namespace UserManagement.ViewModel
 					' Es gibt mindestens noch ein Element in der Liste
 					Dim itemToSelect As BaseTreeViewItem = DirectCast(targetView.GetItemAt(If(index <= 0, 1, index - 1)), BaseTreeViewItem)
 
-					If IsNotNull(itemToMove) Then
+					If ExtensionFunctions.IsNotNull(itemToMove) Then
 						Me.TargetData.Remove(itemToMove)
 					End If
 
 					Me.RefreshTargetData(itemToSelect)
 				Else
-					If IsNotNull(itemToMove) Then
+					If ExtensionFunctions.IsNotNull(itemToMove) Then
 						Me.TargetData.Remove(itemToMove)
 					End If
 					Me.RefreshTargetData(Nothing)
@@ -320,13 +320,13 @@ Namespace UserManagement.ViewModel
 					' Es gibt mindestens noch ein Element in der Liste
 					Dim itemToSelect As BaseTreeViewItem = DirectCast(targetView.GetItemAt(If(index <= 0, 1, index - 1)), BaseTreeViewItem)
 
-					If IsNotNull(itemToMove) Then
+					If ExtensionFunctions.IsNotNull(itemToMove) Then
 						Me.TargetData.Remove(itemToMove)
 					End If
 
 					Me.RefreshTargetData(itemToSelect)
 				Else
-					If IsNotNull(itemToMove) Then
+					If ExtensionFunctions.IsNotNull(itemToMove) Then
 						Me.TargetData.Remove(itemToMove)
 					End If
 					' The last child was removed, so the selection moves to its parent.

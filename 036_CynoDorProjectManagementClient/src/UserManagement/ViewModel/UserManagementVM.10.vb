@@ -205,7 +205,7 @@ Namespace UserManagement.ViewModel
                 Dim groupColl = SelectedGroupCollectionItem.GroupCollection
                 Dim buttN = String.Format("Möchten Sie die Collection {0} wirklich löschen?", groupColl.Name.Highlight)
 
-                If [Shared].Helper.MessageBoxYesNo(buttN, Nothing, TaskDialog.TaskDialogIcon.Warning) = MessageBoxResult.Yes Then
+                If [Shared].Helper.MessageBoxYesNo(buttN, title:=Nothing, TaskDialog.TaskDialogIcon.Warning) = MessageBoxResult.Yes Then
 
                     Using oProjektManagementDataStore = ApplicationInfo.GetInfo.ProjektManagementDataStoreBL
                         oProjektManagementDataStore.DeleteGroupCollection(groupColl.GroupCollectionID)

@@ -5,6 +5,7 @@ Imports System.Windows.Data
 Imports CynoDor.Project.ManagementData
 Imports CynoDor.SharedUI.Commands
 Imports CynoDor.SharedUI.ViewModel
+Imports BaseTreeViewItem = CynoDor.Project.Management.Client.ViewModel.BaseTreeViewItem
 Imports CynoDor.SharedUI.DragDrop
 Imports CynoDor.Project.Management.Shared
 Imports CynoDor.Project.Management.Client.Fehler
@@ -95,7 +96,7 @@ Namespace UserManagement.ViewModel
         Public Property GroupCollectionView As ListCollectionView
             Get
                 ' Created on first access when no view has been assigned yet.
-                If IsNull(_GroupCollectionViews) Then
+                If ObjectExtensions.IsNull(_GroupCollectionViews) Then
                     _GroupCollectionViews = GetGroupCollectionView()
                 End If
                 Return _GroupCollectionViews
@@ -110,7 +111,7 @@ Namespace UserManagement.ViewModel
             Get
                 ' Reading can assign through the setter, so outside a refresh a read may also
                 ' write SelectedUser.StartGroupCollection.
-                If IsNull(_SelectedGroupCollection) And IsNotNull(GroupCollections) Then
+                If ObjectExtensions.IsNull(_SelectedGroupCollection) And ExtensionFunctions.IsNotNull(GroupCollections) Then
                     SelectedGroupCollection = GetStartGroupCollection()
                 End If
                 Return _SelectedGroupCollection
@@ -128,15 +129,15 @@ Namespace UserManagement.ViewModel
 
         Private Function GetStartGroupCollection() As GroupCollectionVM
             Dim startCollection As GroupCollectionVM = Nothing
-            If IsNotNull(GroupCollections) Then
+            If ExtensionFunctions.IsNotNull(GroupCollections) Then
                 'Den aktuellen Vorgabetestsatz des aktuellen Benutzers holen
-                If IsNotNull(SelectedUser) Then
+                If ExtensionFunctions.IsNotNull(SelectedUser) Then
                     ' Matches on Id; if the stored Id is not in the list the result is Nothing and
                     ' the fallback below applies.
                     startCollection = GroupCollections.Where(Function(gc) gc.Id = SelectedUser.StartGroupCollection).FirstOrDefault()
                 End If
                 'Wenn der Benutzer keinen Vorgabetestsatz definiert hat, dann (irgendeinen) Testsatz nehmen.
-                If IsNull(startCollection) Then
+                If ObjectExtensions.IsNull(startCollection) Then
                     startCollection = GroupCollections.FirstOrDefault()
                 End If
             End If

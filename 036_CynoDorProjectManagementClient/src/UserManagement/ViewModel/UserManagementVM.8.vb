@@ -218,7 +218,7 @@ Namespace UserManagement.ViewModel
             Dim messagetest = $"Möchten Sie die Benutzergruppe {coe.UserGroup.Name.Highlight()} mit allen Benutzerzuordnungen wirklich entfernen?"
 
             ' Any answer other than Yes leaves the group and its memberships untouched.
-            If Helper.MessageBoxYesNo(messagetest, Nothing, TaskDialog.TaskDialogIcon.FatalError) = MessageBoxResult.Yes Then
+            If Helper.MessageBoxYesNo(messagetest, title:=Nothing, TaskDialog.TaskDialogIcon.FatalError) = MessageBoxResult.Yes Then
 
                 ' The neighbour is taken before the delete so that RefreshUserData has a node to
                 ' select once this one is gone.

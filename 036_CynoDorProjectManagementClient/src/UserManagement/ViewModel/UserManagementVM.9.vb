@@ -33,7 +33,7 @@ Namespace UserManagement.ViewModel
                         Exit Sub
                     End If
                 End If
-                Dim result = Helper.MessageBoxYesNo($"Möchten Sie den Benutzer {SelectedTreeViewItem.Name.Highlight()} wirklich aus der Benutzergruppe entfernen?", Nothing, CynoDor.SharedUI.Windows.TaskDialog.TaskDialogIcon.Question)
+                Dim result = Helper.MessageBoxYesNo($"Möchten Sie den Benutzer {SelectedTreeViewItem.Name.Highlight()} wirklich aus der Benutzergruppe entfernen?", title:=Nothing, CynoDor.SharedUI.Windows.TaskDialog.TaskDialogIcon.Question)
                 If result = MessageBoxResult.Yes Then
                     If userGroup.Name = "Administratoren" Then
                         ' Sets the flag on both the tree's user and the entity queried from db, so
@@ -76,7 +76,7 @@ Namespace UserManagement.ViewModel
                     Exit Sub
                 End If
 
-                Dim result = Helper.MessageBoxYesNo($"Möchten Sie den Benutzer {SelectedTreeViewItem.Name.Highlight()} wirklich löschen?", Nothing, CynoDor.SharedUI.Windows.TaskDialog.TaskDialogIcon.Question)
+                Dim result = Helper.MessageBoxYesNo($"Möchten Sie den Benutzer {SelectedTreeViewItem.Name.Highlight()} wirklich löschen?", title:=Nothing, CynoDor.SharedUI.Windows.TaskDialog.TaskDialogIcon.Question)
                 If result = MessageBoxResult.Yes Then
                     Dim element As TreeViewItemViewModel = GetElementBefore(SelectedTreeViewItem)
                     ' Re-queried so that the entity passed to DeleteObject is one tracked by db.
@@ -93,7 +93,7 @@ Namespace UserManagement.ViewModel
             Using db = ApplicationInfo.GetInfo().ProjektManagementDataStore
                 Dim tableStyleCount As Integer
                 If user IsNot Nothing Then
-                    Dim result = Helper.MessageBoxYesNo($"Möchten Sie die Layereigenschaften aller Tabellen des Benutzers {SelectedTreeViewItem.Name.Highlight()} auf den Standard zurücksetzen?", Nothing, CynoDor.SharedUI.Windows.TaskDialog.TaskDialogIcon.Question)
+                    Dim result = Helper.MessageBoxYesNo($"Möchten Sie die Layereigenschaften aller Tabellen des Benutzers {SelectedTreeViewItem.Name.Highlight()} auf den Standard zurücksetzen?", title:=Nothing, CynoDor.SharedUI.Windows.TaskDialog.TaskDialogIcon.Question)
                     If result = MessageBoxResult.Yes Then
                         'Prüfen ob TableStyle vorhanden sind
                         tableStyleCount = (From ts In db.TableStyle
