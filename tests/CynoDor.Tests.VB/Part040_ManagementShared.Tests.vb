@@ -1,3 +1,4 @@
+Imports System.Data.Entity.Core.Objects
 Imports System.IO
 Imports System.Reflection
 Imports System.Xml
@@ -6,6 +7,7 @@ Imports CynoDor.Project.Management.Shared
 Imports CynoDor.Project.Management.Shared.Extensions
 Imports CynoDor.Project.Management.Shared.License
 Imports CynoDor.Project.Management.Shared.Serializer
+Imports CynoDor.Project.Management.Shared.Types.Search
 Imports CynoDor.Project.ManagementData
 Imports CynoDor.Shared.Tools
 
@@ -36,6 +38,14 @@ Public Class Part040_ManagementSharedTests
         End Get
     End Property
 
+    Private Shared Function CallPrivate(target As Object, name As String, ParamArray args As Object()) As Object
+        Try
+            Return target.GetType().GetMethod(name, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(target, args)
+        Catch ex As TargetInvocationException
+            Throw ex.InnerException
+        End Try
+    End Function
+
     <Fact>
     Public Sub ApplicationInfo_AppPathIsTheFolderWithProjectMbx_ElseTheIniEntry()
         Dim appPathField = GetType(ApplicationInfo).GetField("_appPath", BindingFlags.NonPublic Or BindingFlags.Instance)
@@ -52,5 +62,142 @@ Public Class Part040_ManagementSharedTests
         appPathField.SetValue(Info, Nothing)
         Assert.Equal(_dir, Info.AppPath)
         Assert.StartsWith(ConfigHome, Info.Ini.FileName)
+    End Sub
+
+    <Fact>
+    Public Sub CynoDorIni_SettersWriteTheirValues()
+        Dim settings As New CynoDorIni(New IniFile(Path.Combine(_dir, "CynoDor64.ini")))
+        settings.CynoDorDir = "C:\CynoDor"
+        settings.ReportPfad = "C:\Reports"
+        settings.ClipExportDestinationPath = "C:\Clip"
+        settings.Sprache = "English"
+        settings.AutoStart = True
+        Dim reread As New CynoDorIni(New IniFile(settings.Ini.FileName))
+        Assert.Equal({"C:\CynoDor", "C:\Reports", "C:\Clip", "English"}, {reread.CynoDorDir, reread.ReportPfad, reread.ClipExportDestinationPath, reread.Sprache})
+        Assert.True(reread.AutoStart)
+    End Sub
+
+    <Fact>
+    Public Sub SessionId_IsFourCharsOfTheMachineAndUserHash_PersistedInTheIniOnRequest()
+        Info.Ini.WriteBoolean("Allgemein", "PersistSessionId", False)
+        Dim dynamicId = Info.SessionId
+        Assert.Matches("^[A-Z0-9]{4}$", dynamicId)
+        Info.Ini.WriteBoolean("Allgemein", "PersistSessionId", True)
+        Info.Ini.WriteString("Allgemein", "SessionId", "")
+        Assert.Equal(dynamicId, Info.SessionId)
+        Assert.Equal(dynamicId, Info.Ini.GetString("Allgemein", "SessionId", ""))
+        Info.Ini.WriteString("Allgemein", "SessionId", "wxyz99")
+        Assert.Equal("wxyz", Info.SessionId)
+        Info.Ini.WriteBoolean("Allgemein", "PersistSessionId", False)
+    End Sub
+
+    <Fact>
+    Public Sub XmlConfig_GivesTheManagementConnection_AndTheStoreQueriesTheDbVersionThere()
+        Info.AppPath = _dir
+        Dim cfg = Config.LoadFromFile(Path.Combine(_dir, "CynoDor.Config.xml"))
+        cfg.SqlServer = New SqlServer With {.Server = "127.0.0.1", .Database = "CynoDor040", .IntegratedSecurity = True, .ConnectTimeout = 1}
+        cfg.Save()
+        Info.RefreshConfig()
+        Assert.Equal("127.0.0.1", Info(False).Server)
+        Assert.Equal("CynoDor040", Info.DbConfig.Database)
+        Assert.True(Config.LoadFromFile(Path.Combine(_dir, "CynoDor.Config.xml")).SqlServer.IntegratedSecurity)
+        Using store = Info.ProjektManagementDataStore
+            Assert.Contains("CynoDor040", store.Connection.ConnectionString)
+            Assert.Contains("[GSysVersion]", DirectCast(store.GSysVersion, ObjectQuery).ToTraceString())
+        End Using
+        ' No SQL Server here: the EF read and the plain "Select version from dbo.GSysVersion" both fail, nothing is cached.
+        Assert.Null(Info.DbVersion)
+    End Sub
+
+    <Fact>
+    Public Sub NameHelpers_FreeNamesCopyNamesAndTableAliases()
+        Dim taken As New List(Of String) From {"Projekt", "Projekt 1"}
+        Assert.Equal("Projekt 2", ProjektManagementDataStoreBL.GetNextFreeName("Projekt", Function(n) If(taken.Contains(n), CObj(1), Nothing)))
+        Assert.Equal("Neu", ProjektManagementDataStoreBL.GetNextFreeName("", Function(n) Nothing))
+        Assert.Equal("Plan - Kopie", ProjektManagementDataStoreBL.GetNextFreeCopyName("Plan"))
+        Assert.Equal("Plan - Kopie (2)", ProjektManagementDataStoreBL.GetNextFreeCopyName("Plan - Kopie"))
+        Assert.Equal("Plan - Kopie (3)", ProjektManagementDataStoreBL.GetNextFreeCopyName("Plan - Kopie (2)"))
+        Assert.Equal("Kosten_Übersicht", Helper.GetTableAliasName("Kosten-Übersicht"))
+        Assert.Equal("_1st_table", Helper.GetTableAliasName("1st table"))
+        Assert.Equal("_Selection", Helper.GetTableAliasName("Selection"))
+    End Sub
+
+    <Fact>
+    Public Sub SearchMacro_GivesItsSearchDataOnlyAsSearchWithTableRelation()
+        Dim data As New SearchData With {.Name = "Flurstück"}
+        data.Tables.Add(New SearchTable With {.Name = "Flurstücke"})
+        Dim macro = CynoDor.Project.ManagementData.Macro.CreateMacro(Guid.NewGuid, "Suche Flurstück")
+        macro.Type = MacroTypeEnum.Search
+        macro.Text = data.Serialize()
+        Assert.Null(macro.Search())
+        macro.TableRelation = TableRelation.CreateTableRelation(Guid.NewGuid, "JOIN")
+        Dim read = macro.Search()
+        Assert.Equal("Flurstück", read.Name)
+        Assert.Equal("Flurstücke", read.Tables.Single.Name)
+        macro.Type = MacroTypeEnum.Macro
+        Assert.Null(macro.Search())
+        Assert.Equal("Neue Suche", MacroTypeEnum.Search.GetNewString())
+    End Sub
+
+    <Theory>
+    <InlineData("Type NATIVE Charset ""WindowsLatin1""", "NATIVE")>
+    <InlineData("Type ""SEAMLESS""" & vbCrLf & """\IsSeamless"" = ""TRUE""", "SEAMLESS")>
+    <InlineData(Nothing, "")>
+    Public Sub RecycleBin_StoresTheTableTypeOfTheTabFile(tabLine As String, expected As String)
+        Dim tbl = Table.CreateTable(Guid.NewGuid, "Haltung", 0)
+        tbl.FileName = "Haltung.tab"
+        If tabLine IsNot Nothing Then
+            File.WriteAllText(Path.Combine(_dir, tbl.FileName), "!table" & Environment.NewLine & "!version 300" & Environment.NewLine & tabLine & Environment.NewLine)
+            tbl.FilePath = FilePath.CreateFilePath(Guid.NewGuid, "Daten", _dir)
+        End If
+        Dim typeElement = CType(CallPrivate(New RecycleBinBL(Nothing), "GetTableType", tbl), XElement)
+        Assert.Equal(expected, typeElement.Value)
+    End Sub
+
+    <Fact>
+    Public Sub Licence_MissingMalformedOrUndecryptableFilesAndCodesAreRefused()
+        Dim bl As New LicenseBL()
+        Assert.Throws(Of FileNotFoundException)(Sub() CallPrivate(bl, "ImportLicenseFile", Path.Combine(_dir, "fehlt.xml")))
+        Dim noInfos = Path.Combine(_dir, "ohneInfos.xml")
+        File.WriteAllText(noInfos, "<CynoDorLicense><License><LicenseID>" & Guid.NewGuid.ToString & "</LicenseID></License></CynoDorLicense>")
+        Dim ex = Assert.Throws(Of CynoDor.Shared.Error.WarningException)(Sub() CallPrivate(bl, "ImportLicenseFile", noInfos))
+        Assert.Contains("fehlerhaft", ex.Message)
+        Dim plainInfos = Path.Combine(_dir, "klartext.xml")
+        File.WriteAllText(plainInfos, "<CynoDorLicense><Infos>&lt;ValidTo&gt;2099-12-31&lt;/ValidTo&gt;</Infos></CynoDorLicense>")
+        Assert.Throws(Of XmlException)(Sub() CallPrivate(bl, "ImportLicenseFile", plainInfos))
+        Assert.Throws(Of XmlException)(Function() New AppLicense With {.DecryptedCode = "<License><ValidTo>2099-12-31</ValidTo></License>"})
+    End Sub
+
+    <Fact>
+    Public Sub GcxConfig_ValidatesAgainstTheSchema_AndFillsTheGcfModel()
+        Dim file = Path.Combine(_dir, "Kanal.gcx")
+        Dim doc = <gcx>
+                      <Application><Id>1</Id><Name>Kanal</Name><Version>3.5</Version><StartMakro>Run Application "kanal.mbx"</StartMakro><Objektgestaltung>true</Objektgestaltung></Application>
+                      <DeveloperMakro><Id>1</Id><MakroName>Haltungen</MakroName><MakroMenu>Kanal</MakroMenu><MakroText>Browse * From Haltung</MakroText><Sortierung>2</Sortierung></DeveloperMakro>
+                      <MetaRelationen><Id>1</Id><Table>Haltung</Table><Key>hide</Key><Value>1</Value></MetaRelationen>
+                      <MetaRelationen><Id>2</Id><Table>Haltung</Table><Key>primarykey</Key><Value>ID</Value></MetaRelationen>
+                      <Dialog><Id>10</Id><Tabelle>Haltung</Tabelle><HauptDialog>true</HauptDialog></Dialog>
+                      <Dialog><Id>11</Id><Tabelle>Schaden</Tabelle><HauptDialog>false</HauptDialog></Dialog>
+                      <Control><Id>100</Id><DialogId>10</DialogId><Typ>Attributliste</Typ><Funktion>ITEMFUNCTIONNAME=Schaeden;ITEMNAME=5</Funktion></Control>
+                      <Link><Id>5</Id><Tab1>Haltung</Tab1><Tab2>Schaden</Tab2><Link1>ID</Link1><Link2>HaltungID</Link2></Link>
+                  </gcx>
+        doc.Save(file)
+        Dim schemas As New XmlSchemaSet()
+        Using xsd = GetType(Gcf).Assembly.GetManifestResourceStream("CynoDor.Project.Management.Shared.gcx.xsd")
+            schemas.Add(Nothing, XmlReader.Create(xsd))
+        End Using
+        XDocument.Load(file).Validate(schemas, Nothing)
+        Assert.Throws(Of XmlSchemaValidationException)(Sub() XDocument.Parse("<gcx><Dialog><Id>zehn</Id></Dialog></gcx>").Validate(schemas, Nothing))
+
+        Dim gcf As New Gcf(file)
+        Assert.Equal("Kanal", gcf.ApplicationName)
+        Assert.Equal({"Haltungen", "AutoStart"}, gcf.Macros.Select(Function(m) m.Name))
+        Assert.Equal(2, gcf.Macros(0).Sort)
+        Assert.Equal("primarykey", gcf.TableMetaDatas.Single.Key)
+        Assert.Equal({"Haltung"}, gcf.GetDialogMainTables())
+        Dim control = gcf.GetControls().Single
+        Assert.Equal("Schaeden", control.GetFunktionItemValue(CynoDor.Contracts.Developer.IGcfControlInfo.ItemNameEnum.ItemFunctionName))
+        Dim link = gcf.GetLink(CInt(control.GetFunktionItemValue(CynoDor.Contracts.Developer.IGcfControlInfo.ItemNameEnum.ItemName)))
+        Assert.Equal("Schaden", gcf.GetLinkedTableName(gcf.GetTableName(CInt(control.DialogId)), link))
     End Sub
 End Class
