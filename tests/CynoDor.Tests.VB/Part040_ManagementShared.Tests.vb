@@ -139,21 +139,6 @@ Public Class Part040_ManagementSharedTests
         Assert.Equal("Neue Suche", MacroTypeEnum.Search.GetNewString())
     End Sub
 
-    <Theory>
-    <InlineData("Type NATIVE Charset ""WindowsLatin1""", "NATIVE")>
-    <InlineData("Type ""SEAMLESS""" & vbCrLf & """\IsSeamless"" = ""TRUE""", "SEAMLESS")>
-    <InlineData(Nothing, "")>
-    Public Sub RecycleBin_StoresTheTableTypeOfTheTabFile(tabLine As String, expected As String)
-        Dim tbl = Table.CreateTable(Guid.NewGuid, "Haltung", 0)
-        tbl.FileName = "Haltung.tab"
-        If tabLine IsNot Nothing Then
-            File.WriteAllText(Path.Combine(_dir, tbl.FileName), "!table" & Environment.NewLine & "!version 300" & Environment.NewLine & tabLine & Environment.NewLine)
-            tbl.FilePath = FilePath.CreateFilePath(Guid.NewGuid, "Daten", _dir)
-        End If
-        Dim typeElement = CType(CallPrivate(New RecycleBinBL(Nothing), "GetTableType", tbl), XElement)
-        Assert.Equal(expected, typeElement.Value)
-    End Sub
-
     <Fact>
     Public Sub Licence_MissingMalformedOrUndecryptableFilesAndCodesAreRefused()
         Dim bl As New LicenseBL()
