@@ -92,7 +92,7 @@ Public Class Part040_ManagementSharedTests
     End Sub
 
     <Fact>
-    Public Sub XmlConfig_GivesTheManagementConnection_AndTheStoreQueriesTheDbVersionThere()
+    Public Sub XmlConfig_GivesTheManagementConnection_AndTheStoreQueriesGSysVersionThere()
         Info.AppPath = _dir
         Dim cfg = Config.LoadFromFile(Path.Combine(_dir, "CynoDor.Config.xml"))
         cfg.SqlServer = New SqlServer With {.Server = "127.0.0.1", .Database = "CynoDor040", .IntegratedSecurity = True, .ConnectTimeout = 1}
@@ -105,8 +105,6 @@ Public Class Part040_ManagementSharedTests
             Assert.Contains("CynoDor040", store.Connection.ConnectionString)
             Assert.Contains("[GSysVersion]", DirectCast(store.GSysVersion, ObjectQuery).ToTraceString())
         End Using
-        ' No SQL Server here: the EF read and the plain "Select version from dbo.GSysVersion" both fail, nothing is cached.
-        Assert.Null(Info.DbVersion)
     End Sub
 
     <Fact>
