@@ -30,6 +30,9 @@ Public Class Part040_ManagementSharedTests
 
     Public Sub Dispose() Implements IDisposable.Dispose
         Directory.Delete(_dir, True)
+        ' The update library's own log again for the other parts' tests (ApplicationInfo.Debug reads WPF's design mode).
+        CynoDor.UpdateBaseLib.Globals.GetInfo.Debug = New CynoDor.UpdateBaseLib.UpdateClientLog
+        CynoDor.UpdateBaseLib.Globals.GetInfo.Protocol = New CynoDor.UpdateBaseLib.UpdateClientLog
     End Sub
 
     Private Shared ReadOnly Property Info As ApplicationInfo
@@ -62,6 +65,8 @@ Public Class Part040_ManagementSharedTests
         appPathField.SetValue(Info, Nothing)
         Assert.Equal(_dir, Info.AppPath)
         Assert.StartsWith(ConfigHome, Info.Ini.FileName)
+        ' At start the update library (009) got this application's Debug and Protocol.
+        Assert.Equal(GetType(ApplicationInfo).Assembly, CynoDor.UpdateBaseLib.Globals.GetInfo.Protocol.GetType.Assembly)
     End Sub
 
     <Fact>
