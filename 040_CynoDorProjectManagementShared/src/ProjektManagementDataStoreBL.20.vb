@@ -3,7 +3,7 @@ Imports System.Security.Cryptography
 Imports System.Text
 Imports System.Text.RegularExpressions
 Imports CynoDor.Common
-Imports xModels = CynoDor.Project.Management.DbConfig.Model
+Imports xModels = CynoDor.Project.Management.[Shared].Model
 
 Imports CynoDor.Extensions
 Imports CynoDor.UpdateBase.Lib
