@@ -18,11 +18,11 @@ Public Class DbLinkModelFactory
         Get
             Select Case Me.DatabasePath.DatabaseType
 
-                Case Contracts.Gis.IGis.TableType.MsSql
+                Case Global.CynoDor.Contracts.Gis.IGis.TableType.MsSql
                     Return New DbLinkModelSqlServer(New DbLinkSourceFromDbPath(Me.DatabasePath), True)
-                Case Contracts.Gis.IGis.TableType.Oracle
+                Case Global.CynoDor.Contracts.Gis.IGis.TableType.Oracle
                     Return New DbLinkModelOracle(New DbLinkSourceFromDbPath(Me.DatabasePath))
-                Case Contracts.Gis.IGis.TableType.Postgre
+                Case Global.CynoDor.Contracts.Gis.IGis.TableType.Postgre
                     Return New DbLinkModelPostgres(New DbLinkSourceFromDbPath(Me.DatabasePath))
                 Case Else
                     Return Nothing

@@ -12,9 +12,8 @@ Partial Public Class GroupInfoWindow : Inherits Window
 
         Me.InitializeComponent()
         Try
-            ' This goes through the default property. openGroups is used only when the view model
-            ' is first created.
-            Me.DataContext = Me(openGroups)
+            ' openGroups is used only when the view model is first created.
+            Me.DataContext = ViewModel(openGroups)
         Catch ex As Exception
             Message.Show(ex)
             ' The window closes if the view model cannot be built.
@@ -24,7 +23,7 @@ Partial Public Class GroupInfoWindow : Inherits Window
     End Sub
 
     Private _viewModel As GroupInfoWindowVM
-    Default Private ReadOnly Property ViewModel(openGroups As List(Of Guid)) As GroupInfoWindowVM
+    Private ReadOnly Property ViewModel(openGroups As List(Of Guid)) As GroupInfoWindowVM
         Get
             If _viewModel.IsNull Then
                 _viewModel = New GroupInfoWindowVM(openGroups)

@@ -2,6 +2,7 @@ Imports CynoDor.Project.Management.Client.Windows.ViewModel
 Imports CynoDor.Project.Management.Shared
 
 Public Class Helper
+  Inherits [Shared].Helper
 
   Public Shared Function ShowMessageTwoButtons(title As String, imgPath As String, message As String, button1Text As String, button2Text As String) As MessageBoxTwoButtonsVm.MessageBoxTwoButtonsResultEnum
 

@@ -54,6 +54,13 @@ Partial Public Class LoginControl
     Input.Keyboard.Focus(txtName)
   End Sub
 
+  ''' <summary>
+  ''' A PasswordBox offers no binding, so its text reaches the view model here.
+  ''' </summary>
+  Private Sub PwbPasswordChanged(ByVal sender As Object, ByVal e As RoutedEventArgs) Handles pwbPassword.PasswordChanged
+    ViewModel.Password = pwbPassword.Password
+  End Sub
+
   Private Sub TxtPasswordGotKeyboardFocus(ByVal sender As System.Object, ByVal e As KeyboardFocusChangedEventArgs) Handles pwbPassword.GotKeyboardFocus
     ' Runs only when a password is present; an empty box needs no selection.
     If pwbPassword.IsNotNull AndAlso pwbPassword.Password.IsNotEmpty Then

@@ -9,4 +9,6 @@ Public Enum ApplicationNameKey
 	Standard
 	ApplicationType
 	MultiSQLEditor
+	' The administration program (036 CynoDor.Management) keeps its start panel under this name.
+	Management
 End Enum

@@ -96,6 +96,11 @@ Namespace Gis
 			Native = MapInfo
 			File = MapInfo
 			ESRIShape = 105
+			' Names 036 (CynoDor.Management's database links) uses.
+			PostGre = PostGis
+			PostGIS2 = PostGis
+			Oralce = Oracle
+			OracleSpatial = Oracle
 		End Enum
 	End Class
 End Namespace

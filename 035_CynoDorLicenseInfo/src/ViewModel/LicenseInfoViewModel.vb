@@ -2,14 +2,14 @@ Imports CynoDor.SharedUI.ViewModel
 Imports System.ComponentModel
 Imports CynoDor.Project.ManagementData
 Imports CynoDor.Project.Management.Shared.License
-Imports ApplicationInfo = CynoDor.Project.Management.Shared.CynoDorProjektData.ApplicationInfo
+Imports ApplicationInfo = CynoDor.Project.Management.Shared.ApplicationInfo
 
 Namespace ViewModel
 Public Class LicenseInfoViewModel
     Inherits ViewModelBase
 
     Public Sub New()
-        SetStatusText(ApplicationInfo.GetInfo().ProjektManagementDataStoreBL.ConnenctionInfoString, ViewModelBase.StatusTextTypeEnum.Info)
+        SetStatusText(ApplicationInfo.GetInfo().ProjektManagementDataStoreBL.ConnenctionInfoString, ViewModelBase.StatusTextTypeEnum.Normal)
     End Sub
 
     Private _licenseTreeViewList As List(Of TreeViewItemViewModel)
@@ -142,6 +142,10 @@ End Class
 
 Public Class LicenseTreeViewItem
     Inherits LicenseInfoTreeViewModelBase
+
+    Public Sub New(licLog As LicenseLog)
+        Init(licLog)
+    End Sub
 
     Private Sub Init(licLog As LicenseLog)
         LicensLog = licLog

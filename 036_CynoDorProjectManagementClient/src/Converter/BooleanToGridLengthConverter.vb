@@ -28,5 +28,8 @@ Partial Public Class BooleanToGridLengthConverter
 
     End Function
 
+    Public Function ConvertBack(ByVal value As Object, ByVal targetType As Type, ByVal parameter As Object, ByVal culture As System.Globalization.CultureInfo) As Object Implements IValueConverter.ConvertBack
+        Throw New NotImplementedException()
+    End Function
 End Class
 End Namespace

@@ -18,12 +18,15 @@ Partial Public Class BooleanToVisibilityHiddenConverter
         End If
 
         If (boolValue.HasValue AndAlso (boolValue.Value = True)) Then
-            Return Windows.Visibility.Visible
+            Return System.Windows.Visibility.Visible
         Else
-            Return Windows.Visibility.Hidden
+            Return System.Windows.Visibility.Hidden
         End If
 
     End Function
 
+    Public Function ConvertBack(ByVal value As Object, ByVal targetType As Type, ByVal parameter As Object, ByVal culture As System.Globalization.CultureInfo) As Object Implements IValueConverter.ConvertBack
+        Throw New NotImplementedException()
+    End Function
 End Class
 End Namespace

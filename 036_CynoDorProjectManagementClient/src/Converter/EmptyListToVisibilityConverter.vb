@@ -16,16 +16,18 @@ Partial Public Class EmptyListToVisibilityConverter
             Dim collection As System.Collections.ICollection = CType(value, System.Collections.ICollection)
 
             If (collection.Count = 0) Then
-                Return Windows.Visibility.Collapsed
+                Return System.Windows.Visibility.Collapsed
             Else
-                Return Windows.Visibility.Visible
+                Return System.Windows.Visibility.Visible
             End If
         Else
-            Return Windows.Visibility.Visible
+            Return System.Windows.Visibility.Visible
         End If
 
     End Function
 
-
+    Public Function ConvertBack(ByVal value As Object, ByVal targetType As Type, ByVal parameter As Object, ByVal culture As System.Globalization.CultureInfo) As Object Implements IValueConverter.ConvertBack
+        Throw New NotImplementedException()
+    End Function
 End Class
 End Namespace

@@ -14,9 +14,12 @@ Namespace Converter
 
 
             Dim strvalue As String = TryCast(TryCast(value, String), String)
-            Return If(strvalue.IsNotEmpty(), Windows.Visibility.Visible, Windows.Visibility.Collapsed)
+            Return If(strvalue.IsNotEmpty(), System.Windows.Visibility.Visible, System.Windows.Visibility.Collapsed)
 
         End Function
 
+        Public Function ConvertBack(ByVal value As Object, ByVal targetType As Type, ByVal parameter As Object, ByVal culture As System.Globalization.CultureInfo) As Object Implements IValueConverter.ConvertBack
+            Throw New NotImplementedException()
+        End Function
     End Class
 End Namespace

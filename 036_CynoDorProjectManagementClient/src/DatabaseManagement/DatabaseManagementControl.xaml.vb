@@ -3,7 +3,7 @@ Imports CynoDor.Project.Management.Client.DatabaseManagement.ViewModel
 Imports CynoDor.Project.ManagementData
 
 Namespace DatabaseManagement
-Public Class DatabaseManagementControl
+Partial Public Class DatabaseManagementControl
     Public Event DatabaseCreated()
 
     ''' <summary>

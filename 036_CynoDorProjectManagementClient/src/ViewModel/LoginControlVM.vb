@@ -8,16 +8,16 @@ Imports CynoDor.SharedUI.ViewModel
 Namespace ViewModel
 Public Class LoginControlVM : Inherits ViewModelBase
 
-    Public Sub New(ByVal ownerControl As Controls.UserControl)
+    Public Sub New(ByVal ownerControl As System.Windows.Controls.UserControl)
         Me.MyControl = ownerControl
     End Sub
 
-    Private _myControl As Controls.UserControl
-    Public Property MyControl As Controls.UserControl
+    Private _myControl As System.Windows.Controls.UserControl
+    Public Property MyControl As System.Windows.Controls.UserControl
         Get
             Return Me._myControl
         End Get
-        Set(value As Controls.UserControl)
+        Set(value As System.Windows.Controls.UserControl)
             Me._myControl = value
         End Set
     End Property

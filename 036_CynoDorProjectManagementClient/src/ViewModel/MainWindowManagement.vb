@@ -930,7 +930,7 @@ Namespace ViewModel
                     startupTabNumer = StartupTab.Update
                 End If
 
-                UserAppDataBL.AddUpdateUserAppData(GetInfo.User, ApplicationNameKey.Management, UserAppDataKey.Startuptab, startupTabNumer)
+                UserAppDataBL.AddUpdateUserAppData(GetInfo.User, ApplicationNameKey.Management, UserAppDataKey.ManagementStartupTab, startupTabNumer)
             End If
         End Sub
 
@@ -938,7 +938,7 @@ Namespace ViewModel
         ''' With no saved entry, selectedTab keeps its default 0, so the group panel opens.
         ''' </summary>
         Private Sub SetUserStartupTab()
-            Dim startupTabList = UserAppDataBL.GetUserAppData(GetInfo.User, UserAppDataKey.Startuptab, ApplicationNameKey.Management)
+            Dim startupTabList = UserAppDataBL.GetUserAppData(GetInfo.User, UserAppDataKey.ManagementStartupTab, ApplicationNameKey.Management)
             Dim selectedTab As StartupTab
 
             ' Count is used as a condition, so any non-zero count means a saved value exists, and

@@ -263,8 +263,8 @@ Namespace ViewModel
 
 
         Private Function GetFomAddress() As String
-            Dim email = ApplicationInfo.GetInfo.ProjektManagementDataStoreBL.GetCynoDorMetaData(CynoDorMetaDataKey.SMTPMailServer)
-            Dim myaddress = ApplicationInfo.GetInfo.ProjektManagementDataStoreBL.GetCynoDorMetaData(CynoDorMetaDataKey.MailAdress)
+            Dim email = ApplicationInfo.GetInfo.ProjektManagementDataStoreBL.GetCynoDorMetaData(CynoDorMetaDataKey.EMailServer)
+            Dim myaddress = ApplicationInfo.GetInfo.ProjektManagementDataStoreBL.GetCynoDorMetaData(CynoDorMetaDataKey.EMailFrom)
             If email.IsNotEmpty AndAlso myaddress.IsNotEmpty Then
                 Return myaddress
             End If
@@ -273,15 +273,15 @@ Namespace ViewModel
         End Function
 
         Private Function GetSmtpClient() As SmtpClient
-            Dim mailserver = ApplicationInfo.GetInfo.ProjektManagementDataStoreBL.GetCynoDorMetaData(CynoDorMetaDataKey.SMTPMailServer)
+            Dim mailserver = ApplicationInfo.GetInfo.ProjektManagementDataStoreBL.GetCynoDorMetaData(CynoDorMetaDataKey.EMailServer)
             If mailserver.IsNotEmpty Then
                 Dim smtp = New SmtpClient(mailserver)
                 smtp.UseDefaultCredentials = False
-                smtp.EnableSsl = ApplicationInfo.GetInfo.ProjektManagementDataStoreBL.GetCynoDorMetaData(CynoDorMetaDataKey.UseSsl).ToBool
+                smtp.EnableSsl = ApplicationInfo.GetInfo.ProjektManagementDataStoreBL.GetCynoDorMetaData(CynoDorMetaDataKey.EMailUseSsl).ToBool
                 smtp.Credentials = New NetworkCredential With
                     {
-                        .UserName = ApplicationInfo.GetInfo.ProjektManagementDataStoreBL.GetCynoDorMetaData(CynoDorMetaDataKey.LogInName),
-                        .Password = Security.DecryptDbms(ApplicationInfo.GetInfo.ProjektManagementDataStoreBL.GetCynoDorMetaData(CynoDorMetaDataKey.LogInPassword))
+                        .UserName = ApplicationInfo.GetInfo.ProjektManagementDataStoreBL.GetCynoDorMetaData(CynoDorMetaDataKey.EMailUser),
+                        .Password = Security.DecryptDbms(ApplicationInfo.GetInfo.ProjektManagementDataStoreBL.GetCynoDorMetaData(CynoDorMetaDataKey.EMailPassword))
                     }
                 Return smtp
             Else

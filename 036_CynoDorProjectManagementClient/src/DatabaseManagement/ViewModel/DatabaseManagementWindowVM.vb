@@ -67,7 +67,7 @@ Namespace DatabaseManagement.ViewModel
 
 #Region "Public Properties"
 
-        Private ReadOnly Property AppInfo As ApplicationInfo
+        Private ReadOnly Property AppInfo As [Shared].ApplicationInfo
             Get
                 Return ApplicationInfo.GetInfo()
             End Get

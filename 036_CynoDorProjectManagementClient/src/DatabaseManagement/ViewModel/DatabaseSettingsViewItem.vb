@@ -124,7 +124,7 @@ Public Class DatabaseSettingsViewItem
 
             If (sql.DataBaseExists(DatabaseName)) Then
                 If (askForAdd) Then
-                    Dim result = MessageBoxYesNo($"Die Datenbank {DatabaseName.Highlight()} existiert schon.{Environment.NewLine}Wollen Sie den Eintrag trotzdem hinzufügen?", Nothing, TaskDialogIcon.Question)
+                    Dim result = MessageBoxYesNo($"Die Datenbank {DatabaseName.Highlight()} existiert schon.{Environment.NewLine}Wollen Sie den Eintrag trotzdem hinzufügen?", title:=Nothing, icon:=TaskDialogIcon.Question)
 
                     ' On confirmation the existing database is kept as is: no create and no schema
                     ' check.

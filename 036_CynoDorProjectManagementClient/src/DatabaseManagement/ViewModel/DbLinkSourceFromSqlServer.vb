@@ -196,7 +196,7 @@ Namespace DatabaseManagement.ViewModel
             End Get
         End Property
 
-        Public Sub InitMetaData(source As IDbLinkSource)
+        Public Sub InitMetaData(source As IDbLinkSource) Implements IDbLinkSource.InitMetaData
         End Sub
 
         Public Function ToDbSettings() As IDbSettings Implements IDbLinkSource.ToDbSettings

@@ -31,7 +31,7 @@ Public Class OptionManagementControlVM
             ' The flag is re-read from the metadata store on every get, so the field only holds
             ' the last value read.
             Using bl = ApplicationInfo.GetInfo().ProjektManagementDataStoreBL
-                _showprojectmessage = CBool(bl.GetCynoDorMetaData(CynoDorMetaDataKey.WithProjectMessageID))
+                _showprojectmessage = CBool(bl.GetCynoDorMetaData(CynoDorMetaDataKey.ShowProjectMessage))
             End Using
             Return _showprojectmessage
         End Get
@@ -39,7 +39,7 @@ Public Class OptionManagementControlVM
             Using bl = ApplicationInfo.GetInfo().ProjektManagementDataStoreBL
                 ' Each write opens its own data store, saves and disposes it, so the value is
                 ' persisted before the change notification.
-                bl.SetCynoDorMetaData(CynoDorMetaDataKey.WithProjectMessageID, value, False)
+                bl.SetCynoDorMetaData(CynoDorMetaDataKey.ShowProjectMessage, value, False)
                 bl.SaveChanges()
             End Using
             RaisePropertyChanged(Function() ShowProjectMessage)
@@ -54,7 +54,7 @@ Public Class OptionManagementControlVM
             ' re-read by this instance.
             If _projectAllUserMessage Is Nothing Then
                 Using bl = ApplicationInfo.GetInfo().ProjektManagementDataStoreBL
-                    _projectAllUserMessage = bl.GetCynoDorMetaData(CynoDorMetaDataKey.ProjectAllUserMessage)
+                    _projectAllUserMessage = bl.GetCynoDorMetaData(CynoDorMetaDataKey.ProjectAllUsersMessage)
                 End Using
             End If
             Return _projectAllUserMessage
@@ -65,7 +65,7 @@ Public Class OptionManagementControlVM
             If _projectAllUserMessage <> value Then
                 _projectAllUserMessage = value
                 Using bl = ApplicationInfo.GetInfo().ProjektManagementDataStoreBL
-                    bl.SetCynoDorMetaData(CynoDorMetaDataKey.ProjectAllUserMessage, value, False)
+                    bl.SetCynoDorMetaData(CynoDorMetaDataKey.ProjectAllUsersMessage, value, False)
                     bl.SaveChanges()
                 End Using
 
@@ -80,13 +80,13 @@ Public Class OptionManagementControlVM
     Public Property ShowCityMessage As Boolean
         Get
             Using bl = ApplicationInfo.GetInfo().ProjektManagementDataStoreBL
-                _showcitymessage = CBool(bl.GetCynoDorMetaData(CynoDorMetaDataKey.WithCityMessageID))
+                _showcitymessage = CBool(bl.GetCynoDorMetaData(CynoDorMetaDataKey.ShowCityMessage))
             End Using
             Return _showcitymessage
         End Get
         Set(value As Boolean)
             Using bl = ApplicationInfo.GetInfo().ProjektManagementDataStoreBL
-                bl.SetCynoDorMetaData(CynoDorMetaDataKey.WithCityMessageID, value, False)
+                bl.SetCynoDorMetaData(CynoDorMetaDataKey.ShowCityMessage, value, False)
                 bl.SaveChanges()
             End Using
             RaisePropertyChanged(Function() ShowCityMessage)
@@ -99,7 +99,7 @@ Public Class OptionManagementControlVM
         Get
             If _cityAllUserMessage Is Nothing Then
                 Using bl = ApplicationInfo.GetInfo().ProjektManagementDataStoreBL
-                    _cityAllUserMessage = bl.GetCynoDorMetaData(CynoDorMetaDataKey.CityAllUserMessage)
+                    _cityAllUserMessage = bl.GetCynoDorMetaData(CynoDorMetaDataKey.CityAllUsersMessage)
                 End Using
             End If
             Return _cityAllUserMessage
@@ -108,7 +108,7 @@ Public Class OptionManagementControlVM
             If _cityAllUserMessage <> value Then
                 _cityAllUserMessage = value
                 Using bl = ApplicationInfo.GetInfo().ProjektManagementDataStoreBL
-                    bl.SetCynoDorMetaData(CynoDorMetaDataKey.CityAllUserMessage, value, False)
+                    bl.SetCynoDorMetaData(CynoDorMetaDataKey.CityAllUsersMessage, value, False)
                     bl.SaveChanges()
                 End Using
             End If
@@ -293,19 +293,19 @@ Public Class OptionManagementControlVM
             ' DownloadAndInstall and DownloadOrInstall form a radio pair. Setting one to True
             ' selects its action, while setting False does nothing, so only selecting the other
             ' flag clears it.
-            Return UpdateDefaultAction = UpdateAction.Auto
+            Return UpdateDefaultAction = UpdateAction.DownloadAndInstall
         End Get
         Set(value As Boolean)
-            If value Then UpdateDefaultAction = UpdateAction.Auto
+            If value Then UpdateDefaultAction = UpdateAction.DownloadAndInstall
         End Set
     End Property
 
     Public Property DownloadOrInstall As Boolean
         Get
-            Return UpdateDefaultAction = UpdateAction.AskDownload
+            Return UpdateDefaultAction = UpdateAction.DownloadOrInstall
         End Get
         Set(value As Boolean)
-            If value Then UpdateDefaultAction = UpdateAction.AskDownload
+            If value Then UpdateDefaultAction = UpdateAction.DownloadOrInstall
         End Set
     End Property
 
@@ -344,10 +344,10 @@ Public Class OptionManagementControlVM
             ' Unlike the message settings, the mail settings use the shared data store directly
             ' without disposing it. Writes pass True as the last argument and make no SaveChanges
             ' call.
-            Return ApplicationInfo.GetInfo().ProjektManagementDataStoreBL.GetCynoDorMetaData(CynoDorMetaDataKey.EmailSMTPServer)
+            Return ApplicationInfo.GetInfo().ProjektManagementDataStoreBL.GetCynoDorMetaData(CynoDorMetaDataKey.EMailServer)
         End Get
         Set(value As String)
-            ApplicationInfo.GetInfo().ProjektManagementDataStoreBL.SetCynoDorMetaData(CynoDorMetaDataKey.EmailSMTPServer, value, True)
+            ApplicationInfo.GetInfo().ProjektManagementDataStoreBL.SetCynoDorMetaData(CynoDorMetaDataKey.EMailServer, value, True)
             RaisePropertyChanged(Function() EMailServer)
         End Set
     End Property
@@ -364,10 +364,10 @@ Public Class OptionManagementControlVM
 
     Public Property EMailUser As String
         Get
-            Return ApplicationInfo.GetInfo().ProjektManagementDataStoreBL.GetCynoDorMetaData(CynoDorMetaDataKey.EmailUserName)
+            Return ApplicationInfo.GetInfo().ProjektManagementDataStoreBL.GetCynoDorMetaData(CynoDorMetaDataKey.EMailUser)
         End Get
         Set(value As String)
-            ApplicationInfo.GetInfo().ProjektManagementDataStoreBL.SetCynoDorMetaData(CynoDorMetaDataKey.EmailUserName, value, True)
+            ApplicationInfo.GetInfo().ProjektManagementDataStoreBL.SetCynoDorMetaData(CynoDorMetaDataKey.EMailUser, value, True)
             RaisePropertyChanged(Function() EMailUser)
         End Set
     End Property

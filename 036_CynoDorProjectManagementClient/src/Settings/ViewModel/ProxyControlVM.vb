@@ -60,7 +60,7 @@ Public Class ProxyControlVM
     Public Property ProxyUserPasswordAuthentication As Boolean
         Get
             Using bl = ApplicationInfo.GetInfo().ProjektManagementDataStoreBL
-                Boolean.TryParse(bl.GetCynoDorMetaData(CynoDorMetaDataKey.ProxyUseUserPasswordAuth), _proxyUserPasswordAuthentication)
+                Boolean.TryParse(bl.GetCynoDorMetaData(CynoDorMetaDataKey.ProxyUserPasswordAuthentication), _proxyUserPasswordAuthentication)
             End Using
             Return _proxyUserPasswordAuthentication
         End Get
@@ -68,7 +68,7 @@ Public Class ProxyControlVM
         Set(value As Boolean)
             _proxyUserPasswordAuthentication = value
             Using bl = ApplicationInfo.GetInfo().ProjektManagementDataStoreBL
-                bl.SetCynoDorMetaData(CynoDorMetaDataKey.ProxyUseUserPasswordAuth, value.ToString, False)
+                bl.SetCynoDorMetaData(CynoDorMetaDataKey.ProxyUserPasswordAuthentication, value.ToString, False)
                 bl.SaveChanges()
                 RefreshProxy()
             End Using
@@ -80,14 +80,14 @@ Public Class ProxyControlVM
     Public Property ProxyBypassProxyOnLocal As Boolean
         Get
             Using bl = ApplicationInfo.GetInfo().ProjektManagementDataStoreBL
-                Boolean.TryParse(bl.GetCynoDorMetaData(CynoDorMetaDataKey.ProxyBypassLocal), _proxyBypassProxyOnLocal)
+                Boolean.TryParse(bl.GetCynoDorMetaData(CynoDorMetaDataKey.ProxyBypassProxyOnLocal), _proxyBypassProxyOnLocal)
             End Using
             Return _proxyBypassProxyOnLocal
         End Get
         Set(value As Boolean)
             _proxyBypassProxyOnLocal = value
             Using bl = ApplicationInfo.GetInfo().ProjektManagementDataStoreBL
-                bl.SetCynoDorMetaData(CynoDorMetaDataKey.ProxyBypassLocal, value.ToString, False)
+                bl.SetCynoDorMetaData(CynoDorMetaDataKey.ProxyBypassProxyOnLocal, value.ToString, False)
                 bl.SaveChanges()
                 RefreshProxy()
             End Using

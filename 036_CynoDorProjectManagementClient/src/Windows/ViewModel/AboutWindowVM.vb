@@ -35,7 +35,7 @@ Public Class AboutWindowVM
   Private ReadOnly Property AssemblyFileName As String
     Get
       ' This value is cached on first read, so Assembly must be set before it is read.
-      If IsNull(_AssemblyFileName) Then _AssemblyFileName = Assembly.Location
+      If ObjectExtensions.IsNull(_AssemblyFileName) Then _AssemblyFileName = Assembly.Location
       Return _AssemblyFileName
     End Get
   End Property
@@ -45,7 +45,7 @@ Public Class AboutWindowVM
 
   Private ReadOnly Property AssemblyDate As String
     Get
-      If IsNull(_AssemblyDate) Then
+      If ObjectExtensions.IsNull(_AssemblyDate) Then
         ' The empty string, not Nothing, marks the value as computed. A missing file then adds no
         ' date to the version.
         _AssemblyDate = ""
@@ -64,7 +64,7 @@ Public Class AboutWindowVM
   Private _AssemblyVersion As String
   Private ReadOnly Property FileVersion As String
     Get
-      If IsNull(_AssemblyVersion) Then _AssemblyVersion = Assembly.GetFileVersion()
+      If ObjectExtensions.IsNull(_AssemblyVersion) Then _AssemblyVersion = Assembly.GetFileVersion()
       Return _AssemblyVersion
     End Get
   End Property
@@ -74,7 +74,7 @@ Public Class AboutWindowVM
     Get
       ' This gives the file version followed by the date suffix, or the file version alone when
       ' the file is missing.
-      If IsNull(_Version) Then _Version = String.Format("{0}{1}", FileVersion, AssemblyDate)
+      If ObjectExtensions.IsNull(_Version) Then _Version = String.Format("{0}{1}", FileVersion, AssemblyDate)
       Return _Version
     End Get
   End Property
