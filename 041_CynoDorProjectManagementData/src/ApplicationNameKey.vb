@@ -9,11 +9,12 @@ Public Enum ApplicationNameKey
 	Standard
 	ApplicationType
 	MultiSQLEditor
+	' The administration program (036 CynoDor.Management) keeps its start panel under this name.
+	Management
 	' Names 036 (CynoDor.Management) uses.
 	CynoDorProject
 	CynoDorCity
 	CynoDorStartWindow
-	Management
 	ProjektManagement
 	ProjektManagementCity
 End Enum
