@@ -12,4 +12,13 @@ Public Enum GroupUserState
 	Unlicensed
 	UserApplied
 	DisabledLoggedIn
+	' Names 036 (CynoDor.Management) uses.
+	Administrator
+	Owner
+	Inherited
+	ExplizitAllow
+	ExplizitForbid
+	UNKNOWN
+	ReadWrite = Write
+	EDIT = Write
 End Enum

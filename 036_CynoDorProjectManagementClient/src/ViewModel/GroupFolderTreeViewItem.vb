@@ -99,16 +99,16 @@ Namespace ViewModel
       Using store = ApplicationInfo.GetInfo.ProjektManagementDataStore
         Dim bl As New GroupAndFolderBL(store)
         Dim order = firstOrder
-        For Each item In Children.OfType(Of BaseGroupTreeViewItem)()
-          If item.Parent IsNot Me Then item.Parent = Me
-          If TypeOf item Is GroupFolderTreeViewItem Then
-            Dim gf = bl.GetGroupFolder(item.Id)
+        For Each child In Children.OfType(Of BaseGroupTreeViewItem)()
+          If child.Parent IsNot Me Then child.Parent = Me
+          If TypeOf child Is GroupFolderTreeViewItem Then
+            Dim gf = bl.GetGroupFolder(child.Id)
             If gf IsNot Nothing Then gf.Order = order
-          ElseIf TypeOf item Is GroupTreeViewItem Then
-            Dim grp = bl.GetGroup(item.Id)
+          ElseIf TypeOf child Is GroupTreeViewItem Then
+            Dim grp = bl.GetGroup(child.Id)
             If grp IsNot Nothing Then grp.Order = order
           End If
-          item.Order = order
+          child.Order = order
           order += 1
         Next
         store.SaveChanges()

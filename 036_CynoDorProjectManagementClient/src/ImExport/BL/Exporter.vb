@@ -145,7 +145,7 @@ Public Class Exporter
         Try
             sourceGroup.GroupMetaData.LazyLoad
 
-            parentNodeWithGroup.GroupMetadatas = New GroupMetadatas With {.GroupMetadataList = New List(Of GroupMetadata)}
+            parentNodeWithGroup.GroupMetadatas = New GroupMetadatas With {.GroupMetadatas = New List(Of GroupMetadata)}
             For Each layStyleMapServiceMd In sourceGroup.GroupMetaData
                 Dim layStyleMapServiceMdXml = New GroupMetadata With
                     {
@@ -154,7 +154,7 @@ Public Class Exporter
                         .Category = layStyleMapServiceMd.Category,
                         .GroupMetaDataID = layStyleMapServiceMd.GroupMetaDataID
                     }
-                parentNodeWithGroup.GroupMetadatas.GroupMetadataList.Add(layStyleMapServiceMdXml)
+                parentNodeWithGroup.GroupMetadatas.GroupMetadatas.Add(layStyleMapServiceMdXml)
             Next
         Catch ex As Exception
             Message.Show(ex)
@@ -194,14 +194,14 @@ Public Class Exporter
                     tableXml.ReadOnlyFlag = tab.ReadOnly.ToString
 
                     tableXml.TableMetadatas = New TableMetadatas With {.TableMetadata = New List(Of TableMetadata)}
-                    tableXml.ColumnMetadatas = New ColumnMetadatas With {.ColumnMetadataList = New List(Of ColumnMetadata)}
-                    tableXml.ColumnInfos = New ColumnInfos With {.ColumnInfoList = New List(Of ColumnInfo)}
+                    tableXml.ColumnMetadatas = New ColumnMetadatas With {.ColumnMetadatas = New List(Of ColumnMetadata)}
+                    tableXml.ColumnInfos = New ColumnInfos With {.ColumnInfos = New List(Of ColumnInfo)}
 
                     GetXmlSubtreeWithTableMetaData(tableXml, tab)
                     GetXmlSubtreeWithColumnInfo(tableXml, tab)
                     GetXmlSubtreeWithColumnMetaData(tableXml, tab)
 
-                    parentNodeWithGroup.Tables.TableList.Add(tableXml)
+                    parentNodeWithGroup.Tables.Tables.Add(tableXml)
                 Next
             End If
 
@@ -265,7 +265,7 @@ Public Class Exporter
                         .NetType = tMC.NetType.ToString,
                         .IsSpatial = tMC.IsSpatial.ToString
                         }
-                parentNodeWithTable.ColumnInfos.ColumnInfoList.Add(tMCXml)
+                parentNodeWithTable.ColumnInfos.ColumnInfos.Add(tMCXml)
             Next
         Catch ex As Exception
             Message.Show(ex)
@@ -283,7 +283,7 @@ Public Class Exporter
                         .Key = cMD.Key,
                         .Value = cMD.Value
                     }
-                parentNodeWithTable.ColumnMetadatas.ColumnMetadataList.Add(tMCXml)
+                parentNodeWithTable.ColumnMetadatas.ColumnMetadatas.Add(tMCXml)
             Next
         Catch ex As Exception
             Message.Show(ex)
@@ -340,7 +340,7 @@ Public Class Exporter
         Try
             sourceGroup.StaticLabel.LazyLoad
 
-            parentNodeWithGroup.ModulConfigurations = New ModulConfigurations With {.ModulConfigurationList = New List(Of ModulConfiguration)}
+            parentNodeWithGroup.ModulConfigurations = New ModulConfigurations With {.ModulConfigurations = New List(Of ModulConfiguration)}
             For Each pl In sourceGroup.StaticLabel
                 Dim layStyleMapServiceMdXml = New ModulConfiguration With
                     {
@@ -352,7 +352,7 @@ Public Class Exporter
                         .MapLayer = pl.MapLayer,
                         .Sort = pl.Sort.Value
                     }
-                parentNodeWithGroup.ModulConfigurations.ModulConfigurationList.Add(layStyleMapServiceMdXml)
+                parentNodeWithGroup.ModulConfigurations.ModulConfigurations.Add(layStyleMapServiceMdXml)
             Next
         Catch ex As Exception
             Message.Show(ex)
@@ -405,7 +405,7 @@ Public Class Exporter
 
                 macroXml.Text = mcro.Text
                 macroXml.Type = mcro.Type
-                parentNodeWithGroup.Macros.MacroList.Add(macroXml)
+                parentNodeWithGroup.Macros.Macros.Add(macroXml)
             Next
 
             ' The first macro of the group that has a file path gives the group's import macro
@@ -567,7 +567,7 @@ Public Class Exporter
 
     Private Sub AddMacrosfilesToZip(group As Xml.Group, filesToZip As Entry4ZipCollection)
         Using ds = Globals.AppInfo.ProjektManagementDataStore
-            For Each macro In group.Macros.MacroList
+            For Each macro In group.Macros.Macros
                 ' VB's = treats Nothing as equal to "", so macros whose Filepath was never set are
                 ' skipped as well.
                 If macro.Filepath = "" Then Continue For

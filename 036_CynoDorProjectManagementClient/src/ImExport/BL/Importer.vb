@@ -275,7 +275,7 @@ Public Class Importer
     Get
       If _HasDbPath Is Nothing Then
         ' True when any table of the first group refers to a database path. The result is cached.
-        _HasDbPath = GroupXmlTree.Tables.Table.Where(Function(t) t.DatabasepathID <> Guid.Empty).Any
+        _HasDbPath = GroupXmlTree.Tables.Tables.Where(Function(t) t.DatabasepathID <> Guid.Empty).Any
       End If
       Return _HasDbPath
     End Get
@@ -319,7 +319,7 @@ Public Class Importer
             Me.GroupXmlTree.ImportMacroFilepathname = .MacroFilePath.Name
           End If
           If Me.Settings.DatabasePath.IsNotNull Then
-            For Each tbl In Me.GroupXmlTree.Tables.Table
+            For Each tbl In Me.GroupXmlTree.Tables.Tables
               tbl.Set(Me.Settings.DatabasePath)
             Next
           End If
@@ -787,7 +787,7 @@ Public Class Importer
         Dim data = Me.DataFromXml
         If data IsNot Nothing Then
           For Each grp In data.Groups.GroupList
-            For Each tbl In grp.Tables.Table
+            For Each tbl In grp.Tables.Tables
               If tbl.FileName IsNot Nothing Then
                 Dim item As New PreliminaryImportInfo
                 If Not New Guid(tbl.Id) = Guid.Empty Then
@@ -814,7 +814,7 @@ Public Class Importer
       Dim result As New ObjectModel.ObservableCollection(Of PreliminaryImportInfo)
       Try
         If Me.GroupXmlTree.IsNotNull AndAlso Me.GroupXmlTree.Macros.IsNotNull Then
-          For Each gmacro In Me.GroupXmlTree.Macros.Macro
+          For Each gmacro In Me.GroupXmlTree.Macros.Macros
             Dim item As New PreliminaryImportInfo
             If gmacro.Id <> Guid.Empty.ToString Then
               item.Id = New Guid(gmacro.Id)
@@ -1002,7 +1002,7 @@ Public Class Importer
   End Sub
   Private Sub CreateGroupMetadatas(context As CynoDor_ProjektManagementDataStore, groupToImport As Group, createCopy As Boolean)
     Try
-      For Each md In Me.GroupXmlTree.GroupMetadatas.GroupMetadata
+      For Each md In Me.GroupXmlTree.GroupMetadatas.GroupMetadatas
         ' A row with the same id is overwritten and moved to this group.
         Dim metaId = If(createCopy, Guid.NewGuid, md.GroupMetaDataID)
         Dim meta = (From m In context.GroupMetaData Where m.GroupMetaDataID = metaId).FirstOrDefault
@@ -1024,7 +1024,7 @@ Public Class Importer
   End Sub
   Private Sub CreateGroupModulConfigurations(context As CynoDor_ProjektManagementDataStore, groupToImport As Group, createCopy As Boolean)
     Try
-      For Each configGroup In Me.GroupXmlTree.ModulConfigurations.ModulConfiguration
+      For Each configGroup In Me.GroupXmlTree.ModulConfigurations.ModulConfigurations
         ' Unlike the other steps, the exported id is kept for copies too. An existing label with
         ' that id is updated and assigned to this group.
         Dim newId = configGroup.StaticlabelId
@@ -1053,7 +1053,7 @@ Public Class Importer
       groupToImport.Table.LazyLoad()
       Dim existingTables = groupToImport.Table.Select(Function(tbl) tbl).ToList
       ' Only the tables of the first group are imported.
-      For Each tblXml In Me.DataFromXml.Groups.GroupList(0).Tables.Table
+      For Each tblXml In Me.DataFromXml.Groups.GroupList(0).Tables.Tables
         'Prüfen, on es sich um eine schon vorhandene Tabelle handelt
         If existingTables.Any(Function(t) t.NameInternal = tblXml.Name And t.TableID <> tblXml.Id.ToGuid) Then
           Me.Messages.Add(String.Format("Die Tabelle {0} ist schon Teil dieser Gruppe und kann nicht erneut hinzugefügt werden.", tblXml.Name.Highlight))
@@ -1224,8 +1224,8 @@ Public Class Importer
 
       '********************
       Dim colList As New Dictionary(Of String, ColumnInfo)
-      If tableXml.ColumnInfos.ColumnInfo?.Count > 0 Then
-        For Each ci In tableXml.ColumnInfos.ColumnInfo
+      If tableXml.ColumnInfos.ColumnInfos?.Count > 0 Then
+        For Each ci In tableXml.ColumnInfos.ColumnInfos
           Dim newID = If(createCopy, Guid.NewGuid, ci.ColumnInfoID)
           Dim newInt As Integer = 0
           ' A sequence number that cannot be parsed becomes 0.
@@ -1325,7 +1325,7 @@ Public Class Importer
       ' and -3.
       Dim tempKey2SequenceNo As Integer = -1 'Die tempkey2SequenceNo sorgt dafür, dass sequenceNumbers, die als Text vorliegen, eine neue sequenceNumber erhalten (in negtiven bereich, sodass keien conflikte auftreten)
 
-      For Each columnMd In tableXml.ColumnMetadatas.ColumnMetadata
+      For Each columnMd In tableXml.ColumnMetadatas.ColumnMetadatas
         Dim id = If(createCopy, Guid.NewGuid, columnMd.ColumnMetaDataID)
         Dim colInfo As ColumnInfo
         If colList.ContainsKey(columnMd.Name) Then
@@ -1529,7 +1529,7 @@ Public Class Importer
 
       Dim defaultFilepath = (From f In context.FilePath Where f.FilePathID = Me.PreliminaryMacroFilePathInfo.Id).FirstOrDefault
 
-      For Each mcrXml In Me.GroupXmlTree.Macros.Macro
+      For Each mcrXml In Me.GroupXmlTree.Macros.Macros
 
         If Not mcrXml.Relativepath.IsEmpty AndAlso Not Zip.IsFileExistingInZip(Me.Filename, mcrXml.Relativepath) Then
           Me.Messages.Add(String.Format("{1} ({0}) konnte nicht importiert werden, da die zugehörige Datei {2} nicht in der Exportdatei existiert.", mcrXml.TypeName, mcrXml.Name.Highlight, mcrXml.Relativepath.Highlight))

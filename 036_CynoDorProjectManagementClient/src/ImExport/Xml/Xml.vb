@@ -77,7 +77,7 @@ Namespace ImExport.Xml
         Public ReadOnly Property FirstDatabaseTable As Table
             Get
                 If _FirstDatabaseTable.IsNull Then
-                    _FirstDatabaseTable = Me.Tables.Import.Where(Function(t) Not t.DatabasepathID = Guid.Empty).Select(Function(t) t).FirstOrDefault
+                    _FirstDatabaseTable = Me.Tables.Tables.Where(Function(t) Not t.DatabasepathID = Guid.Empty).Select(Function(t) t).FirstOrDefault
                 End If
                 Return _FirstDatabaseTable
             End Get

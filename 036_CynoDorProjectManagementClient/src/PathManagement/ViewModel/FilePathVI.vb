@@ -31,6 +31,12 @@ Namespace PathManagement.ViewModel
 
     Public Property FilePathId As Guid
 
+    Public ReadOnly Property Id As Guid
+      Get
+        Return FilePathId
+      End Get
+    End Property
+
     Private _name As String
     Public Property Name As String
       Get
