@@ -21,4 +21,6 @@ Public Enum ApplicationTypeEnum 'Sehr ähnlich zu CynoDorAppType.
 	ManagementSetting
 	Transfer
 	Undefined = Unknown
+	' Name 036 (CynoDor.Management) uses.
+	eCynoDorCity = CynoDorCity
 End Enum

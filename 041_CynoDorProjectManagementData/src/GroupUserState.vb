@@ -21,4 +21,7 @@ Public Enum GroupUserState
 	UNKNOWN
 	ReadWrite = Write
 	EDIT = Write
+	Lesen = Read
+	Schreiben = Write
+	Ändern = Modify
 End Enum

@@ -14,6 +14,30 @@ Public Class EnterNameDialogModel
   Public Property Description As String
   Public Property ShowInAlphabeticOrder As Boolean
   Public Property AllowOverride As Boolean = True
+  ''' <summary>
+  ''' Names already taken; without AllowOverride the dialog accepts none of them.
+  ''' </summary>
+  Public Property CompareList As List(Of String)
+  Public Property User As ManagementData.User
+  ''' <summary>
+  ''' Whether the entry becomes the user's start group collection.
+  ''' </summary>
+  Public Property HasStartGroupCollection As Boolean
+#End Region
+
+#Region " Name"
+  Public Property Name As String
+
+  ''' <summary>
+  ''' An empty name, or (without AllowOverride) one of CompareList, is not accepted.
+  ''' </summary>
+  Public ReadOnly Property NameError As String
+    Get
+      If String.IsNullOrWhiteSpace(Name) Then Return "Bitte einen Namen eingeben."
+      If Not AllowOverride AndAlso CompareList IsNot Nothing AndAlso CompareList.Any(Function(n) String.Equals(n, Name.Trim, StringComparison.OrdinalIgnoreCase)) Then Return "Der Name ist schon vergeben."
+      Return String.Empty
+    End Get
+  End Property
 #End Region
 
 #Region " Current Item"
@@ -47,7 +71,7 @@ Public Class EnterNameDialogModel
   Public Property [Error] As String Implements IDataErrorInfo.Error
     Get
       ' No current item counts as no error.
-      If CurrentItem Is Nothing Then Return String.Empty
+      If CurrentItem Is Nothing Then Return NameError
       If CurrentItem.HasValidationErrors Then Return String.Empty
       Return "invalid"
     End Get
@@ -58,7 +82,7 @@ Public Class EnterNameDialogModel
 
   Default Public ReadOnly Property Item(columnName As String) As String Implements IDataErrorInfo.Item
     Get
-      If CurrentItem Is Nothing Then Return String.Empty
+      If CurrentItem Is Nothing Then Return If(columnName = "Name", NameError, String.Empty)
       ' Column errors come from the current item's own IDataErrorInfo; without an item every
       ' column is valid.
       Dim imp As IDataErrorInfo = CurrentItem

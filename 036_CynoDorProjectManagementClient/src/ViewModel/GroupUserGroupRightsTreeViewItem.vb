@@ -1,4 +1,4 @@
-Imports CynoDor.Data.Enumerations
+Imports UserStatus = CynoDor.Project.ManagementData.GroupUserState
 Imports CynoDor.Project.ManagementData
 Imports CynoDor.SharedUI.ViewModel
 

@@ -53,7 +53,7 @@ Namespace ViewModel
 
         Protected Sub AddBorderBottom(ByRef cell As PdfPCell, color As System.Drawing.Color, thickness As Single)
             cell.Border = 0
-            cell.BorderColorBottom = New iTextSharp.text.Color(color)
+            cell.BorderColorBottom = New iTextSharp.text.BaseColor(color)
             cell.BorderWidthBottom = thickness
         End Sub
         ''' <summary>
@@ -151,7 +151,7 @@ Namespace ViewModel
             Return sb.ToString()
         End Function
         Protected Function GetItalicCell(value As String) As PdfPCell
-            Dim font = FontFactory.GetFont("Arial", 8, iTextSharp.text.Font.ITALIC, iTextSharp.text.Color.GRAY)
+            Dim font = FontFactory.GetFont("Arial", 8, iTextSharp.text.Font.ITALIC, iTextSharp.text.BaseColor.Gray)
             Dim cell As New PdfPCell(New Phrase(value, font))
             cell.Border = 0
             Return cell

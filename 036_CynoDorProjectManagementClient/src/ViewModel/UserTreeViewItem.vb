@@ -239,7 +239,7 @@ Public Class UserTreeViewItem
             Return value
         End Get
         Set(value As Integer)
-            AddUpdateUserAppData(ApplicationNameKey.CynoDorProject, UserAppDataKey.CynoDorProjectRights, value)
+            AddUpdateUserAppData(ApplicationNameKey.CynoDorProject, UserAppDataKey.CynoDorProjectRights, CStr(value))
         End Set
     End Property
 
@@ -250,7 +250,7 @@ Public Class UserTreeViewItem
             Return rights
         End Get
         Set(value As Boolean)
-            AddUpdateUserAppData(ApplicationNameKey.CynoDorProject, UserAppDataKey.CynoDorProjectUseAlkis, value)
+            AddUpdateUserAppData(ApplicationNameKey.CynoDorProject, UserAppDataKey.CynoDorProjectUseAlkis, CStr(value))
         End Set
     End Property
 
@@ -279,7 +279,7 @@ Public Class UserTreeViewItem
             Return _loginmessage
         End Get
         Set(value As Boolean)
-            AddUpdateUserAppData(ApplicationNameKey.CynoDorProject, UserAppDataKey.SetLoginMessage, value)
+            AddUpdateUserAppData(ApplicationNameKey.CynoDorProject, UserAppDataKey.SetLoginMessage, CStr(value))
             RaisePropertyChanged(Function() LoginMessage)
         End Set
     End Property
@@ -373,7 +373,7 @@ Public Class UserTreeViewItem
             Return use
         End Get
         Set(value As Boolean)
-            AddUpdateUserAppData(ApplicationNameKey.CynoDorProject, UserAppDataKey.UseWindowsLogin, value)
+            AddUpdateUserAppData(ApplicationNameKey.CynoDorProject, UserAppDataKey.UseWindowsLogin, CStr(value))
             RaisePropertyChanged(Function() UseWindowsLogin)
             ' The alias binding is told to read the value again.
             RaisePropertyChanged(Function() UserAliasName)
@@ -392,7 +392,7 @@ Public Class UserTreeViewItem
             Return save
         End Get
         Set(value As Boolean)
-            AddUpdateUserAppData(ApplicationNameKey.CynoDorStartWindow, UserAppDataKey.SaveOnClose, value)
+            AddUpdateUserAppData(ApplicationNameKey.CynoDorStartWindow, UserAppDataKey.SaveOnClose, CStr(value))
         End Set
     End Property
 
@@ -451,7 +451,7 @@ Public Class UserTreeViewItem
             _cityLicenseType = GetUserAppDataValueFromKey(ApplicationNameKey.CynoDorCity, UserAppDataKey.CityLicenceType).ConvertTo(Of Integer)(-1)
             If _cityLicenseType < 0 Then
                 _cityLicenseType = 1
-                AddUpdateUserAppData(ApplicationNameKey.CynoDorCity, UserAppDataKey.CityLicenceType, _cityLicenseType)
+                AddUpdateUserAppData(ApplicationNameKey.CynoDorCity, UserAppDataKey.CityLicenceType, CStr(_cityLicenseType))
             End If
 
             Return _cityLicenseType
@@ -485,7 +485,7 @@ Public Class UserTreeViewItem
 
                 End If
 
-                AddUpdateUserAppData(ApplicationNameKey.CynoDorCity, UserAppDataKey.CityLicenceType, value)
+                AddUpdateUserAppData(ApplicationNameKey.CynoDorCity, UserAppDataKey.CityLicenceType, CStr(value))
 
             Catch ex As Exception
                 ' Only this exact exception type is shown in the status bar and rethrown to the

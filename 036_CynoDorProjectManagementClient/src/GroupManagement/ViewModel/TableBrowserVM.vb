@@ -130,10 +130,13 @@ Namespace GroupManagement.ViewModel
       End Get
     End Property
 
-    Public ReadOnly Property Items As List(Of TableItem)
+    Public Property Items As List(Of TableItem)
       Get
         Return _tableData
       End Get
+      Set(value As List(Of TableItem))
+        SetTableData(value)
+      End Set
     End Property
 
     Public Property SelectedItems As New List(Of TableItem)
