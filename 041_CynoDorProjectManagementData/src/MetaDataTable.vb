@@ -14,4 +14,8 @@ Public Enum MetaDataTable
 	DatabasePath
 	' Names 040 (CynoDor.Project.Management.Shared) uses.
 	UserMetaData
+	' Names 036 (CynoDor.Management) uses.
+	Tablefield
+	Filesystem
+	DataSourceGroup
 End Enum

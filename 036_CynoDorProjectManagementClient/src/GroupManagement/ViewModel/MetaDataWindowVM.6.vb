@@ -94,7 +94,7 @@ Namespace GroupManagement.ViewModel
                         .Description = mdc.Description,
                         .DataType = mdc.DataType,
                         .Values = mdc.Values,
-                        .DisplayCategory = mdc.DisplayCategory,
+                        .DisplayCategory = mdc.Category,
                         .Typ = mdc.Typ
                        }))
                     Else
@@ -105,7 +105,7 @@ Namespace GroupManagement.ViewModel
                         .Description = mdc.Description,
                         .DataType = mdc.DataType,
                         .Values = mdc.Values,
-                        .DisplayCategory = mdc.DisplayCategory,
+                        .DisplayCategory = mdc.Category,
                         .Typ = mdc.Typ
                        }))
                     End If
