@@ -10,23 +10,4 @@ Public Module ObjectExtensions
         Return o Is Nothing
     End Function
 
-    ''' <summary>
-    ''' Sets target to value when they differ; True when target changed.
-    ''' </summary>
-    <Extension()>
-    Public Function SetIfNotEqual(Of T)(ByRef target As T, value As T) As Boolean
-        If Object.Equals(target, value) Then Return False
-        target = value
-        Return True
-    End Function
-
-    ''' <summary>
-    ''' As SetIfNotEqual, but Nothing never replaces a value.
-    ''' </summary>
-    <Extension()>
-    Public Function SetIfNotEqualAndNotNull(Of T)(ByRef target As T, value As T) As Boolean
-        If value Is Nothing Then Return False
-        Return SetIfNotEqual(target, value)
-    End Function
-
 End Module

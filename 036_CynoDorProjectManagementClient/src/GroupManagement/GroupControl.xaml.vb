@@ -76,7 +76,7 @@ Public Class GroupControl
                     MetaDataView.ViewModel.DataObjekt = GroupTreeViewItem.Group
                     MetaDataView.Refresh()
                 Case "Manager"
-                    GroupManagerControl.ContextType = CynoDor.Project.Management.Client.Manager.ViewModel.ContextType.Group
+                    GroupManagerControl.ContextType = ContextType.Group
                     GroupManagerControl.Groups = New List(Of CynoDor.Project.ManagementData.Group) From {GroupTreeViewItem.Group}
                     GroupManagerControl.RefreshAsync()
             End Select

@@ -66,7 +66,7 @@ Public Class GroupFolderControl
                     End If
                     MetaDataView.ViewModel.IsReadonlyControl = Me.ViewModel.IsReadonlyControl
                 Case "Manager"
-                    GroupManagerControl.ContextType = CynoDor.Project.Management.Client.Manager.ViewModel.ContextType.GroupFolder
+                    GroupManagerControl.ContextType = ContextType.GroupFolder
                     ' With no folder set, Groups is not reassigned and keeps its previous list.
                     If Not GroupFolderTreeViewItem Is Nothing Then
                         ' The helper is disposed as soon as the group list is built.

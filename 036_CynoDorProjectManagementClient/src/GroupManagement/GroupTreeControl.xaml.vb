@@ -116,7 +116,7 @@ Namespace GroupManagement
                 ViewModel.SelectedMainItem = CType(treeView.SelectedItem, BaseTreeViewItem)
 
             Catch ex As Exception
-                ex.Show()
+                Fehler.Message.Show(ex)
             End Try
         End Sub
 
@@ -132,7 +132,7 @@ Namespace GroupManagement
                 End Select
 
             Catch ex As Exception
-                ex.Show()
+                Fehler.Message.Show(ex)
             End Try
         End Sub
 
@@ -140,7 +140,7 @@ Namespace GroupManagement
             If IsReadonlyControl Then Return
             ' A right click selects the item under the mouse. A click outside any item does
             ' nothing.
-            Dim treeViewItem As TreeViewItem = FindAnchestor(Of TreeViewItem)(DirectCast(e.OriginalSource, DependencyObject))
+            Dim treeViewItem As TreeViewItem = DirectCast(e.OriginalSource, DependencyObject).FindAnchestor(Of TreeViewItem)()
 
             If treeViewItem Is Nothing Then Return
             Dim viewModelItem As BaseTreeViewItem = TryCast(treeViewItem.DataContext, BaseTreeViewItem)

@@ -71,7 +71,7 @@ Public Class GroupTreeControl
         If IsReadonlyControl Then Exit Sub
         ' A right-click does not select a TreeView item by itself. This walks up from the clicked
         ' element to its item, and a click on empty space finds nothing.
-        Dim treeViewItem As TreeViewItem = FindAnchestor(Of TreeViewItem)(e.OriginalSource)
+        Dim treeViewItem As TreeViewItem = CType(e.OriginalSource, DependencyObject).FindAnchestor(Of TreeViewItem)()
         If treeViewItem Is Nothing Then Return
         Dim item As BaseTreeViewItem = TryCast(treeViewItem.DataContext, BaseTreeViewItem)
         If item IsNot Nothing Then

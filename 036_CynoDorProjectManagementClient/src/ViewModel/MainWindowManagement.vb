@@ -34,7 +34,7 @@ Namespace ViewModel
             ' the user and status reads below depend on that configuration.
             TestConnectionSettings()
 
-            If GetInfo.User IsNot Nothing Then
+            If ApplicationInfo.GetInfo.User IsNot Nothing Then
                 ' This setter already opens the saved panel and sets both statuses. The two calls
                 ' below then repeat them: the update request is skipped by the shared flag, and
                 ' the error status sets the same text again.
@@ -320,7 +320,7 @@ Namespace ViewModel
 
                 ' Hiding the login panel with a user present restores that user's last panel and
                 ' refreshes the status labels. Hiding it without a user only refreshes CanUpdate.
-                If value = Visibility.Collapsed AndAlso GetInfo.User IsNot Nothing Then
+                If value = Visibility.Collapsed AndAlso ApplicationInfo.GetInfo.User IsNot Nothing Then
                     SetUserStartupTab()
                     SetUpdateStatus(False)
                     SetErrorStatus()
@@ -573,8 +573,8 @@ Namespace ViewModel
         ''' command can run.
         ''' </summary>
         Private Sub RefreshCanUpdate()
-            Using entityContext = GetInfo.ProjektManagementDataStoreBL
-                CanUpdate = entityContext.CanUpdate(GetInfo.User.Name)
+            Using entityContext = ApplicationInfo.GetInfo.ProjektManagementDataStoreBL
+                CanUpdate = entityContext.CanUpdate(ApplicationInfo.GetInfo.User.Name)
             End Using
         End Sub
 
@@ -584,7 +584,7 @@ Namespace ViewModel
         ''' </summary>
         Private Sub SetErrorStatus()
             Try
-                Dim checkUpdate = New Project.ManagementData.UpdateDatabase(GetInfo.CynoDorConfigConnectionInfo)
+                Dim checkUpdate = New Project.ManagementData.UpdateDatabase(ApplicationInfo.GetInfo.CynoDorConfigConnectionInfo)
 
                 If checkUpdate.AreVersionsDifferent Then
                     StatusBarLabelError = "Die Datenbankversion unterscheidet sich von der Programmversion."
@@ -607,8 +607,8 @@ Namespace ViewModel
                     Exit Sub
                 End If
 
-                Using projectManagementDataContext As ProjektManagementDataStoreBL = GetInfo.ProjektManagementDataStoreBL
-                    If projectManagementDataContext.CanUpdate(GetInfo.User.Name) Then
+                Using projectManagementDataContext As ProjektManagementDataStoreBL = ApplicationInfo.GetInfo.ProjektManagementDataStoreBL
+                    If projectManagementDataContext.CanUpdate(ApplicationInfo.GetInfo.User.Name) Then
                         Dim updateMessageWorker As New UpdateMessageGetter
                         AddHandler updateMessageWorker.RunWorkerCompleted, AddressOf UpdateMessageGetter_Finished
                         ' The flag is set before the worker starts, so a call made while it is
@@ -847,7 +847,7 @@ Namespace ViewModel
                 End If
 
                 If helpTopic > 0 Then
-                    GetInfo().ShowHelp(helpTopic, HelpConfigName)
+                    ApplicationInfo.GetInfo().ShowHelp(helpTopic, HelpConfigName)
                 End If
 
             Catch ex As Exception
@@ -859,8 +859,8 @@ Namespace ViewModel
             ' The dialog is modal and owned by the window that contains Owner. Unlike the other
             ' handlers, errors here are not caught.
             Dim aboutDialog = New Client.Windows.AboutWindow(System.Reflection.Assembly.GetExecutingAssembly()) With {.Owner = Window.GetWindow(Owner)}
-            aboutDialog.AddInfo("Datenbankversion", GetInfo.DbVersionString)
-            aboutDialog.AddInfo("Datenbank", GetInfo.ConnenctionInfoString)
+            aboutDialog.AddInfo("Datenbankversion", ApplicationInfo.GetInfo.DbVersionString)
+            aboutDialog.AddInfo("Datenbank", ApplicationInfo.GetInfo.ConnenctionInfoString)
             aboutDialog.AddDirectoryPath()
             aboutDialog.AddSystemAndSupportInfo()
             aboutDialog.ShowDialog()
@@ -886,7 +886,7 @@ Namespace ViewModel
                 Dim mangementDatabaseWindow = New DatabaseManagement.DatabaseManagementWindow()
                 mangementDatabaseWindow.ShowDialog()
 
-                GetInfo.RefreshConfig()
+                ApplicationInfo.GetInfo.RefreshConfig()
             End If
         End Sub
 
@@ -910,7 +910,7 @@ Namespace ViewModel
         ''' is saved. Nothing is saved while no user is logged in.
         ''' </summary>
         Public Sub SaveUserStartupTab()
-            If GetInfo.User IsNot Nothing Then
+            If ApplicationInfo.GetInfo.User IsNot Nothing Then
                 Dim startupTabNumer As StartupTab
                 If ShowGroupCommandIsChecked Then
                     startupTabNumer = StartupTab.Group
@@ -930,7 +930,7 @@ Namespace ViewModel
                     startupTabNumer = StartupTab.Update
                 End If
 
-                UserAppDataBL.AddUpdateUserAppData(GetInfo.User, ApplicationNameKey.Management, UserAppDataKey.ManagementStartupTab, startupTabNumer)
+                UserAppDataBL.AddUpdateUserAppData(ApplicationInfo.GetInfo.User, ApplicationNameKey.Management, UserAppDataKey.ManagementStartupTab, startupTabNumer)
             End If
         End Sub
 
@@ -938,7 +938,7 @@ Namespace ViewModel
         ''' With no saved entry, selectedTab keeps its default 0, so the group panel opens.
         ''' </summary>
         Private Sub SetUserStartupTab()
-            Dim startupTabList = UserAppDataBL.GetUserAppData(GetInfo.User, UserAppDataKey.ManagementStartupTab, ApplicationNameKey.Management)
+            Dim startupTabList = UserAppDataBL.GetUserAppData(ApplicationInfo.GetInfo.User, UserAppDataKey.ManagementStartupTab, ApplicationNameKey.Management)
             Dim selectedTab As StartupTab
 
             ' Count is used as a condition, so any non-zero count means a saved value exists, and
@@ -973,8 +973,8 @@ Namespace ViewModel
         ''' The version shown comes from the database version string, not from the program assembly.
         ''' </summary>
         Private Sub InitStatusBar()
-            StatusBarLabelServer = GetInfo.ConnenctionInfoString
-            StatusBarLabel = $"{ AppInfo.AppAlias} Management Version {GetInfo.DbVersionString}"
+            StatusBarLabelServer = ApplicationInfo.GetInfo.ConnenctionInfoString
+            StatusBarLabel = $"{ AppInfo.AppAlias} Management Version {ApplicationInfo.GetInfo.DbVersionString}"
         End Sub
 
     End Class

@@ -26,7 +26,7 @@ namespace CynoDor.SharedUI.ViewModel
 
         public event PropertyChangedEventHandler PropertyChanged;
 
-        public virtual void RaisePropertyChanged(string propertyName)
+        public virtual void RaisePropertyChanged([System.Runtime.CompilerServices.CallerMemberName] string propertyName = null)
         {
            PropertyChanged?.Invoke(this,new PropertyChangedEventArgs(propertyName));
         }

@@ -554,6 +554,31 @@ Namespace GroupManagement.ViewModel
 #Region "Private"
 
 #Region "Authorization"
+        ''' <summary>
+        ''' Takes the selected user or user group off the group and reloads the authorization list.
+        ''' </summary>
+        Private Sub ExecuteRemoveAuthorizationCommand()
+            Try
+                Using store = ApplicationInfo.GetInfo.ProjektManagementDataStore
+                    Dim userItem = TryCast(SelectedAuthorizationTreeViewItem, GroupUserRightsTreeViewItem)
+                    Dim userGroupItem = TryCast(SelectedAuthorizationTreeViewItem, GroupUserGroupRightsTreeViewItem)
+                    If userItem IsNot Nothing Then
+                        Dim id = userItem.GroupUser.GroupUserID
+                        store.DeleteObject(store.GroupUser.First(Function(gu) gu.GroupUserID = id))
+                    ElseIf userGroupItem IsNot Nothing Then
+                        Dim id = userGroupItem.GroupUserGroup.GroupUserGroupID
+                        store.DeleteObject(store.GroupUserGroup.First(Function(gug) gug.GroupUserGroupID = id))
+                    Else
+                        Return
+                    End If
+                    store.SaveChanges()
+                End Using
+                RefreshAuthorizationData()
+            Catch ex As Exception
+                Message.Show(ex)
+            End Try
+        End Sub
+
         Private Sub ExecuteAddAuthorizationCommand()
             Try
                 ' The dialog receives the current group; the authorization list is reloaded after

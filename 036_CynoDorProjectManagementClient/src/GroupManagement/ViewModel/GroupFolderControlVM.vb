@@ -29,7 +29,7 @@ Namespace GroupManagement.ViewModel
                     ' If the groups are not loaded, the folder is fetched again with its children
                     ' and replaces the item's GroupFolder.
                     If Not _groupFolderVM.GroupFolder.Groups.IsLoaded Then
-                        Using HELP = New Helper.GroupTreeHelper(ApplicationInfo.GetInfo.ProjektManagementDataStore)
+                        Using HELP = New GroupTreeHelper(ApplicationInfo.GetInfo.ProjektManagementDataStore)
                             Dim groupfolderWithChildren As ManagementData.GroupFolder = HELP.GetGroupFolder(_groupFolderVM)
                             _groupFolderVM.GroupFolder = groupfolderWithChildren
                         End Using

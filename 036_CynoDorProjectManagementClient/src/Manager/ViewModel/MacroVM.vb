@@ -464,7 +464,7 @@ Namespace Manager.ViewModel
 		''' <param name="context"></param>
 		Private Sub DeleteOldGroupMacro(valGroupID As Guid, context As ProjektManagementDataStoreBL)
 			' An empty group ID means no previous group was recorded, so nothing is deleted.
-			If Macro.IsNull OrElse valGroupID.IsEmpty() OrElse valGroupID = Guid.Empty Then
+			If Macro.IsNull OrElse valGroupID = Guid.Empty Then
 				Return
 			End If
 

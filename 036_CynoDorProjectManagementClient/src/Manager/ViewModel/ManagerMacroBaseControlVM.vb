@@ -167,10 +167,34 @@ Namespace Manager.ViewModel
     ''' if DefaultAddMacroWithGroup, the first group of the context.
     ''' </summary>
     Protected Overrides Sub AddItem()
+      AddMacro(GetName(), GetContent())
+    End Sub
+
+    ''' <summary>
+    ''' The type's new-macro name, numbered when the list holds it already ("Neues Makro (2)").
+    ''' </summary>
+    Protected Function GetName() As String
+      Dim baseName = MacroType.GetNewString
+      Dim names = If(Macros Is Nothing, New List(Of String), Macros.Select(Function(m) m.Name).ToList())
+      Dim name = baseName
+      Dim i = 2
+      While names.Contains(name)
+        name = $"{baseName} ({i})"
+        i += 1
+      End While
+      Return name
+    End Function
+
+    ''' <summary>
+    ''' New macro of MacroType with the user of a user context and the given group (else, with
+    ''' DefaultAddMacroWithGroup, the first group of the context); it is selected and NewMacroInserted
+    ''' is raised. An empty name takes GetName.
+    ''' </summary>
+    Protected Sub AddMacro(name As String, text As String, Optional group As Group = Nothing)
       Using bl As ProjektManagementDataStoreBL = ApplicationInfo.GetInfo.ProjektManagementDataStoreBL
-        Dim grp As Group = If(DefaultAddMacroWithGroup AndAlso Groups IsNot Nothing, Groups.FirstOrDefault(), Nothing)
+        Dim grp As Group = If(group, If(DefaultAddMacroWithGroup AndAlso Groups IsNot Nothing, Groups.FirstOrDefault(), Nothing))
         Dim usr As User = If(ContextType = ContextType.User, User, Nothing)
-        Dim newMacro = bl.CreateMacro(MacroType.GetNewString, GetContent(), usr, grp)
+        Dim newMacro = bl.CreateMacro(If(String.IsNullOrEmpty(name), GetName(), name), text, usr, grp)
         newMacro.MacroType = MacroType
         bl.AddToMacro(newMacro)
         bl.SaveChanges()
@@ -191,13 +215,13 @@ Namespace Manager.ViewModel
       Dim toDelete = If(SelectedMacros, If(SelectedMacro Is Nothing, New List(Of MacroVM), New List(Of MacroVM) From {SelectedMacro}))
       If toDelete.Count = 0 Then Return
       Using bl As ProjektManagementDataStoreBL = ApplicationInfo.GetInfo.ProjektManagementDataStoreBL
-        For Each item In toDelete
-          bl.DeleteMacro(item.Macro.MacroID, False)
+        For Each macroVM In toDelete
+          bl.DeleteMacro(macroVM.Macro.MacroID, False)
         Next
         bl.SaveChanges()
       End Using
-      For Each item In toDelete
-        Macros.Remove(item)
+      For Each macroVM In toDelete
+        Macros.Remove(macroVM)
       Next
       Count = Macros.Count
       IsMacroDeleted = True
@@ -216,7 +240,6 @@ Namespace Manager.ViewModel
         Dim grp = orig.GroupMacro.Select(Function(gm) gm.Group).FirstOrDefault()
         Dim newMacro = bl.CreateMacro(orig.Name & " - Kopie", orig.Text, grp)
         newMacro.MacroType = orig.MacroType
-        newMacro.FileName = orig.FileName
         newMacro.FilePath = orig.FilePath
         For Each mu In orig.MacroUser
           Dim copyUser = MacroUser.CreateMacroUser(Guid.NewGuid)

@@ -38,7 +38,7 @@ Public Class ManagerMacroContentControlVM
             ' Created on first access and then reused, so bindings always get the same command
             ' instance.
             If _addMacroFileCommand.IsNull Then
-                _addMacroFileCommand = New SharedUI.Commands.ViewModelCommand(Of ManagerMacroContentControlVM)(Me, AddressOf CanExecuteAddMacroFileCommand, AddressOf ExecuteAddMacroFileCommand)
+                _addMacroFileCommand = New SharedUI.Commands.ViewModelCommand(Of ManagerMacroContentControlVM)(Me, Function() CanExecuteAddMacroFileCommand, AddressOf ExecuteAddMacroFileCommand)
             End If
             Return _addMacroFileCommand
 
@@ -100,7 +100,7 @@ Public Class ManagerMacroContentControlVM
         Get
 
             If _importMacroFileCommand.IsNull Then
-                _importMacroFileCommand = New SharedUI.Commands.ViewModelCommand(Of ManagerMacroContentControlVM)(Me, AddressOf CanExecuteAssignMacroFileCommand, AddressOf ExecuteAssignMacroFileCommand)
+                _importMacroFileCommand = New SharedUI.Commands.ViewModelCommand(Of ManagerMacroContentControlVM)(Me, Function() CanExecuteAssignMacroFileCommand, AddressOf ExecuteAssignMacroFileCommand)
             End If
             Return _importMacroFileCommand
 
@@ -171,7 +171,7 @@ Public Class ManagerMacroContentControlVM
         Get
 
             If _exportMacroFileCommand.IsNull Then
-                _exportMacroFileCommand = New SharedUI.Commands.ViewModelCommand(Of ManagerMacroContentControlVM)(Me, AddressOf CanExecuteExportMacroFileCommand, AddressOf ExecuteExportMacroFileCommand)
+                _exportMacroFileCommand = New SharedUI.Commands.ViewModelCommand(Of ManagerMacroContentControlVM)(Me, Function() CanExecuteExportMacroFileCommand, AddressOf ExecuteExportMacroFileCommand)
             End If
             Return _exportMacroFileCommand
 
@@ -220,7 +220,7 @@ Public Class ManagerMacroContentControlVM
         Get
 
             If _removeMacroFileCommand.IsNull Then
-                _removeMacroFileCommand = New SharedUI.Commands.ViewModelCommand(Of ManagerMacroContentControlVM)(Me, AddressOf CanExecuteRemoveMacroFileCommand, AddressOf ExecuteRemoveMacroFileCommand)
+                _removeMacroFileCommand = New SharedUI.Commands.ViewModelCommand(Of ManagerMacroContentControlVM)(Me, Function() CanExecuteRemoveMacroFileCommand, AddressOf ExecuteRemoveMacroFileCommand)
             End If
             Return _removeMacroFileCommand
 

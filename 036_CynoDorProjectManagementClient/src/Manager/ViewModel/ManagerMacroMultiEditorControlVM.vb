@@ -402,7 +402,7 @@ Namespace Manager.ViewModel
 
         Public Property OpenLinkManagerCommand As System.Windows.Input.ICommand
             Get
-                If _openLinkManagerCommand.IsNull Then _openLinkManagerCommand = New ViewModelCommand(Of ManagerMacroMultiEditorControlVM)(Me, AddressOf CanOpenLinkManager, AddressOf ExecuteOpenLinkManagerCommand)
+                If _openLinkManagerCommand.IsNull Then _openLinkManagerCommand = New ViewModelCommand(Of ManagerMacroMultiEditorControlVM)(Me, AddressOf CanOpenLinkManager, Sub() ExecuteOpenLinkManagerCommand())
                 Return _openLinkManagerCommand
             End Get
             Set(value As System.Windows.Input.ICommand)

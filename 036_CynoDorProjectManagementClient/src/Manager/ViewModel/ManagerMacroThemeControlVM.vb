@@ -124,7 +124,7 @@ Namespace Manager.ViewModel
         For i As Integer = 0 To map.Layers.Count - 1
           Dim layer As IGisApplication.IMapper.ILayer = map.Layer(i)
 
-          If layer.Typ = IGisApplication.IMapper.ILayer.LayerTyp.theme Then
+          If layer.Typ = IGisApplication.IMapper.ILayer.LayerTyp.Thematic Then
             Dim layerName As String = layer.Name
             ' Theme layer names carry a bracketed suffix; everything from the last "(" is cut, so
             ' "A(B)" gives "A".

@@ -396,6 +396,31 @@ Namespace Manager.ViewModel
 
         End Sub
 
+        ''' <summary>
+        ''' Takes the selected user or user group off the macro and reloads the authorization list.
+        ''' </summary>
+        Private Sub ExecuteRemoveAuthorizationCommand()
+            Try
+                Using store = ApplicationInfo.GetInfo.ProjektManagementDataStore
+                    Dim userItem = TryCast(SelectedAuthorizationTreeViewItem, MacroUserRightsTreeViewItem)
+                    Dim userGroupItem = TryCast(SelectedAuthorizationTreeViewItem, MacroUserGroupRightsTreeViewItem)
+                    If userItem IsNot Nothing Then
+                        Dim id = userItem.MacroUser.MacroUserID
+                        store.DeleteObject(store.MacroUser.First(Function(mu) mu.MacroUserID = id))
+                    ElseIf userGroupItem IsNot Nothing Then
+                        Dim id = userGroupItem.MacroUserGroup.MacroUserGroupID
+                        store.DeleteObject(store.MacroUserGroup.First(Function(mug) mug.MacroUserGroupID = id))
+                    Else
+                        Return
+                    End If
+                    store.SaveChanges()
+                End Using
+                RefreshAuthorizationData()
+            Catch ex As Exception
+                Fehler.Message.Show(ex)
+            End Try
+        End Sub
+
         Private Sub ExecuteAddAuthorizationCommand()
             Try
                 Dim verwaltung As New Windows.AssignmentWindow(New AssignUserOrUserGroupToMacroVM(MacroVM.Macro))

@@ -90,7 +90,7 @@ Public NotInheritable Class TableRelationVM
                 ' table change and do not write it into _tableRelation.
                 tabRelationBL.SaveTableRelationChanges(_tableRelation, _sourceTable.Table, _destinationTable.Table)
                 'Neu Laden, sonst stimmt die ID nicht
-                TableRelation = tabRelationBL.GetTableRelation(TableRelationId)
+                TableRelation = tabRelationBL.GetTableRelation(TableRelationId, TableRelationLoadingOptions.RelationOnly)
             End If
 
             ' Edit mode ends only on a valid commit. After an invalid EndEdit the snapshot stays,
