@@ -101,6 +101,9 @@ Namespace Gis
 			PostGIS2 = PostGis
 			Oralce = Oracle
 			OracleSpatial = Oracle
+			' Names 036's path management uses for a new database path.
+			None = Unknown
+			Database = Db
 		End Enum
 	End Class
 End Namespace

@@ -81,7 +81,7 @@ Public Class UserManagementControl
 
         ' A right click does not select a tree item by itself; this looks for the item under the
         ' pointer and selects it. Clicks on empty space are ignored.
-        Dim _TreeViewItem As TreeViewItem = FindAnchestor(Of TreeViewItem)(CType(e.OriginalSource, DependencyObject))
+        Dim _TreeViewItem As TreeViewItem = CType(e.OriginalSource, DependencyObject).FindAnchestor(Of TreeViewItem)()
         If _TreeViewItem Is Nothing Then Exit Sub
         If TypeOf (_TreeViewItem.DataContext) Is UserGroupTreeViewItem Then
             Dim _UserGroupTreeViewItem As UserGroupTreeViewItem = CType(_TreeViewItem.DataContext, UserGroupTreeViewItem)

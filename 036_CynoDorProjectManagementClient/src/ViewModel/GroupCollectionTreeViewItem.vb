@@ -14,6 +14,10 @@ Public Class GroupCollectionTreeViewItem : Inherits BaseTreeViewItem 'Zum Benutz
         MyBase.New(Nothing, True)
         Me.AliasName = String.Empty 'Vermeiden wir Exceptions im Filter
     End Sub
+    Public Sub New(groupCollection As GroupCollection)
+        Me.New()
+        Me.GroupCollection = groupCollection
+    End Sub
     Public Property User As User
     Public Property UserGroup As UserGroup
     Private WithEvents _groupCollection As GroupCollection

@@ -77,6 +77,10 @@ Public Class GroupTreeViewItem
     Public Overrides ReadOnly Property Hierarchy As Integer = 2
     Public Property CheckGroup As Boolean
     ''' <summary>
+    ''' A group node made only to hold search hits (tables) of the group.
+    ''' </summary>
+    Public Property IsVirtualGroup As Boolean
+    ''' <summary>
     ''' WithEvents routes every PropertyChanged of the assigned group to GroupPropertyChanged, which
     ''' saves at once.
     ''' </summary>

@@ -561,7 +561,7 @@ Namespace ViewModel
         Public ReadOnly Property DisplayName As String
             Get
                 If (String.IsNullOrEmpty(_DisplayName)) Then
-                    _DisplayName = $"{AppInfo.AppAlias} Management"
+                    _DisplayName = $"{CynoDor.Project.Management.Shared.Globals.AppInfo.AppAlias} Management"
                 End If
 
                 Return _DisplayName
@@ -974,7 +974,7 @@ Namespace ViewModel
         ''' </summary>
         Private Sub InitStatusBar()
             StatusBarLabelServer = ApplicationInfo.GetInfo.ConnenctionInfoString
-            StatusBarLabel = $"{ AppInfo.AppAlias} Management Version {ApplicationInfo.GetInfo.DbVersionString}"
+            StatusBarLabel = $"{ CynoDor.Project.Management.Shared.Globals.AppInfo.AppAlias} Management Version {ApplicationInfo.GetInfo.DbVersionString}"
         End Sub
 
     End Class

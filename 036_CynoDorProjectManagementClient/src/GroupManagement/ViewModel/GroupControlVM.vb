@@ -233,13 +233,13 @@ Namespace GroupManagement.ViewModel
         Public ReadOnly Property TabModuleVisible As Boolean
             Get
                 ' Both tabs are hidden when the application alias is "quavovo".
-                Return Not AppInfo.AppAlias.IsEqual("quavovo", True)
+                Return Not CynoDor.Project.Management.Shared.Globals.AppInfo.AppAlias.IsEqual("quavovo", True)
             End Get
         End Property
 
         Public ReadOnly Property TabManagerVisible As Boolean
             Get
-                Return Not AppInfo.AppAlias.IsEqual("quavovo", True)
+                Return Not CynoDor.Project.Management.Shared.Globals.AppInfo.AppAlias.IsEqual("quavovo", True)
             End Get
         End Property
 #End Region

@@ -559,7 +559,7 @@ Namespace GroupManagement.ViewModel
         End Sub
 
         Public Function GetItemsBy(ids As List(Of Guid)) As IEnumerable(Of BaseGroupTreeViewItem)
-            Return GroupAndFolderBL.GetGroupsBy(ids).Select(Function(g) (New GroupTreeViewItem With {.Group = g}).CastTo(Of BaseGroupTreeViewItem)())
+            Return GroupAndFolderBL.GetGroupsBy(ids).Select(Function(g) CType(New GroupTreeViewItem With {.Group = g}, BaseGroupTreeViewItem))
         End Function
 
     End Class

@@ -132,12 +132,12 @@ Namespace ImExport.BL
                 If Importer.IsNull Then Return
                 ' Cleared first so repeated runs do not accumulate names.
                 ExistingDatas.Clear()
-                For Each data In Importer.PreliminaryDataInfos
+                For Each dataInfo In Importer.PreliminaryDataInfos
                     ' Without a FilePath the network path is empty, and the check would otherwise
                     ' test names relative to the working directory.
                     If FilePath.IsNotNull AndAlso
-                        File.Exists(Path.Combine(networkpath, data.Name)) Then
-                        ExistingDatas.Add(data.Name)
+                        File.Exists(Path.Combine(networkpath, dataInfo.Name)) Then
+                        ExistingDatas.Add(dataInfo.Name)
                     End If
                 Next
                 ' Only updated when data is imported, so it keeps its previous value otherwise.
@@ -197,9 +197,9 @@ Namespace ImExport.BL
                 Return
             End If
             ExistingConfigs.Clear()
-            For Each config In Importer.PreliminaryConfigInfos
-                If File.Exists(Path.Combine(FolderConfig, config.Name)) Then
-                    ExistingConfigs.Add(config.Name)
+            For Each configInfo In Importer.PreliminaryConfigInfos
+                If File.Exists(Path.Combine(FolderConfig, configInfo.Name)) Then
+                    ExistingConfigs.Add(configInfo.Name)
                 End If
             Next
             HasOverwritableConfig = ExistingConfigs.Count > 0

@@ -1088,8 +1088,8 @@ Public Class Importer
         newtable.Schema = tblXml.Schema
         newtable.Group = groupToImport
         newtable.Thematic = tblXml.Thematic
-        newtable.Hide = ObjectExtensions.ConvertToBoolean(tblXml.HideFlag, False)
-        newtable.ReadOnly = ObjectExtensions.ConvertToBoolean(tblXml.ReadOnlyFlag, False)
+        newtable.Hide = CynoDor.Extensions.ObjectExtensions.ConvertToBoolean(tblXml.HideFlag, False)
+        newtable.ReadOnly = CynoDor.Extensions.ObjectExtensions.ConvertToBoolean(tblXml.ReadOnlyFlag, False)
         If istDb Then
           'Filepath-Tabelle
           newtable.FileName = tblXml.FileName

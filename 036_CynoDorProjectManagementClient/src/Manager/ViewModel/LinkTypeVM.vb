@@ -13,6 +13,21 @@ Public Class LinkTypeVM
     Public Property Name As String
     Public Property Description As String
 
+    ''' <summary>
+    ''' A spatial link (by geometry) rather than one by column values.
+    ''' </summary>
+    Public ReadOnly Property IsGraphical As Boolean
+        Get
+            Select Case Link
+                Case Search.LinkType.INTERSECTS, Search.LinkType.CONTAINS, Search.LinkType.WITHIN, Search.LinkType.CENTROIDWITHIN,
+                     Search.LinkType.CONTAINSCENTROID, Search.LinkType.OVERLAPS, Search.LinkType.SPATIAL, Search.LinkType.SPATIAL2,
+                     Search.LinkType.POLYGON, Search.LinkType.POLYGON_REVERSE
+                    Return True
+            End Select
+            Return False
+        End Get
+    End Property
+
     Public Sub New()
         Link = Search.LinkType.Undefined
         Name = ""

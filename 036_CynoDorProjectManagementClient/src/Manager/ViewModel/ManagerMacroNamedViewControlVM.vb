@@ -86,7 +86,7 @@ Namespace Manager.ViewModel
                             Try
                                 ' Only a Mapper window whose ID matches the front map alias is
                                 ' taken.
-                                If win.Typ = Global.CynoDor.Contracts.Gis.IGisApplication.IWindow.WindowTyp.Mapper AndAlso
+                                If win.Typ = Global.CynoDor.Contracts.Gis.IGisApplication.IWindow.WindowTyp.Map AndAlso
                                    win.Id = frontmap Then
                                     _windowID = Integer.Parse(win.Id)
                                     'id -> window

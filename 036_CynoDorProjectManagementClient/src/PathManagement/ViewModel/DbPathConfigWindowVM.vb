@@ -83,6 +83,36 @@ Namespace PathManagement.ViewModel
             End Get
         End Property
 
+        ''' <summary>
+        ''' Stores the displayed database path (a new row, or the row with its id) and closes the dialog.
+        ''' </summary>
+        Private Sub OkExecute(ByVal obj As Object)
+            Try
+                Dim source = DisplayedDbLink.LinkSource
+                Using store = ApplicationInfo.GetInfo.ProjektManagementDataStore
+                    Dim row = store.DatabasePath.FirstOrDefault(Function(d) d.DatabasePathID = source.DatabasePathID)
+                    If row Is Nothing Then
+                        row = ManagementData.DatabasePath.CreateDatabasePath(source.DatabasePathID, source.Name, source.ServerName, source.DatabaseName)
+                        store.AddToDatabasePath(row)
+                    End If
+                    row.Name = source.Name
+                    row.ServerName = source.ServerName
+                    row.DatabaseName = source.DatabaseName
+                    row.DatabaseType = source.DatabaseType
+                    row.UserName = source.UserName
+                    row.Password = source.Password
+                    row.DSN = source.DSN
+                    row.Schema = source.Schema
+                    row.Port = source.Port
+                    row.Description = source.Description
+                    store.SaveChanges()
+                End Using
+                RaiseEvent CloseDialog(True)
+            Catch ex As Exception
+                Fehler.Message.Show(ex)
+            End Try
+        End Sub
+
         Private Function CanOkExecute(ByVal obj As Object) As Boolean
             Return True
         End Function

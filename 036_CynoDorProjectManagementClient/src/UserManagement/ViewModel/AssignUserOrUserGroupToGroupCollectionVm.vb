@@ -26,7 +26,7 @@ Namespace UserManagement.ViewModel
 			Me.User = usr
 			Me.UserGroup = usrgrp
 
-			Me.TitleText = String.Format("Collection kopieren {0}", StringExtensions.Highlight(gc.Name))
+			Me.TitleText = String.Format("Collection kopieren {0}", CynoDor.Extensions.StringExtensions.Highlight(gc.Name))
 			Me.Icon = "/CynoDor.Management;component/Images/workbook.png"
 			Me.DescriptionText = "Bitte wählen Sie die Benutzer oder  Benutzergruppen aus, die Sie hinzufügen möchten."
 			Me.SourceHeaderText = "Benutzer / Benutzergruppen"

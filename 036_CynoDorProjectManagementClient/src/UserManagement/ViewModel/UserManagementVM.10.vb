@@ -139,10 +139,10 @@ Namespace UserManagement.ViewModel
                 Dim openGroups As New List(Of Guid)
                 Dim btnresult = Helper.ShowMessageTwoButtons("Report", "/CynoDor.Management;component/Images/report.png", "Report für Benutzergruppe erstellen", "Für gewählte Benutzergruppe", "Für alle Benutzergruppen")
 
-                If btnresult = MessageBoxTwoButtonsVm.MessageBoxTwoButtonsResultEnum.Command1 Then
+                If btnresult = MessageBoxTwoButtonsVm.MessageBoxTwoButtonsResultEnum.Button1 Then
                     openGroups.Add(DirectCast(SelectedTreeViewItem, UserGroupTreeViewItem).Id)
                     StartCreatingUserGroupRightsReport(openGroups)
-                ElseIf btnresult = MessageBoxTwoButtonsVm.MessageBoxTwoButtonsResultEnum.Command2 Then
+                ElseIf btnresult = MessageBoxTwoButtonsVm.MessageBoxTwoButtonsResultEnum.Button2 Then
                     StartCreatingUserGroupRightsReport(openGroups)
                 End If
 
@@ -150,10 +150,10 @@ Namespace UserManagement.ViewModel
                 Dim collectionUsers As New List(Of Guid)
                 Dim btnresult = Helper.ShowMessageTwoButtons("Report", "/CynoDor.Management;component/Images/report.png", "Report für Benutzer erstellen", "Für gewählten Benutzer", "Für alle Benutzer")
 
-                If btnresult = MessageBoxTwoButtonsVm.MessageBoxTwoButtonsResultEnum.Command1 Then
+                If btnresult = MessageBoxTwoButtonsVm.MessageBoxTwoButtonsResultEnum.Button1 Then
                     collectionUsers.Add(SelectedUser.User.UserID)
                     StartCreatingUserRightsReport(collectionUsers)
-                ElseIf btnresult = MessageBoxTwoButtonsVm.MessageBoxTwoButtonsResultEnum.Command2 Then
+                ElseIf btnresult = MessageBoxTwoButtonsVm.MessageBoxTwoButtonsResultEnum.Button2 Then
                     StartCreatingUserRightsReport(collectionUsers)
                 End If
             End If

@@ -176,7 +176,7 @@ Namespace UserManagement.ViewModel
                     ' Adding and copying users, adding user groups, reporting rights, editing the
                     ' address config and entering a new password are always enabled. The other
                     ' commands depend on their own can-execute functions.
-                    _addUserCommand = New ViewModelCommand(Of UserManagementVM)(Me, Function() True, Sub() AddUser())
+                    _addUserCommand = New ViewModelCommand(Of UserManagementVM)(Me, Function() True, Sub() ExecuteAddUserCommand())
                 End If
 
                 Return _addUserCommand
@@ -186,7 +186,7 @@ Namespace UserManagement.ViewModel
         Public ReadOnly Property CopyUserCommand As ICommand
             Get
                 If _copyUserCommand.IsNull() Then
-                    _copyUserCommand = New ViewModelCommand(Of UserManagementVM)(Me, Function() True, Sub() CopyUser())
+                    _copyUserCommand = New ViewModelCommand(Of UserManagementVM)(Me, Function() True, Sub() ExecuteCopyUserCommand())
                 End If
 
                 Return _copyUserCommand
@@ -196,7 +196,7 @@ Namespace UserManagement.ViewModel
         Public ReadOnly Property AddUserGroupCommand As ICommand
             Get
                 If _addUserGroupCommand.IsNull() Then
-                    _addUserGroupCommand = New ViewModelCommand(Of UserManagementVM)(Me, Function() True, Sub() AddUserGroup())
+                    _addUserGroupCommand = New ViewModelCommand(Of UserManagementVM)(Me, Function() True, Sub() ExecuteAddUserGroupCommand())
                 End If
 
                 Return _addUserGroupCommand
@@ -206,7 +206,7 @@ Namespace UserManagement.ViewModel
         Public ReadOnly Property DeleteCommand As ICommand
             Get
                 If _deleteCommand.IsNull() Then
-                    _deleteCommand = New ViewModelCommand(Of UserManagementVM)(Me, Function() DeleteCanExecute(), Sub() Delete())
+                    _deleteCommand = New ViewModelCommand(Of UserManagementVM)(Me, Function() DeleteCommandVisible(), Sub() ExecuteDeleteCommand())
                 End If
 
                 Return _deleteCommand
@@ -216,7 +216,7 @@ Namespace UserManagement.ViewModel
         Public ReadOnly Property DeleteStileCommand As ICommand
             Get
                 If _deleteStileCommand.IsNull() Then
-                    _deleteStileCommand = New ViewModelCommand(Of UserManagementVM)(Me, Function() DeleteStileCanExecute(), Sub() DeleteStile())
+                    _deleteStileCommand = New ViewModelCommand(Of UserManagementVM)(Me, Function() DeleteStileCommandVisible(), Sub() ExecuteDeleteStileCommand())
                 End If
 
                 Return _deleteStileCommand
@@ -226,7 +226,7 @@ Namespace UserManagement.ViewModel
         Public ReadOnly Property AddGroupCommand As ICommand
             Get
                 If _addGroupCommand.IsNull() Then
-                    _addGroupCommand = New ViewModelCommand(Of UserManagementVM)(Me, Function() AddGroupCanExecute(), Sub() AddGroup())
+                    _addGroupCommand = New ViewModelCommand(Of UserManagementVM)(Me, Function() AddGroupCanExecute(), Sub() ExecuteAddGroupCommand())
                 End If
 
                 Return _addGroupCommand
@@ -238,7 +238,7 @@ Namespace UserManagement.ViewModel
                 If _addUserToUserGroup.IsNull() Then
                     ' Whether this command is available is decided by AddUserToCollections, and
                     ' AddUserToGroup runs it.
-                    _addUserToUserGroup = New ViewModelCommand(Of UserManagementVM)(Me, Function() AddUserToCollections(), Sub() AddUserToGroup())
+                    _addUserToUserGroup = New ViewModelCommand(Of UserManagementVM)(Me, Function() AddUserToCollections(), Sub() ExecuteAddToUserGroupCommand())
                 End If
 
                 Return _addUserToUserGroup
@@ -248,7 +248,7 @@ Namespace UserManagement.ViewModel
         Public ReadOnly Property RemoveGroupCommand As ICommand
             Get
                 If _removeGroupCommand.IsNull() Then
-                    _removeGroupCommand = New ViewModelCommand(Of UserManagementVM)(Me, Function() RemoveGroupCanExecute(), Sub() RemoveGroup())
+                    _removeGroupCommand = New ViewModelCommand(Of UserManagementVM)(Me, Function() VisibleRemoveGroupCommand(), Sub() RemoveGroup())
                 End If
 
                 Return _removeGroupCommand
@@ -258,7 +258,7 @@ Namespace UserManagement.ViewModel
         Public ReadOnly Property DeleteGroupCollectionCommand As ICommand
             Get
                 If _deleteGroupCollectionCommand.IsNull() Then
-                    _deleteGroupCollectionCommand = New ViewModelCommand(Of UserManagementVM)(Me, Function() DeleteGroupCollectionCanExecute(), Sub() DeleteGroupCollection())
+                    _deleteGroupCollectionCommand = New ViewModelCommand(Of UserManagementVM)(Me, Function() DeleteGroupCollectionCanExecute(), Sub() ExecuteDeleteGroupCollectionCommand())
                 End If
 
                 Return _deleteGroupCollectionCommand
@@ -268,7 +268,7 @@ Namespace UserManagement.ViewModel
         Public ReadOnly Property ReportUserRightsCommand As ICommand
             Get
                 If _reportUserRightsCommand.IsNull() Then
-                    _reportUserRightsCommand = New ViewModelCommand(Of UserManagementVM)(Me, Function() True, Sub() ReportUserRights())
+                    _reportUserRightsCommand = New ViewModelCommand(Of UserManagementVM)(Me, Function() True, Sub() ExecuteReportUserRightsCommand())
                 End If
 
                 Return _reportUserRightsCommand
@@ -278,7 +278,7 @@ Namespace UserManagement.ViewModel
         Public ReadOnly Property RenameGroupCollectionCommand As ICommand
             Get
                 If _renameGroupCollectionCommand.IsNull() Then
-                    _renameGroupCollectionCommand = New ViewModelCommand(Of UserManagementVM)(Me, Function() RenameCanExecute(), Sub() Rename())
+                    _renameGroupCollectionCommand = New ViewModelCommand(Of UserManagementVM)(Me, Function() RenameCanExecute(), Sub() ExecuteRenameGroupCollectionCommand())
                 End If
 
                 Return _renameGroupCollectionCommand
@@ -288,7 +288,7 @@ Namespace UserManagement.ViewModel
         Public ReadOnly Property UserCollectionCommand As ICommand
             Get
                 If _userCollectionCommand.IsNull() Then
-                    _userCollectionCommand = New ViewModelCommand(Of UserManagementVM)(Me, Function() AddGroupCollectionCanExecute(), Sub() AddGroupCollection())
+                    _userCollectionCommand = New ViewModelCommand(Of UserManagementVM)(Me, Function() AddGroupCollectionCanExecute(), Sub() ExecuteUserCollectionCommand())
                 End If
 
                 Return _userCollectionCommand
@@ -298,7 +298,7 @@ Namespace UserManagement.ViewModel
         Public ReadOnly Property ArchiveGroupCollectionCommand As ICommand
             Get
                 If _archiveGroupCollectionCommand.IsNull() Then
-                    _archiveGroupCollectionCommand = New ViewModelCommand(Of UserManagementVM)(Me, Function() ArchiveGroupCollectionCanExecute(), Sub() ArchiveGroupCollection())
+                    _archiveGroupCollectionCommand = New ViewModelCommand(Of UserManagementVM)(Me, Function() ArchiveGroupCollectionCanExecute(), Sub() ExecuteArchiveCollectionCommand())
                 End If
 
                 Return _archiveGroupCollectionCommand
@@ -308,7 +308,7 @@ Namespace UserManagement.ViewModel
         Public ReadOnly Property EditAddressConfigCommand As ICommand
             Get
                 If _editAddressConfigCommand.IsNull() Then
-                    _editAddressConfigCommand = New ViewModelCommand(Of UserManagementVM)(Me, Function() True, Sub() EditAddressConfig())
+                    _editAddressConfigCommand = New ViewModelCommand(Of UserManagementVM)(Me, Function() True, Sub() ExecuteEditAddressConfigCommand())
                 End If
 
                 Return _editAddressConfigCommand
@@ -318,7 +318,7 @@ Namespace UserManagement.ViewModel
         Public ReadOnly Property NewPasswordCommand As ICommand
             Get
                 If _newPasswordCommand.IsNull() Then
-                    _newPasswordCommand = New ViewModelCommand(Of UserManagementVM)(Me, Function() True, Sub() TypeNewPassword())
+                    _newPasswordCommand = New ViewModelCommand(Of UserManagementVM)(Me, Function() True, Sub() ExecuteNewPasswordCommand())
                 End If
 
                 Return _newPasswordCommand
