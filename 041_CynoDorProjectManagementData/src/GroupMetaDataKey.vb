@@ -59,4 +59,5 @@ Public Enum GroupMetaDataKey
 	' Names 036 (CynoDor.Management) uses.
 	RibbonTabText
 	RibbonGroupSearch
+	ExportDataFileFilter
 End Enum

@@ -91,8 +91,8 @@ Public Class ImportDlg
             dlg = New FilePathWindow(model)
         End If
 
-        If TypeOf model Is DbLinkSourceFromDbPath Then
-            Dim modelSource = CType(model, DbLinkSourceFromDbPath)
+        If TypeOf CObj(model) Is DbLinkSourceFromDbPath Then
+            Dim modelSource = CType(CObj(model), DbLinkSourceFromDbPath)
             Dim DbPath As ProjectManagementData.DatabasePath = ProjectManagementData.DatabasePath.CreateDatabasePath(modelSource.DatabasePathId, modelSource.Name, modelSource.ServerName, modelSource.DatabaseName)
             DbPath.DatabaseType = modelSource.DbType
             DbPath.DSN = modelSource.DSN

@@ -167,39 +167,39 @@ Public Class Exporter
             sourceGroup.Table.LazyLoad
 
             If Settings.DoExportGroup Then
-                For Each tab In sourceGroup.Table
-                    If tab.DisplayName.ContainsIC("_Styles_V") Then Continue For
+                For Each tbl In sourceGroup.Table
+                    If tbl.DisplayName.ContainsIC("_Styles_V") Then Continue For
 
-                    tab.FilePathReference.LazyLoad
-                    Dim tableXml As Xml.Table = New Xml.Table(tab.TableID.ToString, tab.NameInternal, tab.FileName)
+                    tbl.FilePathReference.LazyLoad
+                    Dim tableXml As Xml.Table = New Xml.Table(tbl.TableID.ToString, tbl.NameInternal, tbl.FileName)
                     ' A table is either file based, with a file name and network path, or database
                     ' based, with a database path. A table with neither keeps only what the
                     ' constructor set.
-                    If tab.FilePath IsNot Nothing Then
-                        tableXml.Filepath = tab.FileName
-                        tableXml.Networkpath = tab.FilePath.NetworkPath
+                    If tbl.FilePath IsNot Nothing Then
+                        tableXml.Filepath = tbl.FileName
+                        tableXml.Networkpath = tbl.FilePath.NetworkPath
                     Else
-                        tab.DatabasePathReference.LazyLoad
-                        If tab.DatabasePath.IsNotNull Then
-                            tableXml.Set(tab.DatabasePath)
+                        tbl.DatabasePathReference.LazyLoad
+                        If tbl.DatabasePath.IsNotNull Then
+                            tableXml.Set(tbl.DatabasePath)
                         End If
                     End If
                     ' The alias falls back to the internal name when it is empty.
-                    tableXml.Aliasname = If(tab.AliasInternal.IsNotEmpty, tab.AliasInternal, tab.NameInternal)
-                    tableXml.Schema = tab.Schema
-                    tableXml.Style = tab.Style
-                    tableXml.Thematic = tab.Thematic
-                    tableXml.Order = tab.Order
-                    tableXml.HideFlag = tab.Hide.ToString
-                    tableXml.ReadOnlyFlag = tab.ReadOnly.ToString
+                    tableXml.Aliasname = If(tbl.AliasInternal.IsNotEmpty, tbl.AliasInternal, tbl.NameInternal)
+                    tableXml.Schema = tbl.Schema
+                    tableXml.Style = tbl.Style
+                    tableXml.Thematic = tbl.Thematic
+                    tableXml.Order = tbl.Order
+                    tableXml.HideFlag = tbl.Hide.ToString
+                    tableXml.ReadOnlyFlag = tbl.ReadOnly.ToString
 
                     tableXml.TableMetadatas = New TableMetadatas With {.TableMetadata = New List(Of TableMetadata)}
                     tableXml.ColumnMetadatas = New ColumnMetadatas With {.ColumnMetadatas = New List(Of ColumnMetadata)}
                     tableXml.ColumnInfos = New ColumnInfos With {.ColumnInfos = New List(Of ColumnInfo)}
 
-                    GetXmlSubtreeWithTableMetaData(tableXml, tab)
-                    GetXmlSubtreeWithColumnInfo(tableXml, tab)
-                    GetXmlSubtreeWithColumnMetaData(tableXml, tab)
+                    GetXmlSubtreeWithTableMetaData(tableXml, tbl)
+                    GetXmlSubtreeWithColumnInfo(tableXml, tbl)
+                    GetXmlSubtreeWithColumnMetaData(tableXml, tbl)
 
                     parentNodeWithGroup.Tables.Tables.Add(tableXml)
                 Next
