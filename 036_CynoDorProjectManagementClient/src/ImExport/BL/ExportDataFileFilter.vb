@@ -1,7 +1,7 @@
 Imports System.Collections.ObjectModel
 Imports System.IO
 Imports CynoDor.Project.ManagementData
-Imports CynoDor.SharedUI.ViewModel
+Imports System.ComponentModel
 
 Namespace ImExport.BL
   ''' <summary>
@@ -11,7 +11,9 @@ Namespace ImExport.BL
   ''' The entries are kept as the group's metadata (ExportDataFileFilter, separated by "|").
   ''' </summary>
   Public Class ExportDataFileFilter
-    Inherits ViewModelBase
+    Implements INotifyPropertyChanged
+
+    Public Event PropertyChanged As PropertyChangedEventHandler Implements INotifyPropertyChanged.PropertyChanged
 
     Private ReadOnly _group As Group
 
@@ -31,7 +33,7 @@ Namespace ImExport.BL
     End Property
 
     Public Sub RefreshFilterDisplay()
-      RaisePropertyChanged("FilterDisplay")
+      RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs("FilterDisplay"))
     End Sub
 
     ''' <summary>
@@ -92,7 +94,9 @@ Namespace ImExport.BL
   ''' One file pattern of the data file filter.
   ''' </summary>
   Public Class ExportDataFileFilterEntry
-    Inherits ViewModelBase
+    Implements INotifyPropertyChanged
+
+    Public Event PropertyChanged As PropertyChangedEventHandler Implements INotifyPropertyChanged.PropertyChanged
 
     Public Sub New(entry As String)
       Me.Entry = entry
@@ -105,7 +109,7 @@ Namespace ImExport.BL
       End Get
       Set(value As String)
         _entry = value
-        RaisePropertyChanged("Entry")
+        RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs("Entry"))
       End Set
     End Property
 
