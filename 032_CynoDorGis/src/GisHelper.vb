@@ -5,11 +5,6 @@
 Public Module GisHelper
 
     ''' <summary>
-    ''' Name of CynoDor's MapBasic application in MapInfo (as 029's Gis/MapInfo/Application.cs names it).
-    ''' </summary>
-    Public Const CynoDorName As String = "CynoDor"
-
-    ''' <summary>
     ''' MapInfo's selection table.
     ''' </summary>
     Public Const TblSelectionMi As String = MapInfo.Common.SelectionName
