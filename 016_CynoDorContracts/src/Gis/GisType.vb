@@ -70,6 +70,9 @@ Namespace Gis
 			PostGis
 			''' <summary> Normal table in SQLite </summary>
 			SQLite
+			''' <summary> The names 041 (DatabasePath, ColumnInfo) uses: Sql for SQL Server, Task for task tables </summary>
+			Sql = SQLServer
+			Task = 110
 			''' <summary> Table type is unknown </summary>
 			Unknown = 100
 		    ' Names the GIS layer (031/032) uses; a provider's tables report its own (SQL Server Base, Oracle DbTable, PostGIS BasisTable)
