@@ -6,22 +6,10 @@ using System.Linq;
 namespace CynoDor.Extensions
 {
     /// <summary>
-    /// Dictionary, DataTable, DataSet and list helpers CynoDor.Gis (032) calls and no part holds.
+    /// DataTable, DataSet, DataRow and list helpers CynoDor.Gis (032) calls and no part holds.
     /// </summary>
     public static class GisLayerExtensions
     {
-        /// <summary>The value of the key, or the type's default when the key is missing.</summary>
-        public static TValue GetValue<TKey, TValue>(this IDictionary<TKey, TValue> dict, TKey key)
-        {
-            return dict.TryGetValue(key, out var value) ? value : default(TValue);
-        }
-
-        /// <summary>Adds the key or replaces its value.</summary>
-        public static void SetValue<TKey, TValue>(this IDictionary<TKey, TValue> dict, TKey key, TValue value)
-        {
-            dict[key] = value;
-        }
-
         /// <summary>Removes the column when the table has it; returns the table.</summary>
         public static DataTable RemoveColumn(this DataTable dt, string columnName)
         {
