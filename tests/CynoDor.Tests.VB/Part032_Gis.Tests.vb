@@ -439,4 +439,32 @@ Set Legend
         Assert.Equal({"id", "name"}, dt.Columns.Cast(Of DataColumn)().Select(Function(c) c.ColumnName))
     End Sub
 
+    <Fact>
+    Public Sub Data_AddTable_CreatesATabFileFromADataTableAndWritesItsRows()
+        ComMapInfo()
+        Dim data As New CynoDor.Gis.MapInfo.Data()
+        ' MapInfo has a table Punkte open: it is closed, made anew from the DataTable and opened again.
+        StandInMapInfo.Tables.Add("Punkte", New Global.MapInfo.StandInTable())
+        With StandInMapInfo.EvalValues
+            .Add("TableInfo(Punkte, 6)", "F")
+            .Add("TableInfo(Punkte, 4)", "2")
+            .Add("ColumnInfo(Punkte,COL1,1)", "Nr")
+            .Add("ColumnInfo(Punkte,COL2,1)", "Name")
+        End With
+        Dim dt As New DataTable("Punkte")
+        dt.Columns.Add("Nr", GetType(Integer))
+        dt.Columns.Add("Name", GetType(String)).MaxLength = 12
+        dt.Rows.Add(7, "Schacht ""7""")
+        Dim tabPath = Path.Combine(Path.GetTempPath(), "Punkte.tab")
+
+        data.AddTable(dt, New IGisData.ITable.TableParams With {.Path = tabPath, .Hide = True})
+        Assert.Equal({"Do: Close Table Punkte Interactive",
+                      $"Do: Create Table Punkte (Nr Integer, Name Char(12)) File ""{tabPath}""",
+                      "Do: INSERT INTO Punkte ( Nr, Name) VALUES ( 7, ""Schacht """"7"""""")" & vbCrLf,
+                      "Do: COMMIT Table Punkte Interactive",
+                      "Do: Close Table Punkte Interactive",
+                      $"Do: Open Table ""{tabPath}"" As Punkte Hide "}, Sent().Where(Function(l) l.StartsWith("Do: ")))
+        Assert.Equal(DataRowState.Unchanged, dt.Rows(0).RowState)
+    End Sub
+
 End Class
