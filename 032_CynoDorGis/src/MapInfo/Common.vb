@@ -15,6 +15,9 @@ Namespace MapInfo
     ''' </summary>
     Public Class Common
         Implements IGisCommon
+        ' IGisCommon (016) holds HandleQuotes and IsInitialized; the other members were written against a contract
+        ' version that is not in the repo and stand as plain members. The COM types come from CynoDor.Interop.MI17,
+        ' the interop the rest of the layer (Application, Data) uses.
 
         ''' <summary>
         ''' Shared, so every instance uses one connection. Init only searches while it is Nothing,
