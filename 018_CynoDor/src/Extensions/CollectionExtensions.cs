@@ -46,14 +46,6 @@ namespace CynoDor.Extensions
             return list == null || !list.Any();
         }
 
-        /// <summary>
-        /// The value stored under the key, or the type's default when the key is missing (029 SelectionNameManager).
-        /// </summary>
-        public static TValue GetValue<TKey, TValue>(this IDictionary<TKey, TValue> dictionary, TKey key)
-        {
-            return dictionary.TryGetValue(key, out var value) ? value : default(TValue);
-        }
-
         public static bool IsEmpty<T>(this IEnumerable<T> list)
         {
             return IsNullOrEmpty(list);

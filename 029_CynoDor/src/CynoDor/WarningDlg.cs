@@ -62,10 +62,19 @@ namespace CynoDor
             Application.EnableVisualStyles();
             // The arrow bitmaps are read from resources in the assembly of ThreadExceptionDialog.
             // MakeTransparent treats the colour of their lower-left pixel as transparent.
-            _expandImage = new Bitmap(typeof(ThreadExceptionDialog), "down.bmp");
-            _expandImage.MakeTransparent();
-            _collapseImage = new Bitmap(typeof(ThreadExceptionDialog), "up.bmp");
-            _collapseImage.MakeTransparent();
+            try
+            {
+                _expandImage = new Bitmap(typeof(ThreadExceptionDialog), "down.bmp");
+                _expandImage.MakeTransparent();
+                _collapseImage = new Bitmap(typeof(ThreadExceptionDialog), "up.bmp");
+                _collapseImage.MakeTransparent();
+            }
+            catch (System.IO.FileNotFoundException)
+            {
+                // Mono's System.Windows.Forms holds no down.bmp/up.bmp: there the arrows are blank.
+                _expandImage = new Bitmap(16, 16);
+                _collapseImage = new Bitmap(16, 16);
+            }
             InitializeComponent();
             // This must run after InitializeComponent, because PbImage does not exist before it.
             // _iconType starts as Errors, so the error icon shows until IconTyp is set.

@@ -30,6 +30,12 @@ namespace CynoDor.Fehler
 		}
 
 
+		/// <summary>
+		/// SMTP-Server der Fehlermail (eine Einstellung, z. B. 127.0.0.1 für einen Server auf diesem Rechner).
+		/// </summary>
+		public static string SmtpHost { get; set; } = "smtp.vendor.example";
+		public static int SmtpPort { get; set; } = 25;
+
 		[DefaultValue(-1)]
 		public int Status {
 			get { return _status;}
@@ -49,7 +55,7 @@ namespace CynoDor.Fehler
 				// catch block and Status stays at -1.
 				Attachment attachment = new Attachment(_protocolFile);
 				message.Attachments.Add(attachment);
-				SmtpClient client = new SmtpClient("smtp.vendor.example");
+				SmtpClient client = new SmtpClient(SmtpHost, SmtpPort);
 				client.Send(message);
 			    Status = 0;
 			} catch (Exception ex) {

@@ -190,9 +190,10 @@ namespace CynoDor.Tools
                             if (System.IO.File.Exists(f))
                             {
                                 // Each path must start with rootDirectory. A shorter path makes
-                                // Remove throw, and that file is recorded as failed.
+                                // Remove throw, and that file is recorded as failed. The file keeps
+                                // its path below rootDirectory in the archive.
                                 string newFileName = f.Remove(0, rootDirectory.Length);
-                                zip1.AddFile(f, newFileName);
+                                zip1.AddFile(f, Path.GetDirectoryName(newFileName));
                             }
                             else
                             {
