@@ -233,6 +233,13 @@ Namespace Gis
                 Direct
                 DirectWithCache
                 NoOpen
+                ' Names the GIS layer (031/032) uses
+                Tab = Link
+                Server = Direct
+                CachedView = DirectWithCache
+                ' Name 040 (StyleBL) uses
+                Live = Direct
+                View = NoOpen
             End Enum
 
             ''' <summary>
@@ -242,12 +249,16 @@ Namespace Gis
                 NoCollisopn
                 ApplyUpdates
                 DiscardUpdates
+                ' Names the GIS layer (031/032) uses
+                FileOnly = 3
             End Enum
 
             Enum ConvertObjects
                 [On]
                 [Off]
                 Interactive
+                ' Names the GIS layer (031/032) uses
+                RefVisible = 3
             End Enum
 
             '----------------------------------------------------
@@ -345,6 +356,28 @@ Namespace Gis
                     DbTypeTime
                     <Description("datetime")>
                     DbTypeDateTime
+                    ' Names the GIS layer (031/032) uses
+                    caDtText = DbTypeString
+                    caDtDecimal = DbTypedBaseDecimal
+                    caDtInteger = DbTypeInt
+                    caDtSmallInteger = DbTypeSmallInt
+                    caDtDate = DbTypeDate
+                    caDtLogical = DbTypeBoolean
+                    caDtGraphic = DbTypeFeatureGeometry
+                    caDtFloat = DbTypeDouble
+                    caDtTime = DbTypeTime
+                    caDtDateTime = DbTypeDateTime
+                    [String] = DbTypeString
+                    [Decimal] = DbTypedBaseDecimal
+                    [Double] = DbTypeDouble
+                    [Integer] = DbTypeInt
+                    [Long] = 100
+                    [Date] = DbTypeDate
+                    [DateTime] = DbTypeDateTime
+                    [Boolean] = DbTypeBoolean
+                    Geometry = DbTypeFeatureGeometry
+                    BinaryObject = DbTypeBinary
+                    Undefined = 101
                 End Enum
 
                 Function ExecuteScalarAggregateString(funktion As AggregateFunction) As String
@@ -399,11 +432,11 @@ Namespace Gis
             Function Column(index As Integer) As IColumn
 
             Function GetDataTable() As DataTable
-            Function GetDataTable(colList As String()) As DataTable
+            Function GetDataTable(ParamArray colList As String()) As DataTable
             Function GetDataTable(colList As List(Of String)) As DataTable
             Function GetDataTable(colList As List(Of String), sqlWhere As String) As DataTable
             Function GetDataTable(startRowId As Integer, endRowId As Integer) As DataTable
-            Function GetDataTable(startRowId As Integer, endRowId As Integer, colList As String()) As DataTable
+            Function GetDataTable(startRowId As Integer, endRowId As Integer, ParamArray colList As String()) As DataTable
             Function GetDataTable(startRowId As Integer, endRowId As Integer, colList As List(Of String)) As DataTable
             Function GetDataTable(startRowId As Integer, endRowId As Integer, colList As List(Of String), sqlWhere As String) As DataTable
 

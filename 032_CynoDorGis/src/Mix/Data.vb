@@ -1,7 +1,9 @@
 Imports CynoDor.Contracts.Gis
 Imports CynoDor.Contracts.Gis.IGis
-Imports CynoDor.Contracts.Gis.IGisData
-Imports CynoDor.Contracts.Data.Tables.ILink
+' (VB imports no interface: its nested types the file uses are imported by alias)
+Imports ITable = CynoDor.Contracts.Gis.IGisData.ITable
+Imports LinkInfo = CynoDor.Contracts.Data.Tables.ILink.LinkInfo
+Imports LinkVerbindung = CynoDor.Contracts.Data.Tables.ILink.LinkVerbindung
 Imports CynoDor.Project.Contracts
 Imports CynoDor.Contracts
 Imports CynoDor.Extensions
@@ -727,7 +729,7 @@ Public Class Data
         'Einmal vorher hier die Execute command ausführen
         Dim success As Boolean
 
-        For Each gis In TableManager.GetGisList.Where(Function(g) g.GetTableType.IsDb)
+        For Each gis As IGisData In TableManager.GetGisList.Where(Function(g) g.GetTableType.IsDb)
             Try
                 success = gis.Execute(FixCommand(command), showErrMsg)
                 Return success
@@ -768,7 +770,7 @@ Public Class Data
     Public Overrides Function ExecuteScalar(ByVal command As String, Optional showErrMsg As Boolean = True) As String
         Globals.Info.Protocol.Write(New CynoDor.[Shared].[Error].Base.Info(New Exception($"MixDataGis.ExecuteScalar is Obsolete! Command: {command}")))
 
-        For Each gis In TableManager.GetGisList.Where(Function(g) g.GetTableType.IsDb)
+        For Each gis As IGisData In TableManager.GetGisList.Where(Function(g) g.GetTableType.IsDb)
             Try
                 Return gis.ExecuteScalar(FixCommand(command), showErrMsg)
             Catch ex As Exception

@@ -48,6 +48,14 @@ Namespace Data.Tables
     ''' display text, not a value.
     ''' </summary>
     Enum LinkVerbindung
+      ' The link kinds of the developer configuration's Link table as 041 Config.Tables.GcfLink parses them by name
+      ÜberTab = 15
+      VerbindungÜber = 16
+      ExterneVerknüpfung = 17
+      Verknüpfungsverweis = 18
+      Rating = 19
+      List = 20
+      Einzellink = 21
       <Description("=")>
       Join = 0
       <Description("Mehrfachverküpfung")>
@@ -66,6 +74,37 @@ Namespace Data.Tables
       Base = 7
       <Description("überlappt")>
       Overlaps = 8
+        ' Link kinds the GIS layer (031/032) uses by these names (each its own query)
+        Tabellen_Verbindung = 100
+        Tabellarisch = 101
+        EqualValue = 102
+        StrengGleich = 103
+        Tabellen_Ueberlappung = 104
+        Überlappen = 105
+        Überlappen_oder_zu_Teil = 106
+        SchnittN = 107
+        SchnittS = 108
+        SchnittX = 109
+        KreuztNur = 110
+        UeberschneidetAnteilAnAll = 111
+        UeberschneidetAnteilAnAll1 = 112
+        CONTAINSVerbindung = 113
+        EnthaltenIn = 114
+        WITHINVerbindung = 115
+        Teilobjekt_von = 116
+        EnthaltAnteilFlaeche = 117
+        Sammelt_Teilobjekt = 118
+        AlleDS = 119
+        Auswahlhilfe = 120
+        ObjectLink = 121
+        [Nothing] = 122
+      ' The link kinds of the developer configuration's Link table (039 Config.Tables.ConfigLink parses them by name).
+      Auf = 9
+      Interlink = 10
+      Compound = 11
+      BackCompound = 12
+      Gemeinsam = 13
+      Nachfahre = 14
     End Enum
     ''' <summary>
     ''' Flags values combine bitwise. None (0) means no flag is set, and new members need distinct
