@@ -117,6 +117,20 @@ namespace CynoDor.Shared.Tools {
 				foreach (var table in tables)
 					Add(table);
 			}
+			/// <summary>
+			/// Adds the tables as worksheets, with or without a header row and the primary key columns (029 relation exporter).
+			/// </summary>
+			public void Add(IEnumerable<DataTable> tables, bool writeHeader, bool hidePrimaryKey) {
+				foreach (var table in tables) {
+					if (table == null) continue;
+					try {
+						SaveAsXlsx(Filename, table, WritingType.Append, writeHeader, hidePrimaryKey);
+					}
+					catch (Exception ex) {
+						new Error.Message().Show(ex);
+					}
+				}
+			}
 			public void OpenFile() {
 				if (!File.Exists(Filename)) return;
 				Process.Start(Filename);
