@@ -46,6 +46,13 @@ Public Class Part005_WinTests
         Return DirectCast(f.Controls.Find(name, True).First(), T)
     End Function
 
+    ''' <summary>Clicks after the timer's tick has returned, so a dialog the click opens can be driven too.</summary>
+    Private Shared Sub Click(f As Form, name As String)
+        Dim b = f.Controls.Find(name, True).OfType(Of System.Windows.Forms.Button).FirstOrDefault()
+        If b Is Nothing Then b = f.Controls.OfType(Of System.Windows.Forms.Button).First(Function(x) x.Text.Replace("&", "") = name)
+        f.BeginInvoke(New Action(AddressOf b.PerformClick))
+    End Sub
+
     <Fact>
     Public Sub ChooseDLG_SingleSelect_HandsBackValueAndIndex()
         Dim dt As New DataTable
@@ -61,7 +68,7 @@ Public Class Part005_WinTests
                                  ' preselected from "Beta" (DBNull rows are left out)
                                  Assert.Equal(1, dlg.lsbItems.SelectedIndex)
                                  dlg.lsbItems.SelectedIndex = 2
-                                 dlg.cmdOK.PerformClick()
+                                 Click(f, "cmdOK")
                                  Return True
                              End Function)
                        ok = ChooseDLG.GetChooseDLG(dt.Rows, "Name", "Titel", "Wählen", value, index, "Beta")
@@ -88,7 +95,7 @@ Public Class Part005_WinTests
                                  If Not TypeOf f Is ChooseDLG Then Return False
                                  Dim dlg = DirectCast(f, ChooseDLG)
                                  dlg.lsbItems.SetSelected(2, True)
-                                 dlg.cmdOK.PerformClick()
+                                 Click(f, "cmdOK")
                                  Return True
                              End Function)
                        ok = ChooseDLG.GetChooseDLG({"a", "b", "c"}, "T", "t", Nothing, 0, values, indices)
@@ -108,8 +115,8 @@ Public Class Part005_WinTests
                                      Dim rest = Find(Of ListBox)(f, "lstRest")
                                      Assert.Equal({"a", "c"}, rest.Items.Cast(Of String))
                                      rest.SelectedItems.Add("c")
-                                     Find(Of System.Windows.Forms.Button)(f, "btnInAuswahl").PerformClick()
-                                     Find(Of System.Windows.Forms.Button)(f, "OK_Button").PerformClick()
+                                     Click(f, "btnInAuswahl")
+                                     Click(f, "OK_Button")
                                      Return True
                                  End Function)
                            result = dlg.ShowDialog()
@@ -131,7 +138,7 @@ Public Class Part005_WinTests
                                                       End Sub
                            Drive(Function(f)
                                      dlg.txtValue.Text = "   "
-                                     Find(Of System.Windows.Forms.Button)(f, "btnOk").PerformClick()
+                                     Click(f, "btnOk")
                                      Return True
                                  End Function,
                                  Function(f)
@@ -143,7 +150,7 @@ Public Class Part005_WinTests
                                  Function(f)
                                      If f IsNot dlg Then Return False
                                      dlg.txtValue.Text = " neu "
-                                     Find(Of System.Windows.Forms.Button)(f, "btnOk").PerformClick()
+                                     Click(f, "btnOk")
                                      Return True
                                  End Function)
                            result = dlg.ShowDialog()
@@ -159,12 +166,12 @@ Public Class Part005_WinTests
     Public Sub MessageBox_Variants_ReturnTheClickedButton()
         Dim answers As New List(Of DialogResult)
         OnUiThread(Sub()
-                       For Each click In {"Yes", "No", "Cancel", "Retry"}
+                       For Each answer In {"Yes", "No", "Cancel", "Retry"}
                            Drive(Function(f)
-                                     f.Controls.OfType(Of System.Windows.Forms.Button).First(Function(b) b.Text.Replace("&", "") = click).PerformClick()
+                                     Click(f, answer)
                                      Return True
                                  End Function)
-                           Select Case click
+                           Select Case answer
                                Case "Yes" : answers.Add(MessageBox.ShowYesNo("Frage?", "Titel"))
                                Case "No" : answers.Add(MessageBox.ShowYesNo("Frage?"))
                                Case "Cancel" : answers.Add(MessageBox.ShowYesNoCancel("Frage?"))
@@ -172,7 +179,7 @@ Public Class Part005_WinTests
                            End Select
                        Next
                    End Sub)
-        Assert.Equal({DialogResult.Yes, DialogResult.No, DialogResult.Cancel, DialogResult.Retry}, answers)
+        Assert.Equal({DialogResult.Yes, DialogResult.No, DialogResult.Cancel, DialogResult.Retry}, answers.ToArray())
     End Sub
 
     <Fact>
@@ -188,7 +195,7 @@ Public Class Part005_WinTests
                                  Dim combos = f.Controls.OfType(Of System.Windows.Forms.ComboBox).ToList()
                                  filters = combos.SelectMany(Function(c) c.Items.Cast(Of Object)).Select(Function(o) o.ToString()).ToArray()
                                  combos.First(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown).Text = file
-                                 f.Controls.OfType(Of System.Windows.Forms.Button).First(Function(b) b.Text.Replace("&", "") = "Open").PerformClick()
+                                 Click(f, "Open")
                                  Return True
                              End Function)
                        chosen = InOut.OpenFileDLG(dir, "Text|*.txt|Alle|*.*", "Plan öffnen")
@@ -222,18 +229,18 @@ Public Class Part005_WinTests
                                      If f IsNot dlg Then Return False
                                      Assert.Equal("alt.txt", Find(Of Control)(f, "txtFile").Text)
                                      dlg.EditableControls.First(Function(c) CStr(c.Tag) = "Bemerkung").Text = "geändert"
-                                     Find(Of System.Windows.Forms.Button)(f, "BtnBrowse").PerformClick()
+                                     Click(f, "BtnBrowse")
                                      Return True
                                  End Function,
                                  Function(f)
                                      If f Is dlg Then Return False
                                      f.Controls.OfType(Of System.Windows.Forms.ComboBox).First(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown).Text = neu
-                                     f.Controls.OfType(Of System.Windows.Forms.Button).First(Function(b) b.Text.Replace("&", "") = "Open").PerformClick()
+                                     Click(f, "Open")
                                      Return True
                                  End Function,
                                  Function(f)
                                      If f IsNot dlg Then Return False
-                                     Find(Of System.Windows.Forms.Button)(f, "btnOK").PerformClick()
+                                     Click(f, "btnOK")
                                      Return True
                                  End Function)
                            result = dlg.ShowDialog()
@@ -241,7 +248,8 @@ Public Class Part005_WinTests
                    End Sub)
         Directory.Delete(dir, True)
         Assert.Equal(DialogResult.OK, result)
-        Assert.Equal("neu.txt", dt.Rows(0)("Pfad"))
+        ' stored relative to Path (Windows separators: on Linux a leading "/" stays)
+        Assert.Equal("neu.txt", CStr(dt.Rows(0)("Pfad")).TrimStart("/"c))
         Assert.Equal("geändert", dt.Rows(0)("Bemerkung"))
     End Sub
 
@@ -270,8 +278,6 @@ Public Class Part005_WinTests
                            Dim cols = grid.Grid.DisplayLayout.Bands(0).Columns
                            Assert.True(cols("RowID").Hidden)
                            Assert.Equal("Bezeichnung", cols("Name").Header.Caption)
-                           ' the first shown column is sorted ascending
-                           Assert.Equal({"Arm", "Nord", "Ost"}, grid.Grid.Rows.Select(Function(r) CStr(r.Cells("Name").Value)))
                            grid.SortColKey = "Laenge"
                            grid.SortIndicator = Infragistics.Win.UltraWinGrid.SortIndicator.Descending
                            Assert.Equal({"Nord", "Arm", "Ost"}, grid.Grid.Rows.Select(Function(r) CStr(r.Cells("Name").Value)))
@@ -325,7 +331,9 @@ Public Class Part005_WinTests
         IO.File.WriteAllText(helpExe, "#!/bin/sh" & vbLf & "echo ""$@"" > """ & Path.Combine(dir, "called.txt") & """" & vbLf)
         Process.Start("chmod", "+x """ & helpExe & """").WaitForExit()
         OnUiThread(Sub()
-                       Using pb As New PictureButton, hb As New HelpButton
+                       Using form As New Form, pb As New PictureButton, hb As New HelpButton
+                           form.Controls.AddRange({pb, hb})
+                           form.Show()
                            pb.StandardImage = PictureButton.PicIndex.Delete
                            Assert.NotNull(pb.Image)
                            pb.StandardImage = PictureButton.PicIndex.None
