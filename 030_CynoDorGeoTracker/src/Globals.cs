@@ -4,7 +4,7 @@ using System.IO;
 using CynoDor.Contracts;
 using CynoDor.Gis.MapInfo64;
 using CynoDor.GeoTracker.Types;
-using CynoDor.GeoTracker.Types.Data;
+using static CynoDor.GeoTracker.Types.Data;
 using CynoDor.GeoTracker.Views;
 using CynoDor.Project.Contracts.Debug;
 using CynoDor.Project.Contracts.Enums;
@@ -57,7 +57,7 @@ namespace CynoDor.GeoTracker
             GlobalsType = AppType.Ribbon;
             // Computed here and again in Init, because Init runs on an instance that already
             // exists.
-            IsDebug = this.UserSettings.DebugType != DebugType.Off;
+            IsDebug = this.UserSettings.DebugType != DebugType.None;
 
             // Services must be registered before any GetService call, including MessageBox.
             ServiceManager.RegisterDefaultServices();
@@ -82,7 +82,7 @@ namespace CynoDor.GeoTracker
             this.MiPro = miPro;
             this.MiGis = gis;
             this.Addin = addin;
-            this.IsDebug = this.UserSettings.DebugType != DebugType.Off;
+            this.IsDebug = this.UserSettings.DebugType != DebugType.None;
         }
 
         #endregion

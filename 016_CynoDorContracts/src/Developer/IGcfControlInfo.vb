@@ -55,6 +55,7 @@ Namespace Developer
             [Default] = 41
             SelectOnRowChange = 42
             RefreshParent = 43
+            Fields = 44
             ''' <summary>
             ''' CmdTarget through SpecialLink take 97 to 100, apart from the low range.
             ''' </summary>
@@ -62,6 +63,12 @@ Namespace Developer
             Command = 98
             SpecialAction = 99
             SpecialLink = 100
+            ' Funktion entries 041 GcfControlInfo reads: the link filter and the column headers
+            ConnFilter = 101
+            Ue = 102
+            ' Funktion entries 040 GroupInitBL reads: the attribute list's function name and link
+            ItemFunctionName = 103
+            ItemName = 104
         End Enum
 #End Region
 

@@ -69,6 +69,24 @@ namespace CynoDor.Extensions
             }
         }
 
+        /// <summary>
+        /// Converts the value to T with the given culture (e.g. numbers MapInfo returns in invariant form); null, DBNull
+        /// and values that do not convert give defaultValue.
+        /// </summary>
+        public static T ConvertTo<T>(this object value, T defaultValue, IFormatProvider provider)
+        {
+            if (IsNull(value))
+                return defaultValue;
+            try
+            {
+                return (T)Convert.ChangeType(value, Nullable.GetUnderlyingType(typeof(T)) ?? typeof(T), provider);
+            }
+            catch (Exception)
+            {
+                return defaultValue;
+            }
+        }
+
         public static string ConvertToString(this object value, string defaultValue = "")
         {
             return ConvertTo(value, defaultValue);
@@ -146,6 +164,20 @@ namespace CynoDor.Extensions
         {
             column.Caption = caption;
             column.MaxLength = maxLength;
+        }
+
+        /// <summary>
+        /// Copies the values of source's public properties onto the writable properties of target with the same name and
+        /// a fitting type (e.g. from a base-class instance onto a derived one).
+        /// </summary>
+        public static void CopyProperties(this object source, object target)
+        {
+            foreach (var sourceProperty in source.GetType().GetProperties())
+            {
+                var targetProperty = target.GetType().GetProperty(sourceProperty.Name);
+                if (sourceProperty.CanRead && sourceProperty.GetIndexParameters().Length == 0 && targetProperty != null && targetProperty.CanWrite && targetProperty.PropertyType.IsAssignableFrom(sourceProperty.PropertyType))
+                    targetProperty.SetValue(target, sourceProperty.GetValue(source, null), null);
+            }
         }
     }
 }
