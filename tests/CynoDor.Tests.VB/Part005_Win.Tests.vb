@@ -355,4 +355,46 @@ Public Class Part005_WinTests
         Assert.Contains("-Config CynoDor_Modul -TopicId 4711", args)
     End Sub
 
+    ''' <summary>A print dialog of the kind callers derive from BasePrintDLG (no printer here: the constructor that sets no margins).</summary>
+    Private Class PrintDLG
+        Inherits BasePrintDLG
+        Public Sub New()
+            MyBase.New(Nothing)
+            UltraPrintDocument1.DocumentName = "Kartei"
+        End Sub
+    End Class
+
+    <Fact>
+    Public Sub BasePrintDLG_PreviewToolsInGerman()
+        Dim caption As String = Nothing, tools As New List(Of String)
+        OnUiThread(Sub()
+                       Using dlg As New PrintDLG
+                           dlg.Show()
+                           dlg.PerformLayout()
+                           caption = dlg.Text
+                           Dim strip = dlg.Controls.OfType(Of Infragistics.Win.UltraWinToolbars.UltraToolbarsDockArea).First()
+                           tools.AddRange(strip.Items.Cast(Of ToolStripItem).Where(Function(i) i.Available).Select(Function(i) i.Text))
+                       End Using
+                   End Sub)
+        Assert.Equal("Druckvorschau Kartei", caption)
+        Assert.Contains("Drucken", tools)
+        Assert.Contains("&Schließen", tools)
+        Assert.DoesNotContain("Thumbnails", tools)
+        Assert.DoesNotContain("Miniaturansicht", tools)
+    End Sub
+
+    <Fact>
+    Public Sub ReportDLG_ShowsTheHandedReport()
+        Dim source As Object = Nothing
+        Dim doc As New CrystalDecisions.CrystalReports.Engine.ReportDocument With {.FileName = "Kartei.rpt"}
+        OnUiThread(Sub()
+                       Using dlg As New ReportDLG(doc)
+                           dlg.Show()
+                           dlg.InitReport()
+                           source = dlg.Controls.OfType(Of CrystalDecisions.Windows.Forms.CrystalReportViewer).First().ReportSource
+                       End Using
+                   End Sub)
+        Assert.Same(doc, source)
+    End Sub
+
 End Class
