@@ -10,7 +10,31 @@ namespace Infragistics.Win.UltraWinEditors
     {
         private Appearance _appearance = new Appearance();
 
-        public UltraTextEditor() { _appearance.Changed += AppearanceChanged; }
+        public UltraTextEditor()
+        {
+            _appearance.Changed += AppearanceChanged;
+            ButtonsRight = new EditorButtonsCollection(this, ButtonClicked);
+        }
+
+        public EditorButtonsCollection ButtonsRight { get; }
+        public EmbeddableElementDisplayStyle DisplayStyle { get; set; }
+        public IUIElementCreationFilter CreationFilter { get; set; }
+        public event EventHandler<EditorButtonEventArgs> EditorButtonClick;
+        public event EventHandler<BeforeEditorButtonDropDownEventArgs> BeforeEditorButtonDropDown;
+        /// <summary>Raised before the editor is left (Cancel keeps the focus).</summary>
+        public event EventHandler<BeforeExitEditModeEventArgs> BeforeExitEditMode;
+
+        public void CloseEditorButtonDropDowns() => ButtonsRight.CloseDropDowns();
+
+        private void ButtonClicked(EditorButtonBase button) => EditorButtonHelper.Click(this, button, EditorButtonClick, BeforeEditorButtonDropDown);
+
+        protected override void OnValidating(CancelEventArgs e)
+        {
+            var args = new BeforeExitEditModeEventArgs();
+            BeforeExitEditMode?.Invoke(this, args);
+            e.Cancel = args.Cancel;
+            base.OnValidating(e);
+        }
 
         public Appearance Appearance
         {
@@ -48,8 +72,47 @@ namespace Infragistics.Win.UltraWinEditors
         public void EndInit() { }
     }
 
+    internal static class EditorButtonHelper
+    {
+        /// <summary>A drop-down button opens its control unless BeforeEditorButtonDropDown cancels; any other raises EditorButtonClick.</summary>
+        internal static void Click(Control editor, EditorButtonBase button, EventHandler<EditorButtonEventArgs> click, EventHandler<BeforeEditorButtonDropDownEventArgs> beforeDropDown)
+        {
+            if (button is DropDownEditorButton dd)
+            {
+                if (dd.IsDroppedDown) { dd.CloseUp(); return; }
+                var e = new BeforeEditorButtonDropDownEventArgs(dd, editor);
+                beforeDropDown?.Invoke(editor, e);
+                if (!e.Cancel) dd.DropDown();
+            }
+            else click?.Invoke(editor, new EditorButtonEventArgs(button, editor));
+        }
+    }
+
     public class UltraComboEditor : System.Windows.Forms.ComboBox, ISupportInitialize
     {
+        public UltraComboEditor() { ButtonsRight = new EditorButtonsCollection(this, b => EditorButtonHelper.Click(this, b, EditorButtonClick, BeforeEditorButtonDropDown)); }
+
+        public EditorButtonsCollection ButtonsRight { get; }
+        public EmbeddableElementDisplayStyle DisplayStyle { get; set; }
+        public ButtonDisplayStyle DropDownButtonDisplayStyle { get; set; }
+        public IUIElementCreationFilter CreationFilter { get; set; }
+        public Appearance Appearance { get; set; } = new Appearance();
+        public Appearance ItemAppearance { get; set; } = new Appearance();
+        public bool ReadOnly { get => !Enabled; set => Enabled = !value; }
+        /// <summary>The chosen item's value (a ValueListItem's DataValue), else the text.</summary>
+        public object Value
+        {
+            get => SelectedItem is ValueListItem v ? v.DataValue : (object)Text;
+            set
+            {
+                foreach (var item in Items)
+                    if (Equals(item is ValueListItem v ? v.DataValue : item, value)) { SelectedItem = item; return; }
+                Text = Convert.ToString(value);
+            }
+        }
+        public event EventHandler<EditorButtonEventArgs> EditorButtonClick;
+        public event EventHandler<BeforeEditorButtonDropDownEventArgs> BeforeEditorButtonDropDown;
+
         /// <summary>Completes typed text from the list.</summary>
         public bool AutoComplete
         {

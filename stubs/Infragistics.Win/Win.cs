@@ -94,6 +94,15 @@ namespace Infragistics.Win
         public UIElement(Func<Point, UIElement> hitTest) : this((ISelectableItem)null) { _hitTest = hitTest; }
 
         public ISelectableItem SelectableItem { get; }
+        /// <summary>The element this one lies in.</summary>
+        public UIElement Parent { get; set; }
+
+        /// <summary>The nearest element around this one of the given type.</summary>
+        public UIElement GetAncestor(Type type)
+        {
+            for (var p = Parent; p != null; p = p.Parent) if (type.IsInstanceOfType(p)) return p;
+            return null;
+        }
 
         /// <summary>The element at a point in the control's coordinates, or Nothing.</summary>
         public UIElement ElementFromPoint(Point point) => _hitTest?.Invoke(point);
