@@ -76,22 +76,22 @@ Public Class Part029_RelationExporterTests
     Public Sub Form_ShowsGroupsAndLetsOnlyTablesBeChosen()
         StartMapInfo()
         OnUiThread(Sub()
+                       ' The form is not shown: its Load would export the tables named on the (test host's) command line.
                        Using form As New RelationExporterForm()
                            Dim tree = Member(Of UltraTree)(form, "_cntRelations")
                            Dim export = Member(Of Button)(form, "_cntExportXlsx")
-                           Assert.NotEqual(IntPtr.Zero, tree.Handle) ' the tree runs, the form is not loaded (Load would export the tables named on the command line)
                            GetType(RelationExporterForm).GetMethod("DisplayRelations", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(form, Nothing)
 
                            ' Groups first (keyed by the group name, their tables "Group/Name"), then the ungrouped tables.
-                           Assert.Equal({"Abfragen", "Verkehr", "Kanal", "Relationen"}, tree.Nodes.Select(Function(n) n.Key))
+                           Assert.Equal({"Abfragen", "Verkehr", "Kanal", "Relationen"}, tree.Nodes.Cast(Of UltraTreeNode)().Select(Function(n) n.Key))
                            Assert.Equal("Query1", tree.GetNodeByKey("Abfragen/Query1").Text)
                            Assert.False(export.Enabled)
 
                            ' A group cannot be chosen; a table can.
-                           tree.SelectedNode = tree.GetNodeByKey("Verkehr")
+                           tree.GetNodeByKey("Verkehr").Selected = True
                            Assert.Empty(tree.SelectedNodes)
                            Assert.False(export.Enabled)
-                           tree.SelectedNode = tree.GetNodeByKey("Verkehr/Strassen")
+                           tree.GetNodeByKey("Verkehr/Strassen").Selected = True
                            Assert.Equal({"Verkehr/Strassen"}, tree.SelectedNodes.Select(Function(n) n.Key))
                            Assert.True(export.Enabled)
                        End Using

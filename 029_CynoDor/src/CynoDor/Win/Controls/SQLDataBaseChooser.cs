@@ -3,6 +3,8 @@ using System;
 
 namespace CynoDor.Win.Controls
 {
+    // CynoDor.Win (005) has a namespace Fehler of its own: Fehler here is CynoDor.Fehler.
+    using Fehler = CynoDor.Fehler;
     [global::System.Runtime.InteropServices.ComVisible(false)]
     public class SQLDataBaseChooser : AbstractChooser
     {
