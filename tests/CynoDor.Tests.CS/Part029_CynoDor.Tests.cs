@@ -12,6 +12,7 @@ using CynoDor.Contracts.Data;
 using CynoDor.Fehler;
 using CynoDor.Gis;
 using CynoDor.Tools;
+using CynoDor.Win.Controls;
 using Message = CynoDor.Fehler.Message;
 using Xunit;
 
@@ -161,6 +162,47 @@ namespace CynoDor.Tests
                 }
                 return data.ToString();
             }
+        }
+
+        [Fact]
+        public void SQLServerConfigUC_SavesTheSettingsOfTheConnectionString()
+        {
+            var file = Path.Combine(_dir, "CynoDor.Config.xml");
+            var xml = new XmlINI(file);
+            xml.WriteString("SQL-Server", XmlINI.ElementnameSqlServer, "srv-alt");
+            bool okClicked = false;
+            OnUiThread(() =>
+            {
+                using (var form = new Form())
+                {
+                    var uc = new SQLServerConfigUC();
+                    form.Controls.Add(uc);
+                    form.Show();
+                    uc.ButtonOKClicked += () => okClicked = true;
+                    uc.Init(ref xml);
+                    Control Find(string name) => uc.Controls.Find(name, true)[0];
+                    Assert.Equal("srv-alt", Find("cmbServer").Text);
+                    Assert.True(((RadioButton)Find("rdoWin")).Checked); // no user name stored: Windows login
+
+                    Find("cmbServer").Text = "127.0.0.1";
+                    Find("cmbDatabase").Text = "kanal";
+                    ((RadioButton)Find("rdoSQL")).Checked = true;
+                    Find("txtUserID").Text = "gis";
+                    Find("txtPwd").Text = "geheim";
+                    ((System.Windows.Forms.Button)Find("btnOk")).PerformClick();
+                    form.Close();
+                }
+            });
+            Assert.True(okClicked);
+
+            // User and password are stored encrypted; decrypted they give the connection string.
+            var saved = new XmlINI(file);
+            var user = saved.GetString("SQL-Server", XmlINI.ElementnameSqlUserName, "");
+            Assert.NotEqual("gis", user);
+            var settings = new CynoDor.Data.SqlServer.SqlSettings(saved.GetString("SQL-Server", XmlINI.ElementnameSqlServer, ""),
+                saved.GetString("SQL-Server", XmlINI.ElementnameSqlDatabase, ""), Verschluesselung.EntschluesselDBMS(user),
+                Verschluesselung.EntschluesselDBMS(saved.GetString("SQL-Server", XmlINI.ElementnameSqlUserPassword, "")));
+            Assert.StartsWith("Data Source=127.0.0.1;Initial Catalog=kanal;User ID=gis;Password=geheim;", settings.SqlConnection.ConnectionString);
         }
 
         [Fact]

@@ -24,8 +24,17 @@ namespace CynoDor.Shared.Tools
         [DllImport("user32.dll")]
         private static extern IntPtr GetForegroundWindow();
 
-        [DllImport("user32.dll")]
-        public static extern IntPtr GetActiveWindow();
+        [DllImport("user32.dll", EntryPoint = "GetActiveWindow")]
+        private static extern IntPtr GetActiveWindowUser32();
+
+        /// <summary>
+        /// The active window of the calling thread; zero (no owner) where no user32 is (Mono outside Windows).
+        /// </summary>
+        public static IntPtr GetActiveWindow()
+        {
+            try { return GetActiveWindowUser32(); }
+            catch (TypeLoadException) { return IntPtr.Zero; }
+        }
 
         [DllImport("user32.dll")]
         private static extern int SetWindowLong(HandleRef hWnd, int nIndex, int dwNewLong);

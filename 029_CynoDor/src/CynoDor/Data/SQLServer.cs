@@ -15,7 +15,17 @@ namespace CynoDor.Data
         public static List<string> GetSqlServerList()
         {
             var result = new List<string>();
-            foreach (System.Data.DataRow row in SqlDataSourceEnumerator.Instance.GetDataSources().Rows)
+            System.Data.DataTable sources;
+            try
+            {
+                sources = SqlDataSourceEnumerator.Instance.GetDataSources();
+            }
+            catch (System.NotImplementedException)
+            {
+                // Mono has no SQL Server browsing: no server is listed, the name is typed in.
+                return result;
+            }
+            foreach (System.Data.DataRow row in sources.Rows)
             {
                 string instance = row["InstanceName"].ToString();
                 result.Add(string.IsNullOrEmpty(instance) ? row["ServerName"].ToString() : row["ServerName"] + "\\" + instance);
