@@ -107,7 +107,7 @@ namespace CynoDor.MapAndReport.Tools {
             Dictionary<string, string> replacements = new Dictionary<string, string> {
                 { "#Name#", baseFileName },
                 { "#Number#", currNum },
-                { "#Timestamp#", DateTime.Now.ToString("yyyy.MM.dd-hh.mm.ss.ff") }
+                { "#Timestamp#", DateTime.Now.ToString("yyyy.MM.dd-HH.mm.ss.ff") }
             };
 
             // Column keywords are resolved from the current object's values; duplicate matches are

@@ -11,7 +11,7 @@ using CynoDor.MapAndReport.Tools;
 using CynoDor.MapAndReport.Tools.SSRSExport;
 using CynoDor.MapAndReport.Tools.SSRSExport.Keyword;
 using CynoDor.Shared.Error;
-using MessageBox = CynoDor.Shared.Error.MessageBox;
+using MessageBox = CynoDor.Shared.Tools.MessageBox;
 
 namespace CynoDor.MapAndReport.ViewModels {
     /// <summary>
@@ -181,7 +181,7 @@ namespace CynoDor.MapAndReport.ViewModels {
                                                      ? _standardReportPath
                                                      : Path.GetDirectoryName(TemplateFilePath);
                 dialogService.DefaultExt = ".rdlc";
-                dialogService.Filter = "Reports (*.rdlc;*.rdl)|*.rdlc;*rdl";
+                dialogService.Filter = "Reports (*.rdlc;*.rdl)|*.rdlc;*.rdl";
 
                 if (dialogService.ShowDialog(MyView()) == true)
                 {
@@ -203,7 +203,7 @@ namespace CynoDor.MapAndReport.ViewModels {
                                                      ? _standardReportPath
                                                      : Path.GetDirectoryName(DataFilePath);
                 dialogService.DefaultExt = ".mdb";
-                dialogService.Filter = "Reports (*.mdb;*.accdb)|*.mdb;*accdb";
+                dialogService.Filter = "Reports (*.mdb;*.accdb)|*.mdb;*.accdb";
 
                 if (dialogService.ShowDialog(MyView()) == true)
                 {

@@ -9,12 +9,12 @@ using CynoDor.MapAndReport.Tools.Gis.Fehler;
 using CynoDor.MapAndReport.Tools.SSRSExport.Keyword;
 using CynoDor.Shared.Error;
 
-using CynoDor.Contracts.Gis.IGisData;
+using static CynoDor.Contracts.Gis.IGisData;
 using Microsoft.ReportingServices.RdlObjectModel;
 using CynoDor.Contracts.Gis.Geometry;
-using CynoDor.Gis.MapInfo.Application;
-using CynoDor.Contracts.Gis.IGisApplication;
-using CynoDor.Gis.MapInfo.Data;
+using static CynoDor.Gis.MapInfo.Application;
+using static CynoDor.Contracts.Gis.IGisApplication;
+using static CynoDor.Gis.MapInfo.Data;
 
 namespace CynoDor.MapAndReport.Tools.MapInfoExport
 {
@@ -345,7 +345,7 @@ namespace CynoDor.MapAndReport.Tools.MapInfoExport
         }
 
 
-        public void PrepareMapImages(ReportDefinition reportDefinition, List<Keyword.Prompt> prompts)
+        public void PrepareMapImages(ReportDefinition reportDefinition, List<Prompt> prompts)
         {
             if (UseSelection)
             {

@@ -2,7 +2,6 @@ using System;
 using System.Collections.Generic;
 using CynoDor.Contracts.Gis;
 using CynoDor.Shared;
-using CynoDor.Shared.ShellApplication;
 using CynoDor.Gis.MapInfo;
 
 namespace CynoDor.MapAndReport.Tools.MapInfoExport

@@ -359,6 +359,7 @@ namespace CynoDor.MapAndReport.Tools.SSRSExport
 
     /// <summary>
     /// Prompts are read lazily from every text run; enumerating twice scans the textboxes again.
+    /// Each report parameter is a prompt too (ReportExporter passes its value on).
     /// </summary>
     public IEnumerable<Prompt> GetPrompts()
     {
@@ -369,7 +370,8 @@ namespace CynoDor.MapAndReport.Tools.SSRSExport
             (e, textRun) => new {e, textRun})
           .SelectMany(e =>
             Keywords.GetPrompts(e.textRun.Value.ToString()),
-            (e, prompt) => prompt);
+            (e, prompt) => prompt)
+          .Concat(this.Definition.ReportParameters.Select(parameter => new PromptTextBox(parameter.Name)));
     }
 
     public IEnumerable<MapProperties> GetMapProperties(List<Prompt> prompts)

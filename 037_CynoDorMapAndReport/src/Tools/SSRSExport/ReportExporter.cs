@@ -166,10 +166,13 @@ namespace CynoDor.MapAndReport.Tools.SSRSExport {
             var repWriter = new ReportWriter();
             repWriter.Load( modRepPath );
 
-            // Parameters are cleared here and never refilled, so a template with report parameters
-            // fails the count check in IsReadyForExport.
+            // Report parameters take the value of the prompt with their name.
             repWriter.Parameters.Clear();
             repWriter.DataSources.Clear();
+
+            foreach (var parameter in ReportDefinition.Definition.ReportParameters) {
+                repWriter.Parameters.Add(new Microsoft.Reporting.WinForms.ReportParameter(parameter.Name, prompts.FirstOrDefault(p => p.Name == parameter.Name)?.Value));
+            }
 
             foreach (var dataTable in ReportDefinition.DataTables) {
                 repWriter.DataSources.Add(new Microsoft.Reporting.WinForms.ReportDataSource(dataTable.TableName, dataTable));
