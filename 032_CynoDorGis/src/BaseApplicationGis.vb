@@ -110,7 +110,7 @@ Public MustInherit Class BaseApplicationGis
     ''' Base class for implementation of IMapper interface.
     ''' </summary>
     <Serializable>
-    Protected Friend MustInherit Class BaseMapperInfo
+    Public MustInherit Class BaseMapperInfo
         Implements IMapper
         Public MustOverride ReadOnly Property CosmeticLayerName As String Implements IMapper.CosmeticLayerName
         Public MustOverride ReadOnly Property DistanceUnitShortName As String Implements IMapper.DistanceUnitShortName

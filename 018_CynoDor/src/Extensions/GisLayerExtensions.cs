@@ -16,11 +16,7 @@ namespace CynoDor.Extensions
             return dict.TryGetValue(key, out var value) ? value : default(TValue);
         }
 
-        /// <summary>Adds the key or replaces its value.</summary>
-        public static void SetValue<TKey, TValue>(this IDictionary<TKey, TValue> dict, TKey key, TValue value)
-        {
-            dict[key] = value;
-        }
+        // SetValue: CollectionExtensions holds it (same behaviour).
 
         /// <summary>Removes the column when the table has it; returns the table.</summary>
         public static DataTable RemoveColumn(this DataTable dt, string columnName)

@@ -665,7 +665,7 @@ Namespace MapInfo
             Return MiCommonGis.MiEval(kom, showErrMsg)
         End Function
 
-        Friend Sub CloseQueryTab()
+        Public Sub CloseQueryTab()
             MiCommonGis.CloseQueryTab()
         End Sub
 
@@ -999,7 +999,7 @@ Namespace MapInfo
         ''' <summary>
         ''' kartenfensterinfo. ruft direkt die mapbasics eval methode auf.
         ''' </summary>
-        Partial Friend Class MapperInfo
+        Partial Public Class MapperInfo
             Inherits BaseMapperInfo
             Private _enhanced As Boolean
             Private _enhancedSet As Boolean

@@ -74,7 +74,7 @@ namespace CynoDor.MapAndReport.Tools.MapInfoExport
 		/// <summary>
 		/// windowId defaults to -1 when no window is given.
 		/// </summary>
-		public MapImage(MapInfoExporter mapInfoExporter, Image image, MapProperties mapProperties = null,  int windowId = -1)
+		public MapImage(MapInfoExporter mapInfoExporter, Image image = null, MapProperties mapProperties = null,  int windowId = -1)
 		{
 			MapInfoExporter = mapInfoExporter;
 			Image = image;

@@ -447,7 +447,7 @@ namespace CynoDor.MapAndReport.Tools.MapInfoExport
                 foreach (var layerName in mapInfoImage.Layers.Names())
                 {
                     var layerTyp = mapInfoImage.Layer(layerName).Typ;
-                    if (new List<IMapper.ILayer.LayerTyp> { IMapper.ILayer.LayerTyp.Image, IMapper.ILayer.LayerTyp.TileServer, IMapper.ILayer.LayerTyp.Wms }.Contains(layerTyp))
+                    if (new List<IMapper.ILayer.LayerTyp> { IMapper.ILayer.LayerTyp.Image, IMapper.ILayer.LayerTyp.TILESERVER, IMapper.ILayer.LayerTyp.WMS }.Contains(layerTyp))
                     {
                         mapImage.FileType = ImageFileType.JPEG;
                         break;
@@ -647,7 +647,7 @@ namespace CynoDor.MapAndReport.Tools.MapInfoExport
             Mi.Table(SelectionTableName).Commit(filename);
             var selectionTable = Mi.Table(tableName);
             selectionTable.Close();
-            selectionTable.OpenTable(filename);
+            selectionTable.OpenTable(filename, false, false);
             return selectionTable;
         }
 

@@ -52,7 +52,7 @@ namespace CynoDor.MapAndReport.Tools.MapInfoExport
 
 		public void Mido(string cmd, bool showError = true)
 		{
-			AppGis.Mido(cmd, showError);
+			AppGis.MiDo(cmd, showError);
 		}
 
 		public string MiEval(string cmd)
