@@ -26,7 +26,7 @@ namespace CynoDor.Tests
   <Body>
     <ReportItems>
       <Textbox Name=""Titel""><Paragraphs><Paragraph><TextRuns><TextRun>
-        <Value>#Prompt:Projekt# (#Name#) 1:#Scale:Karte|Prompt|Style=hide|Layer=Flur|Style=Pen (1,2,0)# #ColNummer#</Value><Style /></TextRun></TextRuns></Paragraph></Paragraphs>
+        <Value>#Prompt:Projekt# (#Name#) #Scale:Karte|Prompt|Style=hide|Layer=Flur|Style=Pen (1,2,0)# #ColNummer#</Value><Style /></TextRun></TextRuns></Paragraph></Paragraphs>
         <Top>0cm</Top><Left>0cm</Left><Width>10cm</Width><Height>1cm</Height><Style /></Textbox>
       <Textbox Name=""Art""><Paragraphs><Paragraph><TextRuns><TextRun><Value>#Prompt:Art=Bestand;Planung#</Value><Style /></TextRun></TextRuns></Paragraph></Paragraphs><Style /></Textbox>
       <Textbox Name=""Liste""><CanGrow>true</CanGrow><Paragraphs><Paragraph><TextRuns><TextRun>
@@ -52,6 +52,92 @@ namespace CynoDor.Tests
         }
 
         public void Dispose() => Directory.Delete(_dir, true);
+
+        // MapInfo's answers: map window 7 (its clone 12 shows the layers Flur and Wege), one selected object "4711",
+        // the query table DataSet_Liste with the columns Nummer and Flaeche and no rows.
+        private const string EvalAnswers = @"
+FrontWindow() => 7
+WindowInfo(7, 3) => 1
+WindowInfo(7, 4) => 20
+WindowInfo(7, 5) => 15
+WindowInfo(7, 9) => 0
+WindowInfo(7, 45) => F
+SessionInfo(2) => m
+SessionInfo(4) => cm
+SelectionInfo(2) => Query1
+SelectionInfo(3) => 1
+NumTables() => 1
+TableInfo(1, 1) => Flur
+TableInfo(Query1, 3) => 2
+NumWindows() => 3
+WindowId(3) => 12
+MapperInfo(7, 2) => 1000
+MapperInfo(7, 12) => m
+MapperInfo(7, 22) => CoordSys Earth Projection 8, 104, ""m"", 9, 0, 0.9996, 500000, 0
+MapperInfo(12,9) => 2
+LayerInfo(12,1,1) & "";"" & LayerInfo(12,2,1) => Flur;Wege
+LayerInfo(12, 1, 1) => Flur
+LayerInfo(12, 2, 1) => Wege
+LayerInfo(12, 1, 24) => 0
+LayerInfo(12, 2, 24) => 0
+((TableInfo(ExportImageSelection, 20) + TableInfo(ExportImageSelection, 22)) / 2) => 500100
+((TableInfo(ExportImageSelection, 21) + TableInfo(ExportImageSelection, 23)) / 2) => 5700200
+ExportImageSelection.Nummer => 4711
+TableInfo(DataSet_Liste, 4) => 2
+TableInfo(DataSet_Liste, 6) => F
+TableInfo(tmpRowCount ,8) => 0
+";
+
+        /// <summary>Globals without its WPF constructor; a running stand-in MapInfo answering EvalAnswers.</summary>
+        private static void StartMapInfo()
+        {
+            typeof(Globals).GetField("_globals", BindingFlags.NonPublic | BindingFlags.Static)
+                .SetValue(null, FormatterServices.GetUninitializedObject(typeof(Globals)));
+            typeof(CynoDor.Gis.MapInfo.Common).GetField("_Mi", BindingFlags.NonPublic | BindingFlags.Static).SetValue(null, null);
+            StandInMapInfo.Start();
+            foreach (var line in EvalAnswers.Split('\n').Where(l => l.Contains("=>")))
+                StandInMapInfo.EvalValues[line.Substring(0, line.IndexOf("=>")).Trim()] = line.Substring(line.IndexOf("=>") + 2).Trim();
+            foreach (var window in new[] { 7, 12 })
+                foreach (var (info, value) in new[] { (3, "500000"), (4, "5700000"), (5, "499000"), (6, "5699000"), (7, "501000"), (8, "5701000") })
+                    StandInMapInfo.EvalValues[$"MapperInfo({window}, {info})"] = value;
+            var table = new global::MapInfo.StandInTable();
+            table.FieldList.Add(new global::MapInfo.StandInField { Name = "Nummer", Type = 1, Width = 10 });
+            table.FieldList.Add(new global::MapInfo.StandInField { Name = "Flaeche", Type = 8 });
+            StandInMapInfo.Tables["DataSet_Liste"] = table;
+        }
+
+        [Fact]
+        public void ReportBuilder_ExportsAPdfPerSelectedObject_WithMapImageKeywordsAndQueryTable()
+        {
+            StartMapInfo();
+            var prompts = new ReportDefinition(_template).GetPrompts().ToList();
+            prompts[0].Value = "A";
+            prompts[1].Value = "2500";
+            prompts[3].Value = "1.1.2027";
+            var builder = new ReportBuilder { Dpi = 150, CenterReport = true, MultiReport = true, FilePattern = "#Name#-#ColNummer#", KeepImageFiles = true, KeepTemplateFiles = true };
+
+            builder.Export(_template, _dir, prompts);
+
+            var sent = StandInMapInfo.Log.Where(l => l.StartsWith("Do: ") && !l.Contains("PROGRESSBARS")).ToList();
+            Assert.Contains("Do: Remove Map Window 12 Layer \"Wege\"", sent);
+            Assert.Contains("Do: Set Map Window 12 Layer Flur Pen (1,2,0)", sent);
+            var image = Path.Combine(_dir, "Plan", "1", "Karte.PNG");
+            Assert.Contains($"Do: Insert Into ExportImageProperties Values (12, 100, 80, \"mm\", 2500, \"PNG\", 150, 500100, 5700200, \"{image}\", 0) Commit Table ExportImageProperties", sent);
+            Assert.Contains($"Do: Run Application \"{Globals.GetInfo.AppPath}\\exportImageCentered.MBX\"", sent);
+            Assert.Contains("Do: Select Nummer, Flaeche From Flur Where Obj Within (Select Obj From ExportImageSelectionTemp) INTO DataSet_Liste NOSELECT", sent);
+
+            var parsed = File.ReadAllText(Path.Combine(_dir, "Plan", "1", "Definition (All keywords parsed).rdl"));
+            Assert.Contains("<Value>A (Plan) 1:2500 4711</Value>", parsed);
+            Assert.Contains($"<Value>{new Uri(image).AbsoluteUri}</Value>", parsed);
+            Assert.Contains("<Tablix Name=\"Liste\">", parsed);
+            Assert.Contains("<Value>=Fields!Flaeche.Value</Value>", parsed);
+            Assert.Contains("<DataSet Name=\"DataSet_Liste\">", parsed);
+
+            var pdf = File.ReadAllText(Path.Combine(_dir, "Plan-4711.pdf"));
+            Assert.StartsWith("%PDF-1.4", pdf);
+            Assert.Contains("DataSet DataSet_Liste: 0 rows", pdf);
+            Assert.Contains("Parameter Datum: 1.1.2027", pdf);
+        }
 
         [Fact]
         public void Arguments_TemplateAndOutputRequired_PromptValuesAsKeyValue()
