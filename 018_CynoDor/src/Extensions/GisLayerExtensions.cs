@@ -10,13 +10,7 @@ namespace CynoDor.Extensions
     /// </summary>
     public static class GisLayerExtensions
     {
-        /// <summary>The value of the key, or the type's default when the key is missing.</summary>
-        public static TValue GetValue<TKey, TValue>(this IDictionary<TKey, TValue> dict, TKey key)
-        {
-            return dict.TryGetValue(key, out var value) ? value : default(TValue);
-        }
-
-        // SetValue: CollectionExtensions holds it (same behaviour).
+        // GetValue/SetValue on dictionaries: CollectionExtensions holds them.
 
         /// <summary>Removes the column when the table has it; returns the table.</summary>
         public static DataTable RemoveColumn(this DataTable dt, string columnName)
