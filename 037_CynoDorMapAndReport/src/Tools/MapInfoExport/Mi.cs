@@ -2,7 +2,6 @@ using System;
 using System.Collections.Generic;
 using CynoDor.Contracts.Gis;
 using CynoDor.Shared;
-using CynoDor.Shared.ShellApplication;
 using CynoDor.Gis.MapInfo;
 
 namespace CynoDor.MapAndReport.Tools.MapInfoExport
@@ -53,7 +52,7 @@ namespace CynoDor.MapAndReport.Tools.MapInfoExport
 
 		public void Mido(string cmd, bool showError = true)
 		{
-			AppGis.Mido(cmd, showError);
+			AppGis.MiDo(cmd, showError);
 		}
 
 		public string MiEval(string cmd)
