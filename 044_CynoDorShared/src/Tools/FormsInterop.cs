@@ -24,8 +24,24 @@ namespace CynoDor.Shared.Tools
         [DllImport("user32.dll")]
         private static extern IntPtr GetForegroundWindow();
 
-        [DllImport("user32.dll")]
-        public static extern IntPtr GetActiveWindow();
+        [DllImport("user32.dll", EntryPoint = "GetActiveWindow")]
+        private static extern IntPtr GetActiveWindowNative();
+
+        /// <summary>
+        /// The active window of this thread. Where user32 has no such entry (Mono on X11), the
+        /// active Windows Forms form, or no owner.
+        /// </summary>
+        public static IntPtr GetActiveWindow()
+        {
+            try
+            {
+                return GetActiveWindowNative();
+            }
+            catch (Exception e) when (e is EntryPointNotFoundException || e is DllNotFoundException)
+            {
+                return Form.ActiveForm?.Handle ?? IntPtr.Zero;
+            }
+        }
 
         [DllImport("user32.dll")]
         private static extern int SetWindowLong(HandleRef hWnd, int nIndex, int dwNewLong);
