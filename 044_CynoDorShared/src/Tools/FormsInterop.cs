@@ -25,15 +25,22 @@ namespace CynoDor.Shared.Tools
         private static extern IntPtr GetForegroundWindow();
 
         [DllImport("user32.dll", EntryPoint = "GetActiveWindow")]
-        private static extern IntPtr GetActiveWindowUser32();
+        private static extern IntPtr GetActiveWindowNative();
 
         /// <summary>
-        /// The active window of the calling thread; zero (no owner) where no user32 is (Mono outside Windows).
+        /// The active window of this thread. Where user32 has no such entry (Mono on X11), the
+        /// active Windows Forms form, or no owner.
         /// </summary>
         public static IntPtr GetActiveWindow()
         {
-            try { return GetActiveWindowUser32(); }
-            catch (TypeLoadException) { return IntPtr.Zero; }
+            try
+            {
+                return GetActiveWindowNative();
+            }
+            catch (Exception e) when (e is EntryPointNotFoundException || e is DllNotFoundException)
+            {
+                return Form.ActiveForm?.Handle ?? IntPtr.Zero;
+            }
         }
 
         [DllImport("user32.dll")]
