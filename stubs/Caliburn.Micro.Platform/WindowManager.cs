@@ -24,7 +24,7 @@ namespace Caliburn.Micro
             CreateWindowAsync(rootModel, false, context, settings).Result.Show();
         }
 
-        /// <summary>Completes at once: the view is made, bound, given the settings and the model activated.</summary>
+        /// <summary>Completes at once: the view is made, bound (name conventions: ViewModelBinder), given the settings and the model activated.</summary>
         protected virtual Task<Window> CreateWindowAsync(object rootModel, bool isDialog, object context, IDictionary<string, object> settings)
         {
             var view = ViewLocator.LocateForModel(rootModel);
@@ -35,7 +35,7 @@ namespace Caliburn.Micro
             if (settings != null)
                 foreach (var setting in settings)
                     window.GetType().GetProperty(setting.Key)?.SetValue(window, setting.Value);
-            (rootModel as IViewAware)?.AttachView(view, context);
+            ViewModelBinder.Bind(rootModel, view, context);
             (rootModel as IActivate)?.ActivateAsync(CancellationToken.None);
             if (rootModel is IDeactivate deactivate)
                 window.Closed += (s, e) => deactivate.DeactivateAsync(true, CancellationToken.None);
