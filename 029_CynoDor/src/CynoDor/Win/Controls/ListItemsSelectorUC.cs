@@ -4,6 +4,8 @@ using System.Windows.Forms;
 
 namespace CynoDor.Win.Controls
 {
+    // CynoDor.Win (005) has a namespace Fehler of its own: Fehler here is CynoDor.Fehler.
+    using Fehler = CynoDor.Fehler;
     /// <summary>
     /// List editor. The user adds names from the complete list through a selection dialog, removes
     /// them and reorders them. SelectionChanged reports any edit made since Init or Clear.
