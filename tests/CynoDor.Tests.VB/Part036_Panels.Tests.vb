@@ -1,5 +1,6 @@
 Imports System.IO
 Imports CynoDor.Project.Management.Client.ImExport.BL
+Imports GroupExporter = CynoDor.Project.Management.Client.ImExport.BL.Exporter
 Imports CynoDor.Shared.Tools
 Imports XmlModel = CynoDor.Project.Management.Client.ImExport.Xml
 
@@ -21,6 +22,9 @@ Public Class Part036_PanelsTests
 
   Public Sub Dispose() Implements IDisposable.Dispose
     Directory.Delete(_dir, True)
+    ' The exporter's temp folder comes from 040's ApplicationInfo singleton: dropped again, so other
+    ' parts' tests build it with their own settings (INI folder).
+    GetType(CynoDor.Project.Management.Shared.ApplicationInfo).GetField("_applicationInfo", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).SetValue(Nothing, Nothing)
   End Sub
 
   ''' <summary>
@@ -44,7 +48,7 @@ Public Class Part036_PanelsTests
                                                           .DoExportFileMacros = False, .DoExportConfig = False}
     Dim zipFile = Path.Combine(_dir, settings.Filename)
     ' Without a group to load, the exporter writes the tree it holds.
-    Dim exp As New Exporter With {.Settings = settings, .ExportingDataXmlTree = Tree()}
+    Dim exp As New GroupExporter With {.Settings = settings, .ExportingDataXmlTree = Tree()}
     exp.ExportGroup(Nothing, zipFile)
     Return zipFile
   End Function
