@@ -56,7 +56,23 @@ Namespace Manager.ViewModel
         _macros = value
         Count = If(value Is Nothing, 0, value.Count)
         RaisePropertyChanged("Macros")
+        RaisePropertyChanged("View")
       End Set
+    End Property
+
+    ''' <summary>
+    ''' The macro list as the grid shows it (sortable view over Macros).
+    ''' </summary>
+    Public ReadOnly Property View As System.Windows.Data.ListCollectionView
+      Get
+        Return If(Macros Is Nothing, Nothing, New System.Windows.Data.ListCollectionView(Macros))
+      End Get
+    End Property
+
+    Public ReadOnly Property EnableEdit As Boolean
+      Get
+        Return Not IsReadonlyControl
+      End Get
     End Property
 
     Private _selectedMacro As MacroVM
