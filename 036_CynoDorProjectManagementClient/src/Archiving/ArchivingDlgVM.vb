@@ -45,6 +45,18 @@ Namespace Archiving
       End Set
     End Property
 
+    ''' <summary>
+    ''' The managed file paths as roots of the directory tree the archive folder is chosen in.
+    ''' </summary>
+    Public ReadOnly Property Directories As List(Of Controls.FileExplorer.ViewModel.DirectoryTreeViewItemModel)
+      Get
+        Using bl As ProjektManagementDataStoreBL = ApplicationInfo.GetInfo.ProjektManagementDataStoreBL
+          Return bl.GetFilePath.ToList().Where(Function(fp) fp.NetworkPath.IsNotEmpty AndAlso Directory.Exists(fp.NetworkPath)).
+            Select(Function(fp) New Controls.FileExplorer.ViewModel.DirectoryTreeViewItemModel(New DirectoryInfo(fp.NetworkPath), Nothing)).ToList()
+        End Using
+      End Get
+    End Property
+
     Private _isWorking As Boolean
     Public Property IsWorking As Boolean
       Get
