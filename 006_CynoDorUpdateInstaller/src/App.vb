@@ -235,7 +235,6 @@ Partial Public Class UpdateInstaller
 
                 If Not File.Exists(applicationFile) Then
                     InOut.MoveFile(sicFile, applicationFile)
-                    FollowUpFileAfterMove(applicationFile, readOnlyAttributeChanged)
                 End If
 
 
@@ -348,7 +347,7 @@ Partial Public Class UpdateInstaller
 
             Try
 
-                Dim extendedFilePath As String = Path.Combine(ext, file)
+                Dim extendedFilePath As String = file ' Zip.Extract gives the full paths of the extracted files
                 Dim relativePath As String = file.Substring(updatePath.Length + 1)
                 Dim destinationTempFile As String = IO.Path.Combine(appPath, relativePath)
 

@@ -821,6 +821,18 @@ Public NotInheritable Class ApplicationInfo
         End Get
     End Property
 
+    ''' <summary>
+    ''' Deletes the user app data entry <paramref name="key"/> of every user (006's installer: ReactivateHint).
+    ''' </summary>
+    Public Sub UserAppData_DeleteForAllUsers(key As String)
+        Using pmds As ProjektManagementDataStoreBL = ProjektManagementDataStoreBL
+            For Each uad As UserAppData In pmds.DataStore.UserAppData.Where(Function(d) d.Key.ToLower = key.ToLower).ToList()
+                pmds.DeleteObject(uad)
+            Next
+            pmds.SaveChanges()
+        End Using
+    End Sub
+
     Public Sub ShowHelp(topicId As Integer, Optional helpConfigName As String = "CynoDor")
         ' The URL combines the help configuration, the help version from the INI, the UI
         ' culture and the topic. For example .../help/CynoDor/5/de-DE/1200. Process.Start

@@ -33,4 +33,6 @@ Public Enum UserAppDataKey
 	User_ApplicationType
 	User_SaveOnClose
 	User_Standard_GroupCollection
+	' Name 006 (CynoDor.UpdateInstaller, ResetHintWindow) uses.
+	FirstStart
 End Enum

@@ -314,7 +314,7 @@ namespace CynoDor.Shared.Tools {
 							CreateDirectory(Path.Combine(targetDirectory, Path.GetDirectoryName(entryname)));
 							zip.ExtractSelectedEntries(@"name=" + entryname4Query, null, targetDirectory, overWriteMode);
 
-							extractedFiles.Add(Path.Combine(targetDirectory, e.FileName.Replace(@"/", @"\")));
+							extractedFiles.Add(Path.Combine(targetDirectory, e.FileName.Replace('/', Path.DirectorySeparatorChar)));
 						} catch {
 							if (breakOnError) throw;
 						}
