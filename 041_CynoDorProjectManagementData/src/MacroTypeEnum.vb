@@ -33,4 +33,21 @@ Public Enum MacroTypeEnum As Short
 	Display = [Style]
 	LayerStyle = [Style]
 	SQL = MultiSQL
+	' Names 043 (CynoDor.ProjectX) uses: the macro kinds of its macro manager.
+	Syntax = 60
+	SyntaxItem
+	[Static]
+	StaticItem
+	SetReference
+	SetStyle
+	ColumnComputer
+	TableStructure
+	Text
+	Tool
+	Filter
+	Extended
+	Extension
+	Themeblock
+	Reset
+	Assistent
 End Enum

@@ -8,6 +8,7 @@ using CynoDor.ProjectX.Manager.ViewModels;
 using CynoDor.Project.ManagementData;
 using CynoDor.ProjectX.Search.ViewModels;
 using CynoDor.ProjectX.Services;
+using ServiceManager = CynoDor.SharedUI.Services.ServiceManager;
 using CynoDor.ProjectX.TableEdit.ViewModels;
 using CynoDor.Shared;
 using MapInfo.Types;
@@ -247,7 +248,7 @@ namespace CynoDor.ProjectX
         {
             public System.Windows.Window GetView(object rootModel, bool isDialog, object context, System.Collections.Generic.IDictionary<string, object> settings)
             {
-                return this.CreateWindow(rootModel, isDialog, context, settings);
+                return this.CreateWindowAsync(rootModel, isDialog, context, settings).Result;
             }
         }
     }

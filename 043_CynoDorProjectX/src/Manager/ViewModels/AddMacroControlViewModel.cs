@@ -1,6 +1,8 @@
 using CynoDor.Project.ManagementData;
 using CynoDor.ProjectX.Services;
 using CynoDor.ProjectX.ViewModels;
+using CynoDor.SharedUI.ViewModel;
+using ServiceManager = CynoDor.SharedUI.Services.ServiceManager;
 using System;
 
 namespace CynoDor.ProjectX.Manager.ViewModels
@@ -52,10 +54,12 @@ namespace CynoDor.ProjectX.Manager.ViewModels
         {
             try
             {
+#if PROJECT2 // 042 CynoDor.Project2 (ManagerRibbonBl) is not in the build yet
                 Project2.ManagerRibbon.ManagerRibbonBl mr = new Project2.ManagerRibbon.ManagerRibbonBl();
 
                 // A null group is passed through as is for a macro without a group.
                 mr.AddMacro(newMacro, Group);
+#endif
             }
             catch (Exception ex)
             {

@@ -1,5 +1,6 @@
 using CynoDor.Project.ManagementData;
 using CynoDor.ProjectX.ViewModels;
+using CynoDor.SharedUI.ViewModel;
 using System.Windows;
 
 namespace CynoDor.ProjectX.Manager.ViewModels

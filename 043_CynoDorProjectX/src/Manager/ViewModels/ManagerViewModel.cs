@@ -2,6 +2,7 @@ using System;
 using System.Windows;
 using CynoDor.Project.ManagementData;
 using CynoDor.ProjectX.ViewModels;
+using CynoDor.SharedUI.ViewModel;
 using CynoDor.Extensions;
 
 namespace CynoDor.ProjectX.Manager.ViewModels
@@ -73,9 +74,9 @@ namespace CynoDor.ProjectX.Manager.ViewModels
             }
         }
 
-        protected override void OnDeactivate(bool close)
+        protected override async System.Threading.Tasks.Task OnDeactivateAsync(bool close, System.Threading.CancellationToken cancellationToken)
         {
-            base.OnDeactivate(close);
+            await base.OnDeactivateAsync(close, cancellationToken);
             // Deactivation without closing, such as losing focus, keeps the control alive; only a
             // real close disposes it.
             if (close == false)

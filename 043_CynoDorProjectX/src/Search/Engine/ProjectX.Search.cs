@@ -13,11 +13,9 @@ using CynoDor.ProjectX.Search.QueryBuilder.Enums;
 using CynoDor.ProjectX.Search.QueryBuilder.Oracle;
 using CynoDor.ProjectX.Search.QueryBuilder.PostGis;
 using CynoDor.ProjectX.Search.QueryBuilder.SqlServer;
-using CynoDor.ProjectX.Search.Utilness;
 using CynoDor.ProjectX.Search.ViewModels;
 using CynoDor.Project.Management.Shared;
 using CynoDor.Project.Management.Shared.Types.Search;
-using CynoDor.Project.Management.Types;
 
 namespace CynoDor.ProjectX.Search.Engine
 {

@@ -55,6 +55,8 @@ namespace CynoDor.ProjectX.Search.ViewModels
 
 namespace CynoDor.ProjectX.Services
 {
+    using CynoDor.SharedUI.Services; // IService, ServiceManager
+
     internal enum MessageIcon
     {
         None,

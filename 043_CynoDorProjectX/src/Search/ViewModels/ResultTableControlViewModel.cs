@@ -8,7 +8,6 @@ using System.Windows.Data;
 using Caliburn.Micro;
 using CynoDor.Project.Management.Shared.Types.Search;
 using CynoDor.SharedUI.Converters;
-using CynoDor.Shared.SharedPProj.External;
 using CynoDor.Developer;
 using MahApps.Metro.Controls;
 using ColumnBase = CynoDor.Project.Management.Shared.Types.Search.ColumnBase;

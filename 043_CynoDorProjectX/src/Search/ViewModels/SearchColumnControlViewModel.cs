@@ -480,11 +480,11 @@ namespace CynoDor.ProjectX.Search.ViewModels
                     // give ">= 10 AND <= 20". With only the second box filled, it becomes just "<=
                     // SearchTerm2". With only the first filled, it becomes ">= SearchTerm". With
                     // both empty, the clause is built with a null value.
-                    case ComparisonType.Between:
-                        var clause1 = BuildWhereClause(Column, ComparisonType.GreaterThanOrEqualTo, SearchTerm);
+                    case ComparisonType.Range:
+                        var clause1 = BuildWhereClause(Column, ComparisonType.GreaterOrEquals, SearchTerm);
                         if (SearchTerm2.IsNotEmpty())
                         {
-                            var clause2 = BuildWhereClause(Column, ComparisonType.LessThanOrEqualTo, SearchTerm2);
+                            var clause2 = BuildWhereClause(Column, ComparisonType.LessOrEquals, SearchTerm2);
 
                             if (SearchTerm.IsNotEmpty())
                             {
@@ -583,10 +583,9 @@ namespace CynoDor.ProjectX.Search.ViewModels
                     break;
                 case TypeCode.String:
                     result = value;
-                    // Contains and StartsWith both wrap the value in WildCardAny on both sides.
-                    // With wildcard W, "abc" becomes "WabcW", so StartsWith here matches anywhere
-                    // in the text just as Contains does.
-                    if (comp == ComparisonType.Contains || comp == ComparisonType.StartsWith)
+                    // Like ("enthält") wraps the value in WildCardAny on both sides: with wildcard W,
+                    // "abc" becomes "WabcW".
+                    if (comp == ComparisonType.Like)
                         result = "{0}{1}{0}".FormatStr(SearchEngine.WildCardAny, value);
                     break;
                 default:
@@ -607,7 +606,7 @@ namespace CynoDor.ProjectX.Search.ViewModels
                 case TypeCode.String:
                     return new List<ComparisonTypeViewModel>
                     { new ComparisonTypeViewModel(ComparisonType.Equals),
-                        new ComparisonTypeViewModel(ComparisonType.Contains),
+                        new ComparisonTypeViewModel(ComparisonType.Like),
                         new ComparisonTypeViewModel(ComparisonType.NotEquals)};
                 default:
                     break;
@@ -615,12 +614,12 @@ namespace CynoDor.ProjectX.Search.ViewModels
 
             return new List<ComparisonTypeViewModel>
             { new ComparisonTypeViewModel(ComparisonType.Equals),
-                new ComparisonTypeViewModel(ComparisonType.GreaterThan),
-                new ComparisonTypeViewModel(ComparisonType.GreaterThanOrEqualTo),
-                new ComparisonTypeViewModel(ComparisonType.LessThan),
-                new ComparisonTypeViewModel(ComparisonType.LessThanOrEqualTo),
+                new ComparisonTypeViewModel(ComparisonType.GreaterThen),
+                new ComparisonTypeViewModel(ComparisonType.GreaterOrEquals),
+                new ComparisonTypeViewModel(ComparisonType.LessThen),
+                new ComparisonTypeViewModel(ComparisonType.LessOrEquals),
                 new ComparisonTypeViewModel(ComparisonType.NotEquals),
-                new ComparisonTypeViewModel(ComparisonType.Between)};
+                new ComparisonTypeViewModel(ComparisonType.Range)};
         }
 
         #endregion
@@ -660,7 +659,7 @@ namespace CynoDor.ProjectX.Search.ViewModels
             if (textPattern.Length < AutoCompleteMinSearchTermLength) return null;
 
             return SearchEngine.GetTypeAheadResult(
-                    new WhereClause(Column, ComparisonType.Contains,
+                    new WhereClause(Column, ComparisonType.Like,
                     $"{SearchEngine.WildCardAny}{textPattern}{SearchEngine.WildCardAny}"),
                     this);
         }
@@ -813,7 +812,7 @@ namespace CynoDor.ProjectX.Search.ViewModels
         /// </summary>
         private void CheckSearchControl2(ComparisonType compType)
         {
-            if (compType == ComparisonType.Between)
+            if (compType == ComparisonType.Range)
             {
                 if (SearchControl2 == null)
                     SearchControl2 = GetSearchControl(Column.SearchControl, nameof(SearchTerm2));

@@ -12,14 +12,15 @@ using Caliburn.Micro;
 using CynoDor.Contracts.Gis;
 using CynoDor.Developer;
 using CynoDor.Project.Management.Shared;
-using CynoDor.Project.Management.Shared.Data.DataStoreBL.Projekt;
 using CynoDor.Project.Management.Shared.Extensions;
 using CynoDor.Project.Management.Shared.Types.Search;
 using CynoDor.Project.ManagementData;
 using CynoDor.ProjectX.Search.Controls;
 using CynoDor.ProjectX.Search.Engine;
 using CynoDor.ProjectX.Search.Views;
+#if PROJECT2 // 042 CynoDor.Project2 is not in the build yet
 using CynoDor.Project2;
+#endif
 using CynoDor.Shared;
 using CynoDor.SharedUI.Layout;
 using CynoDor.SharedUI.Windows.TaskDialog;

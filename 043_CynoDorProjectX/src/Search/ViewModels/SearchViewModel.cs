@@ -73,9 +73,9 @@ namespace CynoDor.ProjectX.Search.ViewModels
 		/// <summary>
 		/// Only a real close disposes the panel; a plain deactivation keeps it alive for reuse.
 		/// </summary>
-		protected override void OnDeactivate(bool close)
+		protected override async System.Threading.Tasks.Task OnDeactivateAsync(bool close, System.Threading.CancellationToken cancellationToken)
 		{
-			base.OnDeactivate(close);
+			await base.OnDeactivateAsync(close, cancellationToken);
 			if (!close) return;
 			SearchControl.Dispose();
 		}

@@ -72,17 +72,17 @@ namespace CynoDor.ProjectX.Search.QueryBuilder.PostGis
                     switch (jc.JoinType)
                     {
                         // Auto is written as an inner join.
-                        case LinkType.Auto:
-                        case LinkType.Inner:
+                        case LinkType.JOIN:
+                        case LinkType.InnerJoin:
                             sqlQueryPart = "INNER JOIN";
                             break;
-                        case LinkType.Outer:
+                        case LinkType.OuterJoin:
                             sqlQueryPart = "OUTER JOIN";
                             break;
-                        case LinkType.Left:
+                        case LinkType.LeftJoin:
                             sqlQueryPart = "LEFT JOIN";
                             break;
-                        case LinkType.Right:
+                        case LinkType.RightJoin:
                             sqlQueryPart = "RIGHT JOIN";
                             break;
                     }
@@ -223,27 +223,27 @@ namespace CynoDor.ProjectX.Search.QueryBuilder.PostGis
             {
                 switch (comparisonOperator)
                 {
-                    case ComparisonType.Equal:
+                    case ComparisonType.Equals:
                         whereStr = col + " = " + FormatSqlValue(value);
                         break;
 
-                    case ComparisonType.NotEqual:
+                    case ComparisonType.NotEquals:
                         whereStr = col + " <> " + FormatSqlValue(value);
                         break;
 
-                    case ComparisonType.Greater:
+                    case ComparisonType.GreaterThen:
                         whereStr = col + " > " + FormatSqlValue(value);
                         break;
 
-                    case ComparisonType.GreaterOrEqual:
+                    case ComparisonType.GreaterOrEquals:
                         whereStr = col + " >= " + FormatSqlValue(value);
                         break;
 
-                    case ComparisonType.Less:
+                    case ComparisonType.LessThen:
                         whereStr = col + " < " + FormatSqlValue(value);
                         break;
 
-                    case ComparisonType.LessOrEqual:
+                    case ComparisonType.LessOrEquals:
                         whereStr = col + " <= " + FormatSqlValue(value);
                         break;
 
@@ -263,21 +263,21 @@ namespace CynoDor.ProjectX.Search.QueryBuilder.PostGis
                         break;
 
                     // Spacial Clauses
-                    case ComparisonType.SpatialIntersect:
+                    case ComparisonType.Intersects:
                         // The geometry argument goes through FormatSqlValue, so it should arrive
                         // as a SqlLiteral. A plain string would be written as a text literal.
                         whereStr = "ST_Intersects(" + col + ", " + FormatSqlValue(value) + ") = 'TRUE'";
                         break;
 
-                    case ComparisonType.SpatialOverlap:
+                    case ComparisonType.Overlaps:
                         whereStr = "ST_Overlaps(" + col + ", " + FormatSqlValue(value) + ") = 'TRUE'";
                         break;
 
-                    case ComparisonType.SpatialContain:
+                    case ComparisonType.Contains:
                         whereStr = "ST_Contains(" + col + ", " + FormatSqlValue(value) + ") = 'TRUE'";
                         break;
 
-                    case ComparisonType.SpatialWithin:
+                    case ComparisonType.Within:
                         whereStr = "ST_Within(" + col + ", " + FormatSqlValue(value) + ") = 'TRUE'";
                         break;
                     
@@ -285,18 +285,18 @@ namespace CynoDor.ProjectX.Search.QueryBuilder.PostGis
             }
             else
             {
-                if (!(comparisonOperator == ComparisonType.Equal || comparisonOperator == ComparisonType.NotEqual))
+                if (!(comparisonOperator == ComparisonType.Equals || comparisonOperator == ComparisonType.NotEquals))
                 {
                     throw new Exception("Cannot use comparison operator " + comparisonOperator + " for NULL values.");
                 }
 
                 switch (comparisonOperator)
                 {
-                    case ComparisonType.Equal:
+                    case ComparisonType.Equals:
                         whereStr = col + " IS NULL";
                         break;
 
-                    case ComparisonType.NotEqual:
+                    case ComparisonType.NotEquals:
                         // This reads as NOT (col IS NULL).
                         whereStr = "NOT " + col + " IS NULL";
                         break;

@@ -58,9 +58,9 @@ namespace CynoDor.ProjectX.Search.QueryBuilder.SqlServer
 					string commandJoin = "";
                     switch (join.JoinType)
                     {
-                        case LinkType.Join:
+                        case LinkType.JOIN:
                         case LinkType.InnerJoin:  commandJoin = "INNER JOIN"; break;
-                        case LinkType.Outerjoin:  commandJoin = "OUTER JOIN"; break;
+                        case LinkType.OuterJoin:  commandJoin = "OUTER JOIN"; break;
                         case LinkType.LeftJoin:   commandJoin = "LEFT JOIN"; break;
                         case LinkType.RightJoin:  commandJoin = "RIGHT JOIN"; break;
                     }
@@ -177,12 +177,12 @@ namespace CynoDor.ProjectX.Search.QueryBuilder.SqlServer
 			{
 				switch (comparisonOperator)
 				{
-					case ComparisonType.EqualTo:              resString = col + " = "    + FormatSqlValue(value); break;
-					case ComparisonType.NotEqualTo:           resString = col + " <> "   + FormatSqlValue(value); break;
-					case ComparisonType.GreaterThan:          resString = col + " > "    + FormatSqlValue(value); break;
-					case ComparisonType.GreaterThanOrEqualTo: resString = col + " >= "   + FormatSqlValue(value); break;
-					case ComparisonType.LessThan:             resString = col + " < "    + FormatSqlValue(value); break;
-					case ComparisonType.LessThanOrEqualTo:    resString = col + " <= "   + FormatSqlValue(value); break;
+					case ComparisonType.Equals:              resString = col + " = "    + FormatSqlValue(value); break;
+					case ComparisonType.NotEquals:           resString = col + " <> "   + FormatSqlValue(value); break;
+					case ComparisonType.GreaterThen:          resString = col + " > "    + FormatSqlValue(value); break;
+					case ComparisonType.GreaterOrEquals: resString = col + " >= "   + FormatSqlValue(value); break;
+					case ComparisonType.LessThen:             resString = col + " < "    + FormatSqlValue(value); break;
+					case ComparisonType.LessOrEquals:    resString = col + " <= "   + FormatSqlValue(value); break;
 					case ComparisonType.Like:                 resString = col + " LIKE "     + FormatSqlValue(value); break;
 					case ComparisonType.NotLike:              resString = "NOT " + col + " LIKE " + FormatSqlValue(value); break;
 					case ComparisonType.In:                   resString = col + " IN ("  + FormatSqlValue(value) + ")"; break;
@@ -194,14 +194,14 @@ namespace CynoDor.ProjectX.Search.QueryBuilder.SqlServer
 			}
 			else
 			{
-				if (comparisonOperator != ComparisonType.EqualTo && comparisonOperator != ComparisonType.NotEqualTo)
+				if (comparisonOperator != ComparisonType.Equals && comparisonOperator != ComparisonType.NotEquals)
 				{
 					throw new Exception(string.Format("Cannot use comparison operator {0} for NULL values.",comparisonOperator));
 				}
 				switch (comparisonOperator)
 				{
-					case ComparisonType.EqualTo:              resString = col + " IS NULL"; break;
-					case ComparisonType.NotEqualTo:           resString = "NOT " + col + " IS NULL"; break;
+					case ComparisonType.Equals:              resString = col + " IS NULL"; break;
+					case ComparisonType.NotEquals:           resString = "NOT " + col + " IS NULL"; break;
 				}
 			}
 
