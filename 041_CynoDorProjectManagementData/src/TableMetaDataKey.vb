@@ -110,4 +110,6 @@ Public Enum TableMetaDataKey
 	IsControlTable
 	UserDisplayWindow
 	UserRemoveWindow
+	' 043 (ProjectX search, ShowInMap): corner radius factor of the selection shown in the map.
+	CornerRadiusFactor
 End Enum

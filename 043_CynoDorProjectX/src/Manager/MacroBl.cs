@@ -268,7 +268,7 @@ namespace CynoDor.ProjectX.Manager
                 IGisApplication.IMapper.ILayer iLayerInfo = iCurrentMap.Layer(iLayer);
 
                 //Themen
-                if (iLayerInfo.Typ == IGisApplication.IMapper.ILayer.LayerTyp.Theme)
+                if (iLayerInfo.Typ == IGisApplication.IMapper.ILayer.LayerTyp.Thematic)
                 {
                     string key = iLayerInfo.Alias;
                     string value = "";

@@ -7,5 +7,6 @@ namespace CynoDor.ProjectX.ViewModels
     /// </summary>
     public class BaseViewModel : ViewAware
     {
+        protected void OnPropertyChanged(string propertyName) => NotifyOfPropertyChange(propertyName);
     }
 }

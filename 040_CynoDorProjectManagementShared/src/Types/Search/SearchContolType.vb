@@ -11,5 +11,7 @@ Namespace Types.Search
         CheckBox
         <Browsable(False)> DatePicker
         DatePickerCombo
+        ' 043's search mask: a combo box with a date picker laid over it.
+        DatePickerWithTextBox
     End Enum
 End Namespace

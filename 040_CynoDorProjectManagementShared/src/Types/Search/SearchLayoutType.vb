@@ -7,5 +7,6 @@ Namespace Types.Search
         ''' </summary>
         <Description("Automatisch")> Auto
         <Description("Einspaltig")> SingleColumn
+        <Description("Mehrspaltig")> MultiColumn
     End Enum
 End Namespace

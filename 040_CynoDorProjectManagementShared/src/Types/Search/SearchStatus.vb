@@ -6,5 +6,8 @@ Namespace Types.Search
         NotStarted
         InProgress
         Complete
+        ' The names 043's search box (SearchInputControl) uses.
+        None = NotStarted
+        Searched = Complete
     End Enum
 End Namespace

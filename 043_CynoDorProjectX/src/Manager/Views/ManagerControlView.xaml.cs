@@ -1,5 +1,6 @@
 using System;
 using AurelienRibon.Ui.SyntaxHighlightBox;
+using CynoDor.ProjectX.Manager.Controls;
 using System.Windows.Controls;
 
 namespace CynoDor.ProjectX.Manager.Views

@@ -265,7 +265,7 @@ namespace CynoDor.ProjectX.Search.Engine
         {
             switch (DatabaseType)
             {
-                case IGis.TableType.SqlServer:
+                case IGis.TableType.SQLServer:
                     return new SqlQueryBuilder();
                 case IGis.TableType.Oracle:
                     return new OraQueryBuilder();

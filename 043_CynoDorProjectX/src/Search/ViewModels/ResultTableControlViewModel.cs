@@ -16,6 +16,8 @@ namespace CynoDor.ProjectX.Search.ViewModels
 {
     public class ResultTableControlViewModel : ViewAware, IDisposable
     {
+        private void OnPropertyChanged<TProperty>(System.Linq.Expressions.Expression<Func<ResultTableControlViewModel, TProperty>> property) => NotifyOfPropertyChange(((System.Linq.Expressions.MemberExpression)property.Body).Member.Name);
+
         /// <summary>
         /// Content scrolling and the scroll bar setting reach the grid through the bindings set in
         /// the constructor.

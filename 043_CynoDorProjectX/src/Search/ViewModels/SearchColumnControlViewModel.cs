@@ -18,12 +18,14 @@ using CynoDor.ProjectX.Search.Engine;
 using CynoDor.ProjectX.Search.QueryBuilder.Clauses;
 using CynoDor.SharedUI.AutoComplete.Providers;
 using CynoDor.SharedUI.Converters;
+using CynoDor.Wpf.Converter;
+using CynoDor.ProjectX.ViewModels;
 using CheckBox = CynoDor.SharedUI.Controls.CheckBox;
 using ComparisonType = CynoDor.Project.Management.Shared.Types.Search.ComparisonType;
 
 namespace CynoDor.ProjectX.Search.ViewModels
 {
-    public class SearchColumnControlViewModel : ViewAware, IAutoCompleteDataProvider, IDisposable
+    public class SearchColumnControlViewModel : BaseViewModel, IAutoCompleteDataProvider, IDisposable
     {
         #region delegates
 

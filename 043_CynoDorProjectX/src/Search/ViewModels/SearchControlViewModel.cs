@@ -543,7 +543,7 @@ namespace CynoDor.ProjectX.Search.ViewModels
         {
             try
             {
-                if (!SearchEngine.CreateSelection(ResultTabVM, IGis.TableType.Map)) return;
+                if (!SearchEngine.CreateSelection(ResultTabVM, IGis.TableType.MapInfo)) return;
                 // Missing metadata is converted to a double and passed to ShowSelection as the
                 // corner radius factor.
                 var cornerFeactor = ResultTable.GetTableMetaDataValue(TableMetaDataKey.CornerRadiusFactor, false).ConvertTo<double>();
@@ -572,7 +572,9 @@ namespace CynoDor.ProjectX.Search.ViewModels
                 // CloseOnFilecard.
                 if (CloseOnFilecard) RequestViewState?.Invoke(ViewStateType.Minimize);
 
+#if DEVELOPER2 // 028 CynoDor.Developer2 (EntryPoints.ShowAutoKartei) is not in the build yet
                 new EntryPoints().ShowAutoKartei();
+#endif
 
                 if (CloseOnFilecard) RequestViewState?.Invoke(ViewStateType.Close);
             }
