@@ -5,6 +5,8 @@ using System.Linq;
 using CynoDor.Contracts.Gis;
 using CynoDor.Data.PostgreSQL;
 using CynoDor.Project.Management.Shared.Types.Search;
+using CynoDor.Project.ManagementData;
+using CynoDor.ProjectX.Manager.ViewModels;
 using CynoDor.ProjectX.Search.Engine;
 using CynoDor.ProjectX.Search.QueryBuilder;
 using CynoDor.ProjectX.Search.QueryBuilder.Clauses;
@@ -132,6 +134,23 @@ namespace CynoDor.Tests
                     db.ExecuteNonQuery($"DROP TABLE public.\"{name}\"");
                 }
             }
+        }
+
+        [Fact]
+        public void MacroViewModel_EditSaveRefreshAndGlobalGroupRules()
+        {
+            var vm = new MacroViewModel { Macro = new Macro { Name = "m", MacroType = MacroTypeEnum.Theme } };
+            Assert.Equal(MacroViewModel.GlobalGroupName, vm.Group.Name);      // no group link: the global group
+            Assert.True(vm.CanRefreshMacro);
+            Assert.False(new MacroViewModel { Macro = new Macro { MacroType = MacroTypeEnum.Tool } }.CanRefreshMacro);
+
+            Assert.False(vm.CanSaveMacro);
+            vm.EditMacro();
+            Assert.True(vm.CanSaveMacro);
+            vm.HasChanged = true;
+            vm.SaveMacro();
+            Assert.False(vm.CanSaveMacro);
+            Assert.False(vm.HasChanged);
         }
     }
 }
