@@ -36,6 +36,7 @@ namespace Infragistics.Win.UltraWinTree
         public UltraTreeNode(string key, string text) : base(text) { Name = key; }
 
         public string Key { get => Name; set => Name = value; }
+        public new TreeNodesCollection Nodes => new TreeNodesCollection(base.Nodes);
         public new UltraTreeNode Parent => base.Parent as UltraTreeNode;
         public bool HasNodes => Nodes.Count > 0;
         public bool Expanded { get => IsExpanded; set { if (value) Expand(); else Collapse(); } }
@@ -66,13 +67,28 @@ namespace Infragistics.Win.UltraWinTree
         IEnumerator IEnumerable.GetEnumerator() => GetEnumerator();
     }
 
+    /// <summary>The nodes of a tree or a node, found by key or position.</summary>
+    public class TreeNodesCollection : IEnumerable<UltraTreeNode>
+    {
+        private readonly TreeNodeCollection _nodes;
+        internal TreeNodesCollection(TreeNodeCollection nodes) { _nodes = nodes; }
+        public int Count => _nodes.Count;
+        public UltraTreeNode this[string key] => _nodes[key] as UltraTreeNode;
+        public UltraTreeNode this[int index] => _nodes[index] as UltraTreeNode;
+        public UltraTreeNode Add(UltraTreeNode node) { _nodes.Add(node); return node; }
+        public UltraTreeNode Add(string key, string text) => Add(new UltraTreeNode(key, text));
+        public void Clear() => _nodes.Clear();
+        public IEnumerator<UltraTreeNode> GetEnumerator() => _nodes.OfType<UltraTreeNode>().GetEnumerator();
+        IEnumerator IEnumerable.GetEnumerator() => GetEnumerator();
+    }
+
     public class SelectEventArgs : EventArgs
     {
         public SelectEventArgs(SelectedNodesCollection newSelections) { NewSelections = newSelections; }
         public SelectedNodesCollection NewSelections { get; }
     }
 
-    public class UltraTree : TreeView
+    public class UltraTree : TreeView, System.ComponentModel.ISupportInitialize
     {
         public UltraTree()
         {
@@ -80,7 +96,11 @@ namespace Infragistics.Win.UltraWinTree
             UIElement = new UIElement(HitTestElement);
         }
 
-        public Override Override { get; } = new Override();
+        public new TreeNodesCollection Nodes => new TreeNodesCollection(base.Nodes);
+        public Override Override { get; set; } = new Override();
+        public string SettingsKey { get; set; }
+        void System.ComponentModel.ISupportInitialize.BeginInit() { }
+        void System.ComponentModel.ISupportInitialize.EndInit() { }
         public SelectedNodesCollection SelectedNodes { get; } = new SelectedNodesCollection();
         public UIElement UIElement { get; }
         public new event EventHandler<SelectEventArgs> AfterSelect;
@@ -91,7 +111,7 @@ namespace Infragistics.Win.UltraWinTree
             set => SelectedNode = value;
         }
 
-        public UltraTreeNode GetNodeByKey(string key) => Nodes.Find(key, true).OfType<UltraTreeNode>().FirstOrDefault();
+        public UltraTreeNode GetNodeByKey(string key) => base.Nodes.Find(key, true).OfType<UltraTreeNode>().FirstOrDefault();
 
         /// <summary>Selects the node; with extend it joins the present selection (toggled when already in).</summary>
         internal void Select(UltraTreeNode node, bool extend)

@@ -190,9 +190,10 @@ namespace CynoDor.Tools
                             if (System.IO.File.Exists(f))
                             {
                                 // Each path must start with rootDirectory. A shorter path makes
-                                // Remove throw, and that file is recorded as failed.
+                                // Remove throw, and that file is recorded as failed. The file keeps
+                                // its path below rootDirectory in the archive.
                                 string newFileName = f.Remove(0, rootDirectory.Length);
-                                zip1.AddFile(f, newFileName);
+                                zip1.AddFile(f, Path.GetDirectoryName(newFileName));
                             }
                             else
                             {
@@ -439,7 +440,7 @@ namespace CynoDor.Tools
                 // The name may use backslashes; it is converted to the archive's forward slashes
                 // and compared case-insensitively.
                 result = !(Microsoft.VisualBasic.Information.IsNothing((from entry in zf.Entries.Where(entry => entry.FileName.ToLower() == filename.Replace("\\", "/").ToLower()).Select(entry => entry)
-                                                                        select entry)).FirstOrDefault());
+                                                                        select entry).FirstOrDefault()));
             }
 
             return result;
