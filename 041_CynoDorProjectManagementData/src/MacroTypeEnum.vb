@@ -33,10 +33,26 @@ Public Enum MacroTypeEnum As Short
 	Display = [Style]
 	LayerStyle = [Style]
 	SQL = MultiSQL
+	' Names 043 (CynoDor.ProjectX) uses: the macro kinds of its macro manager.
+	Syntax = 60
+	SyntaxItem
+	[Static]
+	StaticItem
+	SetReference
+	SetStyle
+	ColumnComputer
+	TableStructure
+	Text
+	Tool
+	Filter
+	Extended
+	Extension
+	Themeblock
+	Reset
+	Assistent
 	' Names 036 (CynoDor.Management) uses.
 	None = Unknown
 	Undefiniert = Unknown
-	Text = Macro
 	StyleTable = [Style]
 	SearchEditor = Search
 	WindowEditor = Window

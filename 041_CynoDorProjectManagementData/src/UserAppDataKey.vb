@@ -33,6 +33,8 @@ Public Enum UserAppDataKey
 	User_ApplicationType
 	User_SaveOnClose
 	User_Standard_GroupCollection
+	' Name 006 (CynoDor.UpdateInstaller, ResetHintWindow) uses.
+	FirstStart
 	' Names 036 (CynoDor.Management) uses.
 	CityLicenceType
 	CitylicenceMachinename
