@@ -175,6 +175,15 @@ Namespace GroupManagement.ViewModel
     End Property
 #End Region
 
+    ''' <summary>
+    ''' OK of the browser: closes it with True when a file name or a table is chosen.
+    ''' </summary>
+    Public ReadOnly Property OkCommand As System.Windows.Input.ICommand
+      Get
+        Return New CynoDor.SharedUI.Commands.ViewModelCommand(Of TableBrowserVM)(Me, Function() SelectedItems.Count > 0 OrElse SelectedFileName.IsNotEmpty, Sub() _owner.DialogResult = True)
+      End Get
+    End Property
+
 #Region "Loading"
     ''' <summary>
     ''' The files of CurrentDirectory that match the active filter.
