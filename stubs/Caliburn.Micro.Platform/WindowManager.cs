@@ -30,7 +30,8 @@ namespace Caliburn.Micro
             var view = ViewLocator.LocateForModel(rootModel);
             var window = view as Window ?? new Window { Content = view, SizeToContent = SizeToContent.WidthAndHeight };
             window.DataContext = rootModel;
-            if (rootModel is IHaveDisplayName named && !string.IsNullOrEmpty(named.DisplayName))
+            if (rootModel is IHaveDisplayName named && !string.IsNullOrEmpty(named.DisplayName)
+                && !System.Windows.Data.BindingOperations.IsDataBound(window, Window.TitleProperty))
                 window.Title = named.DisplayName;
             if (settings != null)
                 foreach (var setting in settings)

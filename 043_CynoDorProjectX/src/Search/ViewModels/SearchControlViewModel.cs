@@ -465,7 +465,7 @@ namespace CynoDor.ProjectX.Search.ViewModels
         {
             try
             {
-                await Task.Run(() => Search2(ifAnySearchTerm));
+                await Task.Run(() => Search(ifAnySearchTerm));
             }
             catch (Exception e)
             {
@@ -473,7 +473,7 @@ namespace CynoDor.ProjectX.Search.ViewModels
             }
         }
 
-        public void Search2(bool ifAnySearchTerm = false)
+        public void Search(bool ifAnySearchTerm = false)
         {
             try
             {
