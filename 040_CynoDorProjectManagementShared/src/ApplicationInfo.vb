@@ -51,12 +51,12 @@ Public NotInheritable Class ApplicationInfo
     End Sub
 
     ''' <summary>
-    ''' Its own method, so a runtime without WPF (Mono) fails at this call, inside the constructor's Try, and not
-    ''' when the constructor is compiled.
+    ''' A method of its own, so that where WPF is missing (Mono) the load failure is thrown at the
+    ''' call inside the constructor's Try and swallowed there like any other failure.
     ''' </summary>
-    Private Sub OverrideWpfMetadata()
-            System.Windows.FrameworkElement.LanguageProperty.OverrideMetadata(GetType(System.Windows.FrameworkElement), New System.Windows.FrameworkPropertyMetadata(System.Windows.Markup.XmlLanguage.GetLanguage(System.Globalization.CultureInfo.CurrentCulture.IetfLanguageTag)))
-            System.Windows.Controls.ToolTipService.ShowOnDisabledProperty.OverrideMetadata(GetType(System.Windows.FrameworkElement), New System.Windows.FrameworkPropertyMetadata(True))
+    Private Shared Sub OverrideWpfMetadata()
+        System.Windows.FrameworkElement.LanguageProperty.OverrideMetadata(GetType(System.Windows.FrameworkElement), New System.Windows.FrameworkPropertyMetadata(System.Windows.Markup.XmlLanguage.GetLanguage(System.Globalization.CultureInfo.CurrentCulture.IetfLanguageTag)))
+        System.Windows.Controls.ToolTipService.ShowOnDisabledProperty.OverrideMetadata(GetType(System.Windows.FrameworkElement), New System.Windows.FrameworkPropertyMetadata(True))
     End Sub
 
     Private Sub WriteDebugInfos()
@@ -825,6 +825,18 @@ Public NotInheritable Class ApplicationInfo
             Return New LicenseServiceClient(binding, address)
         End Get
     End Property
+
+    ''' <summary>
+    ''' Deletes the user app data entry <paramref name="key"/> of every user (006's installer: ReactivateHint).
+    ''' </summary>
+    Public Sub UserAppData_DeleteForAllUsers(key As String)
+        Using pmds As ProjektManagementDataStoreBL = ProjektManagementDataStoreBL
+            For Each uad As UserAppData In pmds.DataStore.UserAppData.Where(Function(d) d.Key.ToLower = key.ToLower).ToList()
+                pmds.DeleteObject(uad)
+            Next
+            pmds.SaveChanges()
+        End Using
+    End Sub
 
     Public Sub ShowHelp(topicId As Integer, Optional helpConfigName As String = "CynoDor")
         ' The URL combines the help configuration, the help version from the INI, the UI

@@ -110,6 +110,10 @@ Public Enum TableMetaDataKey
 	IsControlTable
 	UserDisplayWindow
 	UserRemoveWindow
+	' 043 (ProjectX search, ShowInMap): corner radius factor of the selection shown in the map.
+	CornerRadiusFactor
+	' Names 036 (CynoDor.Management) uses.
+	TableTitleIcon
 	' Name the record card (025, MultiEditorGisPickerBL) reads: the id of the picked object
 	IdField
 End Enum

@@ -10,9 +10,6 @@ namespace Infragistics.Win.Misc
 {
     public class UltraButton : System.Windows.Forms.Button
     {
-        // the record card (025/027)
-        public Color BackColorInternal { get => BackColor; set => BackColor = value; }
-        public bool ShowOutline { get; set; } = true;
         private Appearance _appearance = new Appearance();
         private Size _imageSize = Size.Empty;
 

@@ -79,14 +79,14 @@ Namespace Gis
 			Task = 110
 			''' <summary> Table type is unknown </summary>
 			Unknown = 100
-		    ' Names the GIS layer (031/032) uses
+		    ' Names the GIS layer (031/032) uses; a provider's tables report its own (SQL Server Base, Oracle DbTable, PostGIS BasisTable)
 		    Mi = MapInfo
 		    PostgreSql = PostGis
 		    Native_Tab = MapInfo
 		    Db = 101
-		    DbTable = 101
-		    Base = 102
-		    BasisTable = 102
+		    DbTable = Oracle
+		    Base = SQLServer
+		    BasisTable = PostGis
 		    View = 103
 		    IImportExport = 104
 			''' <summary> The names the project management (039 Entities Table/DatabasePath) gives the same types </summary>
@@ -100,13 +100,20 @@ Namespace Gis
 			Native = MapInfo
 			File = MapInfo
 			ESRIShape = 105
+			' Names 036 (CynoDor.Management's database links) uses.
+			PostGre = PostGis
+			PostGIS2 = PostGis
+			Oralce = Oracle
+			OracleSpatial = Oracle
+			' Names 036's path management uses for a new database path.
+			None = Unknown
+			Database = Db
 			' Names the record card (025, the newer Developer generation) uses
 			MiTable = MapInfo
 			MapInfoTable = MapInfo
 			MsTable = SQLServer
 			OraTable = Oracle
 			PgTable = PostGis
-			None = Unknown
 			Table = 106
 			Temp = 107
 			Gis = 108

@@ -159,10 +159,6 @@ Namespace Gis
             Concat
             BoolTrue
             BoolFalse
-            ' Names the GIS layer (031/032) uses
-            Length = Len
-            Maximum = Max
-            Minumum = Min
         End Enum
 
         Interface ISelection
@@ -258,7 +254,7 @@ Namespace Gis
                 ApplyUpdates
                 DiscardUpdates
                 ' Names the GIS layer (031/032) uses
-                FileOnly = NoCollisopn
+                FileOnly = 3
                 ' name the card program (028) uses: commit on request, no collision handling
                 CommitManual = NoCollisopn
             End Enum
@@ -268,7 +264,7 @@ Namespace Gis
                 [Off]
                 Interactive
                 ' Names the GIS layer (031/032) uses
-                RefVisible = Interactive
+                RefVisible = 3
                 ' name the card program (028) uses
                 MergeObjects = [On]
             End Enum

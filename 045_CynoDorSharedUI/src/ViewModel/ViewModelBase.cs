@@ -19,12 +19,14 @@ namespace CynoDor.SharedUI.ViewModel
         {
             Normal,
             Success,
-            Error
+            Error,
+            // The status 036 (CynoDor.Management) shows for hints.
+            Info
         }
 
         public event PropertyChangedEventHandler PropertyChanged;
 
-        public virtual void RaisePropertyChanged(string propertyName)
+        public virtual void RaisePropertyChanged([System.Runtime.CompilerServices.CallerMemberName] string propertyName = null)
         {
            PropertyChanged?.Invoke(this,new PropertyChangedEventArgs(propertyName));
         }

@@ -145,7 +145,7 @@ Public Class Exporter
         Try
             sourceGroup.GroupMetaData.LazyLoad
 
-            parentNodeWithGroup.GroupMetadatas = New GroupMetadatas With {.GroupMetadataList = New List(Of GroupMetadata)}
+            parentNodeWithGroup.GroupMetadatas = New GroupMetadatas With {.GroupMetadatas = New List(Of GroupMetadata)}
             For Each layStyleMapServiceMd In sourceGroup.GroupMetaData
                 Dim layStyleMapServiceMdXml = New GroupMetadata With
                     {
@@ -154,7 +154,7 @@ Public Class Exporter
                         .Category = layStyleMapServiceMd.Category,
                         .GroupMetaDataID = layStyleMapServiceMd.GroupMetaDataID
                     }
-                parentNodeWithGroup.GroupMetadatas.GroupMetadataList.Add(layStyleMapServiceMdXml)
+                parentNodeWithGroup.GroupMetadatas.GroupMetadatas.Add(layStyleMapServiceMdXml)
             Next
         Catch ex As Exception
             Message.Show(ex)
@@ -167,41 +167,41 @@ Public Class Exporter
             sourceGroup.Table.LazyLoad
 
             If Settings.DoExportGroup Then
-                For Each tab In sourceGroup.Table
-                    If tab.DisplayName.ContainsIC("_Styles_V") Then Continue For
+                For Each tbl In sourceGroup.Table
+                    If tbl.DisplayName.ContainsIC("_Styles_V") Then Continue For
 
-                    tab.FilePathReference.LazyLoad
-                    Dim tableXml As Xml.Table = New Xml.Table(tab.TableID.ToString, tab.NameInternal, tab.FileName)
+                    tbl.FilePathReference.LazyLoad
+                    Dim tableXml As Xml.Table = New Xml.Table(tbl.TableID.ToString, tbl.NameInternal, tbl.FileName)
                     ' A table is either file based, with a file name and network path, or database
                     ' based, with a database path. A table with neither keeps only what the
                     ' constructor set.
-                    If tab.FilePath IsNot Nothing Then
-                        tableXml.Filepath = tab.FileName
-                        tableXml.Networkpath = tab.FilePath.NetworkPath
+                    If tbl.FilePath IsNot Nothing Then
+                        tableXml.Filepath = tbl.FileName
+                        tableXml.Networkpath = tbl.FilePath.NetworkPath
                     Else
-                        tab.DatabasePathReference.LazyLoad
-                        If tab.DatabasePath.IsNotNull Then
-                            tableXml.Set(tab.DatabasePath)
+                        tbl.DatabasePathReference.LazyLoad
+                        If tbl.DatabasePath.IsNotNull Then
+                            tableXml.Set(tbl.DatabasePath)
                         End If
                     End If
                     ' The alias falls back to the internal name when it is empty.
-                    tableXml.Aliasname = If(tab.AliasInternal.IsNotEmpty, tab.AliasInternal, tab.NameInternal)
-                    tableXml.Schema = tab.Schema
-                    tableXml.Style = tab.Style
-                    tableXml.Thematic = tab.Thematic
-                    tableXml.Order = tab.Order
-                    tableXml.HideFlag = tab.Hide.ToString
-                    tableXml.ReadOnlyFlag = tab.ReadOnly.ToString
+                    tableXml.Aliasname = If(tbl.AliasInternal.IsNotEmpty, tbl.AliasInternal, tbl.NameInternal)
+                    tableXml.Schema = tbl.Schema
+                    tableXml.Style = tbl.Style
+                    tableXml.Thematic = tbl.Thematic
+                    tableXml.Order = tbl.Order
+                    tableXml.HideFlag = tbl.Hide.ToString
+                    tableXml.ReadOnlyFlag = tbl.ReadOnly.ToString
 
                     tableXml.TableMetadatas = New TableMetadatas With {.TableMetadata = New List(Of TableMetadata)}
-                    tableXml.ColumnMetadatas = New ColumnMetadatas With {.ColumnMetadataList = New List(Of ColumnMetadata)}
-                    tableXml.ColumnInfos = New ColumnInfos With {.ColumnInfoList = New List(Of ColumnInfo)}
+                    tableXml.ColumnMetadatas = New ColumnMetadatas With {.ColumnMetadatas = New List(Of ColumnMetadata)}
+                    tableXml.ColumnInfos = New ColumnInfos With {.ColumnInfos = New List(Of ColumnInfo)}
 
-                    GetXmlSubtreeWithTableMetaData(tableXml, tab)
-                    GetXmlSubtreeWithColumnInfo(tableXml, tab)
-                    GetXmlSubtreeWithColumnMetaData(tableXml, tab)
+                    GetXmlSubtreeWithTableMetaData(tableXml, tbl)
+                    GetXmlSubtreeWithColumnInfo(tableXml, tbl)
+                    GetXmlSubtreeWithColumnMetaData(tableXml, tbl)
 
-                    parentNodeWithGroup.Tables.TableList.Add(tableXml)
+                    parentNodeWithGroup.Tables.Tables.Add(tableXml)
                 Next
             End If
 
@@ -265,7 +265,7 @@ Public Class Exporter
                         .NetType = tMC.NetType.ToString,
                         .IsSpatial = tMC.IsSpatial.ToString
                         }
-                parentNodeWithTable.ColumnInfos.ColumnInfoList.Add(tMCXml)
+                parentNodeWithTable.ColumnInfos.ColumnInfos.Add(tMCXml)
             Next
         Catch ex As Exception
             Message.Show(ex)
@@ -283,7 +283,7 @@ Public Class Exporter
                         .Key = cMD.Key,
                         .Value = cMD.Value
                     }
-                parentNodeWithTable.ColumnMetadatas.ColumnMetadataList.Add(tMCXml)
+                parentNodeWithTable.ColumnMetadatas.ColumnMetadatas.Add(tMCXml)
             Next
         Catch ex As Exception
             Message.Show(ex)
@@ -340,7 +340,7 @@ Public Class Exporter
         Try
             sourceGroup.StaticLabel.LazyLoad
 
-            parentNodeWithGroup.ModulConfigurations = New ModulConfigurations With {.ModulConfigurationList = New List(Of ModulConfiguration)}
+            parentNodeWithGroup.ModulConfigurations = New ModulConfigurations With {.ModulConfigurations = New List(Of ModulConfiguration)}
             For Each pl In sourceGroup.StaticLabel
                 Dim layStyleMapServiceMdXml = New ModulConfiguration With
                     {
@@ -352,7 +352,7 @@ Public Class Exporter
                         .MapLayer = pl.MapLayer,
                         .Sort = pl.Sort.Value
                     }
-                parentNodeWithGroup.ModulConfigurations.ModulConfigurationList.Add(layStyleMapServiceMdXml)
+                parentNodeWithGroup.ModulConfigurations.ModulConfigurations.Add(layStyleMapServiceMdXml)
             Next
         Catch ex As Exception
             Message.Show(ex)
@@ -405,7 +405,7 @@ Public Class Exporter
 
                 macroXml.Text = mcro.Text
                 macroXml.Type = mcro.Type
-                parentNodeWithGroup.Macros.MacroList.Add(macroXml)
+                parentNodeWithGroup.Macros.Macros.Add(macroXml)
             Next
 
             ' The first macro of the group that has a file path gives the group's import macro
@@ -567,7 +567,7 @@ Public Class Exporter
 
     Private Sub AddMacrosfilesToZip(group As Xml.Group, filesToZip As Entry4ZipCollection)
         Using ds = Globals.AppInfo.ProjektManagementDataStore
-            For Each macro In group.Macros.MacroList
+            For Each macro In group.Macros.Macros
                 ' VB's = treats Nothing as equal to "", so macros whose Filepath was never set are
                 ' skipped as well.
                 If macro.Filepath = "" Then Continue For

@@ -38,7 +38,7 @@ Public Class ManagerMacroContentControlVM
             ' Created on first access and then reused, so bindings always get the same command
             ' instance.
             If _addMacroFileCommand.IsNull Then
-                _addMacroFileCommand = New SharedUI.Commands.ViewModelCommand(Of ManagerMacroContentControlVM)(Me, AddressOf CanExecuteAddMacroFileCommand, AddressOf ExecuteAddMacroFileCommand)
+                _addMacroFileCommand = New SharedUI.Commands.ViewModelCommand(Of ManagerMacroContentControlVM)(Me, Function() CanExecuteAddMacroFileCommand, AddressOf ExecuteAddMacroFileCommand)
             End If
             Return _addMacroFileCommand
 
@@ -75,7 +75,7 @@ Public Class ManagerMacroContentControlVM
                 SaveSelectedMacro(fullPath)
             Else
                 If SelectedMacro.Text.IsNotEmpty Then
-                    If [Shared].Helper.MessageBoxYesNo($"Wollen Sie {SelectedMacro.Macro.Name.Highlight} mit dem Inhalt der Datei {fullPath.Highlight} überschreiben?", Nothing, SharedUI.Windows.TaskDialog.TaskDialogIcon.Warning) = MessageBoxResult.No Then
+                    If [Shared].Helper.MessageBoxYesNo($"Wollen Sie {SelectedMacro.Macro.Name.Highlight} mit dem Inhalt der Datei {fullPath.Highlight} überschreiben?", title:=Nothing, SharedUI.Windows.TaskDialog.TaskDialogIcon.Warning) = MessageBoxResult.No Then
                         Return
                     End If
                 End If
@@ -100,7 +100,7 @@ Public Class ManagerMacroContentControlVM
         Get
 
             If _importMacroFileCommand.IsNull Then
-                _importMacroFileCommand = New SharedUI.Commands.ViewModelCommand(Of ManagerMacroContentControlVM)(Me, AddressOf CanExecuteAssignMacroFileCommand, AddressOf ExecuteAssignMacroFileCommand)
+                _importMacroFileCommand = New SharedUI.Commands.ViewModelCommand(Of ManagerMacroContentControlVM)(Me, Function() CanExecuteAssignMacroFileCommand, AddressOf ExecuteAssignMacroFileCommand)
             End If
             Return _importMacroFileCommand
 
@@ -139,7 +139,7 @@ Public Class ManagerMacroContentControlVM
                         ' If this check throws, the exception is swallowed and the assignment goes
                         ' ahead as if confirmed.
                         If SelectedMacro.Text.IsNotEmpty Then
-                            If [Shared].Helper.MessageBoxYesNo($"Wollen Sie {SelectedMacro.Macro.Name.Highlight} mit dem Inhalt der Datei {fullPath.Highlight} überschreiben?", Nothing, SharedUI.Windows.TaskDialog.TaskDialogIcon.Warning) = MessageBoxResult.No Then
+                            If [Shared].Helper.MessageBoxYesNo($"Wollen Sie {SelectedMacro.Macro.Name.Highlight} mit dem Inhalt der Datei {fullPath.Highlight} überschreiben?", title:=Nothing, SharedUI.Windows.TaskDialog.TaskDialogIcon.Warning) = MessageBoxResult.No Then
                                 Return
                             End If
                         End If
@@ -171,7 +171,7 @@ Public Class ManagerMacroContentControlVM
         Get
 
             If _exportMacroFileCommand.IsNull Then
-                _exportMacroFileCommand = New SharedUI.Commands.ViewModelCommand(Of ManagerMacroContentControlVM)(Me, AddressOf CanExecuteExportMacroFileCommand, AddressOf ExecuteExportMacroFileCommand)
+                _exportMacroFileCommand = New SharedUI.Commands.ViewModelCommand(Of ManagerMacroContentControlVM)(Me, Function() CanExecuteExportMacroFileCommand, AddressOf ExecuteExportMacroFileCommand)
             End If
             Return _exportMacroFileCommand
 
@@ -203,7 +203,7 @@ Public Class ManagerMacroContentControlVM
             If IO.File.Exists(fullPath) Then
                 ' Export writes the text only after confirmation and does not link the file;
                 ' FileName stays unchanged.
-                If [Shared].Helper.MessageBoxYesNo($"Wollen Sie die Datei {fullPath.Highlight} überschreiben?", Nothing, SharedUI.Windows.TaskDialog.TaskDialogIcon.Warning) = MessageBoxResult.No Then
+                If [Shared].Helper.MessageBoxYesNo($"Wollen Sie die Datei {fullPath.Highlight} überschreiben?", title:=Nothing, SharedUI.Windows.TaskDialog.TaskDialogIcon.Warning) = MessageBoxResult.No Then
                     Return
                 End If
             End If
@@ -220,7 +220,7 @@ Public Class ManagerMacroContentControlVM
         Get
 
             If _removeMacroFileCommand.IsNull Then
-                _removeMacroFileCommand = New SharedUI.Commands.ViewModelCommand(Of ManagerMacroContentControlVM)(Me, AddressOf CanExecuteRemoveMacroFileCommand, AddressOf ExecuteRemoveMacroFileCommand)
+                _removeMacroFileCommand = New SharedUI.Commands.ViewModelCommand(Of ManagerMacroContentControlVM)(Me, Function() CanExecuteRemoveMacroFileCommand, AddressOf ExecuteRemoveMacroFileCommand)
             End If
             Return _removeMacroFileCommand
 
@@ -236,7 +236,7 @@ Public Class ManagerMacroContentControlVM
     End Property
 
     Private Sub ExecuteRemoveMacroFileCommand()
-        If [Shared].Helper.MessageBoxYesNo($"Wollen Sie die Verknüpfung zu der Datei {SelectedMacro.FileName.Highlight} aufheben?", Nothing, SharedUI.Windows.TaskDialog.TaskDialogIcon.Warning) = MessageBoxResult.No Then
+        If [Shared].Helper.MessageBoxYesNo($"Wollen Sie die Verknüpfung zu der Datei {SelectedMacro.FileName.Highlight} aufheben?", title:=Nothing, SharedUI.Windows.TaskDialog.TaskDialogIcon.Warning) = MessageBoxResult.No Then
             Return
         End If
         Dim t As String = ""

@@ -291,7 +291,7 @@ Namespace Manager.ViewModel
         Public ReadOnly Property AddAuthorizationCommand As System.Windows.Input.ICommand
             Get
                 ' Created on first access and reused afterwards.
-                If IsNull(_addAuthorizationCommand) Then
+                If ObjectExtensions.IsNull(_addAuthorizationCommand) Then
                     _addAuthorizationCommand = New SharedUI.Commands.ViewModelCommand(Of AccessRightsLinkedUserVM)(Me, Function() True, Sub() ExecuteAddAuthorizationCommand())
                 End If
                 Return _addAuthorizationCommand
@@ -305,7 +305,7 @@ Namespace Manager.ViewModel
         ''' <returns>ICommand-Objekt</returns>
         Public ReadOnly Property RemoveAuthorizationCommand As System.Windows.Input.ICommand
             Get
-                If IsNull(_removeAuthorizationCommand) Then
+                If ObjectExtensions.IsNull(_removeAuthorizationCommand) Then
                     _removeAuthorizationCommand = New SharedUI.Commands.ViewModelCommand(Of AccessRightsLinkedUserVM)(Me, Function() Me.VisibleAuthorizationCommand(), Sub() ExecuteRemoveAuthorizationCommand())
                 End If
                 Return _removeAuthorizationCommand
@@ -339,9 +339,9 @@ Namespace Manager.ViewModel
             Using Accesslayer = New MacroBL(ApplicationInfo.GetInfo.ProjektManagementDataStore)
                 ' If no macro is set, this returns with e.Result left as Nothing, and
                 ' AuthorizationData is then cleared to Nothing.
-                If IsNull(MacroVM) OrElse IsNull(MacroVM.Macro) Then Return
+                If ObjectExtensions.IsNull(MacroVM) OrElse ObjectExtensions.IsNull(MacroVM.Macro) Then Return
                 Dim WorkerMacro = Accesslayer.GetMacro(MacroVM.Macro.MacroID)
-                If IsNull(WorkerMacro) Then Return
+                If ObjectExtensions.IsNull(WorkerMacro) Then Return
                 ' Loads both link collections before they are sorted and iterated.
                 WorkerMacro.MacroUser.LazyLoad : WorkerMacro.MacroUserGroup.LazyLoad
                 Dim data As New List(Of SharedUI.ViewModel.TreeViewItemViewModel)
@@ -396,13 +396,38 @@ Namespace Manager.ViewModel
 
         End Sub
 
+        ''' <summary>
+        ''' Takes the selected user or user group off the macro and reloads the authorization list.
+        ''' </summary>
+        Private Sub ExecuteRemoveAuthorizationCommand()
+            Try
+                Using store = ApplicationInfo.GetInfo.ProjektManagementDataStore
+                    Dim userItem = TryCast(SelectedAuthorizationTreeViewItem, MacroUserRightsTreeViewItem)
+                    Dim userGroupItem = TryCast(SelectedAuthorizationTreeViewItem, MacroUserGroupRightsTreeViewItem)
+                    If userItem IsNot Nothing Then
+                        Dim id = userItem.MacroUser.MacroUserID
+                        store.DeleteObject(store.MacroUser.First(Function(mu) mu.MacroUserID = id))
+                    ElseIf userGroupItem IsNot Nothing Then
+                        Dim id = userGroupItem.MacroUserGroup.MacroUserGroupID
+                        store.DeleteObject(store.MacroUserGroup.First(Function(mug) mug.MacroUserGroupID = id))
+                    Else
+                        Return
+                    End If
+                    store.SaveChanges()
+                End Using
+                RefreshAuthorizationData()
+            Catch ex As Exception
+                Fehler.Message.Show(ex)
+            End Try
+        End Sub
+
         Private Sub ExecuteAddAuthorizationCommand()
             Try
                 Dim verwaltung As New Windows.AssignmentWindow(New AssignUserOrUserGroupToMacroVM(MacroVM.Macro))
-                If IsNull(verwaltung) Then
+                If ObjectExtensions.IsNull(verwaltung) Then
                     Return
                 End If
-                If IsNotNull(Me.Owner) Then
+                If ExtensionFunctions.IsNotNull(Me.Owner) Then
                     ' Makes the dialog owned by the window that contains Owner.
                     verwaltung.Owner = Window.GetWindow(Me.Owner)
                 End If

@@ -4,6 +4,7 @@ Imports CynoDor.Project.Management.Shared.Extensions
 Imports CynoDor.Project.Management.Shared.Data.Model
 Imports CynoDor.Project.Management.Shared.Types.Search
 Imports CynoDor.Shared.Error
+Imports Message = CynoDor.Project.Management.Client.Fehler.Message
 Imports CynoDor.SharedUI.Features
 Imports CynoDor.SharedUI.ViewModel
 Imports CynoDor.Project.Management.Client.Fehler
@@ -89,7 +90,7 @@ Public NotInheritable Class TableRelationVM
                 ' table change and do not write it into _tableRelation.
                 tabRelationBL.SaveTableRelationChanges(_tableRelation, _sourceTable.Table, _destinationTable.Table)
                 'Neu Laden, sonst stimmt die ID nicht
-                TableRelation = tabRelationBL.GetTableRelation(TableRelationId)
+                TableRelation = tabRelationBL.GetTableRelation(TableRelationId, TableRelationLoadingOptions.RelationOnly)
             End If
 
             ' Edit mode ends only on a valid commit. After an invalid EndEdit the snapshot stays,

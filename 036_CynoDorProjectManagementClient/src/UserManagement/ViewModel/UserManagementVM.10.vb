@@ -139,10 +139,10 @@ Namespace UserManagement.ViewModel
                 Dim openGroups As New List(Of Guid)
                 Dim btnresult = Helper.ShowMessageTwoButtons("Report", "/CynoDor.Management;component/Images/report.png", "Report für Benutzergruppe erstellen", "Für gewählte Benutzergruppe", "Für alle Benutzergruppen")
 
-                If btnresult = MessageBoxTwoButtonsVm.MessageBoxTwoButtonsResultEnum.Command1 Then
+                If btnresult = MessageBoxTwoButtonsVm.MessageBoxTwoButtonsResultEnum.Button1 Then
                     openGroups.Add(DirectCast(SelectedTreeViewItem, UserGroupTreeViewItem).Id)
                     StartCreatingUserGroupRightsReport(openGroups)
-                ElseIf btnresult = MessageBoxTwoButtonsVm.MessageBoxTwoButtonsResultEnum.Command2 Then
+                ElseIf btnresult = MessageBoxTwoButtonsVm.MessageBoxTwoButtonsResultEnum.Button2 Then
                     StartCreatingUserGroupRightsReport(openGroups)
                 End If
 
@@ -150,10 +150,10 @@ Namespace UserManagement.ViewModel
                 Dim collectionUsers As New List(Of Guid)
                 Dim btnresult = Helper.ShowMessageTwoButtons("Report", "/CynoDor.Management;component/Images/report.png", "Report für Benutzer erstellen", "Für gewählten Benutzer", "Für alle Benutzer")
 
-                If btnresult = MessageBoxTwoButtonsVm.MessageBoxTwoButtonsResultEnum.Command1 Then
+                If btnresult = MessageBoxTwoButtonsVm.MessageBoxTwoButtonsResultEnum.Button1 Then
                     collectionUsers.Add(SelectedUser.User.UserID)
                     StartCreatingUserRightsReport(collectionUsers)
-                ElseIf btnresult = MessageBoxTwoButtonsVm.MessageBoxTwoButtonsResultEnum.Command2 Then
+                ElseIf btnresult = MessageBoxTwoButtonsVm.MessageBoxTwoButtonsResultEnum.Button2 Then
                     StartCreatingUserRightsReport(collectionUsers)
                 End If
             End If
@@ -205,7 +205,7 @@ Namespace UserManagement.ViewModel
                 Dim groupColl = SelectedGroupCollectionItem.GroupCollection
                 Dim buttN = String.Format("Möchten Sie die Collection {0} wirklich löschen?", groupColl.Name.Highlight)
 
-                If [Shared].Helper.MessageBoxYesNo(buttN, Nothing, TaskDialog.TaskDialogIcon.Warning) = MessageBoxResult.Yes Then
+                If [Shared].Helper.MessageBoxYesNo(buttN, title:=Nothing, TaskDialog.TaskDialogIcon.Warning) = MessageBoxResult.Yes Then
 
                     Using oProjektManagementDataStore = ApplicationInfo.GetInfo.ProjektManagementDataStoreBL
                         oProjektManagementDataStore.DeleteGroupCollection(groupColl.GroupCollectionID)
@@ -364,7 +364,7 @@ Namespace UserManagement.ViewModel
         ''' Returns the dialog result. If the dialog throws, the error is shown and False is
         ''' returned, so callers treat a failure like Cancel.
         ''' </summary>
-        Private Function OpenNewPasswordWindow(ByRef usr As User, Optional mode As NewPasswordWindowVM.Mode = NewPasswordWindowVM.Mode.NewUser) As Boolean?
+        Private Function OpenNewPasswordWindow(ByRef usr As User, Optional mode As NewPasswordWindowVM.Mode = NewPasswordWindowVM.Mode.CreateUser) As Boolean?
 
             Try
                 Dim dlg As New NewPasswordWindow(usr, mode)

@@ -6,6 +6,8 @@ using System.Runtime.InteropServices;
 
 namespace CynoDor.Win.Controls
 {
+    // CynoDor.Win (005) has a namespace Fehler of its own: Fehler here is CynoDor.Fehler.
+    using Fehler = CynoDor.Fehler;
     /// <summary>
     /// This is a drop-down base class whose list is filled by background work. Subclasses handle
     /// BackgroundworkerDoWork and put a List&lt;string&gt; into e.Result. ChooserName tracks the
