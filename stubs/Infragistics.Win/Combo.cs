@@ -8,11 +8,12 @@ using System.Windows.Forms;
 namespace Infragistics.Win.UltraWinGrid
 {
     public enum UltraComboStyle { Default, DropDown, DropDownList }
-    public enum UltraComboAction { FirstRow, LastRow, NextRow, PrevRow, FirstRowInBand, Dropdown, CloseDropdown, CloseDropDown }
+    public enum UltraComboAction { FirstRow, LastRow, NextRow, PrevRow, FirstRowInBand, Dropdown, CloseDropdown }
     public enum Activation { AllowEdit, ActivateOnly, NoEdit, Disabled }
     public enum ColumnStyle { Default, Edit, EditButton, Button, CheckBox, DropDown, DropDownList, Image, Date, Integer, Double, URL }
     public enum ButtonDisplayStyle { Default, Always, OnMouseEnter, OnCellActivate, OnRowActivate }
     public enum ViewStyle { SingleBand, MultiBand }
+    public enum UpdateMode { OnRowChange, OnCellChange, OnUpdate, OnRowChangeOrLostFocus, OnCellChangeOrLostFocus }
     public enum TabNavigation { NextCell, NextControl, NextControlOnLastCell }
     public enum ScrollStyle { Deferred, Immediate }
     public enum ColumnAutoSizeMode { Default, None, VisibleRows, AllRowsInBand, SiblingRowsOnly }
@@ -32,6 +33,8 @@ namespace Infragistics.Win.UltraWinGrid
 
     public class UltraCombo : ComboBox, ISupportInitialize
     {
+        // the record card (025/027)
+        public new System.Drawing.Size Padding { get => new System.Drawing.Size(base.Padding.Left, base.Padding.Top); set => base.Padding = new Padding(value.Width, value.Height, value.Width, value.Height); }
         private readonly UltraGrid _grid = new UltraGrid { Visible = false };
         private UltraComboStyle _style;
 

@@ -32,8 +32,10 @@ namespace Infragistics.Win
 
     public class ValidateCheckStateEventArgs : CancelEventArgs
     {
-        public ValidateCheckStateEventArgs(CheckState newValue) { NewValue = newValue; }
+        public ValidateCheckStateEventArgs(CheckState newValue) { NewValue = newValue; NewCheckState = newValue; }
         public CheckState NewValue { get; }
+        // the record card (025) reads and sets the state to take
+        public CheckState NewCheckState { get; set; }
     }
 
     /// <summary>An entry of a value list: the value and the text shown.</summary>
@@ -58,7 +60,7 @@ namespace Infragistics.Win.UltraWinEditors
         public object Tag { get; set; }
         public Appearance Appearance { get; set; } = new Appearance();
         /// <summary>The editor the button belongs to.</summary>
-        public Control Editor { get; internal set; }
+        public object Editor { get; internal set; }
         internal System.Windows.Forms.Button Face;
         public bool Visible { get => _visible; set { _visible = value; if (Face != null) Face.Visible = value; } }
     }
@@ -90,7 +92,7 @@ namespace Infragistics.Win.UltraWinEditors
             CloseUp();
             _popup = new UltraPopupControlContainer { PopupControl = Control };
             Shown[Control] = this;
-            _popup.Show(Editor);
+            _popup.Show((Control)Editor);
             if (AutoFocus) Control.Focus();
         }
 
@@ -222,6 +224,9 @@ namespace Infragistics.Win.UltraWinMaskedEdit
         public AlphaBlendMode AlphaBlendMode { get; set; }
         /// <summary>The entered text with the mask's literals.</summary>
         public object Value { get => Text; set => Text = Convert.ToString(value); }
+        private char _promptChar = '_';
+        /// <summary>Char 0 (the record card's EditBox) shows no prompt: the box takes a blank for it.</summary>
+        public new char PromptChar { get => _promptChar; set { _promptChar = value; base.PromptChar = value == '\0' ? ' ' : value; } }
         public void BeginInit() { }
         public void EndInit() { }
     }

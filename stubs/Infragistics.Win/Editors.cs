@@ -8,6 +8,10 @@ namespace Infragistics.Win.UltraWinEditors
 {
     public class UltraTextEditor : System.Windows.Forms.TextBox, ISupportInitialize
     {
+        // the record card (025/027)
+        public object Value { get => Text; set => Text = Convert.ToString(value); }
+        public string CurrentEditText => Text;
+        public bool ShowOverflowIndicator { get; set; }
         private Appearance _appearance = new Appearance();
 
         public UltraTextEditor()
@@ -90,6 +94,8 @@ namespace Infragistics.Win.UltraWinEditors
 
     public class UltraComboEditor : System.Windows.Forms.ComboBox, ISupportInitialize
     {
+        // the record card (025/027)
+        public object Editor => this;
         public UltraComboEditor() { ButtonsRight = new EditorButtonsCollection(this, b => EditorButtonHelper.Click(this, b, EditorButtonClick, BeforeEditorButtonDropDown)); }
 
         public EditorButtonsCollection ButtonsRight { get; }

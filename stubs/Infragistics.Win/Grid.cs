@@ -57,6 +57,13 @@ namespace Infragistics.Win.UltraWinGrid
 
     public class UltraGrid : DataGridView
     {
+        // the record card (025/027)
+        public UpdateMode UpdateMode { get; set; }
+        public void ResetDisplayLayout() { }
+        public event EventHandler<InitializeRowEventArgs> InitializeRow;
+        public event EventHandler<CellEventArgs> AfterCellUpdate;
+        protected override void OnRowsAdded(DataGridViewRowsAddedEventArgs e) { base.OnRowsAdded(e); for (int i = e.RowIndex; i < e.RowIndex + e.RowCount && i < base.Rows.Count; i++) if (!base.Rows[i].IsNewRow) InitializeRow?.Invoke(this, new InitializeRowEventArgs(GetRow(base.Rows[i]), false)); }
+        protected override void OnCellValueChanged(DataGridViewCellEventArgs e) { base.OnCellValueChanged(e); if (e.RowIndex >= 0 && e.ColumnIndex >= 0) AfterCellUpdate?.Invoke(this, new CellEventArgs(new UltraGridCell(GetRow(base.Rows[e.RowIndex]), GetColumn(Columns[e.ColumnIndex])))); }
         private readonly Dictionary<DataGridViewRow, UltraGridRow> _rows = new Dictionary<DataGridViewRow, UltraGridRow>();
         private readonly Dictionary<DataGridViewColumn, UltraGridColumn> _columns = new Dictionary<DataGridViewColumn, UltraGridColumn>();
         private int _lastActiveRow = -1;
@@ -227,6 +234,11 @@ namespace Infragistics.Win.UltraWinGrid
     /// <summary>Layout of the grid: appearance, fit style, bands and the Override defaults.</summary>
     public class UltraGridLayout
     {
+        // the record card (025/027)
+        public UIElementBorderStyle BorderStyle { get; set; }
+        public ScrollStyle ScrollStyle { get; set; }
+        public TabNavigation TabNavigation { get; set; }
+        public ViewStyle ViewStyle { get; set; }
         private readonly UltraGrid _grid;
         private AutoFitStyle _autoFitStyle;
         private Appearance _appearance = new Appearance();
@@ -293,6 +305,11 @@ namespace Infragistics.Win.UltraWinGrid
     /// <summary>Default behaviour and appearances of bands, rows and cells.</summary>
     public class UltraGridOverride
     {
+        // the record card (025/027)
+        public UIElementBorderStyle BorderStyleCell { get; set; }
+        public UIElementBorderStyle BorderStyleRow { get; set; }
+        // the record card (025/027)
+        public ColumnAutoSizeMode ColumnAutoSizeMode { get; set; }
         private readonly UltraGridLayout _layout;
         private Appearance _activeRowAppearance;
         private DefaultableBoolean _allowUpdate, _allowDelete, _rowSelectors;
@@ -347,6 +364,9 @@ namespace Infragistics.Win.UltraWinGrid
     /// <summary>The (single) level of rows of the bound list and its columns.</summary>
     public class UltraGridBand
     {
+        // the record card (025/027)
+        public UltraGridOverride Override { get; set; }
+        public bool ColHeadersVisible { get; set; } = true;
         private readonly UltraGrid _grid;
         internal UltraGridBand(UltraGrid grid) { _grid = grid; }
         public ColumnsCollection Columns => new ColumnsCollection(_grid);
@@ -383,6 +403,13 @@ namespace Infragistics.Win.UltraWinGrid
 
     public class UltraGridColumn
     {
+        // the record card (025/027)
+        public Appearance CellButtonAppearance { get; set; } = new Appearance();
+        public int MinWidth { get => Column.MinimumWidth; set => Column.MinimumWidth = Math.Max(2, value); }
+        public int MaxWidth { get; set; }
+        public bool LockedWidth { get => Column.Resizable == DataGridViewTriState.False; set => Column.Resizable = value ? DataGridViewTriState.False : DataGridViewTriState.NotSet; }
+        public ColumnStyle Style { get; set; }
+        public ButtonDisplayStyle ButtonDisplayStyle { get; set; }
         private readonly UltraGrid _grid;
         internal readonly DataGridViewColumn Column;
         private Appearance _cellAppearance;
@@ -472,12 +499,17 @@ namespace Infragistics.Win.UltraWinGrid
         private IEnumerable<DataGridViewRow> DataRows => ((DataGridView)_grid).Rows.Cast<DataGridViewRow>().Where(r => !r.IsNewRow);
         public int Count => DataRows.Count();
         public UltraGridRow this[int index] => _grid.GetRow(((DataGridView)_grid).Rows[index]);
+        public UltraGridRow GetRowWithListIndex(int listIndex) => listIndex >= 0 && listIndex < Count ? this[listIndex] : null;
         public IEnumerator<UltraGridRow> GetEnumerator() => DataRows.Select(_grid.GetRow).ToList().GetEnumerator();
         IEnumerator IEnumerable.GetEnumerator() => GetEnumerator();
     }
 
     public class UltraGridRow : ISelectableItem
     {
+        // the record card (025/027)
+        public bool Delete(bool displayPrompt) => Delete();
+        // the record card (025/027)
+        public bool Delete() { if (Row.DataGridView == null || Row.IsNewRow) return false; Row.DataGridView.Rows.Remove(Row); return true; }
         private readonly UltraGrid _grid;
         internal readonly DataGridViewRow Row;
 
@@ -516,6 +548,9 @@ namespace Infragistics.Win.UltraWinGrid
 
     public class UltraGridCell
     {
+        // the record card (025/027)
+        public string ToolTipText { get; set; }
+        public bool DataChanged { get; set; }
         internal UltraGridCell(UltraGridRow row, UltraGridColumn column) { Row = row; Column = column; }
         public UltraGridRow Row { get; }
         public UltraGridColumn Column { get; }

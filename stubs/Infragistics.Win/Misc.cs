@@ -10,6 +10,9 @@ namespace Infragistics.Win.Misc
 {
     public class UltraButton : System.Windows.Forms.Button
     {
+        // the record card (025/027)
+        public Color BackColorInternal { get => BackColor; set => BackColor = value; }
+        public bool ShowOutline { get; set; } = true;
         private Appearance _appearance = new Appearance();
         private Size _imageSize = Size.Empty;
 

@@ -23,6 +23,8 @@ namespace Infragistics.Win.UltraWinTabControl
 
     public class UltraTab
     {
+        // the record card (025/027)
+        public UltraTabControl TabControl => Owner;
         private string _text;
         internal UltraTabControl Owner;
         internal readonly TabPage Header = new TabPage();

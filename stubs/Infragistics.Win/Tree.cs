@@ -32,6 +32,10 @@ namespace Infragistics.Win.UltraWinTree
 
     public class UltraTreeNode : TreeNode
     {
+        // the record card (025/027)
+        public void BringIntoView(bool includeChildren) => EnsureVisible();
+        // the record card (025/027)
+        public bool Visible { get; set; } = true;
         public UltraTreeNode() { }
         public UltraTreeNode(string key, string text) : base(text) { Name = key; }
 
@@ -90,6 +94,8 @@ namespace Infragistics.Win.UltraWinTree
 
     public class UltraTree : TreeView, System.ComponentModel.ISupportInitialize
     {
+        // the record card (025/027)
+        public Appearance Appearance { get; set; } = new Appearance();
         public UltraTree()
         {
             HideSelection = false;

@@ -30,6 +30,8 @@ namespace Infragistics.Win
         public Color ForeColor { get => _foreColor; set { _foreColor = value; OnChanged(); } }
         public object Image { get => _image; set { _image = value; OnChanged(); } }
         public HAlign TextHAlign { get => _textHAlign; set { _textHAlign = value; OnChanged(); } }
+        public FontData FontData { get; } = new FontData();
+        public Alpha ThemedElementAlpha { get; set; }
         public Color BorderColor { get; set; }
         public Color BorderColor3DBase { get; set; }
         public Color BackColor2 { get; set; }
@@ -80,8 +82,31 @@ namespace Infragistics.Win
     }
 
     /// <summary>A part of a control under a point: the selectable item there and the objects it belongs to.</summary>
+    /// <summary>Font settings of an appearance (the record card's styles).</summary>
+    public class FontData
+    {
+        public DefaultableBoolean Bold { get; set; }
+        public DefaultableBoolean Italic { get; set; }
+        public DefaultableBoolean Underline { get; set; }
+        public DefaultableBoolean Strikeout { get; set; }
+        public string Name { get; set; }
+        public float SizeInPoints { get; set; }
+    }
+
+    public class AppearanceBase : Appearance { }
+
+    /// <summary>UI elements of an editor (what a creation filter sees of it).</summary>
+    public class EditorWithTextUIElement : UIElement { public EditorWithTextUIElement() : base((ISelectableItem)null) { } }
+    public class EditorWithComboUIElement : UIElement { public EditorWithComboUIElement() : base((ISelectableItem)null) { } }
+    public class DropDownButtonUIElement : UIElement { public DropDownButtonUIElement() : base((ISelectableItem)null) { } }
+
     public class UIElement
     {
+        // the record card (025/027)
+        public System.Collections.Generic.List<UIElement> ChildElements { get; } = new System.Collections.Generic.List<UIElement>();
+        public Rectangle Rect { get; set; }
+        public Rectangle RectInsideBorders => Rect;
+        public UIElement GetDescendant(Type type) { foreach (var c in ChildElements) { if (type.IsInstanceOfType(c)) return c; var d = c.GetDescendant(type); if (d != null) return d; } return null; }
         private readonly Func<Point, UIElement> _hitTest;
         private readonly object[] _context;
 
