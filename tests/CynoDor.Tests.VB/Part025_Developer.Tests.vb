@@ -144,6 +144,31 @@ Public Class Part025_Developer
         End Try
     End Sub
 
+    <Fact>
+    Public Sub PrintDataTablePdf_WritesTheRecordsFieldsIntoThePdf()
+        CynoDor.ApplicationInfoDev.Init(New Global.MapInfo.Types.StandInMapInfoPro(), Nothing)
+        Dim dt As New DataTable("Schacht")
+        dt.Columns.Add("ID") : dt.Columns.Add("Bezeichnung") : dt.Columns.Add("Material")
+        dt.Rows.Add("7", "Schacht am Markt", "Beton")
+        Dim pdfPath = IO.Path.Combine(CynoDor.ApplicationInfoDev.GetInfoDev.TempPath, "Print.pdf")
+        File.Delete(pdfPath)
+        Dim print As New PrintDataTablePdf(dt)
+        Try
+            print.Print()
+        Catch ex As System.ComponentModel.Win32Exception
+            ' no PDF viewer here: the file is written before it is opened
+        End Try
+        Try
+            Dim reader As New iTextSharp.text.pdf.PdfReader(pdfPath)
+            Dim content = System.Text.Encoding.GetEncoding(1252).GetString(reader.GetPageContent(1))
+            reader.Close()
+            Assert.Contains("(Schacht am Markt)", content)
+            Assert.Contains("(Bezeichnung:", content)
+        Finally
+            File.Delete(pdfPath)
+        End Try
+    End Sub
+
     <Theory>
     <InlineData("[Schacht].{ID}", "Schacht.ID")>
     <InlineData("""Kanal""", "Kanal")>
