@@ -176,6 +176,15 @@ Public Class Part025_Developer
         Assert.Equal(expected, macro.StripBrackets())
     End Sub
 
+    <Theory>
+    <InlineData("", False, False, "SqlCommand ist leer")>
+    <InlineData("Select * From {Schacht} Into Sel1", True, True, "können nicht zusammen")>
+    Public Sub MacroParser_DoSql_RefusesAnEmptyCommandAndHideWithDoLink(sql As String, doLink As Boolean, hide As Boolean, expected As String)
+        CynoDor.ApplicationInfoDev.Init(New Global.MapInfo.Types.StandInMapInfoPro(), Nothing)
+        Dim ex = Assert.Throws(Of CynoDor.Shared.Error.WarningException)(Function() New MacroParser().DoSql(sql, "Sel1", False, doLink, hide))
+        Assert.Contains(expected, ex.Message)
+    End Sub
+
     <Fact>
     Public Sub MacroParser_FindRegExDistinct_ListsEachMatchOnce()
         ' The matches are trimmed: " @a" and "@a" are one variable.
