@@ -5,10 +5,30 @@ Imports CynoDor.Developer
 Imports CynoDor.Developer.Macro
 
 ''' <summary>
+''' The card's context is 040's one ApplicationInfo: these tests keep its per-user INI in a temp folder (XDG_CONFIG_HOME,
+''' Mono's ApplicationData) and drop the instance afterwards, so other test classes start their own.
+''' </summary>
+Public MustInherit Class CardContextTests
+    Implements IDisposable
+
+    Private Shared ReadOnly ConfigHome As String = IO.Path.Combine(IO.Path.GetTempPath(), "cd025_cfg_" & Guid.NewGuid.ToString("N"))
+
+    Protected Sub New()
+        Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", ConfigHome)
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        GetType(CynoDor.Project.Management.Shared.ApplicationInfo).GetField("_applicationInfo", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).SetValue(Nothing, Nothing)
+    End Sub
+
+End Class
+
+''' <summary>
 ''' The record card (025 CynoDor.Developer with what only 026/027 hold, 027 CynoDor.Developer.Win, 028 CynoDor.Developer2,
 ''' 019 CynoDor.Developer.Kanal) on a .gcx configuration made here and the MapInfo stand-in.
 ''' </summary>
 Public Class Part025_Developer
+    Inherits CardContextTests
 
     ''' <summary>A .gcx (the DataSet of 040's gcx.xsd) with one main dialog on table Schacht and its field controls.</summary>
     Friend Shared Function MakeGcx() As String
@@ -197,6 +217,7 @@ End Class
 ''' 028's entry points as 042 (MapBasicEntryPoints) calls them, and the card's plug-ins found by name.
 ''' </summary>
 Public Class Part028_Developer2
+    Inherits CardContextTests
 
     <Fact>
     Public Sub CheckConfigFile_AsMapBasicCallsIt_ChecksTheGcxAndWritesItsLockFile()
