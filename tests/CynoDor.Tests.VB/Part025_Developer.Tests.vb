@@ -98,7 +98,7 @@ Public Class Part025_Developer
         With Global.MapInfo.Application.EvalValues
             .Add("SelectionInfo(1)", "Schacht") : .Add("SelectionInfo(2)", "Query1") : .Add("SelectionInfo(3)", "1")
             .Add("TableInfo(Schacht, 6)", "F") : .Add("TableInfo(Query1, 3)", "1") : .Add("TableInfo(tmpRowCount ,8)", "1")
-            .Add("TableInfo(tmpKarteiAkt_0_1, 4)", "4") : .Add("TableInfo(tmpKarteiAkt_0_1, 6)", "F")
+            .Add("TableInfo(tmpKarteiAkt_0_1, 4)", "4") : .Add("TableInfo(tmpKarteiAkt_0_1, 6)", "F") : .Add("TableInfo(tmpKarteiAkt_0_1, 8)", "1")
             .Add("ColumnInfo(Query1,ID,3)", "4") : .Add("ColumnInfo(Schacht,ID,3)", "4") : .Add("ColumnInfo(Schacht,Bezeichnung,3)", "1")
             .Add("ColumnInfo(tmpKarteiAkt_0_1,ID,3)", "4") : .Add("ColumnInfo(tmpKarteiAkt_0_1,Bezeichnung,3)", "1")
             For Each c In {"ID", "Bezeichnung", "Saniert", "Material"}.Select(Function(n, i) (n, i + 1))
@@ -159,6 +159,23 @@ Public Class Part025_Developer
             Dim update = done.FindIndex(Function(l) l.StartsWith("Do: UPDATE tmpKarteiAkt_0_1 SET") AndAlso l.Contains("Bezeichnung=""S2"" WHERE rowid=1"))
             Assert.True(update >= 0)
             Assert.True(done.IndexOf("Do: COMMIT Table Schacht Interactive") > update)
+        Finally
+            File.Delete(path)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub Card_DeletesTheRecordAndCommitsTheTable()
+        Dim path = MakeGcx()
+        Try
+            Dim bl As New KarteiBL(True)
+            Assert.Equal(1, bl.Init(New Gcf(path), MapInfoWithSelectedSchacht(), 0))
+            Global.MapInfo.Application.Log.Clear()
+            Dim cancel As Boolean
+            bl.DeleteData(cancel, False)
+            Assert.False(cancel)
+            Dim done = Global.MapInfo.Application.Log.Where(Function(l) l.StartsWith("Do: ") AndAlso Not l.Contains("PROGRESSBARS")).ToList()
+            Assert.Equal({"Do: DELETE FROM tmpKarteiAkt_0_1", "Do: COMMIT Table Schacht Interactive"}, done)
         Finally
             File.Delete(path)
         End Try
