@@ -31,7 +31,7 @@ Public Class Part025_Developer
     Inherits CardContextTests
 
     ''' <summary>A .gcx (the DataSet of 040's gcx.xsd) with one main dialog on table Schacht and its field controls.</summary>
-    Friend Shared Function MakeGcx() As String
+    Friend Shared Function MakeGcx(Optional autoStyleColumn As String = Nothing) As String
         Dim ds As New DataSet
         ds.ReadXmlSchema(GetType(CynoDor.Project.Management.Shared.Globals).Assembly.GetManifestResourceStream("CynoDor.Project.Management.Shared.gcx.xsd"))
         ds.Tables("Application").Rows.Add(ds.Tables("Application").NewRow().ItemArray)
@@ -39,6 +39,7 @@ Public Class Part025_Developer
             .Item("Id") = 1 : .Item("Name") = "Kanal" : .Item("Version") = "1.0"
         End With
         Dim dlg = ds.Tables("Dialog").NewRow()
+        If autoStyleColumn IsNot Nothing Then ds.Tables("Application").Rows(0)("Objektgestaltung") = True : dlg("AutoStyleSpalte") = autoStyleColumn
         dlg("Id") = 1 : dlg("Tabelle") = "Schacht" : dlg("Titel") = "Schacht" : dlg("HauptDialog") = True : dlg("Schluesselspalte") = "ID" : dlg("ZeilenAbstand") = 24 : dlg("SpaltenAbstand") = 10
         ds.Tables("Dialog").Rows.Add(dlg)
         Dim ctl = Sub(id As Integer, typ As String, col As String, funktion As String)
@@ -176,6 +177,23 @@ Public Class Part025_Developer
             Assert.False(cancel)
             Dim done = Global.MapInfo.Application.Log.Where(Function(l) l.StartsWith("Do: ") AndAlso Not l.Contains("PROGRESSBARS")).ToList()
             Assert.Equal({"Do: DELETE FROM tmpKarteiAkt_0_1", "Do: COMMIT Table Schacht Interactive"}, done)
+        Finally
+            File.Delete(path)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub Card_AutomaticStyling_SendsTheChangedStyleValueThenEndsWhereTheCodeEnds()
+        Dim path = MakeGcx(autoStyleColumn:="Material")
+        Try
+            Dim bl As New KarteiBL(True)
+            Assert.Equal(1, bl.Init(New Gcf(path), MapInfoWithSelectedSchacht(), 0))
+            Global.MapInfo.Application.Log.Clear()
+            Dim msg As String = Nothing
+            bl.SetControlValueByDBSpalte("Material", "PVC", msg)
+            ' The styling call itself is not written in the code (NotImplementedException "ObjektgestaltungsCalling ...").
+            Assert.Throws(Of NotImplementedException)(Sub() bl.ApplyData())
+            Assert.Contains("Do: INSERT INTO gmAutoStyle (KeyCol,Value) VALUES (""Material"", ""PVC"")", Global.MapInfo.Application.Log)
         Finally
             File.Delete(path)
         End Try
