@@ -204,7 +204,7 @@ Public Class Gcf
 
     Public Function CheckConfig(dataGis As IGisData) As Integer
         Globals.Info.Debug.Write("Start", "CFG.CheckConfig")
-        If _hasHistory Then
+        If HasHistory Then
             Dim historyService As New HistoryBaseBL(dataGis, Me)
             historyService.CheckHistory()
         End If

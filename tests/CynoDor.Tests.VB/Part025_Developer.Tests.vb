@@ -31,7 +31,7 @@ Public Class Part025_Developer
     Inherits CardContextTests
 
     ''' <summary>A .gcx (the DataSet of 040's gcx.xsd) with one main dialog on table Schacht and its field controls.</summary>
-    Friend Shared Function MakeGcx(Optional autoStyleColumn As String = Nothing) As String
+    Friend Shared Function MakeGcx(Optional autoStyleColumn As String = Nothing, Optional historyTable As String = Nothing) As String
         Dim ds As New DataSet
         ds.ReadXmlSchema(GetType(CynoDor.Project.Management.Shared.Globals).Assembly.GetManifestResourceStream("CynoDor.Project.Management.Shared.gcx.xsd"))
         ds.Tables("Application").Rows.Add(ds.Tables("Application").NewRow().ItemArray)
@@ -39,6 +39,7 @@ Public Class Part025_Developer
             .Item("Id") = 1 : .Item("Name") = "Kanal" : .Item("Version") = "1.0"
         End With
         Dim dlg = ds.Tables("Dialog").NewRow()
+        If historyTable IsNot Nothing Then ds.Tables("Application").Rows(0)("HistorieTabelle") = historyTable
         If autoStyleColumn IsNot Nothing Then ds.Tables("Application").Rows(0)("Objektgestaltung") = True : dlg("AutoStyleSpalte") = autoStyleColumn
         dlg("Id") = 1 : dlg("Tabelle") = "Schacht" : dlg("Titel") = "Schacht" : dlg("HauptDialog") = True : dlg("Schluesselspalte") = "ID" : dlg("ZeilenAbstand") = 24 : dlg("SpaltenAbstand") = 10
         ds.Tables("Dialog").Rows.Add(dlg)
@@ -194,6 +195,18 @@ Public Class Part025_Developer
             ' The styling call itself is not written in the code (NotImplementedException "ObjektgestaltungsCalling ...").
             Assert.Throws(Of NotImplementedException)(Sub() bl.ApplyData())
             Assert.Contains("Do: INSERT INTO gmAutoStyle (KeyCol,Value) VALUES (""Material"", ""PVC"")", Global.MapInfo.Application.Log)
+        Finally
+            File.Delete(path)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub Gcf_CheckConfig_RefusesAHistoryTableThatIsNotOpen()
+        Dim path = MakeGcx(historyTable:="Historie")
+        Try
+            Dim gis = MapInfoWithSelectedSchacht()
+            Dim ex = Assert.Throws(Of CynoDor.Shared.Error.WarningException)(Function() New Gcf(path).CheckConfig(gis.GisData))
+            Assert.Contains("Historie", ex.Message)
         Finally
             File.Delete(path)
         End Try
