@@ -148,6 +148,26 @@ Public Class Part025_Developer
     End Sub
 
     <Fact>
+    Public Sub Card_NavigatesToTheNextSelectedRecord()
+        Dim path = MakeGcx()
+        Try
+            Dim gis = MapInfoWithSelectedSchacht()
+            Global.MapInfo.Application.EvalValues("SelectionInfo(3)") = "2"
+            Global.MapInfo.Application.EvalValues("TableInfo(tmpRowCount ,8)") = "2"
+            Global.MapInfo.Application.Tables("Schacht").RowList.Add(New Dictionary(Of String, String) From {{"ID", "2"}, {"Bezeichnung", "S2"}, {"Saniert", "F"}, {"Material", "PVC"}})
+            Dim bl As New KarteiBL(True)
+            Assert.Equal(1, bl.Init(New Gcf(path), gis, 0))
+            Assert.Equal((0, 2), (bl.DataPosition, bl.DataCount))
+            Global.MapInfo.Application.Log.Clear()
+            Assert.True(bl.FetchRecord(1))
+            Assert.Equal(1, bl.DataPosition)
+            Assert.Contains("Do: SELECT * FROM tmpKartei_0_1 WHERE tmpKartei_0_1.rowid=2 INTO tmpKarteiAkt_0_1 NOSELECT", Global.MapInfo.Application.Log)
+        Finally
+            File.Delete(path)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub Card_WritesAnEditedValueToTheTableOnApply()
         Dim path = MakeGcx()
         Try
