@@ -148,6 +148,22 @@ Public Class Part025_Developer
     End Sub
 
     <Fact>
+    Public Sub Card_AKeyThatIsNotUniqueAsksThroughTheKeyDialogEvent()
+        Dim path = MakeGcx()
+        Try
+            Dim gis = MapInfoWithSelectedSchacht()
+            Global.MapInfo.Application.EvalValues("tmpScalar.col1") = "2"
+            Dim bl As New KarteiBL(True)
+            Dim asked As String = Nothing
+            AddHandler bl.ShowPrimKeyDlg, Sub(dlgInfo, keyVal) asked = $"{dlgInfo.Tabelle}.{dlgInfo.Schluesselspalte}={keyVal}"
+            bl.Init(New Gcf(path), gis, 0)
+            Assert.Equal("Schacht.ID=1", asked)
+        Finally
+            File.Delete(path)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub Card_NavigatesToTheNextSelectedRecord()
         Dim path = MakeGcx()
         Try
