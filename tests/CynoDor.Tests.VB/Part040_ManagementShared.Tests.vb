@@ -20,11 +20,8 @@ Public Class Part040_ManagementSharedTests
     Private Shared ReadOnly ConfigHome As String = Path.Combine(Path.GetTempPath(), "cd040_cfg_" & Guid.NewGuid.ToString("N"))
     Private ReadOnly _dir As String = Path.Combine(Path.GetTempPath(), "cd040_" & Guid.NewGuid.ToString("N"))
 
-    Shared Sub New()
-        Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", ConfigHome)
-    End Sub
-
     Public Sub New()
+        Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", ConfigHome)
         Directory.CreateDirectory(_dir)
     End Sub
 
