@@ -417,6 +417,12 @@ Public Class CynoDorIni
         ShowLogin = 0
         ShowNoLoginMakeUI = 1
         MakeUI = 2
+        ' Names 021 (the starter) uses: no login state yet; MapInfo started by the starter after its login (with
+        ' Project.mbx, or Project.mbx into a running MapInfo); CynoDor already running (plug-in main).
+        _unknown_ = None
+        CynoDorLogin = ShowNoLoginMakeUI
+        MapInfoLogin = ShowNoLoginMakeUI
+        PlugIn = MakeUI
     End Enum
 
     Dim _ApplicationTyp As Integer

@@ -21,4 +21,10 @@ Public Enum ApplicationTypeEnum 'Sehr ähnlich zu CynoDorAppType.
 	ManagementSetting
 	Transfer
 	Undefined = Unknown
+	' Names 021 (the starter) uses for the values 040 stores and reads.
+	Project = ProjectCS
+	ProjectGeoRPR3 = ProjectMono
+	City = CityCS
+	CityGeoRPR3 = CityMono
+	Management = CynoDorManagement
 End Enum

@@ -59,4 +59,8 @@ Public Enum CynoDorMetaDataKey
 	ProxyUseCredentials
 	ProxyCredentialUserName
 	ProxyCredentialPassword
+	' Names 021 (the starter) uses.
+	IsFirstLogin
+	ProjectMessageText
+	CityMessageText
 End Enum

@@ -33,4 +33,9 @@ Public Enum UserAppDataKey
 	User_ApplicationType
 	User_SaveOnClose
 	User_Standard_GroupCollection
+	' Names 021 (the starter) uses.
+	DontUseAliases
+	AliasOfUser
+	ShowMessage
+	MessageText
 End Enum

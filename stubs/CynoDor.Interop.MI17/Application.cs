@@ -37,7 +37,7 @@ namespace MapInfo
         /// <summary>Sets the stand-in MapInfo running with nothing recorded or set.</summary>
         public static void Start()
         {
-            Log.Clear(); EvalValues.Clear(); Tables.Clear(); Applications.Items.Clear();
+            Log.Clear(); EvalValues.Clear(); Tables.Clear(); Applications.Items.Clear(); AppVisible = false;
             _running = true;
         }
 
@@ -55,6 +55,9 @@ namespace MapInfo
         public string FullName => AppFullName;
         public object MBApplications => Applications;
         public object MIMapGen => new StandInMapGen();
+        /// <summary>Whether MapInfo's main window shows (one stand-in MapInfo: shared by every instance).</summary>
+        public bool Visible { get => AppVisible; set => AppVisible = value; }
+        public static bool AppVisible { get; set; }
 
         public void Do(string command)
         {

@@ -1,5 +1,5 @@
 // Stand-in for the interfaces of MapInfo Pro's COM type library (interop assembly CynoDor.Interop.MI17):
-// only the members CynoDor.Gis (032) calls. No COM here: the class MapInfo.Application (Application.cs) implements them.
+// only the members CynoDor.Gis (032) and the starter (021, Visible) call. No COM here: the class MapInfo.Application (Application.cs) implements them.
 using System.Collections;
 
 namespace CynoDor.Interop.MI17
@@ -16,6 +16,7 @@ namespace CynoDor.Interop.MI17
         string LastErrorMessage { get; }
         object MBApplications { get; }
         object MIMapGen { get; }
+        bool Visible { get; set; }
     }
 
     /// <summary>The MapBasic applications running in MapInfo Pro.</summary>

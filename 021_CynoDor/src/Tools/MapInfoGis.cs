@@ -12,6 +12,9 @@ using Microsoft.Win32;
 
 namespace CynoDor.Tools
 {
+   // MapInfo's COM interop: the automation interfaces of CynoDor.Interop.MI17, which the MapInfo object implements.
+   using MapInfo = CynoDor.Interop.MI17;
+
    /// <summary>
    /// Controls the running MapInfo instance through its automation object and its process; the
    /// automation object is cached statically and shared by all instances.

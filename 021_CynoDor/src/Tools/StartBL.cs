@@ -11,9 +11,7 @@ using CynoDor.Extensions;
 using CynoDor.Project.Management.Client.DatabaseManagement;
 using CynoDor.Project.Management.Shared;
 using CynoDor.Project.ManagementData;
-using CynoDor.Shared.Dialog;
 using CynoDor.Shared.Error;
-using CynoDor.Shared.ViewModel;
 // ReSharper disable UseStringInterpolation
 
 namespace CynoDor.Tools
@@ -28,8 +26,14 @@ namespace CynoDor.Tools
         /// </summary>
         private const int Intervall = 500;
         
-        public bool CheckArguments(StartupEventArgs e)
+        public bool CheckArguments(StartupEventArgs e) => CheckArguments(e.Args);
+
+        /// <summary>
+        /// The command line alone (WPF's StartupEventArgs carries nothing else), so the check also runs without WPF.
+        /// </summary>
+        public bool CheckArguments(string[] args)
         {
+            var e = new { Args = args };
             try
             {
                 var commandArgsVersion = String.Empty;
@@ -93,20 +97,20 @@ namespace CynoDor.Tools
 
                                         // The length of the "Major.Minor" string decides how far
                                         // the value is scaled before it becomes the integer
-                                        // version code. Double.Parse uses the current culture.
+                                        // version code. "Major.Minor" is parsed with the invariant culture.
                                         switch (version.Length)
                                         {
                                             case 5:
                                                 miVersion = version;
                                                 break;
                                             case 4:
-                                                miVersion = (Double.Parse(version) * 10).ToString();
+                                                miVersion = (Double.Parse(version, CultureInfo.InvariantCulture) * 10).ToString();
                                                 break;
                                             case 3:
-                                                miVersion = (Double.Parse(version) * 100).ToString();
+                                                miVersion = (Double.Parse(version, CultureInfo.InvariantCulture) * 100).ToString();
                                                 break;
                                             case 2:
-                                                miVersion = (Double.Parse(version) * 1000).ToString();
+                                                miVersion = (Double.Parse(version, CultureInfo.InvariantCulture) * 1000).ToString();
                                                 break;
                                         }
                                     }
@@ -135,13 +139,13 @@ namespace CynoDor.Tools
                                                 miVersion = version;
                                                 break;
                                             case 4:
-                                                miVersion = (Double.Parse(version) * 10).ToString();
+                                                miVersion = (Double.Parse(version, CultureInfo.InvariantCulture) * 10).ToString();
                                                 break;
                                             case 3:
-                                                miVersion = (Double.Parse(version) * 100).ToString();
+                                                miVersion = (Double.Parse(version, CultureInfo.InvariantCulture) * 100).ToString();
                                                 break;
                                             case 2:
-                                                miVersion = (Double.Parse(version) * 1000).ToString();
+                                                miVersion = (Double.Parse(version, CultureInfo.InvariantCulture) * 1000).ToString();
                                                 break;
                                         }
                                     }

@@ -26,6 +26,10 @@ namespace CynoDor.ViewModels
     using System.Windows;
     using System.Windows.Data;
     using System.Windows.Input;
+    // The starter's Globals (on top of CynoDor.Project.Management.Shared.Globals).
+    using Globals = CynoDor.Globals;
+    using GroupCollection = CynoDor.Project.ManagementData.GroupCollection;
+    using Helper = CynoDor.Project.Management.Shared.Helper;
 
     internal class LoginControlViewModel : Caliburn.Micro.Screen
     {

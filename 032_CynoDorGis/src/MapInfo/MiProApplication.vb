@@ -74,5 +74,15 @@ Namespace MapInfo
                 Throw New NotSupportedException("MIMapGen (COM) with IMapInfoPro")
             End Get
         End Property
+
+        ''' <summary>In-process MapInfo Pro shows while it has a main window; the .NET API cannot hide it.</summary>
+        Public Property Visible As Boolean Implements MapInfoApplication.Visible
+            Get
+                Return _miPro.MainHwnd <> IntPtr.Zero
+            End Get
+            Set(value As Boolean)
+                Throw New NotSupportedException("Visible (COM) with IMapInfoPro")
+            End Set
+        End Property
     End Class
 End Namespace

@@ -1,0 +1,6 @@
+namespace CynoDor
+{
+   public partial class App
+   {
+   }
+}
