@@ -74,7 +74,8 @@ namespace CynoDor.Tools
                {
                   try
                   {
-                     _mapInfoApp = (MapInfo.MapInfoApplication)Microsoft.VisualBasic.Interaction.GetObject(null, "MapInfo.Application.x64");
+                     // Mono's VB runtime has no running object table (GetObject fails there); its CreateObject finds the class by ProgId.
+                     _mapInfoApp = (MapInfo.MapInfoApplication)(Type.GetType("Mono.Runtime") == null ? Microsoft.VisualBasic.Interaction.GetObject(null, "MapInfo.Application.x64") : Microsoft.VisualBasic.Interaction.CreateObject("MapInfo.Application.x64"));
                   }
                   catch
                   {

@@ -26,12 +26,12 @@ namespace CynoDor.Tools
         /// </summary>
         private const int Intervall = 500;
         
-        public bool CheckArguments(StartupEventArgs e) => CheckArguments(e.Args);
+        public bool CheckArguments(StartupEventArgs e) => CheckCommandLine(e.Args);
 
         /// <summary>
         /// The command line alone (WPF's StartupEventArgs carries nothing else), so the check also runs without WPF.
         /// </summary>
-        public bool CheckArguments(string[] args)
+        public bool CheckCommandLine(string[] args)
         {
             var e = new { Args = args };
             try
