@@ -240,4 +240,7 @@ namespace Infragistics.Win.Misc
         public void BeginInit() { }
         public void EndInit() { }
     }
+
+    /// <summary>A group box that can be collapsed (029 ExpandableGroupBox derives from it).</summary>
+    public class UltraExpandableGroupBox : UltraGroupBox { }
 }

@@ -6,6 +6,8 @@ using System.Runtime.InteropServices;
 
 namespace CynoDor.Win.Controls
 {
+    // CynoDor.Win (005) has a namespace Fehler of its own: Fehler here is CynoDor.Fehler.
+    using Fehler = CynoDor.Fehler;
     [ComVisible(false)]
     public class SQLServerChooser : AbstractChooser
     {
