@@ -1,6 +1,7 @@
 namespace CynoDor.ViewModels
 {
     using CynoDor.Project.Management.Client;
+    using CynoDor.Project.Management.Client.UserManagement;
     using CynoDor.Project.Management.Client.UserManagement.ViewModel;
     using CynoDor.Project.Management.Client.ViewModel;
     using CynoDor.Project.Management.Client.Windows;
@@ -937,7 +938,7 @@ namespace CynoDor.ViewModels
             try
             {
                 if (User == null || !LoginVisible) return;
-                NewPasswordWindow newPasswordWindow = new NewPasswordWindow(User, NewPasswordWindowVM.Mode.Default)
+                NewPasswordWindow newPasswordWindow = new NewPasswordWindow(User, NewPasswordWindowVM.Mode.ChangePassword)
                 {
                     Owner = GetView(null) as Window,
                     WindowStartupLocation = WindowStartupLocation.CenterScreen
