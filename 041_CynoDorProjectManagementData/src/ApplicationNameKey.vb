@@ -11,4 +11,10 @@ Public Enum ApplicationNameKey
 	MultiSQLEditor
 	' The administration program (036 CynoDor.Management) keeps its start panel under this name.
 	Management
+	' Names 036 (CynoDor.Management) uses.
+	CynoDorProject
+	CynoDorCity
+	CynoDorStartWindow
+	ProjektManagement
+	ProjektManagementCity
 End Enum

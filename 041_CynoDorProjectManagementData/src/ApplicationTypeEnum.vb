@@ -27,4 +27,6 @@ Public Enum ApplicationTypeEnum 'Sehr ähnlich zu CynoDorAppType.
 	City = CityCS
 	CityGeoRPR3 = CityMono
 	Management = CynoDorManagement
+	' Name 036 (CynoDor.Management) uses.
+	eCynoDorCity = CynoDorCity
 End Enum

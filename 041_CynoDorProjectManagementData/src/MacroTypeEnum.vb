@@ -33,4 +33,33 @@ Public Enum MacroTypeEnum As Short
 	Display = [Style]
 	LayerStyle = [Style]
 	SQL = MultiSQL
+	' Names 043 (CynoDor.ProjectX) uses: the macro kinds of its macro manager.
+	Syntax = 60
+	SyntaxItem
+	[Static]
+	StaticItem
+	SetReference
+	SetStyle
+	ColumnComputer
+	TableStructure
+	Text
+	Tool
+	Filter
+	Extended
+	Extension
+	Themeblock
+	Reset
+	Assistent
+	' Names 036 (CynoDor.Management) uses.
+	None = Unknown
+	Undefiniert = Unknown
+	StyleTable = [Style]
+	SearchEditor = Search
+	WindowEditor = Window
+	MacroType_Window = Window
+	MultiTableEdit = MultiEditor
+	MultiTableSQL = MultiSQL
+	MENU = SelectFrame + 1
+	CELLSTYLE = SelectFrame + 2
+	TOPIC = SelectFrame + 3
 End Enum

@@ -110,4 +110,8 @@ Public Enum TableMetaDataKey
 	IsControlTable
 	UserDisplayWindow
 	UserRemoveWindow
+	' 043 (ProjectX search, ShowInMap): corner radius factor of the selection shown in the map.
+	CornerRadiusFactor
+	' Names 036 (CynoDor.Management) uses.
+	TableTitleIcon
 End Enum

@@ -38,4 +38,15 @@ Public Enum UserAppDataKey
 	AliasOfUser
 	ShowMessage
 	MessageText
+	' Name 006 (CynoDor.UpdateInstaller, ResetHintWindow) uses.
+	FirstStart
+	' Names 036 (CynoDor.Management) uses.
+	CityLicenceType
+	CitylicenceMachinename
+	CynoDorProjectRights
+	CynoDorProjectUseAlkis
+	SetLoginMessage
+	UserLicense
+	CityUserLicense
+	Roam
 End Enum
