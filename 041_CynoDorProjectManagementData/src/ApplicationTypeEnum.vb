@@ -21,6 +21,12 @@ Public Enum ApplicationTypeEnum 'Sehr ähnlich zu CynoDorAppType.
 	ManagementSetting
 	Transfer
 	Undefined = Unknown
+	' Names 021 (the starter) uses for the values 040 stores and reads.
+	Project = ProjectCS
+	ProjectGeoRPR3 = ProjectMono
+	City = CityCS
+	CityGeoRPR3 = CityMono
+	Management = CynoDorManagement
 	' Name 036 (CynoDor.Management) uses.
 	eCynoDorCity = CynoDorCity
 End Enum

@@ -33,6 +33,11 @@ Public Enum UserAppDataKey
 	User_ApplicationType
 	User_SaveOnClose
 	User_Standard_GroupCollection
+	' Names 021 (the starter) uses.
+	DontUseAliases
+	AliasOfUser
+	ShowMessage
+	MessageText
 	' Name 006 (CynoDor.UpdateInstaller, ResetHintWindow) uses.
 	FirstStart
 	' Names 036 (CynoDor.Management) uses.

@@ -12,6 +12,9 @@ using Microsoft.Win32;
 
 namespace CynoDor.Tools
 {
+   // MapInfo's COM interop: the automation interfaces of CynoDor.Interop.MI17, which the MapInfo object implements.
+   using MapInfo = CynoDor.Interop.MI17;
+
    /// <summary>
    /// Controls the running MapInfo instance through its automation object and its process; the
    /// automation object is cached statically and shared by all instances.
@@ -71,7 +74,8 @@ namespace CynoDor.Tools
                {
                   try
                   {
-                     _mapInfoApp = (MapInfo.MapInfoApplication)Microsoft.VisualBasic.Interaction.GetObject(null, "MapInfo.Application.x64");
+                     // Mono's VB runtime has no running object table (GetObject fails there); its CreateObject finds the class by ProgId.
+                     _mapInfoApp = (MapInfo.MapInfoApplication)(Type.GetType("Mono.Runtime") == null ? Microsoft.VisualBasic.Interaction.GetObject(null, "MapInfo.Application.x64") : Microsoft.VisualBasic.Interaction.CreateObject("MapInfo.Application.x64"));
                   }
                   catch
                   {

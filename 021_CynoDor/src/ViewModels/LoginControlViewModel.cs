@@ -1,6 +1,7 @@
 namespace CynoDor.ViewModels
 {
     using CynoDor.Project.Management.Client;
+    using CynoDor.Project.Management.Client.UserManagement;
     using CynoDor.Project.Management.Client.UserManagement.ViewModel;
     using CynoDor.Project.Management.Client.ViewModel;
     using CynoDor.Project.Management.Client.Windows;
@@ -26,6 +27,10 @@ namespace CynoDor.ViewModels
     using System.Windows;
     using System.Windows.Data;
     using System.Windows.Input;
+    // The starter's Globals (on top of CynoDor.Project.Management.Shared.Globals).
+    using Globals = CynoDor.Globals;
+    using GroupCollection = CynoDor.Project.ManagementData.GroupCollection;
+    using Helper = CynoDor.Project.Management.Shared.Helper;
 
     internal class LoginControlViewModel : Caliburn.Micro.Screen
     {
@@ -933,7 +938,7 @@ namespace CynoDor.ViewModels
             try
             {
                 if (User == null || !LoginVisible) return;
-                NewPasswordWindow newPasswordWindow = new NewPasswordWindow(User, NewPasswordWindowVM.Mode.Default)
+                NewPasswordWindow newPasswordWindow = new NewPasswordWindow(User, NewPasswordWindowVM.Mode.ChangePassword)
                 {
                     Owner = GetView(null) as Window,
                     WindowStartupLocation = WindowStartupLocation.CenterScreen
