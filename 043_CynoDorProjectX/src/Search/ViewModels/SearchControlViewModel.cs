@@ -572,9 +572,7 @@ namespace CynoDor.ProjectX.Search.ViewModels
                 // CloseOnFilecard.
                 if (CloseOnFilecard) RequestViewState?.Invoke(ViewStateType.Minimize);
 
-#if DEVELOPER2 // 028 CynoDor.Developer2 (EntryPoints.ShowAutoKartei) is not in the build yet; EntryPoints alone names ProjectX's own
                 new Developer2.EntryPoints().ShowAutoKartei();
-#endif
 
                 if (CloseOnFilecard) RequestViewState?.Invoke(ViewStateType.Close);
             }
