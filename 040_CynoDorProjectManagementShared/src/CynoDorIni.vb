@@ -319,6 +319,8 @@ Public Class CynoDorIni
         None = 0
         File = 1
         Database = 2
+        ' Name 042 (CynoDor.Project2) uses: also writes what is saved, beside the log.
+        Anamnese = 3
     End Enum
     ''' <summary>
     ''' Unlike the version, this flag lets None (0) be cached too, so the file is read only once.
@@ -417,6 +419,10 @@ Public Class CynoDorIni
         ShowLogin = 0
         ShowNoLoginMakeUI = 1
         MakeUI = 2
+        ' Names 042 (CynoDor.Project2) uses: the Windows user logs in (the default), or the last user again.
+        ByWindowsRights = ShowLogin
+        ByLastUser = 3
+        ByLastUserAndGroupCollection = 4
     End Enum
 
     Dim _ApplicationTyp As Integer

@@ -9,4 +9,10 @@ Public Enum ApplicationNameKey
 	Standard
 	ApplicationType
 	MultiSQLEditor
+	' Names 042 (CynoDor.Project2) uses.
+	CynoDor
+	CynoDor_City
+	General
+	Project2
+	geoHintText
 End Enum

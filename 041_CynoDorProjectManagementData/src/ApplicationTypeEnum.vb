@@ -21,4 +21,12 @@ Public Enum ApplicationTypeEnum 'Sehr ähnlich zu CynoDorAppType.
 	ManagementSetting
 	Transfer
 	Undefined = Unknown
+	' Names 042 (CynoDor.Project2) uses.
+	CynoDor = CynoDorProject
+	CynoDorAlkisOnly = CynoDorProjectALKIS
+	CynoDor_City = CynoDorCity
+	CynoDor_City_F = CynoDorCityFloating
+	Geo = 30
+	Budget
+	Viewer
 End Enum

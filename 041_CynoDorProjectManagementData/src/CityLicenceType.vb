@@ -6,4 +6,7 @@ Imports System.ComponentModel
 Public Enum CityLicenceType
 	<Description("Arbeitsplatzlizenz")> Arbeitsplatzlizenz
 	<Description("Zugriffslizenz")> Zugriffslizenz
+	' Names 042 (CynoDor.Project2) uses.
+	SingleUser = Arbeitsplatzlizenz
+	MultiUser = Zugriffslizenz
 End Enum

@@ -22,4 +22,11 @@ Public Enum ColumnMetaDataKey
 
 	IncludeInQuery
 
+	' Names 042 (CynoDor.Project2) uses.
+	CompleteFlag
+	EditField
+	Name
+	SearchColumn
+	Sort
+	TableRelation
 End Enum

@@ -6,4 +6,7 @@ Imports System.ComponentModel
 Public Enum CynoDorAppType 'Sehr ähnlich zu ApplicationTypeEnum
 	<Description("CynoDor Project")> CynoDorProject
 	<Description("CynoDor City")> CynoDorCity
+	' Names 042 (CynoDor.Project2) uses.
+	CynoDor = CynoDorProject
+	CynoDor_City = CynoDorCity
 End Enum

@@ -59,4 +59,9 @@ Public Enum CynoDorMetaDataKey
 	ProxyUseCredentials
 	ProxyCredentialUserName
 	ProxyCredentialPassword
+	' Names 042 (CynoDor.Project2) uses.
+	DbVersion
+	IsCityAllUsersMessage
+	IsProjectAllUsersMessage
+	TeamviewerLink
 End Enum

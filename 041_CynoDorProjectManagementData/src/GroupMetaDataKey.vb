@@ -56,4 +56,11 @@ Public Enum GroupMetaDataKey
 
 	' Names 040 (CynoDor.Project.Management.Shared) uses.
 	Ribbon_Tab
+	' Names 042 (CynoDor.Project2) uses.
+	Author
+	Database
+	Description
+	LinkPath
+	SearchFields
+	TagesLinkApplication
 End Enum

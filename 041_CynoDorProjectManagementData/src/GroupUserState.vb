@@ -12,4 +12,9 @@ Public Enum GroupUserState
 	Unlicensed
 	UserApplied
 	DisabledLoggedIn
+	' Names 042 (CynoDor.Project2) uses.
+	isMappingEnabled = Modify
+	Editor = Write
+	Member = Read
+	Auto = 20
 End Enum

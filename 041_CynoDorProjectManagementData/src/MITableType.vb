@@ -31,4 +31,6 @@ Public Enum MITableType
 	WKS
 	<ComponentModel.Description("Verknüpfte Tabelle")>
 	LINKED
+	' Names 042 (CynoDor.Project2) uses.
+	Raster_WMS = WMS
 End Enum

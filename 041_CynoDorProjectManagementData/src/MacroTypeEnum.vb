@@ -33,4 +33,32 @@ Public Enum MacroTypeEnum As Short
 	Display = [Style]
 	LayerStyle = [Style]
 	SQL = MultiSQL
+	' Names 042 (CynoDor.Project2) uses: the managers' and the ribbon's names of the types above, and the ribbon's own macro kinds.
+	Themen = Theme
+	Thematische_Karte = Theme
+	ThemeConfig = Theme
+	mThemes = Theme
+	Kartenansicht = NamedView
+	mView = NamedView
+	Kartenmacro = Macro
+	Fensteranordnung = Window
+	SaveCloneWindow = Window
+	mFenster = Window
+	Suchen = Search
+	OnlineSearch = Search
+	mSuche = Search
+	StyleConfig = [Style]
+	MultiEditorConfig = MultiEditor
+	Analysis = 30
+	Report
+	Sonstiges
+	MergeMe
+	TemplateMacro
+	GroupCollection
+	mass
+	mLayouts
+	mMapping
+	mMappingTool
+	mTable
+	mZustand
 End Enum

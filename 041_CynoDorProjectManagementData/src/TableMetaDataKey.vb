@@ -110,4 +110,9 @@ Public Enum TableMetaDataKey
 	IsControlTable
 	UserDisplayWindow
 	UserRemoveWindow
+	' Names 042 (CynoDor.Project2) uses.
+	AddColumnMetaDataMI
+	MainTableQueryStr
+	ThemesLoadAtStartup
+	ThemesOnlyPrepare
 End Enum

@@ -10,4 +10,6 @@ Public Enum TableTypeEnum
 	' Names 040 (CynoDor.Project.Management.Shared) uses.
 	DB = Database
 	File = Filesystem
+	' Names 042 (CynoDor.Project2) uses.
+	Map = Undefined + 10
 End Enum

@@ -33,4 +33,16 @@ Public Enum UserAppDataKey
 	User_ApplicationType
 	User_SaveOnClose
 	User_Standard_GroupCollection
+	' Names 042 (CynoDor.Project2) uses.
+	CynoDorCityLicenseType
+	CynoDorProjectLicenseType
+	DBUserName
+	GroupWithOrderNrOpen
+	HasOverrideLicense
+	HintMessage
+	IsShowHintsDisabled
+	IsShowHintsEnabled
+	IsWinUserRights
+	UserState
+	userAppData
 End Enum

@@ -11,4 +11,6 @@ Public Enum UserState
 	Locked
 	ProjectManagerFrozen
 	UserDeactivated
+	' Names 042 (CynoDor.Project2) uses.
+	RunTimeManagement
 End Enum

@@ -1,6 +1,5 @@
 Imports System.Windows
 Imports CynoDor.Contracts.Gis
-Imports CynoDor.Contracts.Gis.IGisApplication.IMapper
 Imports CynoDor.Extensions
 Imports CynoDor.Gis.MapInfo
 Imports CynoDor.Project.Management.Shared

@@ -1,4 +1,3 @@
-Imports CynoDor.Contracts.Gis.IGisApplication
 Imports CynoDor.Extensions
 Imports CynoDor.Project.Management.[Shared].Extensions
 Imports CynoDor.Project.Management.[Shared]

@@ -100,7 +100,7 @@ Partial Public Class ManagementBL
 
                 ' Column metadata is written only when the table's metadata flag is set; a
                 ' missing or unconvertible value counts as False.
-                If ConvertTo(Of Boolean)(tbl.GetTableMetaDataValue(TableMetaDataKey.AddColumnMetaDataMI, False), False) Then AddTabFileColumnMetadata(tbl.DisplayName)
+                If ObjectExtensions.ConvertTo(Of Boolean)(tbl.GetTableMetaDataValue(TableMetaDataKey.AddColumnMetaDataMI, False), False) Then AddTabFileColumnMetadata(tbl.DisplayName)
             Else
                 CallConflictManagement(grp, filename, tbl, showMsgOnlyOnce, dontShowConfMsg)
             End If
@@ -154,9 +154,9 @@ Partial Public Class ManagementBL
             ' TableInfo attribute 4 is the column count. The ColumnInfo attributes used below
             ' are 1 name, 3 type, 4 width and 5 decimal places.
             Dim count = MapInfoGis.MiEval($"TableInfo({tblName}, 4)", True)
-            For i = 1 To ConvertTo(Of Integer)(count)
+            For i = 1 To ObjectExtensions.ConvertTo(Of Integer)(count)
                 Dim name = MapInfoGis.MiEval($"ColumnInfo({tblName}, ""col{i}"", 1)", True)
-                Dim type = ConvertTo(Of Integer)(MapInfoGis.MiEval($"ColumnInfo({tblName}, ""col{i}"", 3)", True), -1)
+                Dim type = ObjectExtensions.ConvertTo(Of Integer)(MapInfoGis.MiEval($"ColumnInfo({tblName}, ""col{i}"", 3)", True), -1)
                 Dim value = ""
                 Dim addit = ""
 

@@ -13,7 +13,7 @@ Imports CynoDor.Project.Management.Client.Windows
 Imports CynoDor.Project.Managementdata
 Imports CynoDor.Project.Managementdata.EntityExtensions
 Imports CynoDor.Project.Management.Shared
-Imports CynoDor.Project.Management.Shared.License
+Imports License = CynoDor.Project.Management.Shared.License
 Imports CynoDor.Project.Management.Shared.Extensions
 Imports CynoDor.Project2.ConfigTables
 Imports CynoDor.Project2.Fehler
@@ -26,6 +26,8 @@ Imports CynoDor.Project2.Windows
 Imports CynoDor.SharedUI.Windows.TaskDialog
 Imports CynoDor.Shared.Error
 Imports CynoDor.Shared.Extensions
+Imports Message = CynoDor.Project2.Fehler.Message
+Imports Protocol = CynoDor.Project2.Fehler.Protocol
 
 Partial Public Class MapBasicEntryPoints
     Private Enum MapInfoTypeEnum
@@ -1185,7 +1187,7 @@ Partial Public Class MapBasicEntryPoints
             Return relicLog.LicenseType
         End If
 
-        Return License.LicenseBL.LicenseTypeEnum.None
+        Return License.LicenseBL.LicenseTypeEnum.Unknown
     End Function
 
     Private Shared Sub FreeLicense(appName As String)

@@ -36,7 +36,7 @@ Public Class DeveloperConfiguration
     ''' </summary>
     Public ReadOnly Property AppConfigList As List(Of Appconfig)
         Get
-            If IsNull(_appConfigList) Then
+            If ObjectExtensions.IsNull(_appConfigList) Then
                 _appConfigList = New List(Of Appconfig)
 
                 ' Groups with no config file name for the current user are skipped, and so are
@@ -66,7 +66,7 @@ Public Class DeveloperConfiguration
     End Property
 
     Public Function GetAppConfig(ByVal group As ManagementData.Group) As Appconfig
-        If IsNull(group) Then Return Nothing
+        If ObjectExtensions.IsNull(group) Then Return Nothing
 
         ' Only developer configs count. This returns the first one for the group's GroupID, or
         ' Nothing when there is none.

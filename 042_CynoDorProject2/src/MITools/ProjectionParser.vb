@@ -10,9 +10,9 @@ Public Class ProjectionParser
     ''' </summary>
     Private ReadOnly Property ProjectionFile As String
         Get
-            If IsNull(_projectionFile) Then
+            If ObjectExtensions.IsNull(_projectionFile) Then
                 Dim app As MapInfo.Application = TryCast(Info.AppGis, MapInfo.Application)
-                If IsNotNull(app) Then
+                If ObjectExtensions.IsNotNull(app) Then
                     _projectionFile = app.MiEval("LocateFile$(6)", True)
                 End If
             End If

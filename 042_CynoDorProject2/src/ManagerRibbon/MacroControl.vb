@@ -19,7 +19,7 @@ Public Class MacroControl
 
         Dim macroControl As New Control With {.Name = name}
         macroControl.Caption = macro.Name
-        macroControl.Type = Control.TypeEnum.MapInfosButton
+        macroControl.Type = Control.TypeEnum.Button
         macroControl.SmallIconName = ManagerRibbonBl.GetMacroIcon(macro.MacroType, True, ManagerRibbonBl.IconTypeEnum.Default)
         macroControl.LargeIconName = ManagerRibbonBl.GetMacroIcon(macro.MacroType, False, ManagerRibbonBl.IconTypeEnum.Default)
         macroControl.ToolTipDescription = GetTooltipDescription()
@@ -58,7 +58,7 @@ Public Class MacroControl
         Marco = menuMacro.Macro
 
         Dim macroControl As New Control With {.Name = name}
-        macroControl.Type = Control.TypeEnum.MapInfosButton
+        macroControl.Type = Control.TypeEnum.Button
         macroControl.SmallIconName = ManagerRibbonBl.GetMacroIcon(menuMacro.Macro.MacroType, True, ManagerRibbonBl.IconTypeEnum.Default)
         macroControl.LargeIconName = ManagerRibbonBl.GetMacroIcon(menuMacro.Macro.MacroType, False, ManagerRibbonBl.IconTypeEnum.Default)
         macroControl.ToolTipDescription = GetTooltipDescription()
@@ -144,7 +144,7 @@ Public Class MacroControl
                 Return Control.FrontWindowEnum.Map
             Case MacroTypeEnum.Analysis
         End Select
-        Return Control.FrontWindowEnum.Any
+        Return Control.FrontWindowEnum.None
     End Function
 
     Private Function GetMacroHelpId() As Integer

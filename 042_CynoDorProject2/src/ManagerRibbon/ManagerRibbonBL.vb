@@ -423,7 +423,7 @@ Public Class ManagerRibbonBl
         Dim macroContainer = New CynoDor.Gis.MapInfo64.Serializer.Control
 
         With macroContainer
-            .Type = Gis.MapInfo64.Serializer.Control.TypeEnum.DropDown
+            .Type = Gis.MapInfo64.Serializer.Control.TypeEnum.DropDownButton
             .Name = GetMacroContainerName(group, macroType)
             .Caption = macroType.GetEnumDescription
             .ModifyExistingControl = False

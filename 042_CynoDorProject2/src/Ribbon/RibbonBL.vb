@@ -139,7 +139,7 @@ Public Class RibbonBL
         Dim Control1 As New Serializer.Control With {.Index = 0,
                                                      .Name = $"{group.GetRibbonTabName}GroupCommonSplitButtonButton1",
                                                      .Caption = "Öffnen",
-                                                     .Type = Serializer.Control.TypeEnum.vbButton,
+                                                     .Type = Serializer.Control.TypeEnum.Button,
                                                      .Calling = "ShowDeveloperAutoKartei",
                                                      .SmallIconName = "Icons\karteikarte16x16.png",
                                                      .LargeIconName = "Icons\karteikarte32x32.png",
@@ -154,7 +154,7 @@ Public Class RibbonBL
         Dim Control2 As New Serializer.Control With {.Index = 1,
                                                     .Name = $"{group.GetRibbonTabName}GroupCommonSplitButtonButton2",
                                                     .Caption = "Direktwahl",
-                                                    .Type = Serializer.Control.TypeEnum.vbToolButton,
+                                                    .Type = Serializer.Control.TypeEnum.ToolButton,
                                                     .Calling = "AutokarteiDirekt",
                                                     .DrawMode = 34,
                                                     .Cursor = "128",
@@ -162,21 +162,21 @@ Public Class RibbonBL
                                                     .LargeIconName = "Icons\karteikartedirekt32x32.png",
                                                     .IsLarge = True,
                                                     .Enabled = False,
-                                                    .RequiresFrontWindow = Serializer.Control.FrontWindowEnum.True
+                                                    .RequiresFrontWindow = Serializer.Control.FrontWindowEnum.Map
                                                     }
 
         'BUTTON: Objecte auswählen 
         Dim Control3 As New Serializer.Control With {.Index = 2,
                                                     .Name = $"{group.GetRibbonTabName}GroupCommonSplitButtonButton3",
                                                     .Caption = "Auswählen",
-                                                    .Type = Serializer.Control.TypeEnum.vbToolButton,
+                                                    .Type = Serializer.Control.TypeEnum.ToolButton,
                                                     .CommandId = 1701,
                                                     .SmallIconName = "images/mapping/select_16x16.png",
                                                     .LargeIconName = "images/mapping/select_32x32.png",
                                                     .IconDLL = "MapInfo.StyleResources",
                                                     .IsLarge = True,
                                                     .Enabled = False,
-                                                    .RequiresFrontWindow = Serializer.Control.FrontWindowEnum.True
+                                                    .RequiresFrontWindow = Serializer.Control.FrontWindowEnum.Map
                                                     }
 
         'GROUP: Allgemein
@@ -252,7 +252,7 @@ Public Class RibbonBL
                 Dim searchValuesField As String = searchValuesSplit(searchValuesSplit.Length - 1)
 
                 'SearchBox
-                Dim controlSearchBox As New Serializer.Control With {.Type = Serializer.Control.TypeEnum.vbSearchBox}
+                Dim controlSearchBox As New Serializer.Control With {.Type = Serializer.Control.TypeEnum.TextBox}
                 ' The box name adds "SearchBox" to the macro container name. The search menu below
                 ' uses the bare container name, so the two names stay distinct.
                 controlSearchBox.Name = $"{group.GetMacroContainerName(MacroTypeEnum.Suchen)}SearchBox"
@@ -287,7 +287,7 @@ Public Class RibbonBL
             ' it is already one higher.
             MenuControlSearch.Index = ctrlIndex
             MenuControlSearch.Caption = "Suchen"
-            MenuControlSearch.Type = Serializer.Control.TypeEnum.vbMenu
+            MenuControlSearch.Type = Serializer.Control.TypeEnum.DropDownButton
             MenuControlSearch.IsLarge = True
             MenuControlSearch.IconDLL = ""
             MenuControlSearch.SmallIconName = "Icons\Search16x16.png"
@@ -360,7 +360,7 @@ Public Class RibbonBL
             controlStatisticBase.Name = $"{group.GetRibbonGroupName}Statistics"
             controlStatisticBase.Index = ctrlIndex
             controlStatisticBase.Caption = "Statistik"
-            controlStatisticBase.Type = Serializer.Control.TypeEnum.vbMenu
+            controlStatisticBase.Type = Serializer.Control.TypeEnum.DropDownButton
             controlStatisticBase.IsLarge = True
             controlStatisticBase.IconDLL = ""
             controlStatisticBase.SmallIconName = "Icons\Statistic16x16.png"
@@ -409,7 +409,7 @@ Public Class RibbonBL
             controlThemeBase.Name = $"{group.GetMacroContainerName(MacroTypeEnum.Themen)}"
             controlThemeBase.Index = ctrlIndex
             controlThemeBase.Caption = "Themenkarten"
-            controlThemeBase.Type = Serializer.Control.TypeEnum.vbMenu
+            controlThemeBase.Type = Serializer.Control.TypeEnum.DropDownButton
             controlThemeBase.IsLarge = True
             controlThemeBase.IconDLL = ManagerRibbon.ManagerRibbonBl.GetMacroIconDll(MacroTypeEnum.Themen)
             controlThemeBase.SmallIconName = ManagerRibbon.ManagerRibbonBl.GetMacroIcon(MacroTypeEnum.Themen, True, ManagerRibbon.ManagerRibbonBl.IconTypeEnum.Default)
@@ -452,7 +452,7 @@ Public Class RibbonBL
 
             ' The assistant and the remove-all entry are added unconditionally. The Count check
             ' below therefore always passes, and the theme menu is always added.
-            Dim controlThemeModify = New Serializer.Control With {.Type = Serializer.Control.TypeEnum.vbButton}
+            Dim controlThemeModify = New Serializer.Control With {.Type = Serializer.Control.TypeEnum.Button}
             controlThemeModify.Name = $"{group.GetMacroContainerName(MacroTypeEnum.Themen)}Modify"
             controlThemeModify.Caption = "Assistent"
             controlThemeModify.Calling = "ModifyMacros"
@@ -529,7 +529,7 @@ Public Class RibbonBL
             controlStaticLabel.Name = $"{group.GetRibbonGroupName}StaticLabel"
             controlStaticLabel.Index = ctrlIndex
             controlStaticLabel.Caption = "Beschriftung"
-            controlStaticLabel.Type = Serializer.Control.TypeEnum.vbGallery
+            controlStaticLabel.Type = Serializer.Control.TypeEnum.GalleryControl
             controlStaticLabel.IsLarge = True
             controlStaticLabel.IconDLL = ""
             controlStaticLabel.SmallIconName = "Icons\Labeling16x16.png"
@@ -542,7 +542,7 @@ Public Class RibbonBL
 
             ' The gallery numbers its own entries from 0, independently of ctrlIndex.
             Dim controlStaticLabelManually As Serializer.Control = Controls.GetDeveloperControl(labelIndex)
-            controlStaticLabelManually.Type = Serializer.Control.TypeEnum.vbToolButton
+            controlStaticLabelManually.Type = Serializer.Control.TypeEnum.ToolButton
             controlStaticLabelManually.DrawMode = 34
             controlStaticLabelManually.Cursor = "128"
             controlStaticLabelManually.Name = $"{group.GetRibbonGroupName}StaticLabelManually"
@@ -559,7 +559,7 @@ Public Class RibbonBL
             ' Manual, selection and window labelling start disabled and are tied to staticTable
             ' through RequiresTable. The settings entry sets neither property here.
             controlStaticLabelManually.Enabled = False
-            controlStaticLabelManually.RequiresFrontWindow = Serializer.Control.FrontWindowEnum.True
+            controlStaticLabelManually.RequiresFrontWindow = Serializer.Control.FrontWindowEnum.Map
             controlStaticLabelManually.RequiresTable = staticTable
 
             controlStaticLabel.Controls.Add(controlStaticLabelManually)
@@ -591,7 +591,7 @@ Public Class RibbonBL
             controlStaticLabelWindow.Calling = "StaticLabelWindow"
             controlStaticLabelWindow.CallingParameters = $"{gcf.ApplicationName.Quote("""", """")},{staticTable.Quote("""", """")}"
             controlStaticLabelWindow.Enabled = False
-            controlStaticLabelWindow.RequiresFrontWindow = Serializer.Control.FrontWindowEnum.True
+            controlStaticLabelWindow.RequiresFrontWindow = Serializer.Control.FrontWindowEnum.Map
             controlStaticLabelWindow.RequiresTable = staticTable
 
             controlStaticLabel.Controls.Add(controlStaticLabelWindow)
@@ -652,7 +652,7 @@ Public Class RibbonBL
         controlSearchBoxAlkis.Name = $"{group.GetRibbonGroupName}SearchBoxAlkis"
         controlSearchBoxAlkis.Index = ctrlIndex
         controlSearchBoxAlkis.Caption = "Suche"
-        controlSearchBoxAlkis.Type = Serializer.Control.TypeEnum.vbSearchBox
+        controlSearchBoxAlkis.Type = Serializer.Control.TypeEnum.TextBox
         controlSearchBoxAlkis.IsLarge = False
         controlSearchBoxAlkis.IconDLL = ""
         controlSearchBoxAlkis.SmallIconName = "Icons\ExecuteArrow16x16.png"
@@ -673,7 +673,7 @@ Public Class RibbonBL
         controlSearchFlurstueck.Name = $"{group.GetRibbonGroupName}Searchflurstueck"
         controlSearchFlurstueck.Index = ctrlIndex
         controlSearchFlurstueck.Caption = "Flurstück"
-        controlSearchFlurstueck.Type = Serializer.Control.TypeEnum.vbButton
+        controlSearchFlurstueck.Type = Serializer.Control.TypeEnum.Button
         controlSearchFlurstueck.IsLarge = True
         controlSearchFlurstueck.IconDLL = ""
         controlSearchFlurstueck.SmallIconName = "Icons\ALKIS_SearchParcel16x16.png"
@@ -692,7 +692,7 @@ Public Class RibbonBL
             controlSearchPerson.Name = $"{group.GetRibbonGroupName}SearchPerson"
             controlSearchPerson.Index = ctrlIndex
             controlSearchPerson.Caption = "Personen"
-            controlSearchPerson.Type = Serializer.Control.TypeEnum.vbButton
+            controlSearchPerson.Type = Serializer.Control.TypeEnum.Button
             controlSearchPerson.IsLarge = True
             controlSearchPerson.IconDLL = ""
             controlSearchPerson.SmallIconName = "Icons\ALKIS_SearchPerson16x16.png"
@@ -711,7 +711,7 @@ Public Class RibbonBL
         controlSearchAdresse.Name = $"{group.GetRibbonGroupName}SearchAdresse"
         controlSearchAdresse.Index = ctrlIndex
         controlSearchAdresse.Caption = "Adresse"
-        controlSearchAdresse.Type = Serializer.Control.TypeEnum.vbButton
+        controlSearchAdresse.Type = Serializer.Control.TypeEnum.Button
         controlSearchAdresse.IsLarge = True
         controlSearchAdresse.IconDLL = ""
         controlSearchAdresse.SmallIconName = "Icons\ALKIS_SearchAddress16x16.png"
@@ -729,7 +729,7 @@ Public Class RibbonBL
         controlSearchCombined.Name = $"{group.GetRibbonGroupName}SearchCombined"
         controlSearchCombined.Index = ctrlIndex
         controlSearchCombined.Caption = "Kombiniert"
-        controlSearchCombined.Type = Serializer.Control.TypeEnum.vbButton
+        controlSearchCombined.Type = Serializer.Control.TypeEnum.Button
         controlSearchCombined.IsLarge = True
         controlSearchCombined.IconDLL = ""
         controlSearchCombined.SmallIconName = "Icons\ALKIS_SearchKombi16x16.png"
@@ -749,7 +749,7 @@ Public Class RibbonBL
         MenuControlSearch.Name = $"{group.GetMacroContainerName(MacroTypeEnum.Suchen)}"
         MenuControlSearch.Index = ctrlIndex
         MenuControlSearch.Caption = "Sonstige"
-        MenuControlSearch.Type = Serializer.Control.TypeEnum.vbMenu
+        MenuControlSearch.Type = Serializer.Control.TypeEnum.DropDownButton
         MenuControlSearch.IsLarge = True
         MenuControlSearch.IconDLL = ""
         MenuControlSearch.SmallIconName = "Icons\Search16x16.png"
@@ -768,7 +768,7 @@ Public Class RibbonBL
         ' Menu entries are numbered from 0, independently of ctrlIndex.
         controlSearchTatsaechlicheNutzung.Index = searchIndex
         controlSearchTatsaechlicheNutzung.Caption = "Tatsächliche Nutzung"
-        controlSearchTatsaechlicheNutzung.Type = Serializer.Control.TypeEnum.vbButton
+        controlSearchTatsaechlicheNutzung.Type = Serializer.Control.TypeEnum.Button
         controlSearchTatsaechlicheNutzung.IsLarge = False
         controlSearchTatsaechlicheNutzung.IconDLL = ""
         controlSearchTatsaechlicheNutzung.SmallIconName = "Icons\Search16x16.png"
@@ -786,7 +786,7 @@ Public Class RibbonBL
         controlSearchNutzung.Name = $"{group.GetRibbonGroupName}SearchNutzung"
         controlSearchNutzung.Index = searchIndex
         controlSearchNutzung.Caption = "Nutzung"
-        controlSearchNutzung.Type = Serializer.Control.TypeEnum.vbButton
+        controlSearchNutzung.Type = Serializer.Control.TypeEnum.Button
         controlSearchNutzung.IsLarge = False
         controlSearchNutzung.IconDLL = ""
         controlSearchNutzung.SmallIconName = "Icons\Search16x16.png"
@@ -804,7 +804,7 @@ Public Class RibbonBL
         controlSearchBuchungsblatt.Name = $"{group.GetRibbonGroupName}SearchBuchungsblatt"
         controlSearchBuchungsblatt.Index = searchIndex
         controlSearchBuchungsblatt.Caption = "Buchungsblatt"
-        controlSearchBuchungsblatt.Type = Serializer.Control.TypeEnum.vbButton
+        controlSearchBuchungsblatt.Type = Serializer.Control.TypeEnum.Button
         controlSearchBuchungsblatt.IsLarge = False
         controlSearchBuchungsblatt.IconDLL = ""
         controlSearchBuchungsblatt.SmallIconName = "Icons\Search16x16.png"
@@ -822,7 +822,7 @@ Public Class RibbonBL
         controlSearchNachbar.Name = $"{group.GetRibbonGroupName}SearchNachbarn"
         controlSearchNachbar.Index = searchIndex
         controlSearchNachbar.Caption = "Angrenzende Flurstücke"
-        controlSearchNachbar.Type = Serializer.Control.TypeEnum.vbButton
+        controlSearchNachbar.Type = Serializer.Control.TypeEnum.Button
         controlSearchNachbar.IsLarge = False
         controlSearchNachbar.IconDLL = ""
         controlSearchNachbar.SmallIconName = "Icons\Search16x16.png"
@@ -844,7 +844,7 @@ Public Class RibbonBL
         controlSearchOptionen.Name = $"{group.GetRibbonGroupName}SearchOptions"
         controlSearchOptionen.Index = searchIndex
         controlSearchOptionen.Caption = "Suchoptionen"
-        controlSearchOptionen.Type = Serializer.Control.TypeEnum.vbButton
+        controlSearchOptionen.Type = Serializer.Control.TypeEnum.Button
         controlSearchOptionen.IsLarge = False
         controlSearchOptionen.IconDLL = ""
         controlSearchOptionen.SmallIconName = "Icons\Settings16x16.png"
@@ -877,7 +877,7 @@ Public Class RibbonBL
             controlStatisticBase.Name = $"{group.GetRibbonGroupName}Statistics"
             controlStatisticBase.Index = ctrlIndex
             controlStatisticBase.Caption = "Statistik"
-            controlStatisticBase.Type = Serializer.Control.TypeEnum.vbMenu
+            controlStatisticBase.Type = Serializer.Control.TypeEnum.DropDownButton
             controlStatisticBase.IsLarge = True
             controlStatisticBase.IconDLL = ""
             controlStatisticBase.SmallIconName = "Icons\Statistic16x16.png"
@@ -897,7 +897,7 @@ Public Class RibbonBL
             controlStatisticGemarkung.Name = $"{group.GetRibbonGroupName}StatisticGemarkung"
             controlStatisticGemarkung.Index = statisticIndex
             controlStatisticGemarkung.Caption = "Gemarkungsfläche"
-            controlStatisticGemarkung.Type = Serializer.Control.TypeEnum.vbButton
+            controlStatisticGemarkung.Type = Serializer.Control.TypeEnum.Button
             controlStatisticGemarkung.IsLarge = False
             controlStatisticGemarkung.IconDLL = ""
             controlStatisticGemarkung.SmallIconName = "Icons\Statistic16x16.png"
@@ -915,7 +915,7 @@ Public Class RibbonBL
             controlStatisticGesamtflaeche.Name = $"{group.GetRibbonGroupName}StatisticGesamtflaeche"
             controlStatisticGesamtflaeche.Index = statisticIndex
             controlStatisticGesamtflaeche.Caption = "Gesamtfläche"
-            controlStatisticGesamtflaeche.Type = Serializer.Control.TypeEnum.vbButton
+            controlStatisticGesamtflaeche.Type = Serializer.Control.TypeEnum.Button
             controlStatisticGesamtflaeche.IsLarge = False
             controlStatisticGesamtflaeche.IconDLL = ""
             controlStatisticGesamtflaeche.SmallIconName = "Icons\Statistic16x16.png"
@@ -933,7 +933,7 @@ Public Class RibbonBL
             controlStatisticNutzungsart.Name = $"{group.GetRibbonGroupName}StatisticNutzungsart"
             controlStatisticNutzungsart.Index = statisticIndex
             controlStatisticNutzungsart.Caption = "Nutzungsart"
-            controlStatisticNutzungsart.Type = Serializer.Control.TypeEnum.vbButton
+            controlStatisticNutzungsart.Type = Serializer.Control.TypeEnum.Button
             controlStatisticNutzungsart.IsLarge = False
             controlStatisticNutzungsart.IconDLL = ""
             controlStatisticNutzungsart.SmallIconName = "Icons\Statistic16x16.png"
@@ -951,7 +951,7 @@ Public Class RibbonBL
             controlStatisticGemarkungNutzungsart.Name = $"{group.GetRibbonGroupName}StatisticGemarkungNutzungsart"
             controlStatisticGemarkungNutzungsart.Index = statisticIndex
             controlStatisticGemarkungNutzungsart.Caption = "Gemarkung mit Nutzungsart"
-            controlStatisticGemarkungNutzungsart.Type = Serializer.Control.TypeEnum.vbButton
+            controlStatisticGemarkungNutzungsart.Type = Serializer.Control.TypeEnum.Button
             controlStatisticGemarkungNutzungsart.IsLarge = False
             controlStatisticGemarkungNutzungsart.IconDLL = ""
             controlStatisticGemarkungNutzungsart.SmallIconName = "Icons\Statistic16x16.png"
@@ -973,7 +973,7 @@ Public Class RibbonBL
             controlStatisticDatenstand.Name = $"{group.GetRibbonGroupName}StatisticDatenstand"
             controlStatisticDatenstand.Index = statisticIndex
             controlStatisticDatenstand.Caption = "Datenstand"
-            controlStatisticDatenstand.Type = Serializer.Control.TypeEnum.vbButton
+            controlStatisticDatenstand.Type = Serializer.Control.TypeEnum.Button
             controlStatisticDatenstand.IsLarge = False
             controlStatisticDatenstand.IconDLL = ""
             controlStatisticDatenstand.SmallIconName = "Icons\Calendar16x16.png"
@@ -1006,7 +1006,7 @@ Public Class RibbonBL
             controlLegendBase.Name = $"{group.GetRibbonGroupName}Legends"
             controlLegendBase.Index = ctrlIndex
             controlLegendBase.Caption = "Legende"
-            controlLegendBase.Type = Serializer.Control.TypeEnum.vbMenu
+            controlLegendBase.Type = Serializer.Control.TypeEnum.DropDownButton
             controlLegendBase.IsLarge = True
             controlLegendBase.IconDLL = "MapInfo.StyleResources"
             controlLegendBase.SmallIconName = "images/mapping/insertlegend_16x16.png"
@@ -1022,7 +1022,7 @@ Public Class RibbonBL
             controlLegendNutzungsart.Name = $"{group.GetRibbonGroupName}LegendNutzungsart"
             controlLegendNutzungsart.Index = statisticIndex
             controlLegendNutzungsart.Caption = "Nutzungsart"
-            controlLegendNutzungsart.Type = Serializer.Control.TypeEnum.vbButton
+            controlLegendNutzungsart.Type = Serializer.Control.TypeEnum.Button
             controlLegendNutzungsart.IsLarge = False
             controlLegendNutzungsart.IconDLL = "MapInfo.StyleResources"
             controlLegendNutzungsart.SmallIconName = "images/mapping/insertlegend_16x16.png"
@@ -1040,7 +1040,7 @@ Public Class RibbonBL
             controlLegendGebaeude.Name = $"{group.GetRibbonGroupName}LegendGebaeudeklasse"
             controlLegendGebaeude.Index = statisticIndex
             controlLegendGebaeude.Caption = "Gebäudeklasse"
-            controlLegendGebaeude.Type = Serializer.Control.TypeEnum.vbButton
+            controlLegendGebaeude.Type = Serializer.Control.TypeEnum.Button
             controlLegendGebaeude.IsLarge = False
             controlLegendGebaeude.IconDLL = "MapInfo.StyleResources"
             controlLegendGebaeude.SmallIconName = "images/mapping/insertlegend_16x16.png"

@@ -5,6 +5,7 @@ Imports System.ComponentModel
 Imports System.Windows.Data
 Imports iTextSharp.text
 Imports iTextSharp.text.pdf
+Imports Table = CynoDor.Project.ManagementData.Table
 
 Namespace ViewModel
 Public Class RelationPathWindowVM
