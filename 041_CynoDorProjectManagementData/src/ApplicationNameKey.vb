@@ -9,6 +9,8 @@ Public Enum ApplicationNameKey
 	Standard
 	ApplicationType
 	MultiSQLEditor
+	' The administration program (036 CynoDor.Management) keeps its start panel under this name.
+	Management
 	' Names 042 (CynoDor.Project2) uses.
 	CynoDor
 	CynoDor_City
