@@ -1,10 +1,8 @@
-using CynoDor.Contracts.Gis.IGisData;
+using static CynoDor.Contracts.Gis.IGisData;
 using CynoDor.Project.ManagementData;
 using CynoDor.Project2;
 using CynoDor.Project2.ManagerRibbon;
 using CynoDor.ProjectX;
-using CynoDor.Management;
-using CynoDor.Shared.UI;
 using MapInfo.Types;
 using MapInfo.Types.Data;
 using System;
@@ -13,14 +11,13 @@ using System.AddIn.Pipeline;
 using System.Globalization;
 using System.IO;
 using System.Windows;
-using CynoDor.Project.ManagementData.BL;
 using CynoDor.Gis.MapInfo64;
 using CynoDor.AddIn.ViewModels;
 using CynoDor.AddIn.Views;
 using CynoDor.RibbonSDK.ViewModel;
-using CynoDor.Gis.MapInfo64.Serializer.Control;
+using static CynoDor.Gis.MapInfo64.Serializer.Control;
 using CynoDor.Project.Management.Shared;
-using CynoDor.Project.Management.Shared.CynoDorIni;
+using static CynoDor.Project.Management.Shared.CynoDorIni;
 
 namespace CynoDor.AddIn
 {
@@ -162,7 +159,7 @@ namespace CynoDor.AddIn
                             case MacroTypeEnum.Basic:
                                 CallMapBasicSubroutine("RunMacro", new[] { MapBasicEntryPoints.GetMacroText(parameters[1]) });
                                 break;
-                            case MacroTypeEnum.MultiSql:
+                            case MacroTypeEnum.MultiSQL:
                                 var pars = new[] { parameters[2], MapBasicEntryPoints.GetMacroText(parameters[1]) };
                                 CallMapBasicSubroutine("RunMultiSQL", pars);
                                 break;
@@ -502,7 +499,7 @@ namespace CynoDor.AddIn
         public static bool DoSql(
             string sqlCommand, string destTableName, bool noSelect, bool doLink, bool hide)
         {
-            return Developer.EntryPoints.DoSql(
+            return Developer2.EntryPoints.DoSql(
                 sqlCommand, destTableName, noSelect, doLink, hide);
         }
 
@@ -510,17 +507,17 @@ namespace CynoDor.AddIn
         public static bool OpenOrRefreshTableInMi(
             string tableName, string destTableName, string sqlCmd, string destTablePath)
         {
-            return Developer.EntryPoints.OpenOrRefreshTableInMi(tableName, destTableName, sqlCmd, destTablePath);
+            return Developer2.EntryPoints.OpenOrRefreshTableInMi(tableName, destTableName, sqlCmd, destTablePath);
         }
 
         public static bool ExecuteSQL(string sqlCommand, string tableName)
         {
-            return Developer.EntryPoints.ExecuteSQL(sqlCommand, tableName);
+            return Developer2.EntryPoints.ExecuteSQL(sqlCommand, tableName);
         }
 
         public static string ExecuteSQLScalar(string sqlCommand, string tableName)
         {
-            return Developer.EntryPoints.ExecuteSQLScalar(sqlCommand, tableName);
+            return Developer2.EntryPoints.ExecuteSQLScalar(sqlCommand, tableName);
         }
 
 

@@ -61,4 +61,7 @@ Public Enum MacroTypeEnum As Short
 	mMappingTool
 	mTable
 	mZustand
+	' Names 022 (CynoDor.AddIn) uses: a MapBasic macro, and a search in native SQL (MapBasic NativeSearch).
+	Basic = Macro
+	NativeSql = 50
 End Enum

@@ -3,7 +3,7 @@ using System.Linq;
 using System.Windows;
 using System.Windows.Controls;
 using CynoDor.AddIn.ViewModels;
-using CynoDor.Contracts.Gis.IGisData;
+using static CynoDor.Contracts.Gis.IGisData;
 using CynoDor.Extensions;
 using CynoDor.Gis;
 using MapInfo.Data;
@@ -105,11 +105,11 @@ namespace CynoDor.AddIn.Views
     /// <param name="tabPath">Path to existing table</param>
     /// <param name="alias">table alias</param>
     /// <returns></returns>
-    public static Table OpenMdalTable(IMapInfoPro pro, string tabPath, string alias = "")
+    public static MapInfo.Data.Table OpenMdalTable(IMapInfoPro pro, string tabPath, string alias = "")
     {
         if (string.IsNullOrEmpty(tabPath)) return null;
 
-        Table tab = null;
+        MapInfo.Data.Table tab = null;
 
         try
         {
