@@ -31,6 +31,4 @@ Public Enum MITableType
 	WKS
 	<ComponentModel.Description("Verknüpfte Tabelle")>
 	LINKED
-	' Names 042 (CynoDor.Project2) uses.
-	Raster_WMS = WMS
 End Enum

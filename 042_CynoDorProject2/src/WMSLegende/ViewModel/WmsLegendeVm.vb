@@ -46,7 +46,7 @@ Namespace WMSLegende.ViewModel
 					For Each GISTableName As String In AppGis.Tables.GetList(False)
 						Dim path As String = MiDataGis.Table(GISTableName).FilePath
 						Dim mitabletyp As MITableType = MITabFileInfo.GetMiTableType(path)
-						If mitabletyp = MITableType.Raster_WMS Then
+						If mitabletyp = MITableType.WMS Then
 							Dim mif As New MITabFileInfo.WmsInfo(path)
 							_CapabilitysList.Add(New WmsCapabilitiesGis(GISTableName, mif.UrlCapabilities, mif.Layers))
 						End If
