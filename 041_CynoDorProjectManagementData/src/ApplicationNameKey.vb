@@ -17,4 +17,10 @@ Public Enum ApplicationNameKey
 	General
 	Project2
 	geoHintText
+	' Names 036 (CynoDor.Management) uses.
+	CynoDorProject
+	CynoDorCity
+	CynoDorStartWindow
+	ProjektManagement
+	ProjektManagementCity
 End Enum

@@ -29,4 +29,6 @@ Public Enum ApplicationTypeEnum 'Sehr ähnlich zu CynoDorAppType.
 	Geo = 30
 	Budget
 	Viewer
+	' Name 036 (CynoDor.Management) uses.
+	eCynoDorCity = CynoDorCity
 End Enum

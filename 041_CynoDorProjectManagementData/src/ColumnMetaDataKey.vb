@@ -29,4 +29,14 @@ Public Enum ColumnMetaDataKey
 	SearchColumn
 	Sort
 	TableRelation
+	' Names 036 (CynoDor.Management) uses.
+	HasHyperlink
+	HasFileLink
+	HasPictureHeaderLink
+	IsForSearchDialog
+	IsForFileCard
+	IsIncludedInQuery
+	IsForHistogramm
+	DisplayName
+	SequenceNumber
 End Enum

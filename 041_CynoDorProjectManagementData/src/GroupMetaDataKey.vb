@@ -63,4 +63,8 @@ Public Enum GroupMetaDataKey
 	LinkPath
 	SearchFields
 	TagesLinkApplication
+	' Names 036 (CynoDor.Management) uses.
+	RibbonTabText
+	RibbonGroupSearch
+	ExportDataFileFilter
 End Enum

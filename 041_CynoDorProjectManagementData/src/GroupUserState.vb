@@ -17,4 +17,16 @@ Public Enum GroupUserState
 	Editor = Write
 	Member = Read
 	Auto = 20
+	' Names 036 (CynoDor.Management) uses.
+	Administrator
+	Owner
+	Inherited
+	ExplizitAllow
+	ExplizitForbid
+	UNKNOWN
+	ReadWrite = Write
+	EDIT = Write
+	Lesen = Read
+	Schreiben = Write
+	Ändern = Modify
 End Enum

@@ -64,4 +64,17 @@ Public Enum MacroTypeEnum As Short
 	' Names 022 (CynoDor.AddIn) uses: a MapBasic macro, and a search in native SQL (MapBasic NativeSearch).
 	Basic = Macro
 	NativeSql = 50
+	' Names 036 (CynoDor.Management) uses.
+	None = Unknown
+	Undefiniert = Unknown
+	Text = Macro
+	StyleTable = [Style]
+	SearchEditor = Search
+	WindowEditor = Window
+	MacroType_Window = Window
+	MultiTableEdit = MultiEditor
+	MultiTableSQL = MultiSQL
+	MENU = SelectFrame + 1
+	CELLSTYLE = SelectFrame + 2
+	TOPIC = SelectFrame + 3
 End Enum

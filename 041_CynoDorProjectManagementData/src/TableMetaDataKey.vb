@@ -115,4 +115,6 @@ Public Enum TableMetaDataKey
 	MainTableQueryStr
 	ThemesLoadAtStartup
 	ThemesOnlyPrepare
+	' Names 036 (CynoDor.Management) uses.
+	TableTitleIcon
 End Enum

@@ -12,4 +12,7 @@ Public Enum TableTypeEnum
 	File = Filesystem
 	' Names 042 (CynoDor.Project2) uses.
 	Map = Undefined + 10
+	' Names 036 (CynoDor.Management) uses.
+	Sheet = Undefined + 1
+	RASTER = Undefined + 2
 End Enum

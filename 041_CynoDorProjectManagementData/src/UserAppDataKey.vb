@@ -45,4 +45,13 @@ Public Enum UserAppDataKey
 	IsWinUserRights
 	UserState
 	userAppData
+	' Names 036 (CynoDor.Management) uses.
+	CityLicenceType
+	CitylicenceMachinename
+	CynoDorProjectRights
+	CynoDorProjectUseAlkis
+	SetLoginMessage
+	UserLicense
+	CityUserLicense
+	Roam
 End Enum

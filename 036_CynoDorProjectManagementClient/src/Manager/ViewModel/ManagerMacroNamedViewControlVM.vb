@@ -3,7 +3,6 @@ Imports System.Windows
 Imports System.Windows.Controls
 Imports CynoDor.Project.Management.Shared
 Imports CynoDor.Project.ManagementData
-Imports MapInfo = CynoDor.Gis.MapInfo
 
 
 Namespace Manager.ViewModel
@@ -67,7 +66,7 @@ Namespace Manager.ViewModel
             End If
         End Sub
 
-        Private ReadOnly Property Gis As MapInfo.Application
+        Private ReadOnly Property Gis As Global.CynoDor.Gis.MapInfo.Application
             Get
                 Throw New NotImplementedException()
             End Get
@@ -87,7 +86,7 @@ Namespace Manager.ViewModel
                             Try
                                 ' Only a Mapper window whose ID matches the front map alias is
                                 ' taken.
-                                If win.Typ = Contracts.Gis.IGisApplication.IWindow.WindowTyp.Mapper AndAlso
+                                If win.Typ = Global.CynoDor.Contracts.Gis.IGisApplication.IWindow.WindowTyp.Map AndAlso
                                    win.Id = frontmap Then
                                     _windowID = Integer.Parse(win.Id)
                                     'id -> window
