@@ -77,4 +77,20 @@ Public Enum MacroTypeEnum As Short
 	MENU = SelectFrame + 1
 	CELLSTYLE = SelectFrame + 2
 	TOPIC = SelectFrame + 3
+	' Names 043 (CynoDor.ProjectX) uses: the macro kinds of its macro manager (its Text is 036's above).
+	Syntax = 60
+	SyntaxItem
+	[Static]
+	StaticItem
+	SetReference
+	SetStyle
+	ColumnComputer
+	TableStructure
+	Tool
+	Filter
+	Extended
+	Extension
+	Themeblock
+	Reset
+	Assistent
 End Enum

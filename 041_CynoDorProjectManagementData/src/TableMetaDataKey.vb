@@ -117,4 +117,6 @@ Public Enum TableMetaDataKey
 	ThemesOnlyPrepare
 	' Names 036 (CynoDor.Management) uses.
 	TableTitleIcon
+	' 043 (ProjectX search, ShowInMap): corner radius factor of the selection shown in the map.
+	CornerRadiusFactor
 End Enum

@@ -54,4 +54,6 @@ Public Enum UserAppDataKey
 	UserLicense
 	CityUserLicense
 	Roam
+	' Name 006 (CynoDor.UpdateInstaller, ResetHintWindow) uses.
+	FirstStart
 End Enum

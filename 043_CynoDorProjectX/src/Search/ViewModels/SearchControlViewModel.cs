@@ -12,14 +12,15 @@ using Caliburn.Micro;
 using CynoDor.Contracts.Gis;
 using CynoDor.Developer;
 using CynoDor.Project.Management.Shared;
-using CynoDor.Project.Management.Shared.Data.DataStoreBL.Projekt;
 using CynoDor.Project.Management.Shared.Extensions;
 using CynoDor.Project.Management.Shared.Types.Search;
 using CynoDor.Project.ManagementData;
 using CynoDor.ProjectX.Search.Controls;
 using CynoDor.ProjectX.Search.Engine;
 using CynoDor.ProjectX.Search.Views;
+#if PROJECT2 // 042 CynoDor.Project2 is not in the build yet
 using CynoDor.Project2;
+#endif
 using CynoDor.Shared;
 using CynoDor.SharedUI.Layout;
 using CynoDor.SharedUI.Windows.TaskDialog;
@@ -542,7 +543,7 @@ namespace CynoDor.ProjectX.Search.ViewModels
         {
             try
             {
-                if (!SearchEngine.CreateSelection(ResultTabVM, IGis.TableType.Map)) return;
+                if (!SearchEngine.CreateSelection(ResultTabVM, IGis.TableType.MapInfo)) return;
                 // Missing metadata is converted to a double and passed to ShowSelection as the
                 // corner radius factor.
                 var cornerFeactor = ResultTable.GetTableMetaDataValue(TableMetaDataKey.CornerRadiusFactor, false).ConvertTo<double>();
@@ -571,7 +572,9 @@ namespace CynoDor.ProjectX.Search.ViewModels
                 // CloseOnFilecard.
                 if (CloseOnFilecard) RequestViewState?.Invoke(ViewStateType.Minimize);
 
+#if DEVELOPER2 // 028 CynoDor.Developer2 (EntryPoints.ShowAutoKartei) is not in the build yet
                 new EntryPoints().ShowAutoKartei();
+#endif
 
                 if (CloseOnFilecard) RequestViewState?.Invoke(ViewStateType.Close);
             }
