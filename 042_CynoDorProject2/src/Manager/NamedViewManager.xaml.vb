@@ -8,8 +8,8 @@ Namespace Manager
 ''' </summary>
 Public Class NamedViewManager
 
-    Public WriteOnly Property ContextType As ViewModel.ContextType
-        Set(value As ViewModel.ContextType)
+    Public WriteOnly Property ContextType As ContextType
+        Set(value As ContextType)
             MacroControl.ContextType = Value
         End Set
     End Property
