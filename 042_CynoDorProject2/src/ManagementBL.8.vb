@@ -402,7 +402,7 @@ Partial Public Class ManagementBL
                         ' deleted from the store after the user is told.
                         UnloadGroups(Groups)
                     Else
-                        Helper.MessageBoxOk($"Die Collection {GroupCollection.Name.Highlight} wird gelöscht, da sie keine Daten enthält.")
+                        Project.Management.Shared.Helper.MessageBoxOk($"Die Collection {GroupCollection.Name.Highlight} wird gelöscht, da sie keine Daten enthält.")
                         pmgr.DeleteGroupCollection(GroupCollection.GroupCollectionID, True)
 
                     End If

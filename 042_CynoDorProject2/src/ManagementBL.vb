@@ -1,7 +1,6 @@
 Imports System.Data.Entity
 Imports System.Windows
 Imports CynoDor.Contracts.Gis
-Imports CynoDor.Extensions
 Imports CynoDor.Project.ManagementData
 Imports CynoDor.Project.Management.Shared
 Imports CynoDor.Project.Management.Shared.Extensions
@@ -100,7 +99,7 @@ Partial Public Class ManagementBL
 
                 ' Column metadata is written only when the table's metadata flag is set; a
                 ' missing or unconvertible value counts as False.
-                If ObjectExtensions.ConvertTo(Of Boolean)(tbl.GetTableMetaDataValue(TableMetaDataKey.AddColumnMetaDataMI, False), False) Then AddTabFileColumnMetadata(tbl.DisplayName)
+                If Extensions.ObjectExtensions.ConvertTo(Of Boolean)(tbl.GetTableMetaDataValue(TableMetaDataKey.AddColumnMetaDataMI, False), False) Then AddTabFileColumnMetadata(tbl.DisplayName)
             Else
                 CallConflictManagement(grp, filename, tbl, showMsgOnlyOnce, dontShowConfMsg)
             End If
@@ -115,7 +114,7 @@ Partial Public Class ManagementBL
                     ' in the conflict dialog.
                     CallConflictManagement(grp, tbl.FileName, tbl, showMsgOnlyOnce, dontShowConfMsg)
                 Else
-                    Message.Show(New Exception($"Die Tabelle {StringExtensions.Highlight(tbl.DisplayName)} wurde nicht gefunden."))
+                    Message.Show(New Exception($"Die Tabelle {Extensions.StringExtensions.Highlight(tbl.DisplayName)} wurde nicht gefunden."))
                 End If
             End If
         End If
@@ -133,8 +132,8 @@ Partial Public Class ManagementBL
             Else
                 If Not showMsgOnlyOnce Then
                     Dim msg =
-                            $"Die Tabelle {StringExtensions.Highlight(tbl.DisplayName)} wurde nicht gefunden.{Environment.NewLine}Da Sie keine Verändern-Rechte an der Gruppe {StringExtensions.Highlight(grp.DisplayName)} haben, können Sie keinen neuen Pfad zuordnen.{Environment.NewLine}Bitte informieren Sie Ihren Administrator."
-                    Helper.MessageBoxOk(msg, "für Tabellen dieser Gruppe nicht mehr anzeigen", showMsgOnlyOnce)
+                            $"Die Tabelle {Extensions.StringExtensions.Highlight(tbl.DisplayName)} wurde nicht gefunden.{Environment.NewLine}Da Sie keine Verändern-Rechte an der Gruppe {Extensions.StringExtensions.Highlight(grp.DisplayName)} haben, können Sie keinen neuen Pfad zuordnen.{Environment.NewLine}Bitte informieren Sie Ihren Administrator."
+                    Project.Management.Shared.Helper.MessageBoxOk(msg, "für Tabellen dieser Gruppe nicht mehr anzeigen", showMsgOnlyOnce)
                 End If
             End If
         Catch ex As Exception
@@ -154,9 +153,9 @@ Partial Public Class ManagementBL
             ' TableInfo attribute 4 is the column count. The ColumnInfo attributes used below
             ' are 1 name, 3 type, 4 width and 5 decimal places.
             Dim count = MapInfoGis.MiEval($"TableInfo({tblName}, 4)", True)
-            For i = 1 To ObjectExtensions.ConvertTo(Of Integer)(count)
+            For i = 1 To Extensions.ObjectExtensions.ConvertTo(Of Integer)(count)
                 Dim name = MapInfoGis.MiEval($"ColumnInfo({tblName}, ""col{i}"", 1)", True)
-                Dim type = ObjectExtensions.ConvertTo(Of Integer)(MapInfoGis.MiEval($"ColumnInfo({tblName}, ""col{i}"", 3)", True), -1)
+                Dim type = Extensions.ObjectExtensions.ConvertTo(Of Integer)(MapInfoGis.MiEval($"ColumnInfo({tblName}, ""col{i}"", 3)", True), -1)
                 Dim value = ""
                 Dim addit = ""
 
@@ -206,10 +205,10 @@ Partial Public Class ManagementBL
         For Each col As ColumnInfo In columnsList
             Dim str = If(col.DisplayName.IsEmpty(),
                 col.Name,
-                If(col.IsUsedSpatial, "OBJECT", $"{StringExtensions.Quote(col.Name, Chr(34), Chr(34))} AS {StringExtensions.Quote(col.DisplayName, Chr(34), Chr(34))}"))
-            columnsStringList.Add(If(StringExtensions.StartsWithIC(str, Chr(34)),
+                If(col.IsUsedSpatial, "OBJECT", $"{Extensions.StringExtensions.Quote(col.Name, Chr(34), Chr(34))} AS {Extensions.StringExtensions.Quote(col.DisplayName, Chr(34), Chr(34))}"))
+            columnsStringList.Add(If(Extensions.StringExtensions.StartsWithIC(str, Chr(34)),
                                      str,
-                                     StringExtensions.Quote(str, Chr(34), Chr(34))))
+                                     Extensions.StringExtensions.Quote(str, Chr(34), Chr(34))))
         Next
         ' With no query columns, all columns are selected.
         Dim mainColumns = If(columnsStringList.Count > 0, columnsStringList.Join(", "), "*")
@@ -221,13 +220,13 @@ Partial Public Class ManagementBL
 
         Select Case tbl.Type()
             Case IGis.TableType.MSSQL
-                Return $"Select {mainColumns} From {StringExtensions.Quote(tbl.DatabasePath.DatabaseName, Chr(34), Chr(34))}.{StringExtensions.Quote(schemaName, Chr(34), Chr(34))}.{StringExtensions.Quote(tbl.DbName, Chr(34), Chr(34))} {queryWhere}"
+                Return $"Select {mainColumns} From {Extensions.StringExtensions.Quote(tbl.DatabasePath.DatabaseName, Chr(34), Chr(34))}.{Extensions.StringExtensions.Quote(schemaName, Chr(34), Chr(34))}.{Extensions.StringExtensions.Quote(tbl.DbName, Chr(34), Chr(34))} {queryWhere}"
             Case IGis.TableType.ORACLE
                 ' For Oracle the whole column list and where clause are upper-cased, including
                 ' aliases and any literals inside the where clause.
-                Return $"Select {mainColumns.ToUpper()} From {StringExtensions.Quote(schemaName.ToUpper(), Chr(34), Chr(34))}.{StringExtensions.Quote(tbl.DbName.ToUpper(), Chr(34), Chr(34))} {queryWhere.ToUpper()}"
+                Return $"Select {mainColumns.ToUpper()} From {Extensions.StringExtensions.Quote(schemaName.ToUpper(), Chr(34), Chr(34))}.{Extensions.StringExtensions.Quote(tbl.DbName.ToUpper(), Chr(34), Chr(34))} {queryWhere.ToUpper()}"
             Case IGis.TableType.POSTGRESQL
-                Return $"Select {mainColumns} From {StringExtensions.Quote(schemaName, Chr(34), Chr(34))}.{StringExtensions.Quote(tbl.DbName, Chr(34), Chr(34))} {queryWhere}"
+                Return $"Select {mainColumns} From {Extensions.StringExtensions.Quote(schemaName, Chr(34), Chr(34))}.{Extensions.StringExtensions.Quote(tbl.DbName, Chr(34), Chr(34))} {queryWhere}"
         End Select
         ' Table types other than the three above get an empty query.
         Return ""
@@ -244,9 +243,9 @@ Partial Public Class ManagementBL
 
         Dim msg As String
         If oldRelativeFilename = "" Then
-            msg = $"Die Tabelle {StringExtensions.Highlight(tbl.DisplayName)} wurde nicht gefunden. Wollen Sie sie aus einem anderen Pfad zuordnen?"
+            msg = $"Die Tabelle {Extensions.StringExtensions.Highlight(tbl.DisplayName)} wurde nicht gefunden. Wollen Sie sie aus einem anderen Pfad zuordnen?"
         Else
-            msg = $"Die Datei {StringExtensions.Highlight(oldRelativeFilename)} wurde nicht gefunden. Wollen Sie sie aus einem anderen Pfad zuordnen?"
+            msg = $"Die Datei {Extensions.StringExtensions.Highlight(oldRelativeFilename)} wurde nicht gefunden. Wollen Sie sie aus einem anderen Pfad zuordnen?"
         End If
 
         ' file/dir (path) doesnt exists, open dialog for select correct file
@@ -274,7 +273,7 @@ Partial Public Class ManagementBL
         Catch ex As Exception
             ' The user is asked whether to pick a new location only when resolving through the
             ' saved path throws. Any answer but Yes leaves the table unopened.
-            If Helper.MessageBoxYesNo(msg, Nothing, TaskDialog.TaskDialogIcon.Warning) <> MessageBoxResult.Yes Then
+            If Project.Management.Shared.Helper.MessageBoxYesNo(msg, Nothing, TaskDialog.TaskDialogIcon.Warning) <> MessageBoxResult.Yes Then
                 Return
             End If
         End Try
@@ -288,7 +287,7 @@ Partial Public Class ManagementBL
             ' The limit is checked before the attempt is counted; once reached, a notice ends
             ' the process instead of another prompt.
             If counter > 10 Then
-                Helper.MessageBoxOk(
+                Project.Management.Shared.Helper.MessageBoxOk(
                     $"Nach dem {10}. Versuch eine neue Datei zuzuordnen, wird der Vorgang nun abgebrochen.", TaskDialog.TaskDialogIcon.Information)
                 Return
             End If
@@ -306,7 +305,7 @@ Partial Public Class ManagementBL
                 ' With the suppression flag set, the conflict is left unresolved and no dialog
                 ' is shown.
                 If Not showmsgonlyonce Then
-                    If Helper.MessageBoxYesNo(newMsg, showmsgonlyonce, TaskDialog.TaskDialogIcon.Warning, "Diese Meldung nicht mehr anzeigen") <> MessageBoxResult.Yes Then
+                    If Project.Management.Shared.Helper.MessageBoxYesNo(newMsg, showmsgonlyonce, TaskDialog.TaskDialogIcon.Warning, "Diese Meldung nicht mehr anzeigen") <> MessageBoxResult.Yes Then
                         Return
                     End If
                 Else
@@ -332,7 +331,7 @@ Partial Public Class ManagementBL
 
                                 ' Answering Yes remembers this location and its relative part,
                                 ' so later missing files are first looked for under it.
-                                If Helper.MessageBoxYesNo("Der Pfad wurde erfolgreich zugewiesen. Soll er bei den nächsten Pfadkonflikten auch verwendet werden?", Nothing, TaskDialog.TaskDialogIcon.Warning) = MessageBoxResult.Yes Then
+                                If Project.Management.Shared.Helper.MessageBoxYesNo("Der Pfad wurde erfolgreich zugewiesen. Soll er bei den nächsten Pfadkonflikten auch verwendet werden?", Nothing, TaskDialog.TaskDialogIcon.Warning) = MessageBoxResult.Yes Then
                                     relativePath = externalFilepath.GetRelativPathTo(externalFilename)
                                     savedPath = externalFilepath
                                     reactOnChange = False
@@ -348,7 +347,7 @@ Partial Public Class ManagementBL
                                 ProjektManagementDataStoreBL.ChangeDatabasePath(tbl, externalDbPath)
                             End Using
 
-                            If Helper.MessageBoxYesNo("Der Pfad wurde erfolgreich zugewiesen. Soll er bei den nächsten Pfadkonflikten auch verwendet werden?", Nothing, TaskDialog.TaskDialogIcon.Warning) = MessageBoxResult.Yes Then
+                            If Project.Management.Shared.Helper.MessageBoxYesNo("Der Pfad wurde erfolgreich zugewiesen. Soll er bei den nächsten Pfadkonflikten auch verwendet werden?", Nothing, TaskDialog.TaskDialogIcon.Warning) = MessageBoxResult.Yes Then
                                 ' Every table in the group that is still missing and whose
                                 ' DisplayName equals a browser item's Name gets that item's
                                 ' database path. Load refreshes the reference so later checks

@@ -2,7 +2,6 @@ Imports System.Data.Entity.Core.Objects
 Imports System.IO
 Imports System.Windows
 Imports CynoDor.Developer
-Imports CynoDor.Extensions
 Imports CynoDor.Project.Management.Client
 Imports CynoDor.Project.Management.Client.DatabaseManagement
 Imports CynoDor.Project.Management.Client.Licenses

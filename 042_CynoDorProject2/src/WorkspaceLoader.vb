@@ -1,7 +1,6 @@
 Imports System.Text
 
 Imports CynoDor.Contracts.Gis
-Imports CynoDor.Extensions
 Imports CynoDor.Gis.MapInfo
 Imports CynoDor.Project.Management.Client
 Imports CynoDor.Project.ManagementData
@@ -260,7 +259,7 @@ Public Class WorkspaceLoader
         End Try
 
         If String.IsNullOrEmpty(ErrorMessage.Description) = False Then
-            Helper.ShowMessageDetails("",
+            Client.Helper.ShowMessageDetails("",
                                       ErrorMessage.Description,
                                       ErrorMessage.Details,
                                       ErrorMessage.Footer)

@@ -288,7 +288,7 @@ Namespace ViewModel
                 End If
 
                 If groupsConf.Count > 0 Then
-                    Helper.ShowMessageDetails("CynoDor", messageText, tablesToRemove, "")
+                    Client.Helper.ShowMessageDetails("CynoDor", messageText, tablesToRemove, "")
                 End If
 
                 If groupsToLoad IsNot Nothing Then

@@ -502,7 +502,7 @@ Public Class LoginWindowManagementVM
                     ' The licence hint appears only after a failed login, and only when the
                     ' CheckLicence metadata converts to True. A value that cannot be converted
                     ' counts as False.
-                    If ObjectExtensions.ConvertToBoolean(ManagementBL.GetCynoDorMetaData(CynoDorMetaDataKey.CheckLicence), False) Then Helper.MessageBoxOk($"Diese Managementdatenbank wurde noch nicht lizenziert.{Environment.NewLine}Bitte starten Sie CynoDor neu.", "Hinweis", CynoDor.SharedUI.Windows.TaskDialog.TaskDialogIcon.Information)
+                    If Extensions.ObjectExtensions.ConvertToBoolean(ManagementBL.GetCynoDorMetaData(CynoDorMetaDataKey.CheckLicence), False) Then Project.Management.Shared.Helper.MessageBoxOk($"Diese Managementdatenbank wurde noch nicht lizenziert.{Environment.NewLine}Bitte starten Sie CynoDor neu.", "Hinweis", CynoDor.SharedUI.Windows.TaskDialog.TaskDialogIcon.Information)
                 End If
             End Using
 
