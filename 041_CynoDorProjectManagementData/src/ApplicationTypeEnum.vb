@@ -31,4 +31,6 @@ Public Enum ApplicationTypeEnum 'Sehr ähnlich zu CynoDorAppType.
 	Viewer
 	' Name 036 (CynoDor.Management) uses.
 	eCynoDorCity = CynoDorCity
+	' Name 042 (CynoDor.Project2, login) further uses.
+	CynoDorLite = Viewer + 1
 End Enum

@@ -64,4 +64,6 @@ Public Enum CynoDorMetaDataKey
 	IsCityAllUsersMessage
 	IsProjectAllUsersMessage
 	TeamviewerLink
+	' Name 042 (CynoDor.Project2, login) reads: the management database awaits its licence.
+	CheckLicence
 End Enum

@@ -29,4 +29,7 @@ Public Enum GroupUserState
 	Lesen = Read
 	Schreiben = Write
 	Ändern = Modify
+	' Names 042 (CynoDor.Project2) further uses: a group the user sees, a group the user edits.
+	Visible = Read
+	EditRead = Write
 End Enum

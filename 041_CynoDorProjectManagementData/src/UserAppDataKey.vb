@@ -56,4 +56,7 @@ Public Enum UserAppDataKey
 	Roam
 	' Name 006 (CynoDor.UpdateInstaller, ResetHintWindow) uses.
 	FirstStart
+	' Names 042 (CynoDor.Project2) further uses: the groups last opened, the group collection last used.
+	LastOpenGroup
+	LastUsedGroupCollection
 End Enum

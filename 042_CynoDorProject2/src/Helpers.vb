@@ -15,4 +15,21 @@ Public Module Helpers
         Next
         Return func()
     End Function
+
+    ''' <summary>
+    ''' Die Layer innerhalb des Gruppenlayers groupName der Karte.
+    ''' </summary>
+    <Runtime.CompilerServices.Extension>
+    Public Function LayersWithinGroup(mapper As CynoDor.Contracts.Gis.IGisApplication.IMapper, groupName As String) As List(Of CynoDor.Contracts.Gis.IGisApplication.IMapper.ILayer)
+        Return mapper.GroupLayer(groupName).Layers
+    End Function
+
+    ''' <summary>
+    ''' Teilstring ab startIndex mit length Zeichen; defaultValue, wenn der Bereich nicht im Text liegt.
+    ''' </summary>
+    <Runtime.CompilerServices.Extension>
+    Public Function Substring(value As String, startIndex As Integer, length As Integer, defaultValue As String) As String
+        If value Is Nothing OrElse startIndex < 0 OrElse length < 0 OrElse startIndex + length > value.Length Then Return defaultValue
+        Return value.Substring(startIndex, length)
+    End Function
 End Module

@@ -223,13 +223,13 @@ Partial Public Class ManagementBL
 
                     ' This is a substring match, so a temp column for layer "Road" also matches
                     ' the alias "Roads ".
-                    Dim layerTempColumns = tempColums.Where(Function(c) layerAlias.Contains(c.LayerName)).Select(Function(c) c.Name)
+                    Dim layerTempColumns = tempColums.Where(Function(c) layerAlias.Contains(c.TableName)).Select(Function(c) c.Name)
                     If layerTempColumns.Count > 0 Then
                         Dim sbl = $"Hinweis: Mindestens eine Ihrer Thematischen Karten benötigt eine temporäre Spalte, die nicht in der Gruppe/Collection gespeichert werden kann. Beim Speichern werden diese Thematischen Karten entfernt."
                         ' The prompt appears at most once per save. Answering No aborts the whole
                         ' save, but layers already removed from earlier maps stay removed.
                         If Not showInfo Then
-                            Dim result = Helper.MessageBoxYesNo(sbl, Nothing, CynoDor.SharedUI.Windows.TaskDialog.TaskDialogIcon.Information)
+                            Dim result = Helper.MessageBoxYesNo(sbl, title:=Nothing, CynoDor.SharedUI.Windows.TaskDialog.TaskDialogIcon.Information)
                             If result = MessageBoxResult.No Then
                                 Return False
                             Else
@@ -240,7 +240,7 @@ Partial Public Class ManagementBL
 
                     ' A layer is dropped when a shade set in this map's export matches the
                     ' stripped alias, whether or not the prompt above was shown.
-                    Dim cntThemeShades = parser.Shades.Where(Function(s) layerAlias.Contains(s.Set)).Count()
+                    Dim cntThemeShades = parser.Shades.Where(Function(s) layerAlias.Contains(s.LayerName)).Count()
                     If cntThemeShades > 0 Then
                         layerAliases.Add(layer.Alias)
                     End If

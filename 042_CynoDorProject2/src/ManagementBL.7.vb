@@ -186,7 +186,7 @@ Partial Public Class ManagementBL
                                     Dim shiftTables As IQueryable(Of Table) = From t In manBl.GetTables(g) Where t.Order >= tabInsertPos
                                     ' Frees the slot before the table is created: with
                                     ' tabInsertPos 3, orders 1,2,3,4 become 1,2,4,5.
-                                    For Each tab In shiftTables
+                                    For Each tab As Table In shiftTables
                                         tab.Order += 1
                                     Next
                                 End If

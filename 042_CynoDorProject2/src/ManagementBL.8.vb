@@ -90,7 +90,7 @@ Partial Public Class ManagementBL
         Dim isnewmap = newMap
         Dim groupname As String = grp.DisplayName
         'sortieren anhand des Suchindex
-        Dim sorted As List(Of Table) = grp.Table.OrderBy(Function(t) t.SuchIndex).Select(Function(t) t) _
+        Dim sorted As List(Of Table) = grp.Table.OrderBy(Function(t) t.Order).Select(Function(t) t) _
                 .Where(Function(t) t.AddMap And t.TableExists).ToList()
 
         ' With no table to add, nothing runs, so redraw and progress bar settings stay as they

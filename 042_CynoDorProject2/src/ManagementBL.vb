@@ -273,7 +273,7 @@ Partial Public Class ManagementBL
         Catch ex As Exception
             ' The user is asked whether to pick a new location only when resolving through the
             ' saved path throws. Any answer but Yes leaves the table unopened.
-            If Project.Management.Shared.Helper.MessageBoxYesNo(msg, Nothing, TaskDialog.TaskDialogIcon.Warning) <> MessageBoxResult.Yes Then
+            If Project.Management.Shared.Helper.MessageBoxYesNo(msg, title:=Nothing, TaskDialog.TaskDialogIcon.Warning) <> MessageBoxResult.Yes Then
                 Return
             End If
         End Try
@@ -331,7 +331,7 @@ Partial Public Class ManagementBL
 
                                 ' Answering Yes remembers this location and its relative part,
                                 ' so later missing files are first looked for under it.
-                                If Project.Management.Shared.Helper.MessageBoxYesNo("Der Pfad wurde erfolgreich zugewiesen. Soll er bei den nächsten Pfadkonflikten auch verwendet werden?", Nothing, TaskDialog.TaskDialogIcon.Warning) = MessageBoxResult.Yes Then
+                                If Project.Management.Shared.Helper.MessageBoxYesNo("Der Pfad wurde erfolgreich zugewiesen. Soll er bei den nächsten Pfadkonflikten auch verwendet werden?", title:=Nothing, TaskDialog.TaskDialogIcon.Warning) = MessageBoxResult.Yes Then
                                     relativePath = externalFilepath.GetRelativPathTo(externalFilename)
                                     savedPath = externalFilepath
                                     reactOnChange = False
@@ -347,7 +347,7 @@ Partial Public Class ManagementBL
                                 ProjektManagementDataStoreBL.ChangeDatabasePath(tbl, externalDbPath)
                             End Using
 
-                            If Project.Management.Shared.Helper.MessageBoxYesNo("Der Pfad wurde erfolgreich zugewiesen. Soll er bei den nächsten Pfadkonflikten auch verwendet werden?", Nothing, TaskDialog.TaskDialogIcon.Warning) = MessageBoxResult.Yes Then
+                            If Project.Management.Shared.Helper.MessageBoxYesNo("Der Pfad wurde erfolgreich zugewiesen. Soll er bei den nächsten Pfadkonflikten auch verwendet werden?", title:=Nothing, TaskDialog.TaskDialogIcon.Warning) = MessageBoxResult.Yes Then
                                 ' Every table in the group that is still missing and whose
                                 ' DisplayName equals a browser item's Name gets that item's
                                 ' database path. Load refreshes the reference so later checks

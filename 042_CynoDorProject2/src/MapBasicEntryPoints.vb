@@ -264,7 +264,7 @@ Partial Public Class MapBasicEntryPoints
                 ShowAdminMessage()
 
                 If showAllUsersMessage Then
-                    ShowAllUsersMessage()
+                    MapBasicEntryPoints.ShowAllUsersMessage()
                 End If
 
                 refGroupCollectionName = GroupCollectionName
@@ -294,7 +294,7 @@ Partial Public Class MapBasicEntryPoints
                     ShowAdminMessage()
 
                     If showAllUsersMessage Then
-                        ShowAllUsersMessage()
+                        MapBasicEntryPoints.ShowAllUsersMessage()
                     End If
                 End If
 
@@ -373,7 +373,7 @@ Partial Public Class MapBasicEntryPoints
                         If response.StatusCode = System.Net.HttpStatusCode.ProxyAuthenticationRequired Then
                             Dim msg = $"Es konnte keine Verbindung zum CynoDor Lizenzserver über Ihren Proxy aufgebaut werden.{Environment.NewLine}Möchten Sie einen Proxy konfigurieren?"
 
-                            If MessageBoxYesNo(msg, Nothing, TaskDialogIcon.Question) = MessageBoxResult.Yes Then
+                            If MessageBoxYesNo(msg, title:=Nothing, TaskDialogIcon.Question) = MessageBoxResult.Yes Then
                                 addProxy = True
                             End If
                         End If
@@ -382,7 +382,7 @@ Partial Public Class MapBasicEntryPoints
             Else
                 Dim msg = $"Es konnte keine Verbindung zum CynoDor Lizenzserver aufgebaut werden.{Environment.NewLine}Möchten Sie einen Proxy konfigurieren?"
 
-                If MessageBoxYesNo(msg, Nothing, TaskDialogIcon.Question) = MessageBoxResult.Yes Then
+                If MessageBoxYesNo(msg, title:=Nothing, TaskDialogIcon.Question) = MessageBoxResult.Yes Then
                     addProxy = True
                 End If
             End If
@@ -521,7 +521,7 @@ Partial Public Class MapBasicEntryPoints
     End Sub
 
     Private Shared Sub GetUpdateMessageAsync()
-        Dim th As New Threading.Thread(AddressOf GetUpdateMessage)
+        Dim th As New System.Threading.Thread(AddressOf GetUpdateMessage)
         th.Start()
     End Sub
 

@@ -104,6 +104,8 @@ Namespace Gis
 			' Names 036's path management uses for a new database path.
 			None = Unknown
 			Database = Db
+			' Name 042 (CynoDor.Project2) uses for a MapInfo .TAB file.
+			MITAB = MapInfo
 		End Enum
 	End Class
 End Namespace

@@ -1168,6 +1168,9 @@ Namespace Gis
                 WMS_Layer = 106
                 WFS_Layer = 107
                 UrlBasicMap = 108
+                ' Names 042 (CynoDor.Project2) uses: the map (document) window
+                MapWindow = Map
+                Document = Map
             End Enum
 
 

@@ -128,6 +128,8 @@ Namespace Gis
             FASTEDIT = 0
             SEAMLESS = 3
             USEREDIT = 7
+            ' Name 042 (CynoDor.Project2, config tables) uses: marks the current config table
+            CurrentConfig = 8
         End Enum
 
         Structure CreateTempTableLinkCols
@@ -240,6 +242,8 @@ Namespace Gis
                 ' Name 040 (StyleBL) uses
                 Live = Direct
                 View = NoOpen
+                ' Name 042 (CynoDor.Project2) uses for a server table not opened through a .TAB
+                MI_XSUPERTABLE = Direct
             End Enum
 
             ''' <summary>

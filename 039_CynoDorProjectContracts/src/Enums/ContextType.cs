@@ -34,6 +34,11 @@ namespace CynoDor.Project.Contracts.Enums
         ///     Benutzer
         /// </summary>
         [Description("Benutzer")]
-        User
+        User,
+
+        /// <summary>
+        ///     Aufruf aus MapInfo (Kontextmenü, MapBasic): die Manager von 042
+        /// </summary>
+        ContextClick
     }
 }

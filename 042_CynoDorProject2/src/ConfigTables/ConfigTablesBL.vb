@@ -514,7 +514,7 @@ Public Class ConfigTablesBL
 
     Private Function GetCommaSeparatedColumnIndexes(colList As IEnumerable(Of TableColumn)) As String
         ' Indexes are written 1-based. A column with Index 0 is written as "1".
-        Return (From c In colList Order By c.SequenceNumber Select c.Index + 1).ToList().Join(",")
+        Return (From c In colList Order By c.DefaultOrder Select c.Index + 1).ToList().Join(",")
     End Function
 
     Private Function LimitColumns(columStr As String, limit As Integer, column As String, ByRef err As List(Of String)) As String
@@ -620,7 +620,7 @@ Public Class ConfigTablesBL
         row.Key = "UserStatus"
         ' Admins always get Write. Other users get their stored state, or 3 when it cannot be read
         ' as an integer.
-        row.Value = (If(User.Admin, CInt(GroupUserState.Write), User.GetUserAppDataValue(UserAppDataKey.UserState).ConvertTo(Of Integer)(3))).ToString()
+        row.Value = (If(User.Admin, CInt(GroupUserState.Write), UserAppDataBL.GetUserAppDataValue(User, UserAppDataKey.UserState).ConvertTo(Of Integer)(3))).ToString()
         GmMetaUser.Rows.Add(row)
     End Sub
 

@@ -11,7 +11,7 @@ Public Class ProjectionParser
     Private ReadOnly Property ProjectionFile As String
         Get
             If ObjectExtensions.IsNull(_projectionFile) Then
-                Dim app As MapInfo.Application = TryCast(Info.AppGis, MapInfo.Application)
+                Dim app As Gis.MapInfo.Application = TryCast(Info.AppGis, Gis.MapInfo.Application)
                 If ObjectExtensions.IsNotNull(app) Then
                     _projectionFile = app.MiEval("LocateFile$(6)", True)
                 End If

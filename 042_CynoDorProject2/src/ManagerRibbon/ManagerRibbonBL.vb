@@ -216,7 +216,7 @@ Public Class ManagerRibbonBl
             If macro.GroupMacro.Any(Function(gm) gm.Group.GroupID = group.GroupID) Then
                 g = group
             Else
-                Dim groupIndex = Globals.AppInfo.Groups?.IndexOf(Function(grp)
+                Dim groupIndex = Globals.AppInfo.Groups?.FindIndex(Function(grp)
                                                                      Return macro.GroupMacro.Any(Function(gm) gm.Group.GroupID = grp.GroupID)
                                                                  End Function)
 

@@ -45,11 +45,11 @@ Public Class Controls
         ' Returns Nothing when the table has no links or an empty link list. Callers must handle a
         ' missing button.
         Dim links As List(Of ProjectManagementData.Config.GcfLinkInfo) = gcf.GetLinks(dlgInfo.Tabelle)?.ToList
-        If IsNull(links) Then
+        If ObjectExtensions.IsNull(links) Then
             Return Nothing
         End If
         Dim link As ProjectManagementData.Config.GcfLinkInfo = links.FirstOrDefault
-        If IsNull(link) Then
+        If ObjectExtensions.IsNull(link) Then
             Return Nothing
         End If
         Dim ctrl As Control = GetDeveloperSearchControl(parentName, index, dlgInfo.Tabelle, gcf)
@@ -73,7 +73,7 @@ Public Class Controls
 
         ' The link is looked up by dialog ID, not by table.
         Dim link As ProjectManagementData.Config.GcfLinkInfo = gcf.GetLink(dlgInfo.ID)
-        If IsNull(link) Then
+        If ObjectExtensions.IsNull(link) Then
             Return Nothing
         End If
         Dim ctrl As Control = GetDeveloperControl(index)
