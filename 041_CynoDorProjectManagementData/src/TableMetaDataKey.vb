@@ -119,4 +119,6 @@ Public Enum TableMetaDataKey
 	TableTitleIcon
 	' 043 (ProjectX search, ShowInMap): corner radius factor of the selection shown in the map.
 	CornerRadiusFactor
+	' Name 042 (CynoDor.Project2, static labels of the ribbon) reads: the table's label definition.
+	LabelMetaData
 End Enum

@@ -384,6 +384,9 @@ namespace CynoDor.RibbonSDK
 
         public static string GetCurrentApplicationRibbonAsString => RibbonBuilder.ApplicationRibbon.Serialize("");
 
+        /// <summary>Writes the live ribbon to fileName (042's ribbon tree reads it back).</summary>
+        public void SaveCurrentRibbons(string fileName) => GetCurrentApplicationRibbon.Save(fileName);
+
         public static void AlterControlEnable(string controlName, bool enable)
         {
             try

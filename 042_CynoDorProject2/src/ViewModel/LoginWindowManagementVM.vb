@@ -89,7 +89,7 @@ Public Class LoginWindowManagementVM
     Private _appVersion As String
     Public Property AppVersion As String
         Get
-            If _appVersion Is Nothing Then _appVersion = AppInfo.DbVersion.GetString(2)
+            If _appVersion Is Nothing Then _appVersion = AppInfo.DbVersion.ToString(2)
             Return _appVersion
         End Get
         Set
@@ -517,7 +517,7 @@ Public Class LoginWindowManagementVM
         Try
             ' Without a resolved user there is nothing to change.
             If User.IsNull Then Exit Sub
-            Dim win = New NewPasswordWindow(User, NewPasswordWindowVM.Mode.ChangePassword)
+            Dim win = New Client.UserManagement.NewPasswordWindow(User, NewPasswordWindowVM.Mode.ChangePassword)
             If MyWindow.IsNotNull Then win.Owner = Window.GetWindow(MyWindow)
             If win.ShowDialog Then
 

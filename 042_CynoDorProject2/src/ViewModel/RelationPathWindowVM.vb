@@ -168,7 +168,7 @@ Public Class RelationPathWindowVM
         Dim doc As New Document(PageSize.A4, 20, 20, 25, 25)
         doc.SetPageSize(PageSize.A4.Rotate())
         Dim writer As PdfWriter = PdfWriter.GetInstance(doc, New IO.FileStream(tempFileName, IO.FileMode.Create))
-        writer.PageEvent = New PrintPageEvents()
+        writer.PageEvent = New Client.ViewModel.PrintPageEvents()
         doc.Open()
         Return doc
     End Function

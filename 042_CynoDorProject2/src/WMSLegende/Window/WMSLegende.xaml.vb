@@ -34,7 +34,7 @@ Namespace WMSLegende.Window
 				Dim parent2 As Controls.ContentPresenter = System.Windows.Media.VisualTreeHelper.GetParent(parent1)
 				Dim parent3 As Controls.StackPanel = System.Windows.Media.VisualTreeHelper.GetParent(parent2)
 				Dim tempPath As String = Viewmodel.GetTmpLegendPath
-				parent3.ExportBitmapToFile(tempPath)
+				Global.System.Runtime.CompilerServices.FrameworkElementExtensions.ExportBitmapToFile(parent3, tempPath)
 				Viewmodel.OpenRasterInMapInfo(tempPath)
 
 			Catch ex As Exception
