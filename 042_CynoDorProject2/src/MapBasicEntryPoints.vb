@@ -117,10 +117,10 @@ Partial Public Class MapBasicEntryPoints
         End Get
     End Property
 
-    Private Shared _developer2Entrypoints As EntryPoints
-    Private Shared ReadOnly Property Developer2Entrypoints As EntryPoints
+    Private Shared _developer2Entrypoints As Developer2.EntryPoints
+    Private Shared ReadOnly Property Developer2Entrypoints As Developer2.EntryPoints
         Get
-            If _developer2Entrypoints.IsNull() Then _developer2Entrypoints = New EntryPoints()
+            If _developer2Entrypoints.IsNull() Then _developer2Entrypoints = New Developer2.EntryPoints()
             Return _developer2Entrypoints
         End Get
     End Property
