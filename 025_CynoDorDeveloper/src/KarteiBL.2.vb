@@ -1,9 +1,11 @@
 Imports CynoDor.Contracts.Developer
 Imports CynoDor.Contracts.Gis
-Imports CynoDor.Contracts.Gis.IGisData
-Imports CynoDor.Contracts.Gis.IGisData.ITable
+Imports ITable = CynoDor.Contracts.Gis.IGisData.ITable
+Imports IColumn = CynoDor.Contracts.Gis.IGisData.ITable.IColumn
+
 Imports CynoDor.Contracts.Data.Tables
-Imports CynoDor.Contracts.Data.Tables.ILink
+Imports LinkInfo = CynoDor.Contracts.Data.Tables.ILink.LinkInfo
+Imports LinkVerbindung = CynoDor.Contracts.Data.Tables.ILink.LinkVerbindung
 Imports CynoDor.Objektgestaltung
 Imports CynoDor.Project.Management.Shared
 
@@ -47,7 +49,7 @@ Partial Public Class KarteiBL
 		If primaryKeys.IsNotNull AndAlso primaryKeys.Any(Function(x) x.Name = primaryKeyCol) Then
 			Return primaryKeyCol 			'aktuelle Tabelle hat Primary key relevant für GCF
 		End If
-			Dim primaryKeyValue As String = maintbl.GetRawValue(primaryKeyCol).ConvertToString
+			Dim primaryKeyValue As String = maintbl.GetRawValue(primaryKeyCol, 0).ConvertToString
            ' A key value of "0" or empty skips the duplicate check, and the column name is still
            ' returned.
            If primaryKeyValue <> "0" AndAlso primaryKeyValue <> "" Then
@@ -148,7 +150,7 @@ Partial Public Class KarteiBL
 					Dim row As DataRow = subDlgDt.NewRow
 					' The new row gets only the link key, taken from the first link's source
 					' column of the current graphic record.
-					Dim pk As String = CStr(DataGis.Table("tmpGrafikSelection").GetRawValue(linkInfos(0).VonTabKey)) ' SelectionTable
+					Dim pk As String = CStr(DataGis.Table("tmpGrafikSelection").GetRawValue(linkInfos(0).VonTabKey, 0)) ' SelectionTable
 					row(linkInfos(0).NachTabKey) = pk
 					subDlgDt.Rows.Add(row)
 					DataGis.Table(DlgInfo.Tabelle).SaveDataTable(subDlgDt)
@@ -213,7 +215,7 @@ Partial Public Class KarteiBL
                        Case CynoDor.Contracts.Gis.IGis.TableType.NOKIS
                            'Copy Selection from NOKIS to tmpKartei Table
                            DataGis.CreateTempTableFromSelection("tmpPrepareMainSelection1")
-                           SelectionNameManager.Add("tmpPrepareMainSelection1")
+                           SelectionNameManager.Add("tmpPrepareMainSelection1", "")
                        Case Else
                            ' The selection's base is NOKIS but this table is not. The rows are
                            ' copied via the key column into the table's own type, and the
@@ -222,12 +224,12 @@ Partial Public Class KarteiBL
                                'Copy Selection from tmpKartei3 Table to tmpKartei Table
                                DataGis.CreateTempTableFromSelection("tmpPrepareMainSelection1", DlgInfo.Schluesselspalte, selTbl.TableType)
                                DataGis.Selection.Set(selTbl.TableType, selTbl.Name)
-                               SelectionNameManager.Add("tmpPrepareMainSelection1")
+                               SelectionNameManager.Add("tmpPrepareMainSelection1", "")
                                SelectionNameManager.Add(DataGis.DefaultSelectionTableName, DlgInfo.Tabelle)
                            Else
                                'Copy Selection from tmpKartei3 Table to tmpKartei Table
                                DataGis.CreateTempTableFromSelection("tmpPrepareMainSelection1")
-                               SelectionNameManager.Add("tmpPrepareMainSelection1")
+                               SelectionNameManager.Add("tmpPrepareMainSelection1", "")
                            End If
                    End Select
 
@@ -242,7 +244,7 @@ Partial Public Class KarteiBL
                                If linkInfos.IsNotNull Then
                                    MainGis.GisData.CreateTempTable("tmpPrepareMainSelection1", "tmpPrepareMainSelection2", linkInfos) 'Aus MainDialog erzeugen
 
-                                   SelectionNameManager.Add("tmpPrepareMainSelection2")
+                                   SelectionNameManager.Add("tmpPrepareMainSelection2", "")
 
                                    If DataGis.Table("tmpPrepareMainSelection2").Rows.Count > 0 Then
                                        'Daten gefunden!
@@ -307,7 +309,7 @@ Partial Public Class KarteiBL
 	''' </summary>
 	''' <returns></returns>
 	''' <remarks></remarks>
-	Public Function FetchFirstRecord() As Boolean Implements IKarteiBl.FetchFirstRecord
+	Public Function FetchFirstRecord() As Boolean
            Dim e As New IKarteiBl.SaveDataEventArgs
            e.SenderFunction = IKarteiBl.SenderFunctionEnum.FetchFirstRecord
 		Return FetchRecord(0, e)
@@ -318,7 +320,7 @@ Partial Public Class KarteiBL
 	''' </summary>
 	''' <returns></returns>
 	''' <remarks></remarks>
-	Public Function FetchPrevRecord() As Boolean Implements IKarteiBl.FetchPrevRecord
+	Public Function FetchPrevRecord() As Boolean
            Dim e As New IKarteiBl.SaveDataEventArgs
            e.SenderFunction = IKarteiBl.SenderFunctionEnum.FetchPrevRecord
            Return FetchRecord(DataPosition - 1, e)
@@ -329,7 +331,7 @@ Partial Public Class KarteiBL
 	''' </summary>
 	''' <returns></returns>
        ''' <remarks></remarks>
-       Public Function FetchNextRecord() As Boolean Implements IKarteiBl.FetchNextRecord
+       Public Function FetchNextRecord() As Boolean
            Dim e As New IKarteiBl.SaveDataEventArgs
            e.SenderFunction = IKarteiBl.SenderFunctionEnum.FetchNextRecord
            Return FetchRecord(DataPosition + 1, e)
@@ -340,7 +342,7 @@ Partial Public Class KarteiBL
 	''' </summary>
 	''' <returns></returns>
 	''' <remarks></remarks>
-	Public Function FetchLastRecord() As Boolean Implements IKarteiBl.FetchLastRecord
+	Public Function FetchLastRecord() As Boolean
            Dim e As New IKarteiBl.SaveDataEventArgs
            e.SenderFunction = IKarteiBl.SenderFunctionEnum.FetchLastRecord
            Return FetchRecord(DataCount - 1, e)
@@ -352,7 +354,7 @@ Partial Public Class KarteiBL
 	''' <param name="index"></param>
        ''' <returns></returns>
        ''' <remarks></remarks>
-       Public Function FetchRecord(ByVal index As Integer) As Boolean Implements IKarteiBl.FetchRecord
+       Public Function FetchRecord(ByVal index As Integer) As Boolean
            Return FetchRecord(index, Nothing)
        End Function
 
@@ -471,7 +473,7 @@ Partial Public Class KarteiBL
                    ' The key value stays empty when the key column is not part of the current
                    ' record's table.
                    If Not primaryKeyCol.IsEmpty AndAlso dt.Columns.Contains(primaryKeyCol) Then
-                       primaryKeyValue = CStr(tbl.GetRawValue(primaryKeyCol))
+                       primaryKeyValue = CStr(tbl.GetRawValue(primaryKeyCol, 0))
                    End If
                End If
            End If

@@ -26,7 +26,6 @@ Partial Public Class KarteiBL : Implements IKarteiBl
     Public Event DisableNoDialogOpenUpdate As IKarteiBl.DisableNoDialogOpenUpdateEventHandler Implements IKarteiBl.DisableNoDialogOpenUpdate
     Public Event NewSubObjectExecute As IKarteiBl.NewSubObjectExecuteEventHandler Implements IKarteiBl.NewSubObjectExecute
     Public Event NewAutoKeyValueSet As IKarteiBl.NewAutoKeyValueSetEventHandler Implements IKarteiBl.NewAutoKeyValueSet
-    Public Event AfterDialogDataRefreshed As IKarteiBl.AfterDialogDataRefreshedEventHandler Implements IKarteiBl.AfterDialogDataRefreshed
 
 #End Region
 
@@ -49,6 +48,8 @@ Partial Public Class KarteiBL : Implements IKarteiBl
 
 #Region "MapInfo"
 
+    Private _MainGIS As IGisMain
+
     Public ReadOnly Property MainGis As IGisMain Implements IKarteiBl.MainGis
         Get
             Return _MainGIS
@@ -67,7 +68,7 @@ Partial Public Class KarteiBL : Implements IKarteiBl
         End Get
     End Property
 
-    Public ReadOnly Property MiDataGIS As Gis.MapInfo.Data Implements IKarteiBl.MiDataGIS
+    Public ReadOnly Property MiDataGIS As Gis.MapInfo.Data
         Get
             Return MainGis.GisData.ToMiDataGis
         End Get
@@ -79,10 +80,10 @@ Partial Public Class KarteiBL : Implements IKarteiBl
     Public Property MultiEditorBoxBL As MultiEditorBoxBL
     Public Property AppLockSave As Boolean 'Solange der Speicherprozess läuft diese Property auf true stellen
     Public Property AppLockBase As Boolean 'Wird auf True gesetzt, sobald über die Basis gelockt wird
-    Public Property EntryDialogLevel As Integer Implements IKarteiBl.EntryDialogLevel
-    Public Property ObjectHasChanged As Boolean Implements IKarteiBl.ObjectHasChanged
-    Public Property AddNewDialogBoxData As Boolean Implements IKarteiBl.AddNewDialogBoxData
-    Public Property DlgClose As Boolean Implements IKarteiBl.DlgClose
+    Public Property EntryDialogLevel As Integer
+    Public Property ObjectHasChanged As Boolean
+    Public Property AddNewDialogBoxData As Boolean
+    Public Property DlgClose As Boolean
 
 
 #Region "Private Properties"
@@ -104,9 +105,9 @@ Partial Public Class KarteiBL : Implements IKarteiBl
 #Region "Selectionen"
 
     Friend Property ParentSelNameManager As SelectionManager
-    Public ReadOnly Property SelectionNameManager As SelectionManager Implements IKarteiBl.SelectionNameManager
+    Public ReadOnly Property SelectionNameManager As New SelectionManager
 
-    Friend ReadOnly Property FunctionSelNameManager As SelectionManager
+    Friend ReadOnly Property FunctionSelNameManager As New SelectionManager
 
 
 #End Region
@@ -212,7 +213,7 @@ Partial Public Class KarteiBL : Implements IKarteiBl
 
 #End Region
 
-    Public Property DialogLevel As Integer Implements IKarteiBl.DialogLevel
+    Public Property DialogLevel As Integer
 
     Public Property DlgInfo As GcfDialogInfo
 
@@ -231,7 +232,7 @@ Partial Public Class KarteiBL : Implements IKarteiBl
 
 
     ''' <summary> Prüfen, ob die geöffnete EditorBox Bearbeitet, bzw. Lesend Bearbeitet werden kann. </summary>
-    Public ReadOnly Property IsReadOnly As Boolean Implements IKarteiBl.IsReadOnly
+    Public ReadOnly Property IsReadOnly As Boolean
         Get
             With DlgInfo
                 ' Any one condition is enough for read-only: no full license, a read-only
@@ -272,5 +273,11 @@ Partial Public Class KarteiBL : Implements IKarteiBl
 
 
 #End Region
+
+    Private ReadOnly Property IKarteiBl_Globals As IGlobals Implements IKarteiBl.Globals
+        Get
+            Return Globals.Info
+        End Get
+    End Property
 
 End Class

@@ -121,4 +121,6 @@ Public Enum TableMetaDataKey
 	CornerRadiusFactor
 	' Name 042 (CynoDor.Project2, static labels of the ribbon) reads: the table's label definition.
 	LabelMetaData
+	' Name the record card (025, MultiEditorGisPickerBL) reads: the id of the picked object
+	IdField
 End Enum

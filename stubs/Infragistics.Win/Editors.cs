@@ -8,33 +8,15 @@ namespace Infragistics.Win.UltraWinEditors
 {
     public class UltraTextEditor : System.Windows.Forms.TextBox, ISupportInitialize
     {
+        // the record card (025/027)
+        public bool ShowOverflowIndicator { get; set; }
+        // the record card (025/027)
+        public EmbeddableElementDisplayStyle DisplayStyle { get; set; }
+        public object Value { get => Text; set => Text = Convert.ToString(value); }
+        public void CloseEditorButtonDropDowns() { foreach (var b in ButtonsRight) (b as DropDownEditorButton)?.CloseUp(); }
         private Appearance _appearance = new Appearance();
 
-        public UltraTextEditor()
-        {
-            _appearance.Changed += AppearanceChanged;
-            ButtonsRight = new EditorButtonsCollection(this, ButtonClicked);
-        }
-
-        public EditorButtonsCollection ButtonsRight { get; }
-        public EmbeddableElementDisplayStyle DisplayStyle { get; set; }
-        public IUIElementCreationFilter CreationFilter { get; set; }
-        public event EventHandler<EditorButtonEventArgs> EditorButtonClick;
-        public event EventHandler<BeforeEditorButtonDropDownEventArgs> BeforeEditorButtonDropDown;
-        /// <summary>Raised before the editor is left (Cancel keeps the focus).</summary>
-        public event EventHandler<BeforeExitEditModeEventArgs> BeforeExitEditMode;
-
-        public void CloseEditorButtonDropDowns() => ButtonsRight.CloseDropDowns();
-
-        private void ButtonClicked(EditorButtonBase button) => EditorButtonHelper.Click(this, button, EditorButtonClick, BeforeEditorButtonDropDown);
-
-        protected override void OnValidating(CancelEventArgs e)
-        {
-            var args = new BeforeExitEditModeEventArgs();
-            BeforeExitEditMode?.Invoke(this, args);
-            e.Cancel = args.Cancel;
-            base.OnValidating(e);
-        }
+        public UltraTextEditor() { _appearance.Changed += AppearanceChanged; }
 
         public Appearance Appearance
         {
@@ -70,49 +52,44 @@ namespace Infragistics.Win.UltraWinEditors
 
         public void BeginInit() { }
         public void EndInit() { }
-    }
 
-    internal static class EditorButtonHelper
-    {
-        /// <summary>A drop-down button opens its control unless BeforeEditorButtonDropDown cancels; any other raises EditorButtonClick.</summary>
-        internal static void Click(Control editor, EditorButtonBase button, EventHandler<EditorButtonEventArgs> click, EventHandler<BeforeEditorButtonDropDownEventArgs> beforeDropDown)
+        // The record card (025/027): editor buttons beside the text, their events, the check before leaving the editor.
+        public EditorButtonsCollection ButtonsRight { get; } = new EditorButtonsCollection();
+        public EditorButtonsCollection ButtonsLeft { get; } = new EditorButtonsCollection();
+        public event EventHandler<EditorButtonEventArgs> EditorButtonClick;
+        public event EventHandler<BeforeEditorButtonDropDownEventArgs> BeforeEditorButtonDropDown;
+        public event EventHandler<BeforeExitEditModeEventArgs> BeforeExitEditMode;
+
+        /// <summary>Presses the editor button: a drop-down button drops its control down, any button raises EditorButtonClick.</summary>
+        public void PerformButtonClick(EditorButtonBase button)
         {
             if (button is DropDownEditorButton dd)
             {
-                if (dd.IsDroppedDown) { dd.CloseUp(); return; }
-                var e = new BeforeEditorButtonDropDownEventArgs(dd, editor);
-                beforeDropDown?.Invoke(editor, e);
-                if (!e.Cancel) dd.DropDown();
+                var args = new BeforeEditorButtonDropDownEventArgs(dd, this);
+                BeforeEditorButtonDropDown?.Invoke(this, args);
+                if (!args.Cancel) dd.DropDown();
             }
-            else click?.Invoke(editor, new EditorButtonEventArgs(button, editor));
+            EditorButtonClick?.Invoke(this, new EditorButtonEventArgs(button, this));
+        }
+
+        protected override void OnValidating(CancelEventArgs e)
+        {
+            var args = new BeforeExitEditModeEventArgs(false, false);
+            BeforeExitEditMode?.Invoke(this, args);
+            e.Cancel = args.Cancel;
+            base.OnValidating(e);
         }
     }
 
     public class UltraComboEditor : System.Windows.Forms.ComboBox, ISupportInitialize
     {
-        public UltraComboEditor() { ButtonsRight = new EditorButtonsCollection(this, b => EditorButtonHelper.Click(this, b, EditorButtonClick, BeforeEditorButtonDropDown)); }
-
-        public EditorButtonsCollection ButtonsRight { get; }
-        public EmbeddableElementDisplayStyle DisplayStyle { get; set; }
-        public ButtonDisplayStyle DropDownButtonDisplayStyle { get; set; }
-        public IUIElementCreationFilter CreationFilter { get; set; }
+        // the record card (025/027)
+        public bool ReadOnly { get => !Enabled; set => Enabled = !value; }
         public Appearance Appearance { get; set; } = new Appearance();
         public Appearance ItemAppearance { get; set; } = new Appearance();
-        public bool ReadOnly { get => !Enabled; set => Enabled = !value; }
-        /// <summary>The chosen item's value (a ValueListItem's DataValue), else the text.</summary>
-        public object Value
-        {
-            get => SelectedItem is ValueListItem v ? v.DataValue : (object)Text;
-            set
-            {
-                foreach (var item in Items)
-                    if (Equals(item is ValueListItem v ? v.DataValue : item, value)) { SelectedItem = item; return; }
-                Text = Convert.ToString(value);
-            }
-        }
-        public event EventHandler<EditorButtonEventArgs> EditorButtonClick;
-        public event EventHandler<BeforeEditorButtonDropDownEventArgs> BeforeEditorButtonDropDown;
-
+        public EmbeddableElementDisplayStyle DisplayStyle { get; set; }
+        public ButtonDisplayStyle DropDownButtonDisplayStyle { get; set; }
+        public object Editor => this;
         /// <summary>Completes typed text from the list.</summary>
         public bool AutoComplete
         {

@@ -69,6 +69,74 @@ Namespace Developer
             ' Funktion entries 040 GroupInitBL reads: the attribute list's function name and link
             ItemFunctionName = 103
             ItemName = 104
+            ' Names the record card (025, the newer Developer generation) uses (Funktion entries, read by name)
+            Autoadd = 105
+            Bedingung = 106
+            Bedingung_Spalte = 107
+            CancelValue = 108
+            Choose_Edit_Dropdown = 109
+            CommandButtonExecuteMethod = 110
+            CommandButtonModifiedTables = 111
+            CommandButtonOwnTable = 112
+            ContentTable = 113
+            ControlId = 114
+            ControlWidth = 115
+            DefaultPath = 116
+            DefaultWert = 117
+            Dialog = 118
+            DialogNr = 119
+            DismissChanges = 120
+            Docu_Pfad = 121
+            ExtraListField = 122
+            FieldID = 123
+            Funktion = 124
+            Funktion2 = 125
+            FunktionArgument = 126
+            GroupId = 127
+            InnerDialogId = 128
+            InputMask = 129
+            Itm_10 = 130
+            Itm_11 = 131
+            Itm_15 = 132
+            Itm_3 = 133
+            Itm_33 = 134
+            KP_READONLY = 135
+            KennungMemo = 136
+            KeySpalte = 137
+            Link = 138
+            ListField = 139
+            ListFields = 140
+            ListTable = 141
+            MUL = 142
+            MultiText = 143
+            NEGATIVE_STYLE = 144
+            PFAD = 145
+            PICKERTABELLE = 146
+            [ReadOnly] = 147
+            SaveData = 148
+            Select_Nachfolgetabelle = 149
+            SortCriteria = 150
+            Spaltenname = 151
+            SpecialButtonExecuteMethod = 152
+            SpecialButtonPicIndex = 153
+            SpecialLinks = 154
+            StandardValue = 155
+            SubSpaltenAbstand = 156
+            Tabelle2 = 157
+            Tabelle_bearbeiten = 158
+            Tag = 159
+            TreeBoxBaseTable = 160
+            TreeBoxColumn = 161
+            Verknüpfungsnummer = 162
+            WidthColumns = 163
+            cItemLinkGcfID = 164
+            laenge = 165
+            linktable = 166
+            vdlClick = 167
+            xExternDockSelInMap = 168
+            ControlDock = 169
+            ' name the Kanal plug-in (019) reads
+            GroovyMacro = 170
         End Enum
 #End Region
 

@@ -244,6 +244,10 @@ Namespace Gis
                 View = NoOpen
                 ' Name 042 (CynoDor.Project2) uses for a server table not opened through a .TAB
                 MI_XSUPERTABLE = Direct
+                ' Names the record card (025, the newer Developer generation) uses
+                FromStatement = 4
+                ' name the Kanal tools (019) use: a server table opened linked
+                ServerTab = Link
             End Enum
 
             ''' <summary>
@@ -255,6 +259,8 @@ Namespace Gis
                 DiscardUpdates
                 ' Names the GIS layer (031/032) uses
                 FileOnly = 3
+                ' name the card program (028) uses: commit on request, no collision handling
+                CommitManual = NoCollisopn
             End Enum
 
             Enum ConvertObjects
@@ -263,6 +269,8 @@ Namespace Gis
                 Interactive
                 ' Names the GIS layer (031/032) uses
                 RefVisible = 3
+                ' name the card program (028) uses
+                MergeObjects = [On]
             End Enum
 
             '----------------------------------------------------
@@ -382,6 +390,22 @@ Namespace Gis
                     Geometry = DbTypeFeatureGeometry
                     BinaryObject = DbTypeBinary
                     Undefined = 101
+                    ' Names the record card (025, the newer Developer generation) uses
+                    Int = DbTypeInt
+                    Float = DbTypeDouble
+                    Text = DbTypeString
+                    Time = DbTypeTime
+                    eChar = DbTypeString
+                    eColAlphaNum = DbTypeString
+                    eDecimal = DbTypedBaseDecimal
+                    [Byte] = 102
+                    Label = 103
+                    Memo = 104
+                    eMultiLine = 104
+                    NotImplemented = 105
+                    NotValid = 106
+                    Timestamp = 107
+                    DateTimestampISO = 108
                 End Enum
 
                 Function ExecuteScalarAggregateString(funktion As AggregateFunction) As String

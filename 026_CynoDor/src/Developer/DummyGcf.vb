@@ -2,7 +2,7 @@ Imports CynoDor.Data.Access
 Imports CynoDor.Shared
 Imports System.IO
 
-Namespace Developer
+Namespace Global.CynoDor.Developer
     ''' <summary>
     ''' Builds a sample configuration file in the temp folder the first time Gcf is read, then
     ''' serves the same instance. Nothing here deletes the file afterwards.
@@ -31,7 +31,7 @@ Namespace Developer
             Get
                 'Copy Empty GCF File
                 If _dummyGcf Is Nothing Then
-                    _dummyGcf = New Gcf
+                    _dummyGcf = New Gcf(GcfPath)
 
                     ' Saving a new Gcf produces the file, which is then filled through AccDatabase
                     ' and reopened at the end.

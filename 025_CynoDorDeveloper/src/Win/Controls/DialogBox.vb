@@ -9,7 +9,7 @@ Imports Infragistics.Win.UltraWinGrid
 Namespace Win.Controls
 Partial Friend Class DialogBox
     Inherits BaseBox
-    Implements CynoDor.Developer.IDeveloperDataControl
+    Implements CynoDor.IDeveloperDataControl
 
 
 #Region " Properties"
@@ -33,7 +33,7 @@ Partial Friend Class DialogBox
             _selectOnRowChange = ctlInfo.GetFunktionItemValue(CynoDor.Contracts.Developer.IGcfControlInfo.ItemNameEnum.xExternDockSelInMap).ConvertTo(Of Boolean)(False)
 
         Catch ex As Exception
-            Throw New DeveloperException(Me.CtlInfo, ex)
+            Throw New Fehler.DeveloperException(Me.CtlInfo, ex)
         End Try
     End Sub
 
@@ -250,7 +250,7 @@ Partial Friend Class DialogBox
                     colbtn.LockedWidth = True
                     colbtn.Hidden = False
                     colbtn.Style = ColumnStyle.Button
-                    colbtn.ButtonDisplayStyle = ButtonDisplayStyle.Always
+                    colbtn.ButtonDisplayStyle = Infragistics.Win.ButtonDisplayStyle.Always
                     colbtn.CellButtonAppearance.BorderAlpha = Infragistics.Win.Alpha.Transparent
                     colbtn.CellButtonAppearance.ThemedElementAlpha = Infragistics.Win.Alpha.Transparent
                     colbtn.CellButtonAppearance.BackColorDisabled = SystemColors.HighlightText
@@ -272,11 +272,11 @@ Partial Friend Class DialogBox
             UpdateCount()
 
         Catch ex As Exception
-            Throw New DeveloperException(CtlInfo, ex)
+            Throw New Fehler.DeveloperException(CtlInfo, ex)
         End Try
     End Sub
 
-    Private Sub IDeveloperDataControl_InitializeData() Implements CynoDor.Developer.IDeveloperDataControl.InitializeData
+    Private Sub IDeveloperDataControl_InitializeData() Implements CynoDor.IDeveloperDataControl.InitializeData
         InitializeData()
     End Sub
 
@@ -307,7 +307,7 @@ Partial Friend Class DialogBox
         Me.DialogGrid.DataSource = Me.Dt
     End Sub
 
-    Private Sub IDeveloperDataControl_ResetData() Implements CynoDor.Developer.IDeveloperDataControl.ResetData
+    Private Sub IDeveloperDataControl_ResetData() Implements CynoDor.IDeveloperDataControl.ResetData
         ResetData()
     End Sub
 
