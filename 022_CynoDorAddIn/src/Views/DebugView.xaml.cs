@@ -8,7 +8,6 @@ using CynoDor.Extensions;
 using CynoDor.Gis;
 using MapInfo.Data;
 using MapInfo.Engine;
-using MapInfo.Mapping;
 using MapInfo.Types;
 using ITable = CynoDor.Contracts.Gis.IGisData.ITable;
 using ISelection = CynoDor.Contracts.Gis.IGisData.ISelection;
