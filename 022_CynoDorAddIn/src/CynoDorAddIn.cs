@@ -12,6 +12,7 @@ using System.Globalization;
 using System.IO;
 using System.Windows;
 using CynoDor.Gis.MapInfo64;
+using CynoDor.Extensions;
 using CynoDor.AddIn.ViewModels;
 using CynoDor.AddIn.Views;
 using CynoDor.RibbonSDK.ViewModel;
@@ -98,7 +99,7 @@ namespace CynoDor.AddIn
                         ShowGroupSwitcher();
                         break;
                     case "WindowManager":
-                        var windowmanager = new WindowManager(Gis.MapInfo64.MapInfoProAddInBase.MapInfoApplication);
+                        var windowmanager = new WindowManager(CynoDor.Gis.MapInfo64.MapInfoProAddInBase.MapInfoApplication);
                         // parameters[0] must hold an integer layout code from 1 to 4; any other
                         // value leaves the windows unchanged, and an empty array throws and yields
                         // false.
@@ -212,7 +213,7 @@ namespace CynoDor.AddIn
             Globals.AppInfo.Groups = new List<Project.ManagementData.Group>();
             RefreshGroupSwitcher();
             SubscribeEvents(RegisterTypesEnum.All);
-            ResetMenu();
+            ResetRibbon(FrontWindowEnum.Map);
         }
         /// <summary>
         /// Saves the collection first, then commits every changed table; errors are only logged, so
@@ -237,7 +238,7 @@ namespace CynoDor.AddIn
                                 currTable.Commit();
                                 break;
                             case TableType.Direct:
-                                currTable.Commit(false, Contracts.Gis.IGisData.ITable.CommitAutomatic.Off);
+                                currTable.Commit(false, Contracts.Gis.IGisData.ITable.CommitAutomatic.Off, Contracts.Gis.IGisData.ITable.ConvertObjects.On);
                                 break;
                         }
                     }
@@ -257,7 +258,7 @@ namespace CynoDor.AddIn
 
             // Events stay unsubscribed through login and user lookup and are subscribed only once
             // the user and the global ribbon are set up.
-            UnSubscribeEvents();
+            UnSubscribeEvents(RegisterTypesEnum.All);
 
             MapBasicEntryPoints.AccelerateDeveloperKartei();
 
@@ -271,9 +272,9 @@ namespace CynoDor.AddIn
             var managerRibbonBl = new ManagerRibbonBl();
             managerRibbonBl.AddGlobal();
 
-            SubscribeEvents();
+            SubscribeEvents(RegisterTypesEnum.All);
 
-            ResetMenu();
+            ResetRibbon(FrontWindowEnum.Map);
 
             PreWindowClosedEvent += CynoDorAddIn_PreWindowClosedEvent;
 
@@ -557,7 +558,7 @@ namespace CynoDor.AddIn
             var firstTime = false;
             if (_DebugView == null)
             {
-                _DebugView = new DebugView(Gis.MapInfo64.MapInfoProAddInBase.MapInfoApplication);
+                _DebugView = new DebugView(CynoDor.Gis.MapInfo64.MapInfoProAddInBase.MapInfoApplication);
                 firstTime = true;
             }
 

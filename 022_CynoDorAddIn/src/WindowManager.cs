@@ -28,9 +28,9 @@ namespace CynoDor.AddIn
                         if (window.WindowType == WindowType.Document)
                         {
                             MapInfoApplication.DockingManager.SetDockingManagerProperty(window,
-                                WindowsDockingProperties.PropertyEnum.DockedSide.ToString(), "Right");
+                                WindowsDockingProperties.PropertyEnum.SideInDockedMode.ToString(), "Right");
                             MapInfoApplication.DockingManager.SetDockingManagerProperty(window,
-                                WindowsDockingProperties.PropertyEnum.WindowState.ToString(), "Dock");
+                                WindowsDockingProperties.PropertyEnum.State.ToString(), "Dock");
                         }
                     }
                     foreach (var window in MapInfoApplication.Windows)
@@ -38,9 +38,9 @@ namespace CynoDor.AddIn
                         if (window.WindowType == WindowType.Map)
                         {
                             MapInfoApplication.DockingManager.SetDockingManagerProperty(window,
-                                WindowsDockingProperties.PropertyEnum.DockedSide.ToString(), "Right");
+                                WindowsDockingProperties.PropertyEnum.SideInDockedMode.ToString(), "Right");
                             MapInfoApplication.DockingManager.SetDockingManagerProperty(window,
-                                WindowsDockingProperties.PropertyEnum.WindowState.ToString(), "Dock");
+                                WindowsDockingProperties.PropertyEnum.State.ToString(), "Dock");
                         }
                     }
                     break;
@@ -69,7 +69,7 @@ namespace CynoDor.AddIn
                         if (window.WindowType == WindowType.Document || window.WindowType == WindowType.Map)
                         {
                             MapInfoApplication.DockingManager.SetDockingManagerProperty(window,
-                                WindowsDockingProperties.PropertyEnum.WindowState.ToString(), "Document");
+                                WindowsDockingProperties.PropertyEnum.State.ToString(), "Document");
                         }
                     }
 
@@ -103,17 +103,17 @@ namespace CynoDor.AddIn
                         if (window.WindowType == WindowType.Map)
                         {
                             MapInfoApplication.DockingManager.SetDockingManagerProperty(window,
-                                WindowsDockingProperties.PropertyEnum.DockedSide.ToString(), "Right");
+                                WindowsDockingProperties.PropertyEnum.SideInDockedMode.ToString(), "Right");
                             MapInfoApplication.DockingManager.SetDockingManagerProperty(window,
-                                WindowsDockingProperties.PropertyEnum.WindowState.ToString(), "Document");
+                                WindowsDockingProperties.PropertyEnum.State.ToString(), "Document");
                         }
 
                         if (window.WindowType == WindowType.Document)
                         {
                             MapInfoApplication.DockingManager.SetDockingManagerProperty(window,
-                                WindowsDockingProperties.PropertyEnum.DockedSide.ToString(), "Right");
+                                WindowsDockingProperties.PropertyEnum.SideInDockedMode.ToString(), "Right");
                             MapInfoApplication.DockingManager.SetDockingManagerProperty(window,
-                                WindowsDockingProperties.PropertyEnum.WindowState.ToString(), "Dock");
+                                WindowsDockingProperties.PropertyEnum.State.ToString(), "Dock");
                         }
                     }
                     break;
@@ -126,9 +126,9 @@ namespace CynoDor.AddIn
                         if (window.WindowType == WindowType.Document)
                         {
                             MapInfoApplication.DockingManager.SetDockingManagerProperty(window,
-                                WindowsDockingProperties.PropertyEnum.WindowState.ToString(), "Dock");
+                                WindowsDockingProperties.PropertyEnum.State.ToString(), "Dock");
                             MapInfoApplication.DockingManager.SetDockingManagerProperty(window,
-                                WindowsDockingProperties.PropertyEnum.DockedSide.ToString(), "Bottom");
+                                WindowsDockingProperties.PropertyEnum.SideInDockedMode.ToString(), "Bottom");
                         }
                     }
 
@@ -137,9 +137,9 @@ namespace CynoDor.AddIn
                         if (window.WindowType == WindowType.Map)
                         {
                             MapInfoApplication.DockingManager.SetDockingManagerProperty(window,
-                                WindowsDockingProperties.PropertyEnum.WindowState.ToString(), "Document");
+                                WindowsDockingProperties.PropertyEnum.State.ToString(), "Document");
                             MapInfoApplication.DockingManager.SetDockingManagerProperty(window,
-                                WindowsDockingProperties.PropertyEnum.DockedSide.ToString(), "Left");
+                                WindowsDockingProperties.PropertyEnum.SideInDockedMode.ToString(), "Left");
                         }
                     }
                     break;

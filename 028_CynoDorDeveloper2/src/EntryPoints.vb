@@ -333,6 +333,21 @@ Public Class EntryPoints
         End Try
     End Function
 
+    ''' <summary>
+    ''' Runs the SQL command on the data source of tableName (the mixed data layer: MapInfo or the table's database);
+    ''' MapBasic reaches it through 022's ExecuteSQL.
+    ''' </summary>
+    Public Shared Function ExecuteSQL(ByVal sqlCommand As String, ByVal tableName As String) As Boolean
+        Return ApplicationInfoWin.GetInfoWin.MixDataGis.Execute(sqlCommand, tableName)
+    End Function
+
+    ''' <summary>
+    ''' The single value the SQL command gives on the data source of tableName (022's ExecuteSQLScalar).
+    ''' </summary>
+    Public Shared Function ExecuteSQLScalar(ByVal sqlCommand As String, ByVal tableName As String) As String
+        Return ApplicationInfoWin.GetInfoWin.MixDataGis.ExecuteScalar(sqlCommand, tableName)
+    End Function
+
     Public Shared Function GetSqlQueryColumns(ByVal tableName As String, ByVal useAlias As Boolean) As String
         Dim ai As ApplicationInfoDev = ApplicationInfoWin.GetInfoWin
         Return ai.GetQueryColumns(tableName, useAlias)

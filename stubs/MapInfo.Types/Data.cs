@@ -3,9 +3,13 @@ using System.Collections.Generic;
 
 namespace MapInfo.Types.Data
 {
+    /// <summary>How a table is held: an ordinary table or a live (direct) server table.</summary>
+    public enum TableType { Table, Direct }
+
     public interface ITable
     {
         string Alias { get; }
+        TableType TableType { get; }
         bool IsMappable { get; }
         bool IsReadOnly { get; }
         IEnumerable<IColumn> Columns { get; }

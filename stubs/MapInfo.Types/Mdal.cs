@@ -1,5 +1,6 @@
 // Stand-in for MapInfo Pro's data access layer (MDAL, namespaces MapInfo.Engine and MapInfo.Data) as 022's debug pane
-// uses it: the session's catalog opens a .TAB file under an alias and hands back the table.
+// uses it: the session's catalog opens a .TAB file under an alias and hands back the table; a connection's command
+// asks the host of the session (the stand-in MapInfo Pro that started) for a single value.
 using System;
 using System.Collections.Generic;
 using System.IO;
@@ -11,6 +12,8 @@ namespace MapInfo.Engine
     {
         public static Session Current { get; } = new Session();
         public MapInfo.Data.Catalog Catalog { get; } = new MapInfo.Data.Catalog();
+        /// <summary>The host the session runs in (set when the stand-in MapInfo Pro starts).</summary>
+        public MapInfo.Types.IMapInfoPro Host { get; internal set; }
     }
 }
 
@@ -44,5 +47,29 @@ namespace MapInfo.Data
             _tables.Add(table);
             return table;
         }
+    }
+
+    public class MIConnection
+    {
+        public bool IsOpen { get; private set; }
+        public void Open()
+        {
+            if (MapInfo.Engine.Session.Current.Host == null) throw new InvalidOperationException("No MapInfo Pro session");
+            IsOpen = true;
+        }
+        public MICommand CreateCommand()
+        {
+            if (!IsOpen) throw new InvalidOperationException("Connection is closed");
+            return new MICommand();
+        }
+        public void Close() => IsOpen = false;
+    }
+
+    public class MICommand : IDisposable
+    {
+        public string CommandText { get; set; }
+        /// <summary>The first value of the query, as the host answers it.</summary>
+        public object ExecuteScalar() => MapInfo.Engine.Session.Current.Host.EvalMapBasicCommand(CommandText);
+        public void Dispose() { }
     }
 }

@@ -24,6 +24,7 @@ namespace MapInfo.Types
             ContextMenus = new StandInContextMenus(this);
             DockingManager = new StandInDockingManager(this);
             BackgroundTasks = new StandInBackgroundTasks(this);
+            MapInfo.Engine.Session.Current.Host = this;
         }
 
         /// <summary>What the add-in asked of the host, in order.</summary>
@@ -529,6 +530,7 @@ namespace MapInfo.Types
     {
         public string Alias { get; set; }
         public string Path { get; set; }
+        public TableType TableType { get; set; }
         public bool IsMappable { get; set; }
         public bool IsReadOnly { get; set; }
         public List<StandInColumn> ColumnList { get; } = new List<StandInColumn>();

@@ -261,6 +261,8 @@ Namespace Gis
                 FileOnly = 3
                 ' name the card program (028) uses: commit on request, no collision handling
                 CommitManual = NoCollisopn
+                ' name 022 (CynoDor.AddIn, SaveAll of direct tables) uses: automatic commit off
+                Off = NoCollisopn
             End Enum
 
             Enum ConvertObjects
