@@ -44,7 +44,7 @@ Public Class Part036_PanelsTests
                                                           .DoExportFileMacros = False, .DoExportConfig = False}
     Dim zipFile = Path.Combine(_dir, settings.Filename)
     ' Without a group to load, the exporter writes the tree it holds.
-    Dim exp As New Exporter With {.Settings = settings, .ExportingDataXmlTree = Tree()}
+    Dim exp As New Global.CynoDor.Project.Management.Client.ImExport.BL.Exporter With {.Settings = settings, .ExportingDataXmlTree = Tree()}
     exp.ExportGroup(Nothing, zipFile)
     Return zipFile
   End Function

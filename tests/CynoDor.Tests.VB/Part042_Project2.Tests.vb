@@ -1,0 +1,102 @@
+Imports System.IO
+Imports System.Reflection
+Imports CynoDor.Project2
+Imports CynoDor.Project2.MITools
+Imports CynoDor.Project2.WMSLegende.ViewModel
+Imports MapInfo.Types
+
+' 042 CynoDor.Project2 (the MapInfo Pro add-in library) on the stand-in host: projection catalogue read from the file
+' MapInfo names, workspace errors classified by their message, WMS legend built from a capabilities document,
+' ini values MapBasic reads and writes, the licence check that refuses without a licence.
+Public Class Part042_Project2Tests
+    Implements IDisposable
+
+    Private ReadOnly _dir As String = Path.Combine(Path.GetTempPath(), "cd042_" & Guid.NewGuid.ToString("N"))
+    Private ReadOnly _host As New StandInMapInfoPro()
+
+    Public Sub New()
+        Directory.CreateDirectory(_dir)
+        Globals.Init(_host, Nothing, Path.Combine(_dir, "CynoDor.Resources.xml"))
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Directory.Delete(_dir, True)
+    End Sub
+
+    <Fact>
+    Public Sub ProjectionParser_ReadsCategoriesAndEpsgFromTheFileMapInfoLocates()
+        Dim prj = Path.Combine(_dir, "MapInfoW.prj")
+        File.WriteAllLines(prj, {"""Ohne Kategorie"", 1, 0", """--- Longitude / Latitude ---""",
+                                 """Longitude / Latitude (WGS 84) \p4326"", 1, 104", """Ohne Code"", 1, 0",
+                                 """--- UTM ---""", """UTM Zone 32 (ETRS89) \p25832"", 8, 115, 7, 9, 0, 0.9996, 500000, 0"},
+                           Text.Encoding.GetEncoding(1252))
+        _host.EvalValues("LocateFile$(6)") = prj
+
+        Dim parser As New ProjectionParser()
+
+        Assert.Equal({"Longitude / Latitude", "UTM"}, parser.CoordSysCategories.Select(Function(c) c.Name))
+        Assert.Equal({"Longitude / Latitude (WGS 84)|4326|Longitude / Latitude", "Ohne Code|0|Longitude / Latitude", "UTM Zone 32 (ETRS89)|25832|UTM"},
+                     parser.CoordSysMembers.Select(Function(m) $"{m.Name}|{m.EPSG}|{m.Category.Name}"))
+    End Sub
+
+    <Theory>
+    <InlineData("Tabelle Strassen ist nicht geöffnet.", 311)>
+    <InlineData("Table Roads is not open.", 311)>
+    <InlineData("Variable or field Roads.Name not defined.", 1)>
+    <InlineData("  Layer is read-only and cannot be edited. ", 963)>
+    <InlineData("Layer is read-only and cannot be edited. (2)", 0)>
+    Public Sub WorkspaceLoader_ClassifiesTheInnermostMessage(message As String, code As Integer)
+        Dim exType = GetType(WorkspaceLoader).GetNestedType("WorkspaceLoaderException", BindingFlags.NonPublic)
+        Dim wrapped As New Exception("Workspace", New Exception(message))
+
+        Dim ex = Activator.CreateInstance(exType, wrapped)
+
+        Assert.Equal(code, CInt(exType.GetProperty("ErrorCode").GetValue(ex)))
+    End Sub
+
+    <Fact>
+    Public Sub WmsLegend_LayersOfTheCapabilitiesDocumentWithTheirLegendImages()
+        Dim cap = Path.Combine(_dir, "capabilities.xml")
+        File.WriteAllText(cap,
+            "<WMS_Capabilities xmlns=""http://www.opengis.net/wms"" xmlns:xlink=""http://www.w3.org/1999/xlink"" version=""1.3.0""><Capability>" &
+            "<Layer><Name>root</Name><Title>Basis</Title>" &
+            "<Layer><Name>roads</Name><Title>Straßen</Title><Style><LegendURL width=""20"" height=""10""><OnlineResource xlink:href=""http://127.0.0.1/roads.png""/></LegendURL></Style></Layer>" &
+            "<Layer><Name>empty</Name><Title>Leer</Title></Layer>" &
+            "</Layer></Capability></WMS_Capabilities>")
+
+        ' The layers as the legend window reads them (WmsCapabilities' own base class needs WPF, Mono has none).
+        Dim doc As New Xml.XmlDocument()
+        doc.Load(cap)
+        Dim nsm As New Xml.XmlNamespaceManager(doc.NameTable)
+        nsm.AddNamespace("NSM", doc.DocumentElement.NamespaceURI)
+        Dim xroot = XDocument.Load(cap).Root.Element(XName.Get("Capability", "http://www.opengis.net/wms")).Element(XName.Get("Layer", "http://www.opengis.net/wms"))
+
+        Dim root As New WmsCapatilitiesLayer(xroot, Nothing, "NSM", nsm)
+
+        ' The legend groups (LayerLegendenInfo) are WPF view models too: the layers' own legend data is checked.
+        Assert.Equal(("root", "Basis", Nothing), (root.Name, root.Title, root.LegendeUrl))
+        Assert.Equal({"roads", "empty"}, root.ChildLayer.Select(Function(l) l.Name))
+        Dim roads = root.ChildLayer(0)
+        Assert.Equal(("Straßen", "http://127.0.0.1/roads.png", 20, 10), (roads.Title, roads.LegendeUrl, roads.LegendeImageWidth, roads.LegendeImageHeight))
+        Assert.Same(root, roads.ParentLayer)
+        Assert.Null(root.ChildLayer(1).LegendeUrl)
+    End Sub
+
+    <Fact>
+    Public Sub IniValues_WrittenByMapBasicAreReadBack()
+        Dim key = "Key" & Guid.NewGuid.ToString("N")
+
+        MapBasicEntryPoints.SetIniWert("Part042", key, "Wert 1")
+
+        Assert.Equal("Wert 1", MapBasicEntryPoints.GetIniWert("Part042", key, "leer"))
+        Assert.Equal("leer", MapBasicEntryPoints.GetIniWert("Part042", key & "x", "leer"))
+    End Sub
+
+    <Fact>
+    Public Sub CheckLicense_WithoutALicenceDoesNotPass()
+        Dim result As Object = Nothing
+        Dim ex = Record.Exception(Sub() result = MapBasicEntryPoints.CheckLicense("CynoDor", Nothing, False, False))
+
+        Assert.True(ex IsNot Nothing OrElse CInt(result) = CInt(CynoDor.Project.Management.Shared.License.LicenseBL.LicenseTypeEnum.Unknown))
+    End Sub
+End Class
