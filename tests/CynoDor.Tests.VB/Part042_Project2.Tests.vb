@@ -93,10 +93,10 @@ Public Class Part042_Project2Tests
     End Sub
 
     <Fact>
-    Public Sub CheckLicense_WithoutALicenceDoesNotPass()
-        Dim result As Object = Nothing
-        Dim ex = Record.Exception(Sub() result = MapBasicEntryPoints.CheckLicense("CynoDor", Nothing, False, False))
+    Public Sub CheckLicense_GivesNoLicenceWithoutTheManagementDatabase()
+        ' The licence is looked up in the management database (SQL Server); with none configured the check stops there.
+        Dim ex = Assert.Throws(Of ArgumentException)(Function() MapBasicEntryPoints.CheckLicense("CynoDor", Nothing, False, False))
 
-        Assert.True(ex IsNot Nothing OrElse CInt(result) = CInt(CynoDor.Project.Management.Shared.License.LicenseBL.LicenseTypeEnum.Unknown))
+        Assert.Contains("connection", ex.Message, StringComparison.OrdinalIgnoreCase)
     End Sub
 End Class
