@@ -99,10 +99,30 @@ namespace Infragistics.Win.UltraWinGrid
                 _rows.Clear();
                 _columns.Clear();
                 _lastActiveRow = -1;
+                _layoutColumns = null;
                 base.DataSource = value;
-                DisplayLayout.ApplyOverride();
-                InitializeLayout?.Invoke(this, new InitializeLayoutEventArgs(DisplayLayout));
+                if (value != null) RaiseInitializeLayout();
             }
+        }
+
+        private DataGridViewColumn[] _layoutColumns;
+
+        /// <summary>Raises InitializeLayout once for each new set of bound columns (binding may rebuild them when shown).</summary>
+        private void RaiseInitializeLayout()
+        {
+            var cols = Columns.Cast<DataGridViewColumn>().ToArray();
+            if (_layoutColumns != null && _layoutColumns.SequenceEqual(cols)) return;
+            _layoutColumns = cols;
+            _columns.Clear();
+            _rows.Clear();
+            DisplayLayout.ApplyOverride();
+            InitializeLayout?.Invoke(this, new InitializeLayoutEventArgs(DisplayLayout));
+        }
+
+        protected override void OnDataBindingComplete(DataGridViewBindingCompleteEventArgs e)
+        {
+            base.OnDataBindingComplete(e);
+            if (base.DataSource != null) RaiseInitializeLayout();
         }
 
         public new RowsCollection Rows => new RowsCollection(this);
