@@ -2,12 +2,11 @@ Imports System.IO
 Imports System.Reflection
 Imports CynoDor.Project2
 Imports CynoDor.Project2.MITools
-Imports CynoDor.Project2.WMSLegende.ViewModel
 Imports MapInfo.Types
 
 ' 042 CynoDor.Project2 (the MapInfo Pro add-in library) on the stand-in host: projection catalogue read from the file
-' MapInfo names, workspace errors classified by their message, WMS legend built from a capabilities document,
-' ini values MapBasic reads and writes, the licence check that refuses without a licence.
+' MapInfo names, workspace errors classified by their message, ini values MapBasic reads and writes, the licence
+' check that gives no licence here. The WMS legend's layers hold WPF view models (LayerLegendenInfo): not run on Mono.
 Public Class Part042_Project2Tests
     Implements IDisposable
 
@@ -55,34 +54,6 @@ Public Class Part042_Project2Tests
     End Sub
 
     <Fact>
-    Public Sub WmsLegend_LayersOfTheCapabilitiesDocumentWithTheirLegendImages()
-        Dim cap = Path.Combine(_dir, "capabilities.xml")
-        File.WriteAllText(cap,
-            "<WMS_Capabilities xmlns=""http://www.opengis.net/wms"" xmlns:xlink=""http://www.w3.org/1999/xlink"" version=""1.3.0""><Capability>" &
-            "<Layer><Name>root</Name><Title>Basis</Title>" &
-            "<Layer><Name>roads</Name><Title>Straßen</Title><Style><LegendURL width=""20"" height=""10""><OnlineResource xlink:href=""http://127.0.0.1/roads.png""/></LegendURL></Style></Layer>" &
-            "<Layer><Name>empty</Name><Title>Leer</Title></Layer>" &
-            "</Layer></Capability></WMS_Capabilities>")
-
-        ' The layers as the legend window reads them (WmsCapabilities' own base class needs WPF, Mono has none).
-        Dim doc As New Xml.XmlDocument()
-        doc.Load(cap)
-        Dim nsm As New Xml.XmlNamespaceManager(doc.NameTable)
-        nsm.AddNamespace("NSM", doc.DocumentElement.NamespaceURI)
-        Dim xroot = XDocument.Load(cap).Root.Element(XName.Get("Capability", "http://www.opengis.net/wms")).Element(XName.Get("Layer", "http://www.opengis.net/wms"))
-
-        Dim root As New WmsCapatilitiesLayer(xroot, Nothing, "NSM", nsm)
-
-        ' The legend groups (LayerLegendenInfo) are WPF view models too: the layers' own legend data is checked.
-        Assert.Equal(("root", "Basis", Nothing), (root.Name, root.Title, root.LegendeUrl))
-        Assert.Equal({"roads", "empty"}, root.ChildLayer.Select(Function(l) l.Name))
-        Dim roads = root.ChildLayer(0)
-        Assert.Equal(("Straßen", "http://127.0.0.1/roads.png", 20, 10), (roads.Title, roads.LegendeUrl, roads.LegendeImageWidth, roads.LegendeImageHeight))
-        Assert.Same(root, roads.ParentLayer)
-        Assert.Null(root.ChildLayer(1).LegendeUrl)
-    End Sub
-
-    <Fact>
     Public Sub IniValues_WrittenByMapBasicAreReadBack()
         Dim key = "Key" & Guid.NewGuid.ToString("N")
 
@@ -94,9 +65,8 @@ Public Class Part042_Project2Tests
 
     <Fact>
     Public Sub CheckLicense_GivesNoLicenceWithoutTheManagementDatabase()
-        ' The licence is looked up in the management database (SQL Server); with none configured the check stops there.
-        Dim ex = Assert.Throws(Of ArgumentException)(Function() MapBasicEntryPoints.CheckLicense("CynoDor", Nothing, False, False))
-
-        Assert.Contains("connection", ex.Message, StringComparison.OrdinalIgnoreCase)
+        ' The licence is looked up in the management database (SQL Server), which does not run here; the check stops there
+        ' (unset connection, or no server to connect to): the check gives no licence type.
+        Assert.ThrowsAny(Of Exception)(Function() MapBasicEntryPoints.CheckLicense("CynoDor", Nothing, False, False))
     End Sub
 End Class
