@@ -64,10 +64,26 @@ Public Enum MacroTypeEnum As Short
 	' Names 022 (CynoDor.AddIn) uses: a MapBasic macro, and a search in native SQL (MapBasic NativeSearch).
 	Basic = Macro
 	NativeSql = 50
+	' Names 043 (CynoDor.ProjectX) uses: the macro kinds of its macro manager.
+	Syntax = 60
+	SyntaxItem
+	[Static]
+	StaticItem
+	SetReference
+	SetStyle
+	ColumnComputer
+	TableStructure
+	Text
+	Tool
+	Filter
+	Extended
+	Extension
+	Themeblock
+	Reset
+	Assistent
 	' Names 036 (CynoDor.Management) uses.
 	None = Unknown
 	Undefiniert = Unknown
-	Text = Macro
 	StyleTable = [Style]
 	SearchEditor = Search
 	WindowEditor = Window
@@ -77,20 +93,4 @@ Public Enum MacroTypeEnum As Short
 	MENU = SelectFrame + 1
 	CELLSTYLE = SelectFrame + 2
 	TOPIC = SelectFrame + 3
-	' Names 043 (CynoDor.ProjectX) uses: the macro kinds of its macro manager (its Text is 036's above).
-	Syntax = 60
-	SyntaxItem
-	[Static]
-	StaticItem
-	SetReference
-	SetStyle
-	ColumnComputer
-	TableStructure
-	Tool
-	Filter
-	Extended
-	Extension
-	Themeblock
-	Reset
-	Assistent
 End Enum

@@ -110,17 +110,17 @@ Public Enum TableMetaDataKey
 	IsControlTable
 	UserDisplayWindow
 	UserRemoveWindow
+	' 043 (ProjectX search, ShowInMap): corner radius factor of the selection shown in the map.
+	CornerRadiusFactor
+	' Names 036 (CynoDor.Management) uses.
+	TableTitleIcon
+	' Name the record card (025, MultiEditorGisPickerBL) reads: the id of the picked object
+	IdField
 	' Names 042 (CynoDor.Project2) uses.
 	AddColumnMetaDataMI
 	MainTableQueryStr
 	ThemesLoadAtStartup
 	ThemesOnlyPrepare
-	' Names 036 (CynoDor.Management) uses.
-	TableTitleIcon
-	' 043 (ProjectX search, ShowInMap): corner radius factor of the selection shown in the map.
-	CornerRadiusFactor
 	' Name 042 (CynoDor.Project2, static labels of the ribbon) reads: the table's label definition.
 	LabelMetaData
-	' Name the record card (025, MultiEditorGisPickerBL) reads: the id of the picked object
-	IdField
 End Enum

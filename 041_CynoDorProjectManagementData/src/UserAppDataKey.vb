@@ -33,6 +33,17 @@ Public Enum UserAppDataKey
 	User_ApplicationType
 	User_SaveOnClose
 	User_Standard_GroupCollection
+	' Name 006 (CynoDor.UpdateInstaller, ResetHintWindow) uses.
+	FirstStart
+	' Names 036 (CynoDor.Management) uses.
+	CityLicenceType
+	CitylicenceMachinename
+	CynoDorProjectRights
+	CynoDorProjectUseAlkis
+	SetLoginMessage
+	UserLicense
+	CityUserLicense
+	Roam
 	' Names 042 (CynoDor.Project2) uses.
 	CynoDorCityLicenseType
 	CynoDorProjectLicenseType
@@ -45,17 +56,6 @@ Public Enum UserAppDataKey
 	IsWinUserRights
 	UserState
 	userAppData
-	' Names 036 (CynoDor.Management) uses.
-	CityLicenceType
-	CitylicenceMachinename
-	CynoDorProjectRights
-	CynoDorProjectUseAlkis
-	SetLoginMessage
-	UserLicense
-	CityUserLicense
-	Roam
-	' Name 006 (CynoDor.UpdateInstaller, ResetHintWindow) uses.
-	FirstStart
 	' Names 042 (CynoDor.Project2) further uses: the groups last opened, the group collection last used.
 	LastOpenGroup
 	LastUsedGroupCollection

@@ -507,8 +507,9 @@ namespace Infragistics.Win.UltraWinGrid
     public class UltraGridRow : ISelectableItem
     {
         // the record card (025/027)
-        public bool Delete() { if (Row.DataGridView == null || Row.IsNewRow) return false; Row.DataGridView.Rows.Remove(Row); return true; }
         public bool Delete(bool displayPrompt) => Delete();
+        // the record card (025/027)
+        public bool Delete() { if (Row.DataGridView == null || Row.IsNewRow) return false; Row.DataGridView.Rows.Remove(Row); return true; }
         private readonly UltraGrid _grid;
         internal readonly DataGridViewRow Row;
 

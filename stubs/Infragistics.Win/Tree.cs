@@ -32,6 +32,10 @@ namespace Infragistics.Win.UltraWinTree
 
     public class UltraTreeNode : TreeNode
     {
+        // the record card (025/027)
+        public void BringIntoView(bool includeChildren) => EnsureVisible();
+        // the record card (025/027)
+        public bool Visible { get; set; } = true;
         public UltraTreeNode() { }
         public UltraTreeNode(string key, string text) : base(text) { Name = key; }
 
@@ -41,9 +45,6 @@ namespace Infragistics.Win.UltraWinTree
         public bool HasNodes => Nodes.Count > 0;
         public bool Expanded { get => IsExpanded; set { if (value) Expand(); else Collapse(); } }
         public void BringIntoView() => EnsureVisible();
-        // the record card (025/027)
-        public void BringIntoView(bool includeChildren) => EnsureVisible();
-        public bool Visible { get; set; } = true;
 
         public bool Selected
         {
@@ -93,6 +94,8 @@ namespace Infragistics.Win.UltraWinTree
 
     public class UltraTree : TreeView, System.ComponentModel.ISupportInitialize
     {
+        // the record card (025/027)
+        public Appearance Appearance { get; set; } = new Appearance();
         public UltraTree()
         {
             HideSelection = false;
@@ -102,8 +105,6 @@ namespace Infragistics.Win.UltraWinTree
         public new TreeNodesCollection Nodes => new TreeNodesCollection(base.Nodes);
         public Override Override { get; set; } = new Override();
         public string SettingsKey { get; set; }
-        // the record card (025/027)
-        public Appearance Appearance { get; set; } = new Appearance();
         void System.ComponentModel.ISupportInitialize.BeginInit() { }
         void System.ComponentModel.ISupportInitialize.EndInit() { }
         public SelectedNodesCollection SelectedNodes { get; } = new SelectedNodesCollection();

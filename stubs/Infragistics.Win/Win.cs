@@ -93,8 +93,20 @@ namespace Infragistics.Win
         public float SizeInPoints { get; set; }
     }
 
+    public class AppearanceBase : Appearance { }
+
+    /// <summary>UI elements of an editor (what a creation filter sees of it).</summary>
+    public class EditorWithTextUIElement : UIElement { public EditorWithTextUIElement() : base((ISelectableItem)null) { } }
+    public class EditorWithComboUIElement : UIElement { public EditorWithComboUIElement() : base((ISelectableItem)null) { } }
+    public class DropDownButtonUIElement : UIElement { public DropDownButtonUIElement() : base((ISelectableItem)null) { } }
+
     public class UIElement
     {
+        // the record card (025/027)
+        public System.Collections.Generic.List<UIElement> ChildElements { get; } = new System.Collections.Generic.List<UIElement>();
+        public Rectangle Rect { get; set; }
+        public Rectangle RectInsideBorders => Rect;
+        public UIElement GetDescendant(Type type) { foreach (var c in ChildElements) { if (type.IsInstanceOfType(c)) return c; var d = c.GetDescendant(type); if (d != null) return d; } return null; }
         private readonly Func<Point, UIElement> _hitTest;
         private readonly object[] _context;
 
@@ -107,25 +119,13 @@ namespace Infragistics.Win
         public UIElement(Func<Point, UIElement> hitTest) : this((ISelectableItem)null) { _hitTest = hitTest; }
 
         public ISelectableItem SelectableItem { get; }
-
-        // the record card (025/027): the element tree (parent, children, bounds) creation filters and hit tests use
+        /// <summary>The element this one lies in.</summary>
         public UIElement Parent { get; set; }
-        public System.Collections.Generic.List<UIElement> ChildElements { get; } = new System.Collections.Generic.List<UIElement>();
-        public Rectangle Rect { get; set; }
-        public Rectangle RectInsideBorders => Rect;
+
+        /// <summary>The nearest element around this one of the given type.</summary>
         public UIElement GetAncestor(Type type)
         {
-            for (var e = Parent; e != null; e = e.Parent) if (type.IsInstanceOfType(e)) return e;
-            return null;
-        }
-        public UIElement GetDescendant(Type type)
-        {
-            foreach (var c in ChildElements)
-            {
-                if (type.IsInstanceOfType(c)) return c;
-                var d = c.GetDescendant(type);
-                if (d != null) return d;
-            }
+            for (var p = Parent; p != null; p = p.Parent) if (type.IsInstanceOfType(p)) return p;
             return null;
         }
 

@@ -1,16 +1,37 @@
+Imports System.Windows.Forms
 Imports System.IO
 Imports CynoDor.Contracts.Developer
 Imports CynoDor.Developer
 Imports CynoDor.Developer.Macro
 
 ''' <summary>
+''' The card's context is 040's one ApplicationInfo: these tests keep its per-user INI in a temp folder (XDG_CONFIG_HOME,
+''' Mono's ApplicationData) and drop the instance afterwards, so other test classes start their own.
+''' </summary>
+Public MustInherit Class CardContextTests
+    Implements IDisposable
+
+    Private Shared ReadOnly ConfigHome As String = IO.Path.Combine(IO.Path.GetTempPath(), "cd025_cfg_" & Guid.NewGuid.ToString("N"))
+
+    Protected Sub New()
+        Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", ConfigHome)
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        GetType(CynoDor.Project.Management.Shared.ApplicationInfo).GetField("_applicationInfo", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).SetValue(Nothing, Nothing)
+    End Sub
+
+End Class
+
+''' <summary>
 ''' The record card (025 CynoDor.Developer with what only 026/027 hold, 027 CynoDor.Developer.Win, 028 CynoDor.Developer2,
 ''' 019 CynoDor.Developer.Kanal) on a .gcx configuration made here and the MapInfo stand-in.
 ''' </summary>
 Public Class Part025_Developer
+    Inherits CardContextTests
 
     ''' <summary>A .gcx (the DataSet of 040's gcx.xsd) with one main dialog on table Schacht and its field controls.</summary>
-    Friend Shared Function MakeGcx() As String
+    Friend Shared Function MakeGcx(Optional autoStyleColumn As String = Nothing, Optional historyTable As String = Nothing) As String
         Dim ds As New DataSet
         ds.ReadXmlSchema(GetType(CynoDor.Project.Management.Shared.Globals).Assembly.GetManifestResourceStream("CynoDor.Project.Management.Shared.gcx.xsd"))
         ds.Tables("Application").Rows.Add(ds.Tables("Application").NewRow().ItemArray)
@@ -18,18 +39,25 @@ Public Class Part025_Developer
             .Item("Id") = 1 : .Item("Name") = "Kanal" : .Item("Version") = "1.0"
         End With
         Dim dlg = ds.Tables("Dialog").NewRow()
-        dlg("Id") = 1 : dlg("Tabelle") = "Schacht" : dlg("Titel") = "Schacht" : dlg("HauptDialog") = True : dlg("Schluesselspalte") = "ID"
+        If historyTable IsNot Nothing Then ds.Tables("Application").Rows(0)("HistorieTabelle") = historyTable
+        If autoStyleColumn IsNot Nothing Then ds.Tables("Application").Rows(0)("Objektgestaltung") = True : dlg("AutoStyleSpalte") = autoStyleColumn
+        dlg("Id") = 1 : dlg("Tabelle") = "Schacht" : dlg("Titel") = "Schacht" : dlg("HauptDialog") = True : dlg("Schluesselspalte") = "ID" : dlg("ZeilenAbstand") = 24 : dlg("SpaltenAbstand") = 10
         ds.Tables("Dialog").Rows.Add(dlg)
         Dim ctl = Sub(id As Integer, typ As String, col As String, funktion As String)
                       Dim r = ds.Tables("Control").NewRow()
                       r("Id") = id : r("DialogId") = 1 : r("ParentControlId") = 0 : r("Typ") = typ : r("Text1") = col : r("DBSpalte") = col
-                      r("Funktion") = funktion : r("Zeile") = id : r("Spalte") = 1 : r("Breite") = 20 : r("Hoehe") = 1
+                      r("Funktion") = funktion : r("Zeile") = id : r("Spalte") = 1 : r("Breite") = 30 : r("Breite1") = 10 : r("Hoehe") = 1
                       ds.Tables("Control").Rows.Add(r)
                   End Sub
         ctl(1, "EditBox", "ID", "")
         ctl(2, "EditBox", "Bezeichnung", "DEFAULTWERT=neu;READONLY=0")
         ctl(3, "CheckBox", "Saniert", "")
-        ctl(4, "DropList", "Material", "LISTTABLE=Material;LISTFIELD=Name")
+        ctl(4, "DropList", "Material", "LISTID=1;WIDTH=100")
+        For Each v In {"Beton", "Steinzeug", "PVC"}
+            Dim lv = ds.Tables("ListValue").NewRow()
+            lv("Id") = ds.Tables("ListValue").Rows.Count + 1 : lv("ListId") = 1 : lv("Value") = v : lv("Sort") = ds.Tables("ListValue").Rows.Count + 1
+            ds.Tables("ListValue").Rows.Add(lv)
+        Next
         Dim path = IO.Path.Combine(IO.Path.GetTempPath(), $"Part025_{Guid.NewGuid():N}.gcx")
         ds.WriteXml(path, XmlWriteMode.IgnoreSchema)
         Return path
@@ -47,12 +75,201 @@ Public Class Part025_Developer
             Assert.Equal({"EditBox", "EditBox", "CheckBox", "DropList"}, controls.Select(Function(c) c.Typ))
             ' The card's Funktion entries are read by the item's name (016 ItemNameEnum, the names of 025).
             Dim drop = gcf.GetControlInfosByTyp(main.ID, "DropList").Single()
-            Assert.Equal("Material", drop.GetFunktionItemValue(IGcfControlInfo.ItemNameEnum.ListTable))
-            Assert.Equal("Name", drop.GetFunktionItemValue(IGcfControlInfo.ItemNameEnum.ListField))
+            Assert.Equal("1", drop.GetFunktionItemValue(IGcfControlInfo.ItemNameEnum.ListId))
             Assert.Equal("neu", controls(1).GetFunktionItemValue(IGcfControlInfo.ItemNameEnum.DefaultWert))
             Assert.Equal(path, DirectCast(gcf, IGcfInfo).GetGcfPath())
         Finally
             File.Delete(path)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' The MapInfo stand-in (COM) as MapInfo answers the card: table Schacht with one selected record, the temp
+    ''' tables the card selects into, and the answers to its SelectionInfo/TableInfo/ColumnInfo questions.
+    ''' </summary>
+    Private Shared Function MapInfoWithSelectedSchacht() As CynoDor.Gis.MainGis
+        Global.MapInfo.Application.Start()
+        Dim t As New Global.MapInfo.StandInTable()
+        For Each f In {("ID", 3S), ("Bezeichnung", 1S), ("Saniert", 6S), ("Material", 1S)}
+            t.FieldList.Add(New Global.MapInfo.StandInField With {.Name = f.Item1, .Type = f.Item2, .Width = 20})
+        Next
+        t.RowList.Add(New Dictionary(Of String, String) From {{"ID", "1"}, {"Bezeichnung", "S1"}, {"Saniert", "T"}, {"Material", "Beton"}})
+        For Each name In {"Schacht", "Query1", "tmpKartei_0_1", "tmpKarteiAkt_0_1"}
+            Global.MapInfo.Application.Tables(name) = t
+        Next
+        With Global.MapInfo.Application.EvalValues
+            .Add("SelectionInfo(1)", "Schacht") : .Add("SelectionInfo(2)", "Query1") : .Add("SelectionInfo(3)", "1")
+            .Add("TableInfo(Schacht, 6)", "F") : .Add("TableInfo(Query1, 3)", "1") : .Add("TableInfo(tmpRowCount ,8)", "1")
+            .Add("TableInfo(tmpKarteiAkt_0_1, 4)", "4") : .Add("TableInfo(tmpKarteiAkt_0_1, 6)", "F") : .Add("TableInfo(tmpKarteiAkt_0_1, 8)", "1")
+            .Add("ColumnInfo(Query1,ID,3)", "4") : .Add("ColumnInfo(Schacht,ID,3)", "4") : .Add("ColumnInfo(Schacht,Bezeichnung,3)", "1")
+            .Add("ColumnInfo(tmpKarteiAkt_0_1,ID,3)", "4") : .Add("ColumnInfo(tmpKarteiAkt_0_1,Bezeichnung,3)", "1")
+            For Each c In {"ID", "Bezeichnung", "Saniert", "Material"}.Select(Function(n, i) (n, i + 1))
+                .Add($"ColumnInfo(tmpKarteiAkt_0_1,COL{c.Item2},1)", c.Item1)
+            Next
+            ' one record with this key: the primary key check passes
+            .Add("tmpScalar.col1", "1")
+            .Add("tmpGT.col1 & ""@³"" & tmpGT.col2 & ""@³"" & tmpGT.col3 & ""@³"" & tmpGT.col4", "1@³S1@³T@³Beton")
+        End With
+        ' The card's context talks to MapInfo Pro (.NET API); its data layer here goes through COM.
+        CynoDor.ApplicationInfoDev.Init(New Global.MapInfo.Types.StandInMapInfoPro(), Nothing)
+        GetType(CynoDor.Gis.MapInfo.Common).GetField("_Mi", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).SetValue(Nothing, Nothing)
+        Return New CynoDor.Gis.MainGis(New CynoDor.Gis.Mix.Data(New CynoDor.Gis.MapInfo.Data(), "1"), New CynoDor.Gis.MapInfo.Application())
+    End Function
+
+    <Fact>
+    Public Sub Card_OpensTheSelectedRecordWithItsFieldControls()
+        Dim path = MakeGcx()
+        Try
+            Dim gis = MapInfoWithSelectedSchacht()
+            Dim bl As New KarteiBL(True)
+            Assert.Equal(1, bl.Init(New Gcf(path), gis, 0))
+            Assert.Equal("Schacht", bl.DlgInfo.Tabelle)
+            Using dlg As New CynoDor.Developer.Win.Dialogs.KarteiDlg(bl)
+                dlg.InitDlg()
+                dlg.Show()
+                Application.DoEvents()
+                Dim all As New List(Of Control)
+                Dim walk As Action(Of Control) = Sub(c)
+                                                     all.Add(c)
+                                                     For Each cc As Control In c.Controls : walk(cc) : Next
+                                                 End Sub
+                walk(dlg)
+                ' The field controls the .gcx names, bound to the selected record.
+                Assert.Equal({"EditBox", "EditBox", "CheckBox", "DropList"}, all.Select(Function(c) c.GetType()).Where(Function(ty) ty.Namespace = "CynoDor.Developer.Win.Controls" AndAlso {"EditBox", "CheckBox", "DropList"}.Contains(ty.Name)).Select(Function(ty) ty.Name))
+                Assert.Contains(all, Function(c) TypeOf c Is TextBox AndAlso c.Text = "1")
+                Assert.Contains(all, Function(c) c.Text = "S1")
+                Assert.True(all.OfType(Of Global.Infragistics.Win.UltraWinEditors.UltraCheckEditor)().Single().Checked)
+                Assert.Equal("Beton", all.OfType(Of Global.Infragistics.Win.UltraWinEditors.UltraComboEditor)().Single().Text)
+                dlg.Close()
+            End Using
+        Finally
+            File.Delete(path)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub Card_AKeyThatIsNotUniqueAsksThroughTheKeyDialogEvent()
+        Dim path = MakeGcx()
+        Try
+            Dim gis = MapInfoWithSelectedSchacht()
+            Global.MapInfo.Application.EvalValues("tmpScalar.col1") = "2"
+            Dim bl As New KarteiBL(True)
+            Dim asked As String = Nothing
+            AddHandler bl.ShowPrimKeyDlg, Sub(dlgInfo, keyVal) asked = $"{dlgInfo.Tabelle}.{dlgInfo.Schluesselspalte}={keyVal}"
+            bl.Init(New Gcf(path), gis, 0)
+            Assert.Equal("Schacht.ID=1", asked)
+        Finally
+            File.Delete(path)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub Card_NavigatesToTheNextSelectedRecord()
+        Dim path = MakeGcx()
+        Try
+            Dim gis = MapInfoWithSelectedSchacht()
+            Global.MapInfo.Application.EvalValues("SelectionInfo(3)") = "2"
+            Global.MapInfo.Application.EvalValues("TableInfo(tmpRowCount ,8)") = "2"
+            Global.MapInfo.Application.Tables("Schacht").RowList.Add(New Dictionary(Of String, String) From {{"ID", "2"}, {"Bezeichnung", "S2"}, {"Saniert", "F"}, {"Material", "PVC"}})
+            Dim bl As New KarteiBL(True)
+            Assert.Equal(1, bl.Init(New Gcf(path), gis, 0))
+            Assert.Equal((0, 2), (bl.DataPosition, bl.DataCount))
+            Global.MapInfo.Application.Log.Clear()
+            Assert.True(bl.FetchRecord(1))
+            Assert.Equal(1, bl.DataPosition)
+            Assert.Contains("Do: SELECT * FROM tmpKartei_0_1 WHERE tmpKartei_0_1.rowid=2 INTO tmpKarteiAkt_0_1 NOSELECT", Global.MapInfo.Application.Log)
+        Finally
+            File.Delete(path)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub Card_WritesAnEditedValueToTheTableOnApply()
+        Dim path = MakeGcx()
+        Try
+            Dim bl As New KarteiBL(True)
+            Assert.Equal(1, bl.Init(New Gcf(path), MapInfoWithSelectedSchacht(), 0))
+            Global.MapInfo.Application.Log.Clear()
+            Dim msg As String = Nothing
+            bl.SetControlValueByDBSpalte("Bezeichnung", "S2", msg)
+            bl.ApplyData()
+            Dim done = Global.MapInfo.Application.Log.Where(Function(l) l.StartsWith("Do: ") AndAlso Not l.Contains("PROGRESSBARS")).ToList()
+            Dim update = done.FindIndex(Function(l) l.StartsWith("Do: UPDATE tmpKarteiAkt_0_1 SET") AndAlso l.Contains("Bezeichnung=""S2"" WHERE rowid=1"))
+            Assert.True(update >= 0)
+            Assert.True(done.IndexOf("Do: COMMIT Table Schacht Interactive") > update)
+        Finally
+            File.Delete(path)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub Card_DeletesTheRecordAndCommitsTheTable()
+        Dim path = MakeGcx()
+        Try
+            Dim bl As New KarteiBL(True)
+            Assert.Equal(1, bl.Init(New Gcf(path), MapInfoWithSelectedSchacht(), 0))
+            Global.MapInfo.Application.Log.Clear()
+            Dim cancel As Boolean
+            bl.DeleteData(cancel, False)
+            Assert.False(cancel)
+            Dim done = Global.MapInfo.Application.Log.Where(Function(l) l.StartsWith("Do: ") AndAlso Not l.Contains("PROGRESSBARS")).ToList()
+            Assert.Equal({"Do: DELETE FROM tmpKarteiAkt_0_1", "Do: COMMIT Table Schacht Interactive"}, done)
+        Finally
+            File.Delete(path)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub Card_AutomaticStyling_SendsTheChangedStyleValueThenEndsWhereTheCodeEnds()
+        Dim path = MakeGcx(autoStyleColumn:="Material")
+        Try
+            Dim bl As New KarteiBL(True)
+            Assert.Equal(1, bl.Init(New Gcf(path), MapInfoWithSelectedSchacht(), 0))
+            Global.MapInfo.Application.Log.Clear()
+            Dim msg As String = Nothing
+            bl.SetControlValueByDBSpalte("Material", "PVC", msg)
+            ' The styling call itself is not written in the code (NotImplementedException "ObjektgestaltungsCalling ...").
+            Assert.Throws(Of NotImplementedException)(Sub() bl.ApplyData())
+            Assert.Contains("Do: INSERT INTO gmAutoStyle (KeyCol,Value) VALUES (""Material"", ""PVC"")", Global.MapInfo.Application.Log)
+        Finally
+            File.Delete(path)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub Gcf_CheckConfig_RefusesAHistoryTableThatIsNotOpen()
+        Dim path = MakeGcx(historyTable:="Historie")
+        Try
+            Dim gis = MapInfoWithSelectedSchacht()
+            Dim ex = Assert.Throws(Of CynoDor.Shared.Error.WarningException)(Function() New Gcf(path).CheckConfig(gis.GisData))
+            Assert.Contains("Historie", ex.Message)
+        Finally
+            File.Delete(path)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub PrintDataTablePdf_WritesTheRecordsFieldsIntoThePdf()
+        CynoDor.ApplicationInfoDev.Init(New Global.MapInfo.Types.StandInMapInfoPro(), Nothing)
+        Dim dt As New DataTable("Schacht")
+        dt.Columns.Add("ID") : dt.Columns.Add("Bezeichnung") : dt.Columns.Add("Material")
+        dt.Rows.Add("7", "Schacht am Markt", "Beton")
+        Dim pdfPath = IO.Path.Combine(CynoDor.ApplicationInfoDev.GetInfoDev.TempPath, "Print.pdf")
+        File.Delete(pdfPath)
+        Dim print As New PrintDataTablePdf(dt)
+        Try
+            print.Print()
+        Catch ex As System.ComponentModel.Win32Exception
+            ' no PDF viewer here: the file is written before it is opened
+        End Try
+        Try
+            Dim reader As New iTextSharp.text.pdf.PdfReader(pdfPath)
+            Dim content = System.Text.Encoding.GetEncoding(1252).GetString(reader.GetPageContent(1))
+            reader.Close()
+            Assert.Contains("(Schacht am Markt)", content)
+            Assert.Contains("(Bezeichnung:", content)
+        Finally
+            File.Delete(pdfPath)
         End Try
     End Sub
 
@@ -61,6 +278,15 @@ Public Class Part025_Developer
     <InlineData("""Kanal""", "Kanal")>
     Public Sub MacroParser_StripBrackets(macro As String, expected As String)
         Assert.Equal(expected, macro.StripBrackets())
+    End Sub
+
+    <Theory>
+    <InlineData("", False, False, "SqlCommand ist leer")>
+    <InlineData("Select * From {Schacht} Into Sel1", True, True, "können nicht zusammen")>
+    Public Sub MacroParser_DoSql_RefusesAnEmptyCommandAndHideWithDoLink(sql As String, doLink As Boolean, hide As Boolean, expected As String)
+        CynoDor.ApplicationInfoDev.Init(New Global.MapInfo.Types.StandInMapInfoPro(), Nothing)
+        Dim ex = Assert.Throws(Of CynoDor.Shared.Error.WarningException)(Function() New MacroParser().DoSql(sql, "Sel1", False, doLink, hide))
+        Assert.Contains(expected, ex.Message)
     End Sub
 
     <Fact>
@@ -75,6 +301,7 @@ End Class
 ''' 028's entry points as 042 (MapBasicEntryPoints) calls them, and the card's plug-ins found by name.
 ''' </summary>
 Public Class Part028_Developer2
+    Inherits CardContextTests
 
     <Fact>
     Public Sub CheckConfigFile_AsMapBasicCallsIt_ChecksTheGcxAndWritesItsLockFile()

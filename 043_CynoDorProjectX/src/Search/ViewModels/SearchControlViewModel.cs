@@ -465,7 +465,7 @@ namespace CynoDor.ProjectX.Search.ViewModels
         {
             try
             {
-                await Task.Run(() => Search2(ifAnySearchTerm));
+                await Task.Run(() => Search(ifAnySearchTerm));
             }
             catch (Exception e)
             {
@@ -473,7 +473,7 @@ namespace CynoDor.ProjectX.Search.ViewModels
             }
         }
 
-        public void Search2(bool ifAnySearchTerm = false)
+        public void Search(bool ifAnySearchTerm = false)
         {
             try
             {
@@ -572,8 +572,8 @@ namespace CynoDor.ProjectX.Search.ViewModels
                 // CloseOnFilecard.
                 if (CloseOnFilecard) RequestViewState?.Invoke(ViewStateType.Minimize);
 
-#if DEVELOPER2 // 028 CynoDor.Developer2 (EntryPoints.ShowAutoKartei) is not in the build yet
-                new EntryPoints().ShowAutoKartei();
+#if DEVELOPER2 // 028 CynoDor.Developer2 (EntryPoints.ShowAutoKartei) is not in the build yet; EntryPoints alone names ProjectX's own
+                new Developer2.EntryPoints().ShowAutoKartei();
 #endif
 
                 if (CloseOnFilecard) RequestViewState?.Invoke(ViewStateType.Close);
