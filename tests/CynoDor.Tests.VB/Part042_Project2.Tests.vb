@@ -54,6 +54,14 @@ Public Class Part042_Project2Tests
     End Sub
 
     <Fact>
+    Public Sub CloseGroupCollection_WithoutACollectionClosesAllTablesInMapInfo()
+        Dim closed = New ManagementBL().CloseGroupCollection(Nothing)
+
+        Assert.True(closed)
+        Assert.Contains(_host.Log, Function(l) l.StartsWith("Do: Close All"))
+    End Sub
+
+    <Fact>
     Public Sub IniValues_WrittenByMapBasicAreReadBack()
         Dim key = "Key" & Guid.NewGuid.ToString("N")
 
