@@ -423,6 +423,12 @@ Public Class CynoDorIni
         ByWindowsRights = ShowLogin
         ByLastUser = 3
         ByLastUserAndGroupCollection = 4
+        ' Names 021 (the starter) uses: no login state yet; MapInfo started by the starter after its login (with
+        ' Project.mbx, or Project.mbx into a running MapInfo); CynoDor already running (plug-in main).
+        _unknown_ = None
+        CynoDorLogin = ShowNoLoginMakeUI
+        MapInfoLogin = ShowNoLoginMakeUI
+        PlugIn = MakeUI
     End Enum
 
     Dim _ApplicationTyp As Integer

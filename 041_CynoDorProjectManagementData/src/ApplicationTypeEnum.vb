@@ -29,6 +29,12 @@ Public Enum ApplicationTypeEnum 'Sehr ähnlich zu CynoDorAppType.
 	Geo = 30
 	Budget
 	Viewer
+	' Names 021 (the starter) uses for the values 040 stores and reads.
+	Project = ProjectCS
+	ProjectGeoRPR3 = ProjectMono
+	City = CityCS
+	CityGeoRPR3 = CityMono
+	Management = CynoDorManagement
 	' Name 036 (CynoDor.Management) uses.
 	eCynoDorCity = CynoDorCity
 	' Name 042 (CynoDor.Project2, login) further uses.

@@ -66,4 +66,8 @@ Public Enum CynoDorMetaDataKey
 	TeamviewerLink
 	' Name 042 (CynoDor.Project2, login) reads: the management database awaits its licence.
 	CheckLicence
+	' Names 021 (the starter) uses.
+	IsFirstLogin
+	ProjectMessageText
+	CityMessageText
 End Enum
