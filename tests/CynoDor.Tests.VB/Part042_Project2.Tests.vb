@@ -15,10 +15,13 @@ Public Class Part042_Project2Tests
 
     Public Sub New()
         Directory.CreateDirectory(_dir)
+        ' 040's one ApplicationInfo keeps its per-user INI in this temp folder (Mono's ApplicationData) and is dropped afterwards.
+        Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", _dir)
         Globals.Init(_host, Nothing, Path.Combine(_dir, "CynoDor.Resources.xml"))
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
+        GetType(CynoDor.Project.Management.Shared.ApplicationInfo).GetField("_applicationInfo", BindingFlags.NonPublic Or BindingFlags.Static).SetValue(Nothing, Nothing)
         Directory.Delete(_dir, True)
     End Sub
 
