@@ -1,10 +1,8 @@
-using CynoDor.Contracts.Gis.IGisData;
+using static CynoDor.Contracts.Gis.IGisData;
 using CynoDor.Project.ManagementData;
 using CynoDor.Project2;
 using CynoDor.Project2.ManagerRibbon;
 using CynoDor.ProjectX;
-using CynoDor.Management;
-using CynoDor.Shared.UI;
 using MapInfo.Types;
 using MapInfo.Types.Data;
 using System;
@@ -13,14 +11,14 @@ using System.AddIn.Pipeline;
 using System.Globalization;
 using System.IO;
 using System.Windows;
-using CynoDor.Project.ManagementData.BL;
 using CynoDor.Gis.MapInfo64;
+using CynoDor.Extensions;
 using CynoDor.AddIn.ViewModels;
 using CynoDor.AddIn.Views;
 using CynoDor.RibbonSDK.ViewModel;
-using CynoDor.Gis.MapInfo64.Serializer.Control;
+using static CynoDor.Gis.MapInfo64.Serializer.Control;
 using CynoDor.Project.Management.Shared;
-using CynoDor.Project.Management.Shared.CynoDorIni;
+using static CynoDor.Project.Management.Shared.CynoDorIni;
 
 namespace CynoDor.AddIn
 {
@@ -101,7 +99,7 @@ namespace CynoDor.AddIn
                         ShowGroupSwitcher();
                         break;
                     case "WindowManager":
-                        var windowmanager = new WindowManager(Gis.MapInfo64.MapInfoProAddInBase.MapInfoApplication);
+                        var windowmanager = new WindowManager(CynoDor.Gis.MapInfo64.MapInfoProAddInBase.MapInfoApplication);
                         // parameters[0] must hold an integer layout code from 1 to 4; any other
                         // value leaves the windows unchanged, and an empty array throws and yields
                         // false.
@@ -162,7 +160,7 @@ namespace CynoDor.AddIn
                             case MacroTypeEnum.Basic:
                                 CallMapBasicSubroutine("RunMacro", new[] { MapBasicEntryPoints.GetMacroText(parameters[1]) });
                                 break;
-                            case MacroTypeEnum.MultiSql:
+                            case MacroTypeEnum.MultiSQL:
                                 var pars = new[] { parameters[2], MapBasicEntryPoints.GetMacroText(parameters[1]) };
                                 CallMapBasicSubroutine("RunMultiSQL", pars);
                                 break;
@@ -215,7 +213,7 @@ namespace CynoDor.AddIn
             Globals.AppInfo.Groups = new List<Project.ManagementData.Group>();
             RefreshGroupSwitcher();
             SubscribeEvents(RegisterTypesEnum.All);
-            ResetMenu();
+            ResetRibbon(FrontWindowEnum.Map);
         }
         /// <summary>
         /// Saves the collection first, then commits every changed table; errors are only logged, so
@@ -240,7 +238,7 @@ namespace CynoDor.AddIn
                                 currTable.Commit();
                                 break;
                             case TableType.Direct:
-                                currTable.Commit(false, Contracts.Gis.IGisData.ITable.CommitAutomatic.Off);
+                                currTable.Commit(false, Contracts.Gis.IGisData.ITable.CommitAutomatic.Off, Contracts.Gis.IGisData.ITable.ConvertObjects.On);
                                 break;
                         }
                     }
@@ -260,7 +258,7 @@ namespace CynoDor.AddIn
 
             // Events stay unsubscribed through login and user lookup and are subscribed only once
             // the user and the global ribbon are set up.
-            UnSubscribeEvents();
+            UnSubscribeEvents(RegisterTypesEnum.All);
 
             MapBasicEntryPoints.AccelerateDeveloperKartei();
 
@@ -274,9 +272,9 @@ namespace CynoDor.AddIn
             var managerRibbonBl = new ManagerRibbonBl();
             managerRibbonBl.AddGlobal();
 
-            SubscribeEvents();
+            SubscribeEvents(RegisterTypesEnum.All);
 
-            ResetMenu();
+            ResetRibbon(FrontWindowEnum.Map);
 
             PreWindowClosedEvent += CynoDorAddIn_PreWindowClosedEvent;
 
@@ -502,7 +500,7 @@ namespace CynoDor.AddIn
         public static bool DoSql(
             string sqlCommand, string destTableName, bool noSelect, bool doLink, bool hide)
         {
-            return Developer.EntryPoints.DoSql(
+            return Developer2.EntryPoints.DoSql(
                 sqlCommand, destTableName, noSelect, doLink, hide);
         }
 
@@ -510,17 +508,17 @@ namespace CynoDor.AddIn
         public static bool OpenOrRefreshTableInMi(
             string tableName, string destTableName, string sqlCmd, string destTablePath)
         {
-            return Developer.EntryPoints.OpenOrRefreshTableInMi(tableName, destTableName, sqlCmd, destTablePath);
+            return Developer2.EntryPoints.OpenOrRefreshTableInMi(tableName, destTableName, sqlCmd, destTablePath);
         }
 
         public static bool ExecuteSQL(string sqlCommand, string tableName)
         {
-            return Developer.EntryPoints.ExecuteSQL(sqlCommand, tableName);
+            return Developer2.EntryPoints.ExecuteSQL(sqlCommand, tableName);
         }
 
         public static string ExecuteSQLScalar(string sqlCommand, string tableName)
         {
-            return Developer.EntryPoints.ExecuteSQLScalar(sqlCommand, tableName);
+            return Developer2.EntryPoints.ExecuteSQLScalar(sqlCommand, tableName);
         }
 
 
@@ -560,7 +558,7 @@ namespace CynoDor.AddIn
             var firstTime = false;
             if (_DebugView == null)
             {
-                _DebugView = new DebugView(Gis.MapInfo64.MapInfoProAddInBase.MapInfoApplication);
+                _DebugView = new DebugView(CynoDor.Gis.MapInfo64.MapInfoProAddInBase.MapInfoApplication);
                 firstTime = true;
             }
 

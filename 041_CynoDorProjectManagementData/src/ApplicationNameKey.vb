@@ -11,6 +11,12 @@ Public Enum ApplicationNameKey
 	MultiSQLEditor
 	' The administration program (036 CynoDor.Management) keeps its start panel under this name.
 	Management
+	' Names 042 (CynoDor.Project2) uses.
+	CynoDor
+	CynoDor_City
+	General
+	Project2
+	geoHintText
 	' Names 036 (CynoDor.Management) uses.
 	CynoDorProject
 	CynoDorCity

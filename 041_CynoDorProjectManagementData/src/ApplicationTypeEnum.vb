@@ -21,6 +21,14 @@ Public Enum ApplicationTypeEnum 'Sehr ähnlich zu CynoDorAppType.
 	ManagementSetting
 	Transfer
 	Undefined = Unknown
+	' Names 042 (CynoDor.Project2) uses.
+	CynoDor = CynoDorProject
+	CynoDorAlkisOnly = CynoDorProjectALKIS
+	CynoDor_City = CynoDorCity
+	CynoDor_City_F = CynoDorCityFloating
+	Geo = 30
+	Budget
+	Viewer
 	' Names 021 (the starter) uses for the values 040 stores and reads.
 	Project = ProjectCS
 	ProjectGeoRPR3 = ProjectMono
@@ -29,4 +37,6 @@ Public Enum ApplicationTypeEnum 'Sehr ähnlich zu CynoDorAppType.
 	Management = CynoDorManagement
 	' Name 036 (CynoDor.Management) uses.
 	eCynoDorCity = CynoDorCity
+	' Name 042 (CynoDor.Project2, login) further uses.
+	CynoDorLite = Viewer + 1
 End Enum

@@ -22,6 +22,13 @@ Public Enum ColumnMetaDataKey
 
 	IncludeInQuery
 
+	' Names 042 (CynoDor.Project2) uses.
+	CompleteFlag
+	EditField
+	Name
+	SearchColumn
+	Sort
+	TableRelation
 	' Names 036 (CynoDor.Management) uses.
 	HasHyperlink
 	HasFileLink

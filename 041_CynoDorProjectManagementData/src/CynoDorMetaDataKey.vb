@@ -59,6 +59,13 @@ Public Enum CynoDorMetaDataKey
 	ProxyUseCredentials
 	ProxyCredentialUserName
 	ProxyCredentialPassword
+	' Names 042 (CynoDor.Project2) uses.
+	DbVersion
+	IsCityAllUsersMessage
+	IsProjectAllUsersMessage
+	TeamviewerLink
+	' Name 042 (CynoDor.Project2, login) reads: the management database awaits its licence.
+	CheckLicence
 	' Names 021 (the starter) uses.
 	IsFirstLogin
 	ProjectMessageText

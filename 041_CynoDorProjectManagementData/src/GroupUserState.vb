@@ -12,6 +12,11 @@ Public Enum GroupUserState
 	Unlicensed
 	UserApplied
 	DisabledLoggedIn
+	' Names 042 (CynoDor.Project2) uses.
+	isMappingEnabled = Modify
+	Editor = Write
+	Member = Read
+	Auto = 20
 	' Names 036 (CynoDor.Management) uses.
 	Administrator
 	Owner
@@ -24,4 +29,7 @@ Public Enum GroupUserState
 	Lesen = Read
 	Schreiben = Write
 	Ändern = Modify
+	' Names 042 (CynoDor.Project2) further uses: a group the user sees, a group the user edits.
+	Visible = Read
+	EditRead = Write
 End Enum

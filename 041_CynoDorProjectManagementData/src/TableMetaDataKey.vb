@@ -116,4 +116,11 @@ Public Enum TableMetaDataKey
 	TableTitleIcon
 	' Name the record card (025, MultiEditorGisPickerBL) reads: the id of the picked object
 	IdField
+	' Names 042 (CynoDor.Project2) uses.
+	AddColumnMetaDataMI
+	MainTableQueryStr
+	ThemesLoadAtStartup
+	ThemesOnlyPrepare
+	' Name 042 (CynoDor.Project2, static labels of the ribbon) reads: the table's label definition.
+	LabelMetaData
 End Enum

@@ -10,6 +10,8 @@ Public Enum TableTypeEnum
 	' Names 040 (CynoDor.Project.Management.Shared) uses.
 	DB = Database
 	File = Filesystem
+	' Names 042 (CynoDor.Project2) uses.
+	Map = Undefined + 10
 	' Names 036 (CynoDor.Management) uses.
 	Sheet = Undefined + 1
 	RASTER = Undefined + 2

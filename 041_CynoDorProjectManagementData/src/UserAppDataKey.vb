@@ -49,4 +49,19 @@ Public Enum UserAppDataKey
 	UserLicense
 	CityUserLicense
 	Roam
+	' Names 042 (CynoDor.Project2) uses.
+	CynoDorCityLicenseType
+	CynoDorProjectLicenseType
+	DBUserName
+	GroupWithOrderNrOpen
+	HasOverrideLicense
+	HintMessage
+	IsShowHintsDisabled
+	IsShowHintsEnabled
+	IsWinUserRights
+	UserState
+	userAppData
+	' Names 042 (CynoDor.Project2) further uses: the groups last opened, the group collection last used.
+	LastOpenGroup
+	LastUsedGroupCollection
 End Enum

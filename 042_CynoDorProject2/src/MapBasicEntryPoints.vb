@@ -2,7 +2,6 @@ Imports System.Data.Entity.Core.Objects
 Imports System.IO
 Imports System.Windows
 Imports CynoDor.Developer
-Imports CynoDor.Extensions
 Imports CynoDor.Project.Management.Client
 Imports CynoDor.Project.Management.Client.DatabaseManagement
 Imports CynoDor.Project.Management.Client.Licenses
@@ -13,7 +12,7 @@ Imports CynoDor.Project.Management.Client.Windows
 Imports CynoDor.Project.Managementdata
 Imports CynoDor.Project.Managementdata.EntityExtensions
 Imports CynoDor.Project.Management.Shared
-Imports CynoDor.Project.Management.Shared.License
+Imports License = CynoDor.Project.Management.Shared.License
 Imports CynoDor.Project.Management.Shared.Extensions
 Imports CynoDor.Project2.ConfigTables
 Imports CynoDor.Project2.Fehler
@@ -26,6 +25,8 @@ Imports CynoDor.Project2.Windows
 Imports CynoDor.SharedUI.Windows.TaskDialog
 Imports CynoDor.Shared.Error
 Imports CynoDor.Shared.Extensions
+Imports Message = CynoDor.Project2.Fehler.Message
+Imports Protocol = CynoDor.Project2.Fehler.Protocol
 
 Partial Public Class MapBasicEntryPoints
     Private Enum MapInfoTypeEnum
@@ -116,10 +117,10 @@ Partial Public Class MapBasicEntryPoints
         End Get
     End Property
 
-    Private Shared _developer2Entrypoints As EntryPoints
-    Private Shared ReadOnly Property Developer2Entrypoints As EntryPoints
+    Private Shared _developer2Entrypoints As Developer2.EntryPoints
+    Private Shared ReadOnly Property Developer2Entrypoints As Developer2.EntryPoints
         Get
-            If _developer2Entrypoints.IsNull() Then _developer2Entrypoints = New EntryPoints()
+            If _developer2Entrypoints.IsNull() Then _developer2Entrypoints = New Developer2.EntryPoints()
             Return _developer2Entrypoints
         End Get
     End Property
@@ -263,7 +264,7 @@ Partial Public Class MapBasicEntryPoints
                 ShowAdminMessage()
 
                 If showAllUsersMessage Then
-                    ShowAllUsersMessage()
+                    MapBasicEntryPoints.ShowAllUsersMessage()
                 End If
 
                 refGroupCollectionName = GroupCollectionName
@@ -293,7 +294,7 @@ Partial Public Class MapBasicEntryPoints
                     ShowAdminMessage()
 
                     If showAllUsersMessage Then
-                        ShowAllUsersMessage()
+                        MapBasicEntryPoints.ShowAllUsersMessage()
                     End If
                 End If
 
@@ -372,7 +373,7 @@ Partial Public Class MapBasicEntryPoints
                         If response.StatusCode = System.Net.HttpStatusCode.ProxyAuthenticationRequired Then
                             Dim msg = $"Es konnte keine Verbindung zum CynoDor Lizenzserver über Ihren Proxy aufgebaut werden.{Environment.NewLine}Möchten Sie einen Proxy konfigurieren?"
 
-                            If MessageBoxYesNo(msg, Nothing, TaskDialogIcon.Question) = MessageBoxResult.Yes Then
+                            If MessageBoxYesNo(msg, title:=Nothing, TaskDialogIcon.Question) = MessageBoxResult.Yes Then
                                 addProxy = True
                             End If
                         End If
@@ -381,7 +382,7 @@ Partial Public Class MapBasicEntryPoints
             Else
                 Dim msg = $"Es konnte keine Verbindung zum CynoDor Lizenzserver aufgebaut werden.{Environment.NewLine}Möchten Sie einen Proxy konfigurieren?"
 
-                If MessageBoxYesNo(msg, Nothing, TaskDialogIcon.Question) = MessageBoxResult.Yes Then
+                If MessageBoxYesNo(msg, title:=Nothing, TaskDialogIcon.Question) = MessageBoxResult.Yes Then
                     addProxy = True
                 End If
             End If
@@ -520,7 +521,7 @@ Partial Public Class MapBasicEntryPoints
     End Sub
 
     Private Shared Sub GetUpdateMessageAsync()
-        Dim th As New Threading.Thread(AddressOf GetUpdateMessage)
+        Dim th As New System.Threading.Thread(AddressOf GetUpdateMessage)
         th.Start()
     End Sub
 
@@ -1185,7 +1186,7 @@ Partial Public Class MapBasicEntryPoints
             Return relicLog.LicenseType
         End If
 
-        Return License.LicenseBL.LicenseTypeEnum.None
+        Return License.LicenseBL.LicenseTypeEnum.Unknown
     End Function
 
     Private Shared Sub FreeLicense(appName As String)

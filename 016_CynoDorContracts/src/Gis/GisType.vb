@@ -108,6 +108,8 @@ Namespace Gis
 			' Names 036's path management uses for a new database path.
 			None = Unknown
 			Database = Db
+			' Name 042 (CynoDor.Project2) uses for a MapInfo .TAB file.
+			MITAB = MapInfo
 			' Names the record card (025, the newer Developer generation) uses
 			MiTable = MapInfo
 			MapInfoTable = MapInfo

@@ -128,6 +128,8 @@ Namespace Gis
             FASTEDIT = 0
             SEAMLESS = 3
             USEREDIT = 7
+            ' Name 042 (CynoDor.Project2, config tables) uses: marks the current config table
+            CurrentConfig = 8
         End Enum
 
         Structure CreateTempTableLinkCols
@@ -240,6 +242,8 @@ Namespace Gis
                 ' Name 040 (StyleBL) uses
                 Live = Direct
                 View = NoOpen
+                ' Name 042 (CynoDor.Project2) uses for a server table not opened through a .TAB
+                MI_XSUPERTABLE = Direct
                 ' Names the record card (025, the newer Developer generation) uses
                 FromStatement = 4
                 ' name the Kanal tools (019) use: a server table opened linked
@@ -257,6 +261,8 @@ Namespace Gis
                 FileOnly = 3
                 ' name the card program (028) uses: commit on request, no collision handling
                 CommitManual = NoCollisopn
+                ' name 022 (CynoDor.AddIn, SaveAll of direct tables) uses: automatic commit off
+                Off = NoCollisopn
             End Enum
 
             Enum ConvertObjects

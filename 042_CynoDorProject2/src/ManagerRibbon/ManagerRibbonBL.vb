@@ -216,7 +216,7 @@ Public Class ManagerRibbonBl
             If macro.GroupMacro.Any(Function(gm) gm.Group.GroupID = group.GroupID) Then
                 g = group
             Else
-                Dim groupIndex = Globals.AppInfo.Groups?.IndexOf(Function(grp)
+                Dim groupIndex = Globals.AppInfo.Groups?.FindIndex(Function(grp)
                                                                      Return macro.GroupMacro.Any(Function(gm) gm.Group.GroupID = grp.GroupID)
                                                                  End Function)
 
@@ -423,7 +423,7 @@ Public Class ManagerRibbonBl
         Dim macroContainer = New CynoDor.Gis.MapInfo64.Serializer.Control
 
         With macroContainer
-            .Type = Gis.MapInfo64.Serializer.Control.TypeEnum.DropDown
+            .Type = Gis.MapInfo64.Serializer.Control.TypeEnum.DropDownButton
             .Name = GetMacroContainerName(group, macroType)
             .Caption = macroType.GetEnumDescription
             .ModifyExistingControl = False

@@ -89,7 +89,7 @@ Public Class LoginWindowManagementVM
     Private _appVersion As String
     Public Property AppVersion As String
         Get
-            If _appVersion Is Nothing Then _appVersion = AppInfo.DbVersion.GetString(2)
+            If _appVersion Is Nothing Then _appVersion = AppInfo.DbVersion.ToString(2)
             Return _appVersion
         End Get
         Set
@@ -502,7 +502,7 @@ Public Class LoginWindowManagementVM
                     ' The licence hint appears only after a failed login, and only when the
                     ' CheckLicence metadata converts to True. A value that cannot be converted
                     ' counts as False.
-                    If ObjectExtensions.ConvertToBoolean(ManagementBL.GetCynoDorMetaData(CynoDorMetaDataKey.CheckLicence), False) Then Helper.MessageBoxOk($"Diese Managementdatenbank wurde noch nicht lizenziert.{Environment.NewLine}Bitte starten Sie CynoDor neu.", "Hinweis", CynoDor.SharedUI.Windows.TaskDialog.TaskDialogIcon.Information)
+                    If Extensions.ObjectExtensions.ConvertToBoolean(ManagementBL.GetCynoDorMetaData(CynoDorMetaDataKey.CheckLicence), False) Then Project.Management.Shared.Helper.MessageBoxOk($"Diese Managementdatenbank wurde noch nicht lizenziert.{Environment.NewLine}Bitte starten Sie CynoDor neu.", "Hinweis", CynoDor.SharedUI.Windows.TaskDialog.TaskDialogIcon.Information)
                 End If
             End Using
 
@@ -517,7 +517,7 @@ Public Class LoginWindowManagementVM
         Try
             ' Without a resolved user there is nothing to change.
             If User.IsNull Then Exit Sub
-            Dim win = New NewPasswordWindow(User, NewPasswordWindowVM.Mode.ChangePassword)
+            Dim win = New Client.UserManagement.NewPasswordWindow(User, NewPasswordWindowVM.Mode.ChangePassword)
             If MyWindow.IsNotNull Then win.Owner = Window.GetWindow(MyWindow)
             If win.ShowDialog Then
 
