@@ -54,12 +54,10 @@ namespace CynoDor.ProjectX.Manager.ViewModels
         {
             try
             {
-#if PROJECT2 // 042 CynoDor.Project2 (ManagerRibbonBl) is not in the build yet
                 Project2.ManagerRibbon.ManagerRibbonBl mr = new Project2.ManagerRibbon.ManagerRibbonBl();
 
                 // A null group is passed through as is for a macro without a group.
                 mr.AddMacro(newMacro, Group);
-#endif
             }
             catch (Exception ex)
             {

@@ -9,9 +9,7 @@ using System.Windows.Data;
 using System.Windows.Input;
 using System.Windows.Threading;
 using CynoDor.Project.ManagementData;
-#if PROJECT2 // 042 CynoDor.Project2 (ManagerRibbonBl) is not in the build yet
 using CynoDor.Project2.ManagerRibbon;
-#endif
 using CynoDor.ProjectX.ViewModels;
 using CynoDor.SharedUI.ViewModel;
 using CynoDor.SharedUI.Commands;
@@ -606,12 +604,10 @@ namespace CynoDor.ProjectX.Manager.ViewModels
         {
             try
             {
-#if PROJECT2
                 ManagerRibbonBl bl = new ManagerRibbonBl();
                 // Errors are shown here and swallowed, so a failed ribbon update does not stop the
                 // macro from being added to the list.
                 bl.AddMacro(newMacro, this.Group);
-#endif
             }
             catch (Exception e1)
             {

@@ -358,7 +358,6 @@ namespace CynoDor.ProjectX.Manager.ViewModels
         {
             try
             {
-#if PROJECT2 // 042 CynoDor.Project2 (ManagerRibbonBl) is not in the build yet
                 Project2.ManagerRibbon.ManagerRibbonBl mr = new Project2.ManagerRibbon.ManagerRibbonBl();
 
                 // A deleted macro is taken off the ribbon; otherwise its button is updated in
@@ -367,7 +366,6 @@ namespace CynoDor.ProjectX.Manager.ViewModels
                     mr.RemoveMacro(this.Macro);
                 else
                     mr.RefreshMacro(this.Macro, this.Group);
-#endif
             }
             catch (Exception exc)
             {

@@ -18,9 +18,7 @@ using CynoDor.Project.ManagementData;
 using CynoDor.ProjectX.Search.Controls;
 using CynoDor.ProjectX.Search.Engine;
 using CynoDor.ProjectX.Search.Views;
-#if PROJECT2 // 042 CynoDor.Project2 is not in the build yet
 using CynoDor.Project2;
-#endif
 using CynoDor.Shared;
 using CynoDor.SharedUI.Layout;
 using CynoDor.SharedUI.Windows.TaskDialog;
