@@ -151,6 +151,10 @@ TableInfo(tmpRowCount ,8) => 0
             Assert.Equal(150, args.Dpi);
             Assert.True(args.Quiet);
             Assert.Null(args.CenterReport);
+            // The record card (027 KarteiButtons) passes its flags as -c:True -q:False.
+            var card = (MapAndReportArguments)parser.Parse(new[] { "-t", "Plan.rdlc", "-o", "Export", "-i", "300", "-c:True", "-q:False" });
+            Assert.True(card.CenterReport);
+            Assert.False(card.Quiet);
             Assert.Throws<CommandLineArgumentException>(() => parser.Parse(new[] { "-t", "Plan.rdlc" }));
             Assert.Throws<CommandLineArgumentException>(() => parser.Parse(new[] { "Plan.rdlc", "Export", "-v", "Projekt" }));
         }

@@ -232,8 +232,8 @@ Friend Class KarteiButtons
                          Dim aufloesung As Integer = _karteiBL.DlgInfo.GetReportItemValue(IGcfDialogInfo.ReportItemType.ViewerUnload).ConvertTo(Of Integer)(300)
                          Dim dbFull As Boolean = _karteiBL.DlgInfo.GetReportItemValue(IGcfDialogInfo.ReportItemType.ViewerUnload).ConvertTo(Of Boolean)(True)
                          Dim version As String = _karteiBL.DlgInfo.GetReportItemValue(IGcfDialogInfo.ReportItemType.Version)
-                         Dim arguments As String = String.Format("-t {0} -d {1} - {2} -c {3} -q {4} {5}", _
-                                                            reportFullPath, sourceFile, aufloesung, beim1Aufruf, dbFull, version)
+                         Dim arguments As String = String.Format("-t ""{0}"" -o ""{1}"" -i {2} -c:{3} -q:{4}", _
+                                                            reportFullPath, IO.Path.GetDirectoryName(sourceFile), aufloesung, beim1Aufruf, dbFull)
                          Dim startInfo As New ProcessStartInfo(IO.Path.Combine(ApplicationInfoDev.GetInfo.AppPath, "CynoDor.MapAndReport.exe"), arguments)
                          Process.Start(startInfo)
                     End If
