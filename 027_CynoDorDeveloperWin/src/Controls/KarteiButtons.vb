@@ -229,7 +229,7 @@ Friend Class KarteiButtons
                          mapAndReport.Export()
                          Dim sourceFile As String = mapAndReport.DbPath
                          Dim beim1Aufruf As Boolean = _karteiBL.DlgInfo.GetReportItemValue(IGcfDialogInfo.ReportItemType.ViewerUnload).ConvertTo(Of Boolean)(True)
-                         Dim aufloesung As Integer = _karteiBL.DlgInfo.GetReportItemValue(IGcfDialogInfo.ReportItemType.ViewerUnload).ConvertTo(Of Integer)(300)
+                         Dim aufloesung As Integer = _karteiBL.DlgInfo.GetReportItemValue(IGcfDialogInfo.ReportItemType.Dpi).ConvertTo(Of Integer)(300)
                          Dim dbFull As Boolean = _karteiBL.DlgInfo.GetReportItemValue(IGcfDialogInfo.ReportItemType.ViewerUnload).ConvertTo(Of Boolean)(True)
                          Dim version As String = _karteiBL.DlgInfo.GetReportItemValue(IGcfDialogInfo.ReportItemType.Version)
                          Dim arguments As String = String.Format("-t ""{0}"" -o ""{1}"" -i {2} -c:{3} -q:{4}", _
