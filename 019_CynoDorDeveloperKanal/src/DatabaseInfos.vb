@@ -25,8 +25,11 @@ Public Class DatabaseInfos
         End Get
     End Property
 
+    ''' <summary>
+    ''' The data source's GIS type (PostGis, SQLServer, Oracle); the table type has several names for one value.
+    ''' </summary>
     Public Function GetDatabaseTyp() As String
-        Return MixDataGis.Table("Schacht").TableType.ToString()
+        Return MixDataGis.TableManager.GetBaseTableGis("Schacht", True).GisType.ToString()
     End Function
 
     Public Function GetServer() As String

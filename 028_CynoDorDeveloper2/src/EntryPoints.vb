@@ -563,7 +563,7 @@ Public Class EntryPoints
     Public Function KanalLaengsschnitt(ByRef startknoten As String, ByRef endknoten As String) As Integer
         Try
             DebugLog("BEGIN", "KanalLaengsschnitt")
-            Dim laengsschnitt As New Developer.Kanal.Laengsschnitt(AppInfoWin.MainGis)
+            Dim laengsschnitt As New Developer.Kanal.Laengsschnitt(AppInfoWin.MainGis.GisData)
             Try
                 ' startknoten and endknoten are passed by reference and returned to the
                 ' caller. The result is 1 on success, and -1 after an exception has been
@@ -588,7 +588,7 @@ Public Class EntryPoints
 
         Try
             DebugLog("BEGIN", "KanalStrangverfolgung")
-            Dim vs As New Developer.Kanal.Strangverfolgung(AppInfoWin.MainGis)
+            Dim vs As New Developer.Kanal.Strangverfolgung(AppInfoWin.MainGis.GisData)
             Try
                 ' The result is 1 on success, and -1 after an exception has been shown.
                 vs.Verfolgung(knoten, inFliessrichtung)
