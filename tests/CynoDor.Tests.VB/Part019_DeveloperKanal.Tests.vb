@@ -6,7 +6,7 @@ Imports CynoDor.Data.PostgreSQL
 ''' <summary>
 ''' The sewer tools (019 CynoDor.Developer.Kanal) as 028's EntryPoints call them (MapBasic through 042), on the MapInfo
 ''' Pro stand-in (MapInfo.Types) and the PostgreSQL server of PGHOST/PGPORT/PGUSER/PGPASSWORD/PGDATABASE: a schema of
-''' their own with a small network (Kanten, Knoten, KantenBefahrungZustand), dropped afterwards; the trace functions
+''' their own with a small network (Kanten, Knoten, KantenBefahrungZustand, FilmObjekte), dropped afterwards; the trace functions
 ''' (019 cynodor_kanten_strangverfolgung.sql) are loaded first.
 '''   A1 -AL1-> S2;  S1 -H1-> S2 -H2-> S3 -H3-> S4
 ''' </summary>
@@ -34,9 +34,11 @@ Public Class Part019_DeveloperKanal
             CREATE TABLE {_schema}.""Knoten"" (""KnotenID"" bigint PRIMARY KEY, ""Objektbezeichnung"" varchar(20));
             CREATE TABLE {_schema}.""Kanten"" (""KantenID"" integer PRIMARY KEY, ""Objektbezeichnung"" varchar(20), ""KnotenZulauf"" varchar(20), ""KnotenAblauf"" varchar(20));
             CREATE TABLE {_schema}.""KantenBefahrungZustand"" (""ID"" serial PRIMARY KEY, ""KantenID"" integer, ""Zustand"" varchar(20));
+            CREATE TABLE {_schema}.""FilmObjekte"" (""FilmObjekteID"" serial PRIMARY KEY, ""Objektbezeichnung"" varchar(20), ""Typ"" integer);
             INSERT INTO {_schema}.""Knoten"" VALUES (1, 'S1'), (2, 'S2'), (3, 'S3'), (4, 'S4'), (5, 'A1');
             INSERT INTO {_schema}.""Kanten"" VALUES (10, 'H1', 'S1', 'S2'), (11, 'H2', 'S2', 'S3'), (12, 'H3', 'S3', 'S4'), (13, 'AL1', 'A1', 'S2');
-            INSERT INTO {_schema}.""KantenBefahrungZustand"" (""KantenID"", ""Zustand"") VALUES (11, 'Riss');")
+            INSERT INTO {_schema}.""KantenBefahrungZustand"" (""KantenID"", ""Zustand"") VALUES (11, 'Riss');
+            INSERT INTO {_schema}.""FilmObjekte"" (""Objektbezeichnung"", ""Typ"") VALUES ('S1', 1), ('S1', 1), ('S1', 4), ('S2', 1);")
         ' The card program in MapInfo Pro; its sewer layers are open from the sewer database.
         CynoDor.ApplicationInfoWin.Init(_mapInfo, Nothing)
         For Each layer In {"Schacht", "Haltung", "KantenBefahrungZustand"}
@@ -47,7 +49,17 @@ Public Class Part019_DeveloperKanal
 
     Private Sub DropSchema() Implements IDisposable.Dispose
         _db.ExecuteNonQuery($"DROP SCHEMA {_schema} CASCADE")
+        Unregister("Schacht", "Haltung", "KantenBefahrungZustand", "FilmObjekte")
         MyBase.Dispose()
+    End Sub
+
+    ''' <summary>The GIS layer keeps one list of base tables per process: these are MapInfo's again (as when none is registered).</summary>
+    Private Shared Sub Unregister(ParamArray names As String())
+        Dim tables = DirectCast(GetType(CynoDor.Gis.TableManager).GetField("_baseTables", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).
+            GetValue(CynoDor.ApplicationInfoWin.GetInfoWin.MixDataGis.TableManager), IDictionary)
+        For Each name In names
+            tables.Remove(name)
+        Next
     End Sub
 
     Private ReadOnly Property SessionId As String
@@ -146,6 +158,48 @@ Public Class Part019_DeveloperKanal
         Dim box = Boxes(Sub() Call New CynoDor.Developer2.EntryPoints().KanalDbInfo()).Single()
         Assert.StartsWith("Kanal: ", box)
         Assert.Contains($"Datenbanksystem: PostGis{Environment.NewLine}Server: {Env("PGHOST", "127.0.0.1")}{Environment.NewLine}Datenbank: {Env("PGDATABASE", "cynodor_test")}{Environment.NewLine}Version: PostgreSQL ", box)
+    End Sub
+
+    ''' <summary>
+    ''' The card of Part025 with the Kanal plug-in and its film button; the selected record is a pipe of the given
+    ''' Objektart/Typ, the films are counted in FilmObjekte on PostgreSQL (two of Anlagentyp 1, one of 4 for "S1").
+    ''' </summary>
+    <Theory>
+    <InlineData(1, 0, "Filme (2)", True)>
+    <InlineData(2, 2, "Filme (1)", True)>
+    <InlineData(2, 0, "Filme (0)", False)>
+    Public Sub KanalXPlugin_FilmButtonCountsTheRecordsFilmsThroughTheCard(objektart As Integer, typ As Integer, caption As String, enabled As Boolean)
+        Dim path = Part025_Developer.MakeGcx()
+        Try
+            Dim ds As New DataSet
+            ds.ReadXmlSchema(GetType(CynoDor.Project.Management.Shared.Globals).Assembly.GetManifestResourceStream("CynoDor.Project.Management.Shared.gcx.xsd"))
+            ds.ReadXml(path)
+            ds.Tables("Application").Rows(0)("PlugIn") = "Kanal"
+            ds.Tables("Control").Rows.Add(ds.Tables("Control").Rows(0).ItemArray)
+            With ds.Tables("Control").Rows(4)
+                .Item("Id") = 5 : .Item("Typ") = "SpecialButton" : .Item("Text1") = "Filme ({0})" : .Item("DBSpalte") = DBNull.Value : .Item("Funktion") = "GroovyMacro=FilmStarter"
+            End With
+            ds.WriteXml(path, XmlWriteMode.IgnoreSchema)
+            Unregister("Schacht")
+            Dim gis = Part025_Developer.MapInfoWithSelectedSchacht()
+            ' The selected record is a pipe: Objektbezeichnung, Objektart and Typ beside the fixture's columns.
+            With Global.MapInfo.Application.Tables("Schacht")
+                .FieldList.AddRange({"Objektbezeichnung", "Objektart", "Typ"}.Select(Function(n, i) New Global.MapInfo.StandInField With {.Name = n, .Type = If(i = 0, 1S, 3S), .Width = 20}))
+                .RowList(0).Add("Objektbezeichnung", "S1") : .RowList(0).Add("Objektart", CStr(objektart)) : .RowList(0).Add("Typ", CStr(typ))
+            End With
+            With Global.MapInfo.Application.EvalValues
+                .Item("TableInfo(tmpKarteiAkt_0_1, 4)") = "7"
+                .Add(String.Join(" & ""@³"" & ", Enumerable.Range(1, 7).Select(Function(i) $"tmpGT.col{i}")), $"1@³S1@³T@³Beton@³S1@³{objektart}@³{typ}")
+            End With
+            DirectCast(gis.GisData, CynoDor.Gis.BaseDataGis).TableManager.AddBaseTable(New CynoDor.Gis.TableManager.TableInfo With {.Name = "FilmObjekte", .TableType = IGis.TableType.PostGis, .Schema = _schema, .DbSettings = _db.DbSet})
+            Dim bl As New CynoDor.Developer.KarteiBL(True)
+            Assert.Equal(1, bl.Init(New CynoDor.Developer.Gcf(path), gis, 0))
+            Dim button = bl.Gcf.GetControlInfosByTyp(bl.DlgInfo.ID, "SpecialButton").Single()
+            Assert.Equal(caption, bl.GetSpecialButtonCaption(button))
+            Assert.Equal(enabled, bl.GetSpecialButtonEnabled(button))
+        Finally
+            File.Delete(path)
+        End Try
     End Sub
 
 End Class
