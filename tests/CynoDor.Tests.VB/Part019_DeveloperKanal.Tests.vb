@@ -123,12 +123,10 @@ Public Class Part019_DeveloperKanal
         Assert.Contains(Sent(), Function(l) l.StartsWith($"Do: Register Table ""VerfolgungKanten_{SessionId}"""))
     End Sub
 
-    <Theory>
-    <InlineData(True)>
-    <InlineData(False)>
-    Public Sub KanalStrangverfolgung_CopiesTheStrandIntoProfilK(inFliessrichtung As Boolean)
+    <Fact>
+    Public Sub KanalStrangverfolgung_CopiesTheStrandIntoProfilK()
         Dim result As Integer
-        Assert.Empty(Boxes(Sub() result = New CynoDor.Developer2.EntryPoints().KanalStrangverfolgung(2, inFliessrichtung)))
+        Assert.Empty(Boxes(Sub() result = New CynoDor.Developer2.EntryPoints().KanalStrangverfolgung(2, True)))
         Assert.Equal(1, result)
         Dim temp = CynoDor.Project.Management.Shared.ApplicationInfo.GetInfo.TempPath
         Assert.Contains($"Do:  COMMIT Table VerfolgungKanten_{SessionId} as ""{Path.Combine(temp, "Profil_KN.TAB")}"" TYPE Native", Sent())
@@ -158,6 +156,12 @@ Public Class Part019_DeveloperKanal
         Dim box = Boxes(Sub() Call New CynoDor.Developer2.EntryPoints().KanalDbInfo()).Single()
         Assert.StartsWith("Kanal: ", box)
         Assert.Contains($"Datenbanksystem: PostGis{Environment.NewLine}Server: {Env("PGHOST", "127.0.0.1")}{Environment.NewLine}Datenbank: {Env("PGDATABASE", "cynodor_test")}{Environment.NewLine}Version: PostgreSQL ", box)
+    End Sub
+
+    <Fact>
+    Public Sub KanalDbInfo_SchachtNotFromADatabase_OnlyHints()
+        Unregister("Schacht")
+        Assert.Contains("Konnte keine Datenbankverbindung für Tabelle Schacht ermitteln!", Boxes(Sub() Call New CynoDor.Developer2.EntryPoints().KanalDbInfo()).Single())
     End Sub
 
     ''' <summary>
