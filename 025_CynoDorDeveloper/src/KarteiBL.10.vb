@@ -617,7 +617,7 @@ Partial Public Class KarteiBL
 			' From the file card, the rows to delete are in the current-selection table.
 			' Otherwise the caller's selection name is used.
 			If fromFileCard Then
-				ArchiveAllDeletedRows(GetSelectionNameCurrent(), vonTabName)
+				' The card archived these rows in DeleteClicked before it deleted them.
 				DataGis.Table(GetSelectionNameCurrent()).DeleteAllRows()
 			Else
 				ArchiveAllDeletedRows(vonTabTmpName, vonTabName)

@@ -87,7 +87,7 @@ Public Class Part025_Developer
     ''' The MapInfo stand-in (COM) as MapInfo answers the card: table Schacht with one selected record, the temp
     ''' tables the card selects into, and the answers to its SelectionInfo/TableInfo/ColumnInfo questions.
     ''' </summary>
-    Private Shared Function MapInfoWithSelectedSchacht() As CynoDor.Gis.MainGis
+    Friend Shared Function MapInfoWithSelectedSchacht() As CynoDor.Gis.MainGis
         Global.MapInfo.Application.Start()
         Dim t As New Global.MapInfo.StandInTable()
         For Each f In {("ID", 3S), ("Bezeichnung", 1S), ("Saniert", 6S), ("Material", 1S)}
@@ -339,6 +339,99 @@ Public Class Part028_Developer2
         CynoDor.ApplicationInfoDev.Init(New Global.MapInfo.Types.StandInMapInfoPro(), Nothing)
         Dim plugIn = CynoDor.ApplicationInfoDev.GetInfoDev.GetPlugIn(name)
         Assert.Equal(expected, plugIn?.GetType().Name)
+    End Sub
+
+End Class
+
+''' <summary>
+''' The card's new record, its key check, the history table, and the multi-editor card with the GIS picker (025 KarteiBL
+''' with 026's UpdateFunctionsBL and HistoryBL, 025 MultiEditorGisPickerBL/GcfBL) on the MapInfo stand-in.
+''' </summary>
+Public Class Part025_DeveloperCard
+    Inherits CardContextTests
+
+    Private Shared Function Sent() As List(Of String)
+        Return Global.MapInfo.Application.Log.Where(Function(l) l.StartsWith("Do: ") AndAlso Not l.Contains("PROGRESSBARS")).ToList()
+    End Function
+
+    <Fact>
+    Public Sub NewRecord_GetsTheNextKeyAndTheGcxDefaultWrittenToTheTable()
+        Dim path = Part025_Developer.MakeGcx()
+        Try
+            Dim gis = Part025_Developer.MapInfoWithSelectedSchacht()
+            ' A record just made in MapInfo: no key, no Bezeichnung (the .gcx gives DEFAULTWERT=neu).
+            With Global.MapInfo.Application.Tables("Schacht").RowList(0)
+                .Item("ID") = "" : .Item("Bezeichnung") = ""
+            End With
+            With Global.MapInfo.Application.EvalValues
+                .Add("TableInfo(Schacht, 3)", "1") : .Add("tmpAutoValue.col1", "41") : .Add("TableInfo(tmpTableChecker, 8)", "1")
+                ' MapInfo's answer for the record once the two updates are in
+                .Item("tmpGT.col1 & ""@³"" & tmpGT.col2 & ""@³"" & tmpGT.col3 & ""@³"" & tmpGT.col4") = "42@³neu@³T@³Beton"
+            End With
+            Dim bl As New KarteiBL(True)
+            Assert.Equal(1, bl.Init(New Gcf(path), gis, 0))
+            Dim done = Sent()
+            Dim key = done.IndexOf("Do: UPDATE tmpKarteiAkt_0_1 SET ID = 42")
+            Dim def = done.IndexOf("Do: UPDATE tmpKarteiAkt_0_1 SET Bezeichnung = neu")
+            Assert.True(key >= 0 AndAlso def > key)
+            Assert.Equal("Do: COMMIT Table Schacht Interactive", done(def + 1))
+            Assert.Equal("42", bl.GetControlValueByDBSpalte("ID"))
+        Finally
+            File.Delete(path)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' The card has no required-field flag (016 ItemNameEnum, the .gcx and KarteiBL hold none): the field it refuses is the
+    ''' key column. An empty key gets the next key (test above); a key another record holds is refused with WRN_0011, which
+    ''' the EditBox shows before it reloads the stored value.
+    ''' </summary>
+    <Fact>
+    Public Sub KeyField_AValueAnotherRecordHoldsIsRefused()
+        Dim path = Part025_Developer.MakeGcx()
+        Try
+            Dim bl As New KarteiBL(True)
+            Dim gcf As New Gcf(path)
+            Assert.Equal(1, bl.Init(gcf, Part025_Developer.MapInfoWithSelectedSchacht(), 0))
+            Dim keyCtl = gcf.GetControlInfos(bl.DlgInfo.ID, 0).First(Function(c) c.DbSpalte = "ID")
+            Global.MapInfo.Application.EvalValues("TableInfo(tmpPrimaryCol, 8)") = "1"
+            Dim msg = bl.CheckPrimaryKey(keyCtl, "7")
+            Assert.Contains("Der Wert der Spalte ID in Schacht ist bereits vorhanden", msg)
+            Assert.Contains(Sent(), Function(l) l.Contains("FROM Schacht") AndAlso l.Contains("INTO tmpPrimaryCol"))
+            ' the record's own key is no clash
+            Assert.Null(bl.CheckPrimaryKey(keyCtl, "1"))
+        Finally
+            File.Delete(path)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub History_ApplyAndDeleteArchiveTheOldValuesInTheHistorieTable()
+        Dim path = Part025_Developer.MakeGcx(historyTable:="Historie")
+        Try
+            Dim gis = Part025_Developer.MapInfoWithSelectedSchacht()
+            Global.MapInfo.Application.Tables("Historie") = New Global.MapInfo.StandInTable()
+            Global.MapInfo.Application.EvalValues("TableInfo(Historie, 6)") = "F"
+            Dim bl As New KarteiBL(True)
+            Assert.Equal(1, bl.Init(New Gcf(path), gis, 0))
+            Assert.True(bl.HasHistory)
+            Global.MapInfo.Application.Log.Clear()
+            Dim msg As String = Nothing
+            bl.SetControlValueByDBSpalte("Bezeichnung", "S2", msg)
+            bl.ApplyData()
+            Dim head = "Do: INSERT INTO Historie (Datum,Uhrzeit,PrimaerSchluessel,PrimaerSpalte,PrimaerTabelle,FremdSchluessel,FremdSpalte,FremdTabelle,Spalte,Wert_Alt,Wert_Neu) VALUES ("
+            Dim inserts = Function() Sent().Where(Function(l) l.StartsWith(head)).Select(Function(l) String.Join(",", l.Substring(head.Length).Split(","c).Skip(2))).ToList()
+            ' (date and time left out) the old value is archived before the record is written
+            Assert.Equal({"""1"",""ID"",""Schacht"","""","""","""",""Bezeichnung"",""S1"",""S2"")"}, inserts())
+            Assert.True(Sent().IndexOf("Do: COMMIT Table Historie Interactive") < Sent().FindIndex(Function(l) l.StartsWith("Do: UPDATE tmpKarteiAkt_0_1 SET")))
+            Global.MapInfo.Application.Log.Clear()
+            Dim cancel As Boolean
+            bl.DeleteData(cancel, False)
+            ' each column of the deleted record once, marked DLG_0257
+            Assert.Equal({"ID"",""1", "Bezeichnung"",""S1", "Saniert"",""True", "Material"",""Beton"}.Select(Function(v) $"""1"",""ID"",""Schacht"","""","""","""",""{v}"",""archiviert"")"), inserts())
+        Finally
+            File.Delete(path)
+        End Try
     End Sub
 
 End Class
