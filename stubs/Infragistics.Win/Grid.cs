@@ -247,7 +247,7 @@ namespace Infragistics.Win.UltraWinGrid
         {
             _grid = grid;
             Override = new UltraGridOverride(this);
-            Bands = new BandsCollection(new UltraGridBand(grid));
+            Bands = new BandsCollection(new UltraGridBand(grid) { Override = new UltraGridOverride(this) });
             UIElement = new UIElement(grid.HitTestElement);
         }
 

@@ -138,7 +138,8 @@ namespace Infragistics.Win.UltraWinTabControl
                     value.TabPage.BringToFront();
                     if (_strip.SelectedTab != value.Header) _strip.SelectedTab = value.Header;
                 }
-                ActiveTabChanged?.Invoke(this, new ActiveTabChangedEventArgs(value, previous));
+                // the first tab added is shown without becoming the active tab (no ActiveTabChanged)
+                if (previous != null) ActiveTabChanged?.Invoke(this, new ActiveTabChangedEventArgs(value, previous));
             }
         }
 

@@ -434,4 +434,133 @@ Public Class Part025_DeveloperCard
         End Try
     End Sub
 
+    ''' <summary>
+    ''' 028's context over the stand-in MapInfo (COM) of MapInfoWithSelectedSchacht; runs entry, answers the dialogs it
+    ''' shows modally (onForm; the form is closed after unless onForm returns False) and returns what entry returned.
+    ''' </summary>
+    Private Shared Function RunCard028(entry As Func(Of CynoDor.Developer2.EntryPoints, Integer), onForm As Func(Of Form, Boolean)) As Integer
+        CynoDor.ApplicationInfoWin.GetInfoWin.SetAppName(Nothing)
+        GetType(CynoDor.Gis.MapInfo.Common).GetField("_Mi", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).SetValue(Nothing, Nothing)
+        Dim unused As New CynoDor.Gis.MapInfo.Data()
+        Dim idle As EventHandler = Sub(sender, e)
+                                       For Each f In Application.OpenForms.Cast(Of Form)().ToList()
+                                           If onForm(f) Then f.Close()
+                                       Next
+                                   End Sub
+        AddHandler Application.Idle, idle
+        Try
+            Return entry(New CynoDor.Developer2.EntryPoints())
+        Finally
+            RemoveHandler Application.Idle, idle
+        End Try
+    End Function
+
+    Private Shared Function AllControls(c As Control) As IEnumerable(Of Control)
+        Return {c}.Concat(c.Controls.Cast(Of Control)().SelectMany(AddressOf AllControls))
+    End Function
+
+    <Fact>
+    Public Sub GisPicker_ATablePickedAtThePointIsChosenAndItsCardOpens()
+        Dim path = Part025_Developer.MakeGcx()
+        Try
+            Part025_Developer.MapInfoWithSelectedSchacht()
+            ' Schacht is a main table of a group's .gcx, Haltung has a multi-editor link: both have objects in the circle.
+            Dim grp As New CynoDor.Project.ManagementData.Group With {.ConfigFileName = path}
+            grp.Table.Add(New CynoDor.Project.ManagementData.Table With {.NameInternal = "Schacht"})
+            CynoDor.Project.Management.Shared.Globals.AppInfo.Groups.Add(grp)
+            OpenTable("tmpMELink2", 1, "Id", "Tab1", "Tab2")
+            OpenTable("Haltung", 1, "ID")
+            OpenTable("tmpME", 1, "Bezug", "Ziel", "KarteiTyp", "Spalte", "MinZoom")
+            With Global.MapInfo.Application.EvalValues
+                .Item("TableInfo(Schacht, 5)") = "T" : .Item("TableInfo(Haltung, 5)") = "T"
+                .Item("tmpGT.col1 & ""@³"" & tmpGT.col2 & ""@³"" & tmpGT.col3") = "7@³Haltung@³Schacht"
+                .Item("tmpGT.col1 & ""@³"" & tmpGT.col2 & ""@³"" & tmpGT.col3 & ""@³"" & tmpGT.col4 & ""@³"" & tmpGT.col5") = "Schacht@³Schacht@³0@³@³0"
+            End With
+            Dim offered As String() = Nothing, shown As New List(Of String)
+            ' The program's culture: 032's CastDoubleToString swaps the separators of the German number format.
+            Dim culture = Threading.Thread.CurrentThread.CurrentCulture
+            Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+            Dim r As Integer
+            Try
+                r = RunCard028(Function(ep) ep.ShowMultiEditorGisPicker(3500000.5, 5700000.25, 25, -1),
+                               Function(f)
+                                   If f.GetType().Name = "ChooseDLG" Then
+                                       offered = AllControls(f).OfType(Of ListBox)().Single().Items.Cast(Of Object)().Select(Function(i) i.ToString()).ToArray()
+                                       AllControls(f).OfType(Of Button)().First(Function(b) b.Text = "OK").PerformClick()
+                                       Return False
+                                   End If
+                                   shown.AddRange(AllControls(f).OfType(Of TextBox)().Select(Function(t) t.Text))
+                                   Return True
+                               End Function)
+            Finally
+                Threading.Thread.CurrentThread.CurrentCulture = culture
+            End Try
+            Assert.Equal({"Schacht (Fachmodul)", "Haltung"}, offered)
+            Assert.Contains("Do: select * from Schacht where TmpDotNetPoint contains part obj into ""TmpMEGisPicker"" noselect", Global.MapInfo.Application.Log)
+            Assert.Contains("Do: dim TmpDotNetPoint as object  Set Distance Units ""m"" TmpDotNetPoint=CreateCircle(3500000.5,5700000.25,25)", Global.MapInfo.Application.Log)
+            ' the group's card on the record picked
+            Assert.Equal(1, r)
+            Assert.Contains("1", shown)
+        Finally
+            File.Delete(path)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub MultiEditorCard_ShowsTheLinkedRecordsOfTheSelectedRecord()
+        Part025_Developer.MapInfoWithSelectedSchacht()
+        ' gmMultieditor: a Schacht shows its Haltung records; gmLink: Schacht.ID = Haltung.SchachtID
+        For Each t In {"gmMultieditor", "tmpME"}
+            OpenTable(t, 1, "Bezug", "Ziel", "KarteiTyp", "Spalte", "Info", "MinZoom")
+        Next
+        For Each t In {"gmLink", "tmpLink", "tmpLinkME2"}
+            OpenTable(t, 1, "Id", "Tab1", "Tab2", "Link1", "Link2", "Verbindung", "LinkTyp", "KeineLoeschWeitergabe", "Sortsequence")
+        Next
+        For Each t In {"Haltung", "tmpKarteiCtl_0_1_1_1"}
+            OpenTable(t, 1, "HID", "SchachtID", "Laenge")
+        Next
+        With Global.MapInfo.Application.EvalValues
+            .Item("tmpGT.col1 & ""@³"" & tmpGT.col2 & ""@³"" & tmpGT.col3 & ""@³"" & tmpGT.col4 & ""@³"" & tmpGT.col5 & ""@³"" & tmpGT.col6") = "Schacht@³Haltung@³1@³1,2@³@³0"
+            .Item(String.Join(" & ""@³"" & ", Enumerable.Range(1, 9).Select(Function(i) $"tmpGT.col{i}"))) = "7@³Schacht@³Haltung@³ID@³SchachtID@³Tabellen_Verbindung@³@³False@³1"
+            .Item("tmpGT.col1 & ""@³"" & tmpGT.col2 & ""@³"" & tmpGT.col3") = "H5@³1@³12.5"
+            ' the card's header: ID and Bezeichnung of the selected Schacht records
+            .Item("TableInfo(Schacht, 4)") = "4" : .Item("TableInfo(tmpKartei_0_1, 6)") = "F"
+            For Each c In {"ID", "Bezeichnung", "Saniert", "Material"}.Select(Function(n, i) (n, i + 1))
+                .Item($"ColumnInfo(Schacht,COL{c.Item2},1)") = c.Item1 : .Item($"ColumnInfo(Schacht,{c.Item1},1)") = c.Item1 : .Item($"ColumnInfo(tmpKartei_0_1,{c.Item1},2)") = CStr(c.Item2)
+            Next
+            .Item("tmpGT.col1 & ""@³"" & tmpGT.col2") = "1@³S1"
+        End With
+        Dim tabs As String() = Nothing, cells As String() = Nothing, errors As New List(Of String)
+        Dim r = RunCard028(Function(ep) ep.ShowMultiEditorKarteiPicker(CynoDor.Contracts.Gis.IGis.TableType.MapInfoTable, "Schacht"),
+                           Function(f)
+                               If TypeOf f IsNot CynoDor.Developer.Win.Dialogs.KarteiDlg Then errors.Add(f.GetType().Name) : Return True
+                               Dim box = AllControls(f).Single(Function(c) c.GetType().Name = "MultiEditorBox")
+                               tabs = AllControls(box).OfType(Of TabPage)().Select(Function(t) t.Text).ToArray()
+                               Dim grid = AllControls(box).OfType(Of CynoDor.Win.Controls.BaseGrid)().First(Function(g) g.DataSource IsNot Nothing)
+                               cells = grid.DataSource.Rows(0).ItemArray.Select(Function(v) CStr(v)).ToArray()
+                               Return True
+                           End Function)
+        Assert.Empty(errors)
+        Assert.Equal(1, r)
+        Assert.Contains("Do: SELECT * FROM Haltung WHERE Haltung.SchachtID IN (SELECT ID FROM tmpKarteiAkt_0_1 GROUP BY ID)   INTO tmpKarteiCtl_0_1_1_1 NOSELECT", Global.MapInfo.Application.Log)
+        Assert.Equal({"Haltung (1)"}, tabs)
+        Assert.Contains("H5", cells)
+    End Sub
+
+    ''' <summary>A table open in the stand-in MapInfo with these columns (text) and this many rows.</summary>
+    Private Shared Sub OpenTable(name As String, rows As Integer, ParamArray columns As String())
+        Dim t As New Global.MapInfo.StandInTable()
+        For Each c In columns
+            t.FieldList.Add(New Global.MapInfo.StandInField With {.Name = c, .Type = 1, .Width = 32})
+        Next
+        Global.MapInfo.Application.Tables(name) = t
+        With Global.MapInfo.Application.EvalValues
+            .Item($"TableInfo({name}, 4)") = CStr(columns.Length) : .Item($"TableInfo({name}, 8)") = CStr(rows) : .Item($"TableInfo({name}, 6)") = "F"
+            For i = 1 To columns.Length
+                .Item($"ColumnInfo({name},COL{i},1)") = columns(i - 1) : .Item($"ColumnInfo({name},COL{i},3)") = "1"
+                .Item($"ColumnInfo({name},{columns(i - 1)},1)") = columns(i - 1) : .Item($"ColumnInfo({name},{columns(i - 1)},2)") = CStr(i)
+            Next
+        End With
+    End Sub
+
 End Class
