@@ -198,10 +198,10 @@ Public Class Part032_Gis
     Public Sub SqlServerAndOracle_NameTheSessionsTempTablesAndQuoteAsTheirServerReads()
         Dim sql As New CynoDor.Gis.SQLServer.Data(New CynoDor.Data.SqlServer.SqlSettings("sqlhost", "kanal", "sa", "pw"), "s032")
         Dim ora As New CynoDor.Gis.Oracle.Data(New CynoDor.Data.Oracle.OraSettings("orahost/GIS", "scott", "tiger"), "s032")
-        sql.TableManager.AddBaseTable(New TableManager.TableInfo With {.Name = "Haltung", .Schema = "dbo", .DataGis = sql})
+        sql.TableManager.AddBaseTable(New TableManager.TableInfo With {.Name = "Rinne", .Schema = "dbo", .DataGis = sql})
 
-        Assert.Equal("[dbo].[Haltung]", sql.Table("Haltung", "dbo").NameSql)
-        Assert.False(sql.Table("Haltung", "dbo").Temporary)
+        Assert.Equal("[dbo].[Rinne]", sql.Table("Rinne", "dbo").NameSql)
+        Assert.False(sql.Table("Rinne", "dbo").Temporary)
         Dim temp = sql.Table("tmpSel", "dbo")
         Assert.Equal("[dbo].[tmpSel_s032]", temp.NameSql)
         Assert.True(temp.Temporary)

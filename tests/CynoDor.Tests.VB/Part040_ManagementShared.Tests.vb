@@ -23,6 +23,8 @@ Public Class Part040_ManagementSharedTests
     Public Sub New()
         Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", ConfigHome)
         Directory.CreateDirectory(_dir)
+        ' another class's tests may have made the one instance on their own INI folder
+        If Not ApplicationInfo.GetInfo.Ini.FileName.StartsWith(ConfigHome) Then GetType(ApplicationInfo).GetField("_applicationInfo", BindingFlags.NonPublic Or BindingFlags.Static).SetValue(Nothing, Nothing)
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose

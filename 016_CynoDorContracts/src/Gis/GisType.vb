@@ -119,9 +119,10 @@ Namespace Gis
 			Table = 106
 			Temp = 107
 			Gis = 108
-			NOKIS = 109
-			GIS4W = 111
-			GeoConsult = 112
+			' NOKIS names the file (MapInfo) table; GeoConsult To GIS4W spans the database tables
+			NOKIS = MapInfo
+			GIS4W = SQLite
+			GeoConsult = SQLServer
 		End Enum
 	End Class
 End Namespace

@@ -74,10 +74,10 @@ Namespace Data.Tables
       Base = 7
       <Description("überlappt")>
       Overlaps = 8
-        ' Link kinds the GIS layer (031/032) uses by these names (each its own query)
-        Tabellen_Verbindung = 100
-        Tabellarisch = 101
-        EqualValue = 102
+        ' Link kinds the GIS layer (031/032) uses by these names (each its own query; the attribute link "=" is Join in each layer's own name)
+        Tabellen_Verbindung = Join
+        Tabellarisch = Join
+        EqualValue = Join
         StrengGleich = 103
         Tabellen_Ueberlappung = 104
         Überlappen = 105
