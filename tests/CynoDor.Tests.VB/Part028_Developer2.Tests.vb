@@ -1,0 +1,184 @@
+Imports System.IO
+Imports System.Reflection
+Imports System.Windows.Forms
+Imports CynoDor.Contracts.Gis
+Imports CynoDor.Developer2
+
+''' <summary>
+''' 028's entry points as MapBasic reaches them (through 042's MapBasicEntryPoints where 042 joins them), on the MapInfo
+''' stand-ins and a .gcx made here. The project-management database (SQL Server) does not run here: the jobs that read
+''' it end there. The card's modal dialogs are closed by a timer.
+''' </summary>
+Public Class Part028_Developer2_EntryPoints
+    Inherits CardContextTests
+
+    ''' <summary>
+    ''' The selected Schacht record on the COM stand-in (025's fixture) under the program's context (ApplicationInfoWin),
+    ''' whose data layer then also talks to MapInfo through COM.
+    ''' </summary>
+    Private Shared Sub ProgramOnMapInfo()
+        Part025_Developer.MapInfoWithSelectedSchacht()
+        Dim program = CynoDor.ApplicationInfoWin.GetInfoWin
+        GetType(CynoDor.Gis.MapInfo.Common).GetField("_Mi", BindingFlags.NonPublic Or BindingFlags.Static).SetValue(Nothing, Nothing)
+        Dim com As New CynoDor.Gis.MapInfo.Data()
+    End Sub
+
+    ''' <summary>Runs the call while a timer closes each form it opens (onCard, when given, handles the card instead); gives what the forms showed.</summary>
+    Private Shared Function Run(Of T)(call_ As Func(Of T), shown As List(Of String), Optional onCard As Action(Of Form) = Nothing) As T
+        Using timer As New Timer With {.Interval = 200}
+            AddHandler timer.Tick, Sub()
+                                       For Each f In Application.OpenForms.Cast(Of Form)().ToList()
+                                           Dim texts As New List(Of String)
+                                           Dim walk As Action(Of Control) = Sub(c)
+                                                                                texts.Add(c.Text)
+                                                                                For Each cc As Control In c.Controls : walk(cc) : Next
+                                                                            End Sub
+                                           walk(f)
+                                           ' Mono's message box draws its text: it is read from the form.
+                                           texts.Add(TryCast(f.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)?.GetValue(f), String))
+                                           shown.Add(f.GetType().Name & ": " & String.Join("|", texts))
+                                           If onCard IsNot Nothing AndAlso f.GetType().Name = "KarteiDlg" Then onCard(f) Else f.Close()
+                                       Next
+                                   End Sub
+            timer.Start()
+            Return call_()
+        End Using
+    End Function
+
+    ''' <summary>A copy of the .gcx for the application ALKIS (the licence check passes ALKIS cards by its own rule).</summary>
+    Private Shared Function AlkisGcx() As String
+        Dim path = Part025_Developer.MakeGcx()
+        Dim alkis = IO.Path.Combine(IO.Path.GetDirectoryName(path), "ALKIS_" & IO.Path.GetFileName(path))
+        File.WriteAllText(alkis, File.ReadAllText(path).Replace("<Name>Kanal</Name>", "<Name>ALKIS</Name>"))
+        File.Delete(path)
+        Return alkis
+    End Function
+
+    <Fact>
+    Public Sub ShowDeveloperKarteiFromMI_AsMapBasicCallsIt_EndsAtTheManagementDatabase()
+        CynoDor.Project2.Globals.Init(New Global.MapInfo.Types.StandInMapInfoPro(), Nothing, Nothing)
+        ProgramOnMapInfo()
+        Dim path = Part025_Developer.MakeGcx()
+        Try
+            Dim shown As New List(Of String)
+            ' The group is looked up in the management database before the card opens; without it 042 gives -1.
+            Assert.Equal(-1, Run(Function() CynoDor.Project2.MapBasicEntryPoints.ShowDeveloperKartei("Kanal", path, Guid.NewGuid().ToString(), True, True), shown))
+            Assert.Contains(shown, Function(s) s.Contains("connectionString") AndAlso s.Contains("ShowDeveloperKarteiFromMI"))
+            Assert.DoesNotContain(shown, Function(s) s.StartsWith("KarteiDlg"))
+        Finally
+            File.Delete(path)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub ShowDeveloperKartei_OpensTheCardOnTheSelectedRecord()
+        ProgramOnMapInfo()
+        Dim path = AlkisGcx()
+        Try
+            Dim shown As New List(Of String)
+            Assert.Equal(1, Run(Function() New EntryPoints().ShowDeveloperKartei("ALKIS", path, True, IGis.TableType.Gis, "Schacht", New List(Of String)), shown))
+            Assert.Contains(shown, Function(s) s.StartsWith("KarteiDlg: ") AndAlso s.Contains("|S1|") AndAlso s.Contains("Beton"))
+            ' The card's temp tables are closed after the dialog.
+            Assert.Contains("Do: Close Table tmpKarteiAkt_0_1 Interactive", Global.MapInfo.Application.Log)
+        Finally
+            File.Delete(path)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub ShowDeveloperKartei_Gives600WhenTheCardAsksForTheMapBasicCard()
+        ProgramOnMapInfo()
+        Dim path = AlkisGcx()
+        Try
+            Dim shown As New List(Of String)
+            ' As the multi-editor box does for a table without usable configuration: the card closes and MapBasic shows its own.
+            ' (The card checks that its form was closed through DialogResult, which .NET's Close sets on a modal form and Mono's does not.)
+            Dim askMapBasic = Sub(card As Form)
+                                  card.DialogResult = DialogResult.Cancel
+                                  Dim bl = card.GetType().GetProperty("KarteiBL", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(card)
+                                  DirectCast(bl, CynoDor.Contracts.Developer.IKarteiBl).ShowMapBasicAutokartei()
+                              End Sub
+            Assert.Equal(600, Run(Function() New EntryPoints().ShowDeveloperKartei("ALKIS", path, True, IGis.TableType.Gis, "Schacht", New List(Of String)), shown, askMapBasic))
+        Finally
+            File.Delete(path)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub ShowDeveloperKartei_TheLicenceCheckStopsACardOfAnotherApplication()
+        ProgramOnMapInfo()
+        Dim path = Part025_Developer.MakeGcx()
+        Try
+            Dim shown As New List(Of String)
+            ' Kanal's licence is looked up in the management database, which does not run here: no card, 0.
+            Assert.Equal(0, Run(Function() New EntryPoints().ShowDeveloperKartei("Kanal", path, True, IGis.TableType.Gis, "Schacht", New List(Of String)), shown))
+            Assert.Contains(shown, Function(s) s.Contains("LicenseBL.CheckLicense"))
+            Assert.DoesNotContain(shown, Function(s) s.StartsWith("KarteiDlg"))
+        Finally
+            File.Delete(path)
+        End Try
+    End Sub
+
+    ''' <summary>The Gruppen row that relationen links to the selected table (the temp table tmpGruppen), or none.</summary>
+    Private Shared Sub Gruppe(cfgFile As String, Optional programm As String = Nothing)
+        Dim t As New Global.MapInfo.StandInTable()
+        For Each f In {("Gruppenname", 1S), ("CFG_Datei", 1S), ("Programm", 1S), ("UserStatus", 3S)}
+            t.FieldList.Add(New Global.MapInfo.StandInField With {.Name = f.Item1, .Type = f.Item2, .Width = 254})
+        Next
+        If cfgFile IsNot Nothing Then t.RowList.Add(New Dictionary(Of String, String) From {{"Gruppenname", "Liegenschaften"}, {"CFG_Datei", cfgFile}, {"Programm", programm}, {"UserStatus", "1"}})
+        Global.MapInfo.Application.Tables("tmpGruppen") = t
+        Global.MapInfo.Application.EvalValues("TableInfo(tmpGruppen, 6)") = "F"
+        Global.MapInfo.Application.EvalValues("TableInfo(tmpGruppen, 4)") = "4"
+        ' MapInfo's rows are read through the temp table tmpGT (the stand-in has one canned answer for it).
+        Global.MapInfo.Application.EvalValues("TableInfo(tmpRowCount ,8)") = t.RowList.Count.ToString()
+        If cfgFile IsNot Nothing Then Global.MapInfo.Application.EvalValues("tmpGT.col1 & ""@³"" & tmpGT.col2 & ""@³"" & tmpGT.col3 & ""@³"" & tmpGT.col4") = String.Join("@³", t.RowList(0).Values)
+    End Sub
+
+    <Fact>
+    Public Sub ShowAutoKartei_StartsTheCardOfTheGroupOfTheSelectedTable()
+        ProgramOnMapInfo()
+        Dim path = Part025_Developer.MakeGcx()
+        Try
+            Gruppe(path, "C:\Programme\CynoDor\Kanal.exe")
+            Dim shown As New List(Of String)
+            Run(Function()
+                    Call New EntryPoints().ShowAutoKartei()
+                    Return 0
+                End Function, shown)
+            Assert.Contains("Do: SELECT Gruppenname,CFG_Datei,Programm,UserStatus FROM Gruppen INTO tmpGruppen  WHERE Gruppen_id = (SELECT Gruppen_id FROM relationen WHERE relationen.Tabelle = ""Schacht"") NOSELECT", Global.MapInfo.Application.Log)
+            ' The group's configuration is started as a card of the application its program names; Kanal's licence is
+            ' looked up in the management database, so the start ends at the licence check.
+            Assert.Equal("Kanal", CynoDor.ApplicationInfoWin.GetInfoWin.AppName)
+            Assert.Contains(shown, Function(s) s.Contains("LicenseBL.CheckLicense"))
+            Assert.DoesNotContain(shown, Function(s) s.StartsWith("KarteiDlg"))
+        Finally
+            File.Delete(path)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub ShowAutoKartei_WithoutConfiguration_OpensTheMultiEditorPicker()
+        ProgramOnMapInfo()
+        Gruppe(Nothing)
+        Global.MapInfo.Application.Tables("tmpME") = New Global.MapInfo.StandInTable()
+        Global.MapInfo.Application.EvalValues("TableInfo(tmpME, 6)") = "F"
+        Dim shown As New List(Of String)
+        Dim ex = Run(Function() Record.Exception(Sub() Call New EntryPoints().ShowAutoKartei()), shown)
+        ' The picker looks for the multi-editor rows of the table; there are none here.
+        Assert.Contains("Do: SELECT * FROM gmMultieditor WHERE Bezug = ""Schacht"" INTO tmpME NOSELECT", Global.MapInfo.Application.Log)
+        Assert.IsType(Of CynoDor.Shared.Error.InfoException)(ex)
+        Assert.Contains("Schacht", ex.Message)
+    End Sub
+
+    <Fact>
+    Public Sub CommitTableOrGroup_AsMapBasicCallsIt_EndsAtTheManagementDatabase()
+        CynoDor.Project2.Globals.Init(New Global.MapInfo.Types.StandInMapInfoPro(), Nothing, Nothing)
+        ProgramOnMapInfo()
+        Dim shown As New List(Of String)
+        ' The table (and its group's AutoCommit) are read from the management database: without it nothing is committed.
+        Assert.False(Run(Function() CynoDor.Project2.MapBasicEntryPoints.CommitTableOrGroup(Guid.NewGuid().ToString()), shown))
+        Assert.Contains(shown, Function(s) s.Contains("connectionString") AndAlso s.Contains("CommitTableOrGroup"))
+        Assert.DoesNotContain(Global.MapInfo.Application.Log, Function(l) l.Contains("COMMIT"))
+    End Sub
+
+End Class
