@@ -181,4 +181,94 @@ Public Class Part028_Developer2_EntryPoints
         Assert.DoesNotContain(Global.MapInfo.Application.Log, Function(l) l.Contains("COMMIT"))
     End Sub
 
+    <Fact>
+    Public Sub ExecutePlugInFunction_FindsTheConfigurationUnderTheApplicationPathAndRunsThePlugIn()
+        ProgramOnMapInfo()
+        Dim path = Part025_Developer.MakeGcx()
+        File.WriteAllText(path, File.ReadAllText(path).Replace("<Name>Kanal</Name>", "<Name>Kanal</Name><PlugIn>Kanal</PlugIn>"))
+        ' The card is set up on level 1: its temp tables are those of level 1.
+        For Each level0 In Global.MapInfo.Application.EvalValues.Where(Function(e) e.Key.Contains("_0_1")).ToList()
+            Global.MapInfo.Application.EvalValues(level0.Key.Replace("_0_1", "_1_1")) = level0.Value
+        Next
+        Global.MapInfo.Application.Tables("tmpKartei_1_1") = Global.MapInfo.Application.Tables("Schacht")
+        Global.MapInfo.Application.Tables("tmpKarteiAkt_1_1") = Global.MapInfo.Application.Tables("Schacht")
+        Try
+            Dim shown As New List(Of String)
+            Run(Function()
+                    Call New EntryPoints().ExecutePlugInFunction("Kanal", IO.Path.GetDirectoryName(path), IO.Path.GetFileName(path), "Strangverfolgung")
+                    Return 0
+                End Function, shown)
+            ' The card the plug-in works on is set up on the selected record, without a dialog.
+            Assert.Empty(shown)
+            Assert.Contains("Do: FETCH First FROM Selection SELECT * FROM Selection INTO tmpKartei_1_1 NOSELECT", Global.MapInfo.Application.Log)
+        Finally
+            File.Delete(path)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub DeleteLinkedData_DeletesTheLinkedRowsThenTheSelectedOnesAndCommitsBoth()
+        ProgramOnMapInfo()
+        Dim path = Part025_Developer.MakeGcx()
+        File.WriteAllText(path, File.ReadAllText(path).Replace("</Application>", "</Application><Link><Id>1</Id><Tab1>Schacht</Tab1><Tab2>Haltung</Tab2><Link1>ID</Link1><Link2>SchachtID</Link2><Verbindung>Tabellen_Verbindung</Verbindung><KeineLoeschWeitergabe>False</KeineLoeschWeitergabe></Link>"))
+        With Global.MapInfo.Application.EvalValues
+            .Add("TableInfo(Haltung, 6)", "F") : .Add("TableInfo(tmpDelete1, 8)", "2") : .Add("TableInfo(Query1, 8)", "1")
+        End With
+        Try
+            Dim shown As New List(Of String)
+            Dim deleted = Run(Function() New EntryPoints().DeleteLinkedData("Kanal", IO.Path.GetDirectoryName(path), path, "Schacht", "Query1", True), shown)
+            Assert.True(deleted)
+            Dim sent = Global.MapInfo.Application.Log.Where(Function(l) l.StartsWith("Do: ") AndAlso Not l.Contains("PROGRESSBARS")).ToList()
+            Assert.Equal({"Do: SELECT * FROM Haltung WHERE Haltung.SchachtID IN (SELECT ID FROM Query1 GROUP BY ID)   INTO tmpDelete1 NOSELECT",
+                          "Do: DELETE FROM tmpDelete1", "Do: DELETE FROM Query1", "Do: COMMIT Table Haltung Interactive", "Do: COMMIT Table Schacht Interactive"},
+                         sent.Skip(sent.FindIndex(Function(l) l.Contains("INTO tmpDelete1"))))
+        Finally
+            File.Delete(path)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub GetSqlQueryColumns_GivesTheColumnsTheManagementKeepsForTheTable()
+        ProgramOnMapInfo()
+        Assert.Equal("*", EntryPoints.GetSqlQueryColumns("Schacht", True))
+        Dim grp = CynoDor.Project.ManagementData.Group.CreateGroup(Guid.NewGuid(), "Kanal", 1)
+        Dim tbl = CynoDor.Project.ManagementData.Table.CreateTable(Guid.NewGuid(), "Schacht", 1)
+        For Each c In {"ID", "Bezeichnung"}.Select(Function(n, i) (n, i))
+            tbl.ColumnInfo.Add(CynoDor.Project.ManagementData.ColumnInfo.CreateColumnInfo(Guid.NewGuid(), c.n, c.n, "System.String", "char", c.i))
+        Next
+        grp.Table.Add(tbl)
+        CynoDor.Project.Management.Shared.ApplicationInfo.GetInfo.Groups.Add(grp)
+        Assert.Equal("ID,Bezeichnung", EntryPoints.GetSqlQueryColumns("Schacht", True))
+    End Sub
+
+    <Fact>
+    Public Sub OpenOrRefreshTableInMi_OpensTheTableInMapInfoUnderItsNewName()
+        ProgramOnMapInfo()
+        Dim tab = IO.Path.Combine(IO.Path.GetTempPath(), "SchachtMi.TAB")
+        Assert.True(EntryPoints.OpenOrRefreshTableInMi("Schacht", "SchachtMi", "Select * From Schacht", tab))
+        ' Schacht is a MapInfo table: the file at destTablePath is opened under the new name.
+        Assert.Equal($"Do: open table ""{tab}"" as ""SchachtMi"" interactive", Global.MapInfo.Application.Log.Last())
+    End Sub
+
+    <Fact>
+    Public Sub DoSql_RunsTheMacroSqlOnTheDatabaseOfTheTable()
+        ProgramOnMapInfo()
+        Dim env = Function(n As String, v As String) If(String.IsNullOrEmpty(Environment.GetEnvironmentVariable(n)), v, Environment.GetEnvironmentVariable(n))
+        Dim pg As New CynoDor.Gis.PostGis.Data(New CynoDor.Data.PostgreSQL.PgSettings(env("PGHOST", "127.0.0.1"), Integer.Parse(env("PGPORT", "5432")),
+            env("PGUSER", "cynodor"), env("PGPASSWORD", "cynodor"), env("PGDATABASE", "cynodor_test"), "public"), "s028")
+        Dim name = "t028d" & Guid.NewGuid().ToString("N").Substring(0, 6)
+        pg.Execute($"CREATE TABLE public.{name} (id integer PRIMARY KEY, name varchar(20))")
+        Try
+            pg.Execute($"INSERT INTO public.{name} VALUES (1, 'alt'), (2, 'alt')")
+            CynoDor.ApplicationInfoWin.GetInfoWin.MixDataGis.TableManager.AddBaseTable(New CynoDor.Gis.TableManager.TableInfo With {.Name = name, .Schema = "public", .DataGis = pg})
+            Dim shown As New List(Of String)
+            Dim done = Run(Function() EntryPoints.DoSql($"Update {{{name}}} Set [name] = 'neu' Where [id] = 2", "", False, False, False), shown)
+            Assert.True(done)
+            Assert.Equal("neu", pg.ExecuteScalar($"SELECT name FROM public.{name} WHERE id = 2"))
+            Assert.Equal("alt", pg.ExecuteScalar($"SELECT name FROM public.{name} WHERE id = 1"))
+        Finally
+            pg.Execute($"DROP TABLE IF EXISTS public.{name}")
+        End Try
+    End Sub
+
 End Class
