@@ -25,9 +25,10 @@ Public Class Part028_Developer2_EntryPoints
 
     ''' <summary>Runs the call while a timer closes each form it opens (onCard, when given, handles the card instead); gives what the forms showed.</summary>
     Private Shared Function Run(Of T)(call_ As Func(Of T), shown As List(Of String), Optional onCard As Action(Of Form) = Nothing) As T
+        Dim before = Application.OpenForms.Cast(Of Form)().ToList()
         Using timer As New Timer With {.Interval = 200}
             AddHandler timer.Tick, Sub()
-                                       For Each f In Application.OpenForms.Cast(Of Form)().ToList()
+                                       For Each f In Application.OpenForms.Cast(Of Form)().Except(before).ToList()
                                            Dim texts As New List(Of String)
                                            Dim walk As Action(Of Control) = Sub(c)
                                                                                 texts.Add(c.Text)
@@ -210,17 +211,17 @@ Public Class Part028_Developer2_EntryPoints
     Public Sub DeleteLinkedData_DeletesTheLinkedRowsThenTheSelectedOnesAndCommitsBoth()
         ProgramOnMapInfo()
         Dim path = Part025_Developer.MakeGcx()
-        File.WriteAllText(path, File.ReadAllText(path).Replace("</Application>", "</Application><Link><Id>1</Id><Tab1>Schacht</Tab1><Tab2>Haltung</Tab2><Link1>ID</Link1><Link2>SchachtID</Link2><Verbindung>Tabellen_Verbindung</Verbindung><KeineLoeschWeitergabe>False</KeineLoeschWeitergabe></Link>"))
+        File.WriteAllText(path, File.ReadAllText(path).Replace("</Application>", "</Application><Link><Id>1</Id><Tab1>Schacht</Tab1><Tab2>Anschluss</Tab2><Link1>ID</Link1><Link2>SchachtID</Link2><Verbindung>Tabellen_Verbindung</Verbindung><KeineLoeschWeitergabe>False</KeineLoeschWeitergabe></Link>"))
         With Global.MapInfo.Application.EvalValues
-            .Add("TableInfo(Haltung, 6)", "F") : .Add("TableInfo(tmpDelete1, 8)", "2") : .Add("TableInfo(Query1, 8)", "1")
+            .Add("TableInfo(Anschluss, 6)", "F") : .Add("TableInfo(tmpDelete1, 8)", "2") : .Add("TableInfo(Query1, 8)", "1")
         End With
         Try
             Dim shown As New List(Of String)
             Dim deleted = Run(Function() New EntryPoints().DeleteLinkedData("Kanal", IO.Path.GetDirectoryName(path), path, "Schacht", "Query1", True), shown)
-            Assert.True(deleted)
+            Assert.True(deleted, String.Join(Environment.NewLine, shown))
             Dim sent = Global.MapInfo.Application.Log.Where(Function(l) l.StartsWith("Do: ") AndAlso Not l.Contains("PROGRESSBARS")).ToList()
-            Assert.Equal({"Do: SELECT * FROM Haltung WHERE Haltung.SchachtID IN (SELECT ID FROM Query1 GROUP BY ID)   INTO tmpDelete1 NOSELECT",
-                          "Do: DELETE FROM tmpDelete1", "Do: DELETE FROM Query1", "Do: COMMIT Table Haltung Interactive", "Do: COMMIT Table Schacht Interactive"},
+            Assert.Equal({"Do: SELECT * FROM Anschluss WHERE Anschluss.SchachtID IN (SELECT ID FROM Query1 GROUP BY ID)   INTO tmpDelete1 NOSELECT",
+                          "Do: DELETE FROM tmpDelete1", "Do: DELETE FROM Query1", "Do: COMMIT Table Anschluss Interactive", "Do: COMMIT Table Schacht Interactive"},
                          sent.Skip(sent.FindIndex(Function(l) l.Contains("INTO tmpDelete1"))))
         Finally
             File.Delete(path)
