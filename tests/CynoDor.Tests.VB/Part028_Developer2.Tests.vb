@@ -183,7 +183,7 @@ Public Class Part028_Developer2_EntryPoints
     End Sub
 
     <Fact>
-    Public Sub ExecutePlugInFunction_FindsTheConfigurationUnderTheApplicationPathAndRunsThePlugIn()
+    Public Sub ExecutePlugInFunction_FindsTheConfigurationUnderTheApplicationPathAndSetsUpTheCardForThePlugIn()
         ProgramOnMapInfo()
         Dim path = Part025_Developer.MakeGcx()
         File.WriteAllText(path, File.ReadAllText(path).Replace("<Name>Kanal</Name>", "<Name>Kanal</Name><PlugIn>Kanal</PlugIn>"))
@@ -264,7 +264,7 @@ Public Class Part028_Developer2_EntryPoints
             CynoDor.ApplicationInfoWin.GetInfoWin.MixDataGis.TableManager.AddBaseTable(New CynoDor.Gis.TableManager.TableInfo With {.Name = name, .Schema = "public", .DataGis = pg})
             Dim shown As New List(Of String)
             Dim done = Run(Function() EntryPoints.DoSql($"Update {{{name}}} Set [name] = 'neu' Where [id] = 2", "", False, False, False), shown)
-            Assert.True(done)
+            Assert.True(done, String.Join(Environment.NewLine, shown))
             Assert.Equal("neu", pg.ExecuteScalar($"SELECT name FROM public.{name} WHERE id = 2"))
             Assert.Equal("alt", pg.ExecuteScalar($"SELECT name FROM public.{name} WHERE id = 1"))
         Finally
