@@ -136,22 +136,25 @@ Public Class Part028_Developer2_EntryPoints
     End Sub
 
     <Fact>
-    Public Sub ShowAutoKartei_StartsTheCardOfTheGroupOfTheSelectedTable()
+    Public Sub ShowAutoKartei_OpensTheCardOfTheGroupOfTheSelectedTable()
         ProgramOnMapInfo()
-        Dim path = Part025_Developer.MakeGcx()
+        ' Schacht with a fifth column: the stand-in's one canned answer per column count keeps its record apart from the Gruppen row.
+        Global.MapInfo.Application.Tables("Schacht").FieldList.Add(New Global.MapInfo.StandInField With {.Name = "Tiefe", .Type = 8, .Width = 8})
+        With Global.MapInfo.Application.EvalValues
+            .Item("TableInfo(tmpKarteiAkt_0_1, 4)") = "5" : .Item("ColumnInfo(tmpKarteiAkt_0_1,COL5,1)") = "Tiefe"
+            .Item("tmpGT.col1 & ""@³"" & tmpGT.col2 & ""@³"" & tmpGT.col3 & ""@³"" & tmpGT.col4 & ""@³"" & tmpGT.col5") = "1@³S1@³T@³Beton@³2.5"
+        End With
+        Dim path = AlkisGcx()
         Try
-            Gruppe(path, "C:\Programme\CynoDor\Kanal.exe")
+            Gruppe(path, "C:\Programme\CynoDor\Alkis.exe")
             Dim shown As New List(Of String)
             Run(Function()
                     Call New EntryPoints().ShowAutoKartei()
                     Return 0
                 End Function, shown)
             Assert.Contains("Do: SELECT Gruppenname,CFG_Datei,Programm,UserStatus FROM Gruppen INTO tmpGruppen  WHERE Gruppen_id = (SELECT Gruppen_id FROM relationen WHERE relationen.Tabelle = ""Schacht"") NOSELECT", Global.MapInfo.Application.Log)
-            ' The group's configuration is started as a card of the application its program names; Kanal's licence is
-            ' looked up in the management database, so the start ends at the licence check.
-            Assert.Equal("Kanal", CynoDor.ApplicationInfoWin.GetInfoWin.AppName)
-            Assert.Contains(shown, Function(s) s.Contains("LicenseBL.CheckLicense"))
-            Assert.DoesNotContain(shown, Function(s) s.StartsWith("KarteiDlg"))
+            Assert.Equal("ALKIS", CynoDor.ApplicationInfoWin.GetInfoWin.AppName)
+            Assert.Contains(shown, Function(s) s.StartsWith("KarteiDlg: ") AndAlso s.Contains("|S1|") AndAlso s.Contains("Beton"))
         Finally
             File.Delete(path)
         End Try
