@@ -552,6 +552,15 @@ Public Class Gcf
         Return resultList
     End Function
 
+    ''' <summary>
+    ''' Alle MetaRelationen-Einträge mit diesem Key und Value (die Synchronisation fragt so ihre SyncType-Tabellen ab); Nothing, wenn keiner passt.
+    ''' </summary>
+    Public Function GetMetaRelationenInfosByKeysValues(key As String, value As String) As GcfMetaRelationenInfo()
+        Dim view As DataView = GetViewByFilter(Subjects.MetaRelationen, String.Format("{0}= {1} And {2} = {3} ", "Key", Tools.HQ(key), "Value", Tools.HQ(value)))
+        If view.IsNull OrElse view.Count = 0 Then Return Nothing
+        Return view.Cast(Of DataRowView).Select(Function(rowVw) New GcfMetaRelationenInfo(rowVw.Row)).ToArray
+    End Function
+
     Public Function GetMetaRelationenInfo(table As String, key As String) As GcfMetaRelationenInfo
         Dim row As DataRow = GetRowByFilter(Subjects.MetaRelationen, String.Format("{0} = {1} AND {2} = {3}", "Table", Tools.HQ(table), "Key", Tools.HQ(key)))
         If row IsNot Nothing Then

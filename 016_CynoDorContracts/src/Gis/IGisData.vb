@@ -130,6 +130,8 @@ Namespace Gis
             USEREDIT = 7
             ' Name 042 (CynoDor.Project2, config tables) uses: marks the current config table
             CurrentConfig = 8
+            ' Name the synchronisation (026 SynchronisationsBL) uses
+            INSYSTEM = 1
         End Enum
 
         Structure CreateTempTableLinkCols

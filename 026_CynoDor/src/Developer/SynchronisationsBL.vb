@@ -8,9 +8,8 @@ Imports CynoDor.Contracts.Data
 Imports CynoDor.Contracts.Data.Tables
 Imports CynoDor.Contracts.Developer
 Imports CynoDor.Contracts.Gis
-Imports CynoDor.Contracts.Gis.IGisData
 Imports CynoDor.Data
-Imports CynoDor.Data.Tables.Gcf
+Imports CynoDor.Project.ManagementData.Config.Tables
 Imports CynoDor.Data.Tables.GisMiMeta
 Imports CynoDor.Data.Tables.User
 Imports CynoDor.Data.Tables.User.Syncronisationsverwaltung
@@ -18,7 +17,7 @@ Imports CynoDor.Resources.Resources
 Imports CynoDor.Data.DataTools
 Imports CynoDor.Shared.Error
 
-Namespace Developer
+Namespace Global.CynoDor.Developer
     Public Class SynchronisationsBL
         Inherits SynchronisationsBaseBL
 
@@ -32,7 +31,7 @@ Namespace Developer
         Private ReadOnly _allBaseTablesAllLayers As Dictionary(Of String, TabellenInfo) = New Dictionary(Of String, TabellenInfo)
         Private WithEvents _linkedTables As LinkedTables
         Private _protocolFile As StreamWriter
-        Private _linkBL As Link
+        Private _linkBL As GcfLink
         Private _gcf As Gcf
         Private _dataGis As IGisData
         Private _startTable As String
@@ -152,7 +151,7 @@ Namespace Developer
             End If
 
             'Linklisten prüfen
-            Dim cntrNfos() As GcfControlInfo = _gcf.GetControlInfosByTyp(GcfControlInfo.ControlTypen.LinkBox.ToString)
+            Dim cntrNfos As List(Of IGcfControlInfo) = _gcf.GetControlInfosByTyp(Gcf.CTL_LINKBOX)
             If cntrNfos IsNot Nothing Then
                 For Each ci As GcfControlInfo In cntrNfos
                     Dim linkIdStr As String = ci.GetFunktionItemValue(IGcfControlInfo.ItemNameEnum.LinkId)
@@ -172,10 +171,10 @@ Namespace Developer
                 Next
             End If
 
-            cntrNfos = _gcf.GetControlInfosByTyp(GcfControlInfo.ControlTypen.DropTable.ToString)
+            cntrNfos = _gcf.GetControlInfosByTyp(Gcf.CTL_DROPTABLE)
             If Not cntrNfos Is Nothing Then
                 For Each ctrNfo As GcfControlInfo In cntrNfos
-                    Dim nachschlagetab = ctrNfo.GetFunktionItemValue(IGcfControlInfo.ItemNameEnum.DropTable)
+                    Dim nachschlagetab = ctrNfo.GetFunktionItemValue(IGcfControlInfo.ItemNameEnum.ListTable)
                     If Not tabellenListe.Contains(nachschlagetab) Then
                         tabellenListe.Add(nachschlagetab)
                     End If
@@ -294,7 +293,7 @@ Namespace Developer
                             msg = WRN_0118
                             Return False
                         End If
-                        _dataGis.Table(tableName).Columns.Add(LinkedTables.GetColNameAuftragsId, IGisData.ITable.IColumn.ColDataType.Numerical, 0, 0, True)
+                        _dataGis.Table(tableName).Columns.Add(LinkedTables.GetColNameAuftragsId, IGisData.ITable.IColumn.ColDataType.Integer, 0, 0, True)
                         userChanged = True
                         ' The column is checked again after adding it. If it is still missing,
                         ' cancel is set so Initialize appends WRN_0063.
@@ -491,7 +490,7 @@ Namespace Developer
 
         Private Function ExportMarkierteDaten(auftragsId As Integer, pfadListe As Dictionary(Of String, String), ByRef msg As String, statusSetter As StatusSetterDelegate) As Boolean
             Dim successOrganismus As Boolean = False
-            Dim tempTable As ITable = _dataGis.Table("tmpExport")
+            Dim tempTable As IGisData.ITable = _dataGis.Table("tmpExport")
             Try
                 For Each tblInfo In _allBaseTablesAllLayers.Values
                     Dim tableName As String = tblInfo.Name
@@ -1099,7 +1098,7 @@ Namespace Developer
 
                         ' A blank key is 0 for numeric types and an empty string for all others.
                         Select Case type
-                            Case IGisData.ITable.IColumn.ColDataType.Numerical, IGisData.ITable.IColumn.ColDataType.Float, IGisData.ITable.IColumn.ColDataType.ChoosenValues, IGisData.ITable.IColumn.ColDataType.Decimal
+                            Case IGisData.ITable.IColumn.ColDataType.Integer, IGisData.ITable.IColumn.ColDataType.Float, IGisData.ITable.IColumn.ColDataType.caDtSmallInteger, IGisData.ITable.IColumn.ColDataType.Decimal
                                 sql = $"SELECT * FROM {aliasTable} WHERE {primaryKey} = {0} INTO {"tmpPreSelect"} NOSELECT"
                             Case Else
                                 sql = $"SELECT * FROM {aliasTable} WHERE {primaryKey} = {mi.HandleQuotes("")} INTO {"tmpPreSelect"} NOSELECT"
@@ -1109,7 +1108,7 @@ Namespace Developer
 
                         If _dataGis.Table("tmpPreSelect").Rows.Count > 0 Then
                             Select Case type
-                                Case IGisData.ITable.IColumn.ColDataType.Numerical, IGisData.ITable.IColumn.ColDataType.Float, IGisData.ITable.IColumn.ColDataType.ChoosenValues, IGisData.ITable.IColumn.ColDataType.Decimal
+                                Case IGisData.ITable.IColumn.ColDataType.Integer, IGisData.ITable.IColumn.ColDataType.Float, IGisData.ITable.IColumn.ColDataType.caDtSmallInteger, IGisData.ITable.IColumn.ColDataType.Decimal
                                     ' On import, blank numeric keys are numbered on from the live
                                     ' maximum: with a maximum of 120 and three blank rows they
                                     ' become 121, 122 and 123. On export they fail the check
@@ -1148,7 +1147,7 @@ Namespace Developer
                         ' handled above.
                         Dim doNotSelectZeroWhere As String = ""
                         Select Case type
-                            Case IGisData.ITable.IColumn.ColDataType.Numerical, IGisData.ITable.IColumn.ColDataType.Float, IGisData.ITable.IColumn.ColDataType.ChoosenValues, IGisData.ITable.IColumn.ColDataType.Decimal
+                            Case IGisData.ITable.IColumn.ColDataType.Integer, IGisData.ITable.IColumn.ColDataType.Float, IGisData.ITable.IColumn.ColDataType.caDtSmallInteger, IGisData.ITable.IColumn.ColDataType.Decimal
                                 doNotSelectZeroWhere = " and Col2 <> 0 "
                         End Select
                         mi.Mido($"select col2 from tmpPreSelect where col1 > 1 {doNotSelectZeroWhere}  into tmpPreSelect2 Noselect")
@@ -1207,7 +1206,7 @@ Namespace Developer
                                     Dim fldType As IGisData.ITable.IColumn.ColDataType = _dataGis.Table(tableName).Column(col).DataTyp
                                     Dim schluesselArray As ArrayList = _dataGis.Table("TmpSchluesselcheck").Column(col).GetValueList()
                                     Select Case fldType
-                                        Case IGisData.ITable.IColumn.ColDataType.Numerical, IGisData.ITable.IColumn.ColDataType.Float, IGisData.ITable.IColumn.ColDataType.ChoosenValues, IGisData.ITable.IColumn.ColDataType.Decimal
+                                        Case IGisData.ITable.IColumn.ColDataType.Integer, IGisData.ITable.IColumn.ColDataType.Float, IGisData.ITable.IColumn.ColDataType.caDtSmallInteger, IGisData.ITable.IColumn.ColDataType.Decimal
                                             'Löschung zulassen > zielschlüssel wird in nächsten abfragen auf eigd. gesetzt
                                             If KorrigiereNummerischeSpalten(msg, tableName, col, tableNameList, schluesselArray) = False Then
                                                 boolResult = False
@@ -1535,7 +1534,7 @@ Namespace Developer
 
 #Disable Warning BC42105 ' Die Funktion erzeugt nicht an allen Steuerelementspfaden einen Wert
         Private Function VerwerfeExportId(auftragsId As Integer, ByRef msg As String) As Boolean
-            Dim tempTable As ITable = _dataGis.Table("tmpExport")
+            Dim tempTable As IGisData.ITable = _dataGis.Table("tmpExport")
             Try
                 Dim where2 As String = $"{LinkedTables.GetColNameAuftragsId} = {auftragsId}"
 
@@ -1584,13 +1583,13 @@ Namespace Developer
             ''' including the children built through the private constructor, so building a second
             ''' tree replaces them for the first one too.
             ''' </summary>
-            Private Shared _linkBL As Link
+            Private Shared _linkBL As GcfLink
             Private Shared _dataGis As IGisData
             Private _columnTable As ColumnInfo
             Private ReadOnly _updateCol As List(Of ColumnUpdate) = New List(Of ColumnUpdate)
             Private Shared _tableList As Dictionary(Of String, ImportTableInfos)
 
-            Friend Sub New(baseTable As String, ByRef column As String, ByRef linkbl As Link, ByRef gis As IGisData, tableList As Dictionary(Of String, ImportTableInfos))
+            Friend Sub New(baseTable As String, ByRef column As String, ByRef linkbl As GcfLink, ByRef gis As IGisData, tableList As Dictionary(Of String, ImportTableInfos))
                 _linkBL = linkbl
                 _dataGis = gis
                 _tableList = tableList

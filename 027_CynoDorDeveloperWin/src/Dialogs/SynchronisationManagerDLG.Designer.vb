@@ -69,7 +69,7 @@ Partial Class SynchronisationManagerDLG
         'btnHelp
         '
         resources.ApplyResources(Me.btnHelp, "btnHelp")
-        Appearance2.Image = CType(CynoDor.Win.Controls.PictureButton.PicIndex.Fragezeichen, Object)
+        Appearance2.Image = CType(CynoDor.Win.Controls.PictureButton.PicIndex.Help, Object)
         Me.btnHelp.Appearance = Appearance2
         Me.btnHelp.HelpDirectory = ""
         Me.btnHelp.HelpFileName = Nothing
@@ -77,7 +77,7 @@ Partial Class SynchronisationManagerDLG
         Me.btnHelp.Name = "btnHelp"
         Me.btnHelp.Padding = New System.Drawing.Size(1, 0)
         Me.btnHelp.ShowFocusRect = False
-        Me.btnHelp.StandardImage = CynoDor.Win.Controls.PictureButton.PicIndex.Fragezeichen
+        Me.btnHelp.StandardImage = CynoDor.Win.Controls.PictureButton.PicIndex.Help
         Me.btnHelp.TopicID = 20043
         resources.ApplyResources(UltraToolTipInfo1, "UltraToolTipInfo1")
         Me.UltraToolTipManager.SetUltraToolTip(Me.btnHelp, UltraToolTipInfo1)

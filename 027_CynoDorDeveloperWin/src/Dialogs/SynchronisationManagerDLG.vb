@@ -92,7 +92,7 @@ Public Class SynchronisationManagerDLG
 
         If CreateEnabled Then
             Dim errMsg As String = ""
-            Dim UserDefPath As String = CynoDor.ApplicationInfoDev.GetInfo.ProjektManagementDataStoreBL.GetUser(user).GetUserMetaDataValue(CynoDor.Project.ManagementData.UserMetaDataKey.Sync_SyncPath)
+            Dim UserDefPath As String = CynoDor.ApplicationInfoDev.GetInfo.ProjektManagementDataStoreBL.GetUser(user).GetUserMetaDataValue(CynoDor.Project.ManagementData.UserMetaDataKey.SyncExportPath)
 
             ' The folder can be chosen only when the user has no stored sync path. A stored path
             ' always wins over the group default.

@@ -2,7 +2,7 @@ Option Explicit On
 Imports CynoDor.Shared
 Imports CynoDor.Data.ADO
 
-Namespace Data.Tables.User
+Namespace Global.CynoDor.Data.Tables.User
     ''' <summary>
     ''' Klasse um Pfade aus Tabelle 'Pfade' zu verwalten.
     ''' </summary>

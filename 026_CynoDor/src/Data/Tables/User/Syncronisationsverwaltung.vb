@@ -6,7 +6,7 @@ Imports CynoDor.Data.ADO
 Imports CynoDor.Data.SqlServer
 Imports System.IO
 
-Namespace Data.Tables.User
+Namespace Global.CynoDor.Data.Tables.User
     ''' <summary>
     ''' Hier werden Einträge zu den Synchronisationsaufträgen getracket
     ''' </summary>
@@ -28,6 +28,18 @@ Namespace Data.Tables.User
         Public Const ColGruppe As String = "Group"
         Public Const ColUsername As String = "UserName"
         Public Const ColImportDatum As String = "ImportDate"
+
+        'Spaltennamen, wie sie das Grid des Synchronisationsmanagers (SynchronControl) anspricht
+        Public NotInheritable Class ColNames
+            Public Const SyncID As String = ColAuftragsnr
+            Public Const ExportDate As String = ColExportDatum
+            Public Const ExportTime As String = ColExportZeit
+            Public Const Folder As String = ColVerzeichnis
+            Public Const Description As String = ColBeschreibung
+            Public Const Group As String = ColGruppe
+            Public Const UserName As String = ColUsername
+            Public Const ImportDate As String = ColImportDatum
+        End Class
 
 #End Region
 
@@ -188,7 +200,7 @@ Namespace Data.Tables.User
         End Function
 
         Private Function GetSyncDb() As Contracts.Data.IDatabase
-            Return New SqlDatabase(DirectCast(ApplicationInfoDev.GetInfo.DbConfig(False), CynoDor.Project.Management.Shared.Serializer.SqlServer).ToSqlServerSettings)
+            Return New SqlDatabase(DirectCast(ApplicationInfoDev.GetInfo.DbConfig, CynoDor.Project.Management.Shared.Serializer.SqlServer).ToSqlServerSettings)
         End Function
 
         Friend Function GetSyncManagerRowBySyncId(ByVal syncId As Long) As SyncManagerRow
