@@ -410,6 +410,9 @@ namespace Infragistics.Win.UltraWinGrid
         public bool LockedWidth { get => Column.Resizable == DataGridViewTriState.False; set => Column.Resizable = value ? DataGridViewTriState.False : DataGridViewTriState.NotSet; }
         public ColumnStyle Style { get; set; }
         public ButtonDisplayStyle ButtonDisplayStyle { get; set; }
+        // the sync manager (027 SynchronControl): only AllowEdit lets the cells be typed in
+        private Activation _cellActivation;
+        public Activation CellActivation { get => _cellActivation; set { _cellActivation = value; Column.ReadOnly = value != Activation.AllowEdit; } }
         private readonly UltraGrid _grid;
         internal readonly DataGridViewColumn Column;
         private Appearance _cellAppearance;

@@ -97,6 +97,15 @@ Namespace Global.CynoDor
         End Function
 
         ''' <summary>
+        ''' The configuration's synchronisation start table (MetaRelationen key Synchronisation = True); Nothing when none.
+        ''' </summary>
+        Public Function GetSyncStartTable(gcf As CynoDor.Developer.Gcf) As String
+            Dim tables = gcf.GetMetaRelationenTablesByKeyValue(CynoDor.Project.ManagementData.Config.GcfMetaRelationenInfo.Keys.Synchronisation, True)
+            If tables.Count > 1 Then Throw New Exception(AppName & ": In der gcf sind mehrere Synchronisations-Starttabellen konfiguriert!")
+            Return tables.FirstOrDefault()
+        End Function
+
+        ''' <summary>
         ''' User status of the table: 1 = full rights, 3 and more = read only.
         ''' </summary>
         Public Function GetUserStatus(tableName As String) As Integer

@@ -76,15 +76,67 @@ Namespace Global.CynoDor
         End Function
 
         ''' <summary>
-        ''' The synchronisation manager (026 SynchronisationsBL, 027 SynchronisationManagerDLG) is written against the
-        ''' older Access GCF model and is not part of this build.
+        ''' The synchronisation manager over the project's groups (MapInfo table Gruppen): the group of the selected table
+        ''' may export; each group's open package is the SyncID in its configuration's sync start table.
         ''' </summary>
         Public Function ShowSyncManager() As Integer
-            Throw New NotImplementedException("Der Synchronisationsmanager ist in dieser Version nicht enthalten.")
+            Dim gruppen As DataTable = DataGis.Table("Gruppen").GetDataTable()
+            Dim gruppenSyncIdStarttable As New Dictionary(Of String, Long)
+            For Each row As DataRow In gruppen.Rows
+                Dim cfgFile As String = GetGcfPath(CynoDor.Data.DataTools.GetTrimmedRecValueS(row, "CFG_Datei"))
+                Dim startTable As String = If(IO.File.Exists(cfgFile), GetSyncStartTable(New Gcf(cfgFile)), Nothing)
+                gruppenSyncIdStarttable(CynoDor.Data.DataTools.GetTrimmedRecValueS(row, "Gruppenname")) = SynchronisationsBaseBL.GetSyncId(startTable, DataGis)
+            Next
+            Dim exportGruppe As String = ""
+            If DataGis.Selection.RowCount > 0 Then
+                Dim gruppenId As String = DataGis.Table("Relationen").ExecuteScalar("Select Gruppen_ID from Relationen where Tabelle = " & DataGis.HandleQuotes(DataGis.Selection.BaseTableName), True)
+                Dim found As DataRow() = gruppen.Select("Gruppen_ID = " & gruppenId)
+                If found.Length > 0 Then exportGruppe = CynoDor.Data.DataTools.GetTrimmedRecValueS(found(0), "Gruppenname")
+            End If
+            Using dlg As New CynoDor.Developer.Win.Dialogs.SynchronisationManagerDLG(exportGruppe, gruppen, UserName, gruppenSyncIdStarttable)
+                Return dlg.ShowDialog()
+            End Using
         End Function
 
+        ''' <summary>
+        ''' Checks that the application's tables can be synchronised (SynchronisationsBL.Initialize); its messages are shown.
+        ''' </summary>
         Public Function InitSynchronisation(applicationName As String, configurationFile As String) As Boolean
-            Throw New NotImplementedException("Die Synchronisation ist in dieser Version nicht enthalten.")
+            Return GetSynchronisationsBL(applicationName, configurationFile) IsNot Nothing
+        End Function
+
+        ''' <summary>The project's Pfade table (open in MapInfo): where the groups' programs stand.</summary>
+        Public Function GetDataTablePfade() As DataTable
+            Return DataGis.Table(CynoDor.Data.Tables.User.Pfade.TableName).GetDataTable()
+        End Function
+
+        Public Function SynchronisationExport(applicationName As String, configurationFile As String, ByRef syncRow As CynoDor.Data.Tables.User.Syncronisationsverwaltung.SyncManagerRow, ByRef msg As String, statusSetter As StatusSetterDelegate) As Boolean
+            Dim bl = GetSynchronisationsBL(applicationName, configurationFile)
+            Return bl IsNot Nothing AndAlso bl.StartExport(syncRow, msg, statusSetter)
+        End Function
+
+        Public Function SynchronisationImport(applicationName As String, configurationFile As String, ByRef syncData As CynoDor.Data.Tables.User.Syncronisationsverwaltung.SynchronDataAndObj, ByRef msg As String, statusSetter As StatusSetterDelegate) As Boolean
+            Dim bl = GetSynchronisationsBL(applicationName, configurationFile)
+            Return bl IsNot Nothing AndAlso bl.StartImport(syncData, msg, statusSetter)
+        End Function
+
+        Public Function SynchronisationVerwerfen(applicationName As String, configurationFile As String, ByRef syncData As CynoDor.Data.Tables.User.Syncronisationsverwaltung.SynchronDataAndObj, ByRef msg As String) As Boolean
+            Dim bl = GetSynchronisationsBL(applicationName, configurationFile)
+            Return bl IsNot Nothing AndAlso bl.ExportVerwefen(syncData, msg)
+        End Function
+
+        ''' <summary>
+        ''' The synchronisation from the configuration's sync start table, initialised; Nothing when Initialize refused
+        ''' (it has shown why).
+        ''' </summary>
+        Private Function GetSynchronisationsBL(applicationName As String, configurationFile As String) As SynchronisationsBL
+            SetAppName(applicationName)
+            Dim cfg As New Gcf(GetGcfPath(configurationFile))
+            Dim bl As New SynchronisationsBL
+            AddHandler bl.ShowMessage, Sub(msg) CynoDor.Win.Dialogs.MessageBox.ShowInfo(msg)
+            AddHandler bl.DlgYesNoMessages, Sub(msg As String, ByRef dlgres As Boolean) dlgres = (CynoDor.Win.Dialogs.MessageBox.ShowYesNo(msg) = System.Windows.Forms.DialogResult.Yes)
+            If bl.Initialize(GetSyncStartTable(cfg), cfg, DataGis) Then Return bl
+            Return Nothing
         End Function
 
     End Class
