@@ -87,7 +87,7 @@ Public Class Part025_Developer
     ''' The MapInfo stand-in (COM) as MapInfo answers the card: table Schacht with one selected record, the temp
     ''' tables the card selects into, and the answers to its SelectionInfo/TableInfo/ColumnInfo questions.
     ''' </summary>
-    Private Shared Function MapInfoWithSelectedSchacht() As CynoDor.Gis.MainGis
+    Friend Shared Function MapInfoWithSelectedSchacht() As CynoDor.Gis.MainGis
         Global.MapInfo.Application.Start()
         Dim t As New Global.MapInfo.StandInTable()
         For Each f In {("ID", 3S), ("Bezeichnung", 1S), ("Saniert", 6S), ("Material", 1S)}
