@@ -293,7 +293,7 @@ Namespace Global.CynoDor.Developer
                             msg = WRN_0118
                             Return False
                         End If
-                        _dataGis.Table(tableName).Columns.Add(LinkedTables.GetColNameAuftragsId, IGisData.ITable.IColumn.ColDataType.Integer, 0, 0, True)
+                        _dataGis.Table(tableName).Columns.Add(LinkedTables.GetColNameAuftragsId, IGisData.ITable.IColumn.ColDataType.caDtInteger, 0, 0, True)
                         userChanged = True
                         ' The column is checked again after adding it. If it is still missing,
                         ' cancel is set so Initialize appends WRN_0063.
@@ -1098,7 +1098,7 @@ Namespace Global.CynoDor.Developer
 
                         ' A blank key is 0 for numeric types and an empty string for all others.
                         Select Case type
-                            Case IGisData.ITable.IColumn.ColDataType.Integer, IGisData.ITable.IColumn.ColDataType.Float, IGisData.ITable.IColumn.ColDataType.caDtSmallInteger, IGisData.ITable.IColumn.ColDataType.Decimal
+                            Case IGisData.ITable.IColumn.ColDataType.caDtInteger, IGisData.ITable.IColumn.ColDataType.Float, IGisData.ITable.IColumn.ColDataType.caDtSmallInteger, IGisData.ITable.IColumn.ColDataType.Decimal
                                 sql = $"SELECT * FROM {aliasTable} WHERE {primaryKey} = {0} INTO {"tmpPreSelect"} NOSELECT"
                             Case Else
                                 sql = $"SELECT * FROM {aliasTable} WHERE {primaryKey} = {mi.HandleQuotes("")} INTO {"tmpPreSelect"} NOSELECT"
@@ -1108,7 +1108,7 @@ Namespace Global.CynoDor.Developer
 
                         If _dataGis.Table("tmpPreSelect").Rows.Count > 0 Then
                             Select Case type
-                                Case IGisData.ITable.IColumn.ColDataType.Integer, IGisData.ITable.IColumn.ColDataType.Float, IGisData.ITable.IColumn.ColDataType.caDtSmallInteger, IGisData.ITable.IColumn.ColDataType.Decimal
+                                Case IGisData.ITable.IColumn.ColDataType.caDtInteger, IGisData.ITable.IColumn.ColDataType.Float, IGisData.ITable.IColumn.ColDataType.caDtSmallInteger, IGisData.ITable.IColumn.ColDataType.Decimal
                                     ' On import, blank numeric keys are numbered on from the live
                                     ' maximum: with a maximum of 120 and three blank rows they
                                     ' become 121, 122 and 123. On export they fail the check
@@ -1147,7 +1147,7 @@ Namespace Global.CynoDor.Developer
                         ' handled above.
                         Dim doNotSelectZeroWhere As String = ""
                         Select Case type
-                            Case IGisData.ITable.IColumn.ColDataType.Integer, IGisData.ITable.IColumn.ColDataType.Float, IGisData.ITable.IColumn.ColDataType.caDtSmallInteger, IGisData.ITable.IColumn.ColDataType.Decimal
+                            Case IGisData.ITable.IColumn.ColDataType.caDtInteger, IGisData.ITable.IColumn.ColDataType.Float, IGisData.ITable.IColumn.ColDataType.caDtSmallInteger, IGisData.ITable.IColumn.ColDataType.Decimal
                                 doNotSelectZeroWhere = " and Col2 <> 0 "
                         End Select
                         mi.Mido($"select col2 from tmpPreSelect where col1 > 1 {doNotSelectZeroWhere}  into tmpPreSelect2 Noselect")
@@ -1206,7 +1206,7 @@ Namespace Global.CynoDor.Developer
                                     Dim fldType As IGisData.ITable.IColumn.ColDataType = _dataGis.Table(tableName).Column(col).DataTyp
                                     Dim schluesselArray As ArrayList = _dataGis.Table("TmpSchluesselcheck").Column(col).GetValueList()
                                     Select Case fldType
-                                        Case IGisData.ITable.IColumn.ColDataType.Integer, IGisData.ITable.IColumn.ColDataType.Float, IGisData.ITable.IColumn.ColDataType.caDtSmallInteger, IGisData.ITable.IColumn.ColDataType.Decimal
+                                        Case IGisData.ITable.IColumn.ColDataType.caDtInteger, IGisData.ITable.IColumn.ColDataType.Float, IGisData.ITable.IColumn.ColDataType.caDtSmallInteger, IGisData.ITable.IColumn.ColDataType.Decimal
                                             'Löschung zulassen > zielschlüssel wird in nächsten abfragen auf eigd. gesetzt
                                             If KorrigiereNummerischeSpalten(msg, tableName, col, tableNameList, schluesselArray) = False Then
                                                 boolResult = False
