@@ -102,7 +102,9 @@ Public Class Part026_CynoDor
 
     <Fact>
     Public Sub SyncManagerDialog_OpensUnderXvfb_ItsDataEndsAtTheJobTable()
-        MapInfoWithSchachtTab(Nothing)
+        Dim tab As String = Nothing
+        MapInfoWithSchachtTab(tab)
+        File.Delete(tab)
         Using dlg As New CynoDor.Developer.Win.Dialogs.SynchronisationManagerDLG()
             dlg.Show()
             Application.DoEvents()
