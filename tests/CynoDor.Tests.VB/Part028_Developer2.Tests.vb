@@ -64,7 +64,7 @@ Public Class Part028_Developer2_EntryPoints
             Dim shown As New List(Of String)
             ' The group is looked up in the management database before the card opens; without it 042 gives -1.
             Assert.Equal(-1, Run(Function() CynoDor.Project2.MapBasicEntryPoints.ShowDeveloperKartei("Kanal", path, Guid.NewGuid().ToString(), True, True), shown))
-            Assert.Contains(shown, Function(s) s.Contains("connectionString") AndAlso s.Contains("ShowDeveloperKarteiFromMI"))
+            Assert.Contains(shown, Function(s) s.Contains("System.Data.Entity") AndAlso s.Contains("ShowDeveloperKarteiFromMI"))
             Assert.DoesNotContain(shown, Function(s) s.StartsWith("KarteiDlg"))
         Finally
             File.Delete(path)
