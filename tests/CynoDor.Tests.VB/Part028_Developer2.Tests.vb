@@ -46,15 +46,6 @@ Public Class Part028_Developer2_EntryPoints
         End Using
     End Function
 
-    ''' <summary>A copy of the .gcx for the application ALKIS (the licence check passes ALKIS cards by its own rule).</summary>
-    Private Shared Function AlkisGcx() As String
-        Dim path = Part025_Developer.MakeGcx()
-        Dim alkis = IO.Path.Combine(IO.Path.GetDirectoryName(path), "ALKIS_" & IO.Path.GetFileName(path))
-        File.WriteAllText(alkis, File.ReadAllText(path).Replace("<Name>Kanal</Name>", "<Name>ALKIS</Name>"))
-        File.Delete(path)
-        Return alkis
-    End Function
-
     <Fact>
     Public Sub ShowDeveloperKarteiFromMI_AsMapBasicCallsIt_EndsAtTheManagementDatabase()
         CynoDor.Project2.Globals.Init(New Global.MapInfo.Types.StandInMapInfoPro(), Nothing, Nothing)
@@ -72,41 +63,7 @@ Public Class Part028_Developer2_EntryPoints
     End Sub
 
     <Fact>
-    Public Sub ShowDeveloperKartei_OpensTheCardOnTheSelectedRecord()
-        ProgramOnMapInfo()
-        Dim path = AlkisGcx()
-        Try
-            Dim shown As New List(Of String)
-            Assert.Equal(1, Run(Function() New EntryPoints().ShowDeveloperKartei("ALKIS", path, True, IGis.TableType.Gis, "Schacht", New List(Of String)), shown))
-            Assert.Contains(shown, Function(s) s.StartsWith("KarteiDlg: ") AndAlso s.Contains("|S1|") AndAlso s.Contains("Beton"))
-            ' The card's temp tables are closed after the dialog.
-            Assert.Contains("Do: Close Table tmpKarteiAkt_0_1 Interactive", Global.MapInfo.Application.Log)
-        Finally
-            File.Delete(path)
-        End Try
-    End Sub
-
-    <Fact>
-    Public Sub ShowDeveloperKartei_Gives600WhenTheCardAsksForTheMapBasicCard()
-        ProgramOnMapInfo()
-        Dim path = AlkisGcx()
-        Try
-            Dim shown As New List(Of String)
-            ' As the multi-editor box does for a table without usable configuration: the card closes and MapBasic shows its own.
-            ' (The card checks that its form was closed through DialogResult, which .NET's Close sets on a modal form and Mono's does not.)
-            Dim askMapBasic = Sub(card As Form)
-                                  card.DialogResult = DialogResult.Cancel
-                                  Dim bl = card.GetType().GetProperty("KarteiBL", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(card)
-                                  DirectCast(bl, CynoDor.Contracts.Developer.IKarteiBl).ShowMapBasicAutokartei()
-                              End Sub
-            Assert.Equal(600, Run(Function() New EntryPoints().ShowDeveloperKartei("ALKIS", path, True, IGis.TableType.Gis, "Schacht", New List(Of String)), shown, askMapBasic))
-        Finally
-            File.Delete(path)
-        End Try
-    End Sub
-
-    <Fact>
-    Public Sub ShowDeveloperKartei_TheLicenceCheckStopsACardOfAnotherApplication()
+    Public Sub ShowDeveloperKartei_TheLicenceCheckStopsTheCardWithoutALicence()
         ProgramOnMapInfo()
         Dim path = Part025_Developer.MakeGcx()
         Try
@@ -136,25 +93,21 @@ Public Class Part028_Developer2_EntryPoints
     End Sub
 
     <Fact>
-    Public Sub ShowAutoKartei_OpensTheCardOfTheGroupOfTheSelectedTable()
+    Public Sub ShowAutoKartei_OpensTheCardOfTheGroupOfTheSelectedTable_BehindItsLicenceCheck()
         ProgramOnMapInfo()
-        ' Schacht with a fifth column: the stand-in's one canned answer per column count keeps its record apart from the Gruppen row.
-        Global.MapInfo.Application.Tables("Schacht").FieldList.Add(New Global.MapInfo.StandInField With {.Name = "Tiefe", .Type = 8, .Width = 8})
-        With Global.MapInfo.Application.EvalValues
-            .Item("TableInfo(tmpKarteiAkt_0_1, 4)") = "5" : .Item("ColumnInfo(tmpKarteiAkt_0_1,COL5,1)") = "Tiefe"
-            .Item("tmpGT.col1 & ""@³"" & tmpGT.col2 & ""@³"" & tmpGT.col3 & ""@³"" & tmpGT.col4 & ""@³"" & tmpGT.col5") = "1@³S1@³T@³Beton@³2.5"
-        End With
-        Dim path = AlkisGcx()
+        Dim path = Part025_Developer.MakeGcx()
         Try
-            Gruppe(path, "C:\Programme\CynoDor\Alkis.exe")
+            Gruppe(path, "C:\Programme\CynoDor\Kanal.exe")
             Dim shown As New List(Of String)
             Run(Function()
                     Call New EntryPoints().ShowAutoKartei()
                     Return 0
                 End Function, shown)
             Assert.Contains("Do: SELECT Gruppenname,CFG_Datei,Programm,UserStatus FROM Gruppen INTO tmpGruppen  WHERE Gruppen_id = (SELECT Gruppen_id FROM relationen WHERE relationen.Tabelle = ""Schacht"") NOSELECT", Global.MapInfo.Application.Log)
-            Assert.Equal("ALKIS", CynoDor.ApplicationInfoWin.GetInfoWin.AppName)
-            Assert.Contains(shown, Function(s) s.StartsWith("KarteiDlg: ") AndAlso s.Contains("|S1|") AndAlso s.Contains("Beton"))
+            Assert.Equal("Kanal", CynoDor.ApplicationInfoWin.GetInfoWin.AppName)
+            ' The group's card goes through the licence check, which asks the management database (not here): no card.
+            Assert.Contains(shown, Function(s) s.Contains("LicenseBL.CheckLicense"))
+            Assert.DoesNotContain(shown, Function(s) s.StartsWith("KarteiDlg"))
         Finally
             File.Delete(path)
         End Try

@@ -165,11 +165,11 @@ Namespace Global.CynoDor
 
         ''' <summary>
         ''' The licence of a (sub-)configuration's application, checked by 040's LicenseBL (it throws when there is none
-        ''' or it has expired).
+        ''' or it has expired); ALKIS is checked too, as MapBasic's own licence check does.
         ''' </summary>
         Public Overridable Sub CheckLicense(gcf As CynoDor.Developer.Gcf)
             Dim licBl As New CynoDor.Project.Management.Shared.License.LicenseBL()
-            licBl.CheckLicense(gcf.AppName, Nothing, False, False)
+            licBl.CheckLicense(gcf.AppName, Nothing, True, False)
         End Sub
 
 #Region "IGlobals (the contracts' view of the context, for plug-ins)"
