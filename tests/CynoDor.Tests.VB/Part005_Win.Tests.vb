@@ -11,7 +11,7 @@ Imports MessageBox = CynoDor.Win.Dialogs.MessageBox
 Public Class Part005_WinTests
 
     ''' <summary>Runs the body on its own UI thread and hands back what it threw.</summary>
-    Private Shared Sub OnUiThread(body As Action)
+    Friend Shared Sub OnUiThread(body As Action)
         Dim err As Exception = Nothing
         Dim t As New Thread(Sub()
                                 Try

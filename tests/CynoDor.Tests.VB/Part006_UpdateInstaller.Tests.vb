@@ -37,14 +37,6 @@ Public Class Part006_UpdateInstallerTests
         target.GetType().GetField(name, BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(target, value)
     End Sub
 
-    Private Shared Function CallPrivate(target As Object, name As String, ParamArray args As Object()) As Object
-        Try
-            Return target.GetType().GetMethod(name, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(target, args)
-        Catch ex As TargetInvocationException
-            Throw ex.InnerException
-        End Try
-    End Function
-
     Private Sub Write(relative As String, text As String)
         Directory.CreateDirectory(Path.GetDirectoryName(Path.Combine(_app, relative)))
         File.WriteAllText(Path.Combine(_app, relative), text)
@@ -78,22 +70,22 @@ Public Class Part006_UpdateInstallerTests
 
         Dim installer As New CynoDor.UpdateInstaller.UpdateInstaller
 
-        CallPrivate(installer, "CheckCallingApplicationAndLock")
+        Part040_ManagementSharedTests.CallPrivate(installer, "CheckCallingApplicationAndLock")
         Assert.False(File.Exists(Path.Combine(_app, "Project.mbx")))
         Assert.Equal("alt", Read("Project.sic"))
         Assert.Equal("alt", Read("CynoDor.Management.sic"))
 
-        CallPrivate(installer, "Extract", zip)
+        Part040_ManagementSharedTests.CallPrivate(installer, "Extract", zip)
         Assert.Equal("neu", Read("CynoDor.Management.exe"))
         Assert.Equal("neu", Read(Path.Combine("Sub", "neu.dll")))
 
         Dim args As Object() = {New List(Of String) From {zip}, False}
-        CallPrivate(installer, "DoMetainfoInstructions", args)
+        Part040_ManagementSharedTests.CallPrivate(installer, "DoMetainfoInstructions", args)
         Assert.False(File.Exists(Path.Combine(_app, "old.dll")))
         Assert.Equal("bleibt", File.ReadAllText(Path.Combine(_dir, "outside.dll")))
         Assert.True(CBool(args(1)))   ' the file outside the application path is a warning
 
-        CallPrivate(installer, "UnLockApplication")
+        Part040_ManagementSharedTests.CallPrivate(installer, "UnLockApplication")
         Assert.Equal("alt", Read("Project.mbx"))                 ' not replaced: back from its .sic
         Assert.Equal("neu", Read("CynoDor.Management.exe"))      ' replaced: the new one stays
         Assert.Empty(Directory.GetFiles(_app, "*.sic"))

@@ -43,22 +43,6 @@ Public Class Part029_RelationExporterTests
         End With
     End Sub
 
-    ''' <summary>Runs the body on its own UI (STA) thread and rethrows what it threw.</summary>
-    Private Shared Sub OnUiThread(body As Action)
-        Dim err As Exception = Nothing
-        Dim t As New Thread(Sub()
-                                Try
-                                    body()
-                                Catch ex As Exception
-                                    err = ex
-                                End Try
-                            End Sub)
-        t.SetApartmentState(ApartmentState.STA)
-        t.Start()
-        t.Join()
-        If err IsNot Nothing Then Throw New Exception(err.ToString())
-    End Sub
-
     ''' <summary>A private member of the form (its controls are the designer's private fields).</summary>
     Private Shared Function Member(Of T)(obj As Object, name As String) As T
         Return CType(obj.GetType().GetField(name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(obj), T)
@@ -75,7 +59,7 @@ Public Class Part029_RelationExporterTests
     <Fact>
     Public Sub Form_ShowsGroupsAndLetsOnlyTablesBeChosen()
         StartMapInfo()
-        OnUiThread(Sub()
+        Part005_WinTests.OnUiThread(Sub()
                        ' The form is not shown: its Load would export the tables named on the (test host's) command line.
                        Using form As New RelationExporterForm()
                            Dim tree = Member(Of UltraTree)(form, "_cntRelations")
@@ -108,7 +92,7 @@ Public Class Part029_RelationExporterTests
         End With
         Dim prompt As String = Nothing, user As String = Nothing
         Dim exporter As New RelationExporter2Excel()
-        OnUiThread(Sub()
+        Part005_WinTests.OnUiThread(Sub()
                        Dim tm As New Windows.Forms.Timer With {.Interval = 100}
                        AddHandler tm.Tick, Sub()
                                                Dim login = Application.OpenForms.OfType(Of LoginForm)().FirstOrDefault(Function(f) f.Visible)

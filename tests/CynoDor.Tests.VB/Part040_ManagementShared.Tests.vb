@@ -23,8 +23,8 @@ Public Class Part040_ManagementSharedTests
     Public Sub New()
         Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", ConfigHome)
         Directory.CreateDirectory(_dir)
-        ' another class's tests may have made the one instance on their own INI folder
-        If Not ApplicationInfo.GetInfo.Ini.FileName.StartsWith(ConfigHome) Then GetType(ApplicationInfo).GetField("_applicationInfo", BindingFlags.NonPublic Or BindingFlags.Static).SetValue(Nothing, Nothing)
+        ' the one instance is built anew on this INI folder (another class's tests may have made it on theirs)
+        GetType(ApplicationInfo).GetField("_applicationInfo", BindingFlags.NonPublic Or BindingFlags.Static).SetValue(Nothing, Nothing)
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
@@ -40,7 +40,7 @@ Public Class Part040_ManagementSharedTests
         End Get
     End Property
 
-    Private Shared Function CallPrivate(target As Object, name As String, ParamArray args As Object()) As Object
+    Friend Shared Function CallPrivate(target As Object, name As String, ParamArray args As Object()) As Object
         Try
             Return target.GetType().GetMethod(name, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(target, args)
         Catch ex As TargetInvocationException
