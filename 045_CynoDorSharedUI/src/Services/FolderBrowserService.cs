@@ -1,6 +1,5 @@
 using System;
 using System.Windows;
-using System.Windows.Interop;
 using CynoDor.SharedUI.Services.Contracts;
 
 namespace CynoDor.SharedUI.Services
@@ -22,28 +21,17 @@ namespace CynoDor.SharedUI.Services
 
         public bool? ShowDialog(Window owner)
         {
-            using (var dialog = new System.Windows.Forms.FolderBrowserDialog
+            // the same folder dialog 037's service opens
+            var dialog = new Ookii.Dialogs.Wpf.FolderBrowserDialog
             {
                 Description = Description ?? string.Empty,
                 RootFolder = RootFolder,
-                SelectedPath = SelectedPath ?? string.Empty,
+                SelectedPath = SelectedPath,
                 ShowNewFolderButton = ShowNewFolderButton
-            })
-            {
-                var result = owner == null
-                    ? dialog.ShowDialog()
-                    : dialog.ShowDialog(new Win32Owner(new WindowInteropHelper(owner).Handle));
-                if (result != System.Windows.Forms.DialogResult.OK) return false;
-                SelectedPath = dialog.SelectedPath;
-                return true;
-            }
-        }
-
-        private class Win32Owner : System.Windows.Forms.IWin32Window
-        {
-            public Win32Owner(IntPtr handle) { Handle = handle; }
-
-            public IntPtr Handle { get; }
+            };
+            if (dialog.ShowDialog(owner) != true) return false;
+            SelectedPath = dialog.SelectedPath;
+            return true;
         }
     }
 }
