@@ -93,7 +93,7 @@ Public Class Part028_Developer2_EntryPoints
     End Sub
 
     <Fact>
-    Public Sub ShowAutoKartei_OpensTheCardOfTheGroupOfTheSelectedTable_BehindItsLicenceCheck()
+    Public Sub ShowAutoKartei_FindsTheGroupOfTheSelectedTable_ThenStopsAtTheLicenceCheck()
         ProgramOnMapInfo()
         Dim path = Part025_Developer.MakeGcx()
         Try
