@@ -24,6 +24,8 @@ namespace CynoDor.AddIn.Views
             InitializeComponent();
          }
 
+        private void ApplyChanges_Click(object sender, RoutedEventArgs e) => ViewModel.ApplyChanges();
+
 
        
     }
