@@ -1,6 +1,8 @@
+using System.Collections;
 using System.Collections.ObjectModel;
 using System.ComponentModel;
 using System.Linq;
+using System.Resources;
 using CynoDor.SharedUI.Commands;
 using CynoDor.SharedUI.Controls.Treeview;
 using CynoDor.SharedUI.Extensions;
@@ -70,6 +72,14 @@ namespace CynoDor.Tests
             Assert.Equal(new[] { "a", "b" }, list.Names);
             list.AddInitial(new LastUsedSearchEntry("late"));
             Assert.Equal(2, list.Count);
+        }
+
+        [Fact]
+        public void Resources_HoldTheFolderImageOfTheIconChooser()
+        {
+            // IconChooserViewModel loads pack://application:,,,/CynoDor.SharedUI;component/Images/folder.png.
+            using (var resources = new ResourceReader(typeof(RelayCommand).Assembly.GetManifestResourceStream("CynoDor.SharedUI.g.resources")))
+                Assert.Contains("images/folder.png", resources.Cast<DictionaryEntry>().Select(r => (string)r.Key));
         }
 
         [Theory]
