@@ -48,6 +48,24 @@ namespace CynoDor.Tests
         }
 
         [Fact]
+        public void Ribbon_LoadAsTheBuilderDoes_ReadsANamespacedFileAndKeepsTheAddInName()
+        {
+            // A ribbon file written with the default namespace (as RibbonBuilder.SaveRibbons writes it).
+            var file = TempFile(Ribbon.Load(RibbonXml).Serialize("http://cynodor.de/ribbon"));
+            try
+            {
+                var ribbon = Ribbon.Load(file, "Hello", "http://cynodor.de/ribbon", CynoDor.Gis.MapInfo64.Serializer.Control.EditionFlagsEnum.None, null);
+
+                Assert.Equal("ShowHelloWorld", ribbon.Tabs[0].Groups[0].Controls[0].Calling);
+                Assert.Equal("Hello", Ribbon.FileName);
+            }
+            finally
+            {
+                File.Delete(file);
+            }
+        }
+
+        [Fact]
         public void SerializerV1_Format10_BecomesTheCurrentModel()
         {
             var file = TempFile("<Ribbon><Tabs><Tab Name=\"TabOld\" Caption=\"Alt\" Index=\"2\"><Groups><Group Name=\"GrpOld\" Caption=\"G\">" +

@@ -96,7 +96,7 @@ namespace CynoDor.Gis.MapInfo64.Ribbon
             // XML version "1.0" files are read by the old serializer and wrapped into the current
             // Ribbon model. Every other version string goes through the current loader, which also
             // filters by edition and the exclude list.
-            ApplicationRibbon = XmlVersion == "1.0" ? new Ribbon(SerializerV1.Ribbon.Load(ResourceFilePath, ResourceDefaultNameSpace)) : Ribbon.Load(ResourceFilePath, ResourceDefaultNameSpace, null, currentEdition, excludeControls);
+            ApplicationRibbon = XmlVersion == "1.0" ? new Ribbon(SerializerV1.Ribbon.Load(ResourceFilePath, ResourceDefaultNameSpace)) : Ribbon.Load(ResourceFilePath, AddInName, ResourceDefaultNameSpace, currentEdition, excludeControls);
             // AppInfo is never null, even when the resource file has no application section.
             AppInfo = ApplicationRibbon.ApplicationInfo ?? new ApplicationInfo();
         }
