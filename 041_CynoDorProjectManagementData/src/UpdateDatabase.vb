@@ -121,6 +121,8 @@ Public Class UpdateDatabase
       Tables.TableRelation.GetTabInfo(), Tables.TableRelationLink.GetTabInfo(), Tables.StaticLabel.GetTabInfo(),
       Tables.Macro.GetTabInfo(), Tables.GroupMacro.GetTabInfo(), Tables.MacroUser.GetTabInfo(), Tables.MacroUserGroup.GetTabInfo(),
       Tables.License.GetTabInfo(), Tables.LicenseLog.GetTabInfo(), Tables.MetaDataConfig.GetTabInfo(),
+      Tables.InternetCityProjekt.GetTabInfo(), Tables.InternetCityProjektMetaData.GetTabInfo(), Tables.InternetCityProjektGroupMetaData.GetTabInfo(),
+      Tables.InternetCityProjektUser.GetTabInfo(), Tables.InternetCityProjektUserGroup.GetTabInfo(),
       Tables.RecycleBinTable.GetTabInfo(), Tables.Synchronisation.GetTabInfo(), Tables.AccessLogging.GetTabInfo(), Tables.Debug.GetTabInfo(),
       Tables.CfgMass.GetTabInfo(), Tables.CfgOverview.GetTabInfo(), Tables.CfgView.GetTabInfo()}
   End Function

@@ -69,6 +69,19 @@ Public Class Part041_ManagementDataTests
     End Using
   End Sub
 
+  ''' <summary>The database UpdateDatabase creates holds every table the model reads, with each of its columns.</summary>
+  <Fact>
+  Public Sub UpdateDatabase_CreatesEveryTableOfTheModel()
+    Dim created = UpdateDatabase.GetTableInfos().ToDictionary(Function(t) t.TableName, StringComparer.OrdinalIgnoreCase)
+    Using store = NewStore()
+      Dim storeSets = CType(store.Connection, EntityConnection).GetMetadataWorkspace().GetItems(Of EntityContainer)(DataSpace.SSpace).Single().BaseEntitySets.OfType(Of EntitySet)()
+      For Each tbl In storeSets.Where(Function(s) Not s.Table.StartsWith("View_"))
+        Assert.True(created.ContainsKey(tbl.Table), tbl.Table)
+        Assert.Empty(tbl.ElementType.Properties.Select(Function(p) p.Name).Except(created(tbl.Table).ColumnInfos.Select(Function(c) c.ColumnName)))
+      Next
+    End Using
+  End Sub
+
   ''' <summary>Type "1", "2", "3" of a stored database path gives the settings of SQL Server, Oracle, PostgreSQL.</summary>
   <Theory>
   <InlineData("1", "CynoDor.Data.SqlServer.SqlSettings", "sa", False)>
