@@ -1,15 +1,18 @@
 Imports System.IO
+Imports CynoDor.Contracts.Gis
 Imports CynoDor.Project.Management.Client.ImExport.BL
 Imports GroupExporter = CynoDor.Project.Management.Client.ImExport.BL.Exporter
 Imports CynoDor.Shared.Tools
 Imports XmlModel = CynoDor.Project.Management.Client.ImExport.Xml
+Imports StandInMapInfo = MapInfo.Application
 
 ''' <summary>
 ''' 036 CynoDor.Management panels [F9]. Mono has no WPF: every view model and tree item of the panels
 ''' stands on SharedUI's ViewModelBase (a Brush field) and does not load here; groups, users, paths,
 ''' macros, archiving and the PDF reports read and write the SQL Server management database (EF).
 ''' What runs here is the import/export package: a group's XML tree written into a .geozip (with and
-''' without password) and read back by the importer.
+''' without password) and read back by the importer; and the running MapInfo (COM stand-in) the macro
+''' manager's theme and named-view macros are computed from.
 ''' </summary>
 Public Class Part036_PanelsTests
   Implements IDisposable
@@ -65,6 +68,33 @@ Public Class Part036_PanelsTests
     Assert.Equal("Leitungen", reader.PreliminaryGroupInfo.Name)
     Assert.True(reader.HasGroupData)
     Assert.Equal(New Version(1, 1), reader.ImportGeoZipVersion)
+  End Sub
+
+  ''' <summary>
+  ''' A theme macro is computed from the theme layers of the running MapInfo's front map. The view model
+  ''' (ManagerMacroThemeControlVM) does not load under Mono: this is the MapInfo it takes and what it asks of it.
+  ''' </summary>
+  <Fact>
+  Public Sub ThemeMacro_RunningMapInfo_GivesTheFrontMapsThemeLayer()
+    GetType(CynoDor.Gis.MapInfo.Common).GetField("_Mi", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).SetValue(Nothing, Nothing)
+    StandInMapInfo.Start()
+    With StandInMapInfo.EvalValues
+      .Add("FrontWindow()", "102")
+      .Add("windowinfo(FrontWindow(), 3)", "1")
+      .Add("MapperInfo(102,9)", "2")
+      .Add("LayerInfo(102, 1, 1)", "Flur (Nutzung)")
+      .Add("LayerInfo(102, 1, 24)", "3")
+      .Add("LayerInfo(102, 2, 1)", "Flur")
+      .Add("LayerInfo(102, 2, 24)", "0")
+    End With
+
+    Dim gis As IGisMain = New CynoDor.Gis.MainGis(New CynoDor.Gis.MapInfo.Application())
+    Dim map = gis.GisApplication.Map(CInt(gis.GisApplication.FrontMapAlias()))
+    Dim themes As New List(Of String)
+    For i = 0 To map.Layers.Count - 1
+      If map.Layer(i).Typ = IGisApplication.IMapper.ILayer.LayerTyp.Thematic Then themes.Add(map.Layer(i).Name)
+    Next
+    Assert.Equal({"Flur (Nutzung)"}, themes)
   End Sub
 
   <Fact>

@@ -849,8 +849,8 @@ Namespace Gis
                     ''' </summary>
                     ''' <remarks></remarks>
                     TILESERVER
-                    ' Names the GIS layer (031/032) uses
-                    VektorLayer = Normal
+                    ' Names the GIS layer (031/032) uses; its VektorLayer is MapBasic's layer type 3, a thematic layer
+                    VektorLayer = Thematic
                     Kosmetik = Cosmetic
                     Bild = Image
                 End Enum

@@ -68,9 +68,14 @@ Namespace Manager.ViewModel
 
         Private ReadOnly Property Gis As Global.CynoDor.Gis.MapInfo.Application
             Get
-                Throw New NotImplementedException()
+                ' The running MapInfo Pro (as the relation exporter takes it), found on first use.
+                If _gis Is Nothing Then
+                    _gis = New Global.CynoDor.Gis.MapInfo.Application()
+                End If
+                Return _gis
             End Get
         End Property
+        Private _gis As Global.CynoDor.Gis.MapInfo.Application
 
         Private ReadOnly Property WindowID As Integer
             Get

@@ -83,8 +83,9 @@ Namespace Manager.ViewModel
 
     Private ReadOnly Property Gis As IGisMain
       Get
+        ' The running MapInfo Pro (as the relation exporter takes it), found on first use.
         If _gis Is Nothing Then
-          Throw New NotImplementedException()
+          _gis = New CynoDor.Gis.MainGis(New CynoDor.Gis.MapInfo.Application())
         End If
 
         Return _gis
