@@ -213,7 +213,7 @@ Public Class UpdateMessageGetter : Inherits BackgroundWorker
             If String.IsNullOrEmpty(cynodorUpd.Info.Info.NewestVersion) = False Then
 
                 Dim updateVersion = (New VersionNumber(cynodorUpd.Info.Info.NewestVersion))
-                Dim installVersion = cynodorUpd.Info.InstalledVersion(UpdateBaseLib.Config.Client.GetAppComponentName)
+                Dim installVersion = cynodorUpd.Info.InstalledVersion(cynodorUpd.Info.AppComponent.Name)
 
                 If Not updateVersion.IsBuildUpdate(installVersion) Then
                     e.Result = "Neues Update verfügbar"

@@ -90,6 +90,27 @@ Public Class Part009_UpdateBaseLibTests
     End Sub
 
     <Fact>
+    Public Sub UpdateCheck_ReportsTheUpdateOfAnAppNotFirstInTheConfig()
+        ' CynoDor's own component is "Project", behind "Project 64" of the app Project in the built-in config.
+        Dim zips As String = Path.Combine(_dir, "zips")
+        MakeZip(zips, "UpdateCynoDor.Project_8.0To8.1.zip", "Neu in 8.1")
+        Directory.CreateDirectory(Config.Client.GetUpdateDirectory)
+        VersionInfo.Serialize(Config.Client.GetVersionInfoFilename, New VersionInfo With {.Version = "8.0.0.0", .Type = "Final"})
+
+        Using StartService(zips)
+            Dim worker As New UpdateWorker(Of ClientCynoDorInfo)(Nothing)
+            Dim customerId As String = Guid.NewGuid.ToString
+            worker.Init(True, "CynoDor", customerId, "srv", "db")
+            If worker.UpdatingState = UpdatingStates.NetworkNotAvailable Then worker.Info.Init(True, "CynoDor", customerId, "srv", "db", worker.MinimumStage)
+            Assert.Equal("8.1", worker.Info.Info.NewestVersion)
+            ' As 042's MapBasic entry point asks: no new request, the newest version of the last check.
+            worker.Init(False, "CynoDor", customerId, "srv", "db")
+            Assert.True(worker.NewUpdateAvailable)
+            Assert.Contains("8.1", worker.GetDetailedUpdateMessage())
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub Download_WorkerFinishesAfterTheFileIsComplete()
         Dim zips As String = Path.Combine(_dir, "zips")
         Dim source As String = MakeZip(zips, "UpdateProject.Project 64_8.0To8.1.zip", "Neu in 8.1")

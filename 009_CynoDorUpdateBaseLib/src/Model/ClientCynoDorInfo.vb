@@ -32,9 +32,12 @@ Public Class ClientCynoDorInfo
     ''' </summary>
     Public ReadOnly Property NewestVersion As New Dictionary(Of String, VersionNumber2)
 
+    ''' <summary>
+    ''' Die eigene Komponente der Anwendung: die erste, deren AppName der der Anwendung ist.
+    ''' </summary>
     Public ReadOnly Property AppComponent As ComponentConfig
         Get
-            Return Config.Client.GetComponentByName(Config.Client.GetAppComponentName)
+            Return Config.Client.Components.FirstOrDefault(Function(c) String.Equals(c.AppName, AppName, StringComparison.OrdinalIgnoreCase))
         End Get
     End Property
 
@@ -68,7 +71,7 @@ Public Class ClientCynoDorInfo
             If version IsNot Nothing Then InstalledVersion(component.Name) = version
         Next
 
-        Dim appComponentName As String = Config.Client.GetAppComponentName
+        Dim appComponentName As String = AppComponent.Name
         If doNewRequest Then
             Using client As UpdateServiceClient = Globals.UpdateServiceClient
                 For Each name In InstalledVersion.Keys

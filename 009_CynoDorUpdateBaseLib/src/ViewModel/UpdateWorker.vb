@@ -63,11 +63,11 @@ Public Class UpdateWorker(Of T As {New, Model.ClientCynoDorInfo})
 
     Public Function GetDetailedUpdateMessage() As String
         Dim msg As String
-        Dim updateTarget As String = Config.Client.GetAppComponentName
+        Dim updateTarget As String = Info.AppComponent.Name
         If Not IsNothing(Info.NewestVersion) AndAlso
             Info.NewestVersion.ContainsKey(updateTarget) AndAlso
             Not IsNothing(Info.NewestVersion(updateTarget)) Then
-            Dim installedVersion As Model.VersionNo = Info.InstalledVersion(Config.Client.GetAppComponentName)
+            Dim installedVersion As Model.VersionNo = Info.InstalledVersion(updateTarget)
             ' A message is built only when IsBuildUpdate returns False for the installed version;
             ' otherwise the result is empty.
             If Not Info.NewestVersion(updateTarget).IsBuildUpdate(installedVersion) Then
