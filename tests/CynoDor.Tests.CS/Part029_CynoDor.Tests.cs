@@ -44,7 +44,7 @@ namespace CynoDor.Tests
         }
 
         /// <summary>Runs the body on its own UI (STA) thread and rethrows what it threw.</summary>
-        private static void OnUiThread(Action body)
+        internal static void OnUiThread(Action body)
         {
             Exception error = null;
             var t = new System.Threading.Thread(() => { try { body(); } catch (Exception ex) { error = ex; } });
@@ -55,7 +55,7 @@ namespace CynoDor.Tests
         }
 
         /// <summary>Runs show (a modal dialog) and hands the first open form of type T to inspect, then closes it.</summary>
-        private static void WhileModal<T>(Action show, Action<T> inspect) where T : Form
+        internal static void WhileModal<T>(Action show, Action<T> inspect) where T : Form
         {
             var timer = new Timer { Interval = 200 };
             timer.Tick += (s, e) =>

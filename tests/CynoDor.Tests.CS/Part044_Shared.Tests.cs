@@ -2,15 +2,20 @@ using System;
 using System.Collections.Generic;
 using System.Data;
 using System.IO;
+using System.Linq;
+using System.Windows.Forms;
 using CynoDor.Contracts;
 using CynoDor.Shared.Error;
 using CynoDor.Shared.Error.Base;
+using CynoDor.Shared.Error.Views;
 using CynoDor.Shared.Extensions;
 using CynoDor.Shared.Tools;
+using Message = CynoDor.Shared.Error.Message;
 using Xunit;
 
 namespace CynoDor.Tests
 {
+    [Collection("WinForms")]
     public class Part044_SharedTests : IDisposable
     {
         private readonly string _dir = Path.Combine(Path.GetTempPath(), "p044_" + Guid.NewGuid().ToString("N"));
@@ -155,6 +160,24 @@ namespace CynoDor.Tests
             Assert.Equal(3, lines.Length);
             Assert.Contains(";PC1;S1;user1;TestApp;", lines[1]);
             Assert.Contains("System.InvalidOperationException;außen -> innen", lines[1]);
+        }
+
+        [Fact]
+        public void Message_OpensTheErrorDialog()
+        {
+            var app = new AppInfo { LogPath = F("logs") };
+            Exception ex;
+            try { throw new InvalidOperationException("Tabelle fehlt"); } catch (Exception e) { ex = e; }
+            Form shown = null;
+            string details = null;
+            Part029_CynoDorTests.OnUiThread(() => Part029_CynoDorTests.WhileModal<Form>(() => new Message(app).Show(ex, IntPtr.Zero), f =>
+            {
+                shown = f;
+                details = f.Controls.Find("TbDetails", true).FirstOrDefault()?.Text;
+            }));
+            Assert.IsAssignableFrom<WarningView>(shown);   // not the plain fallback box
+            Assert.Equal("TestApp", shown.Text);
+            Assert.Contains(nameof(Message_OpensTheErrorDialog), details);
         }
 
         [Fact]

@@ -37,6 +37,9 @@ Public Class Part028_Developer2_EntryPoints
                                            walk(f)
                                            ' Mono's message box draws its text: it is read from the form.
                                            texts.Add(TryCast(f.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)?.GetValue(f), String))
+                                           ' 044's error dialog opens its protocol (F1): the entry written for it names where the job stopped.
+                                           Dim protocol = TryCast(f.GetType().GetProperty("ProtocolFile")?.GetValue(f), String)
+                                           If protocol IsNot Nothing Then texts.Add(File.ReadLines(protocol, Text.Encoding.GetEncoding(1252)).Last())
                                            shown.Add(f.GetType().Name & ": " & String.Join("|", texts))
                                            If onCard IsNot Nothing AndAlso f.GetType().Name = "KarteiDlg" Then onCard(f) Else f.Close()
                                        Next
@@ -55,7 +58,7 @@ Public Class Part028_Developer2_EntryPoints
             Dim shown As New List(Of String)
             ' The group is looked up in the management database before the card opens; without it 042 gives -1.
             Assert.Equal(-1, Run(Function() CynoDor.Project2.MapBasicEntryPoints.ShowDeveloperKartei("Kanal", path, Guid.NewGuid().ToString(), True, True), shown))
-            Assert.Contains(shown, Function(s) s.Contains("System.Data.Entity") AndAlso s.Contains("ShowDeveloperKarteiFromMI"))
+            Assert.Contains(shown, Function(s) s.Contains("CynoDor_ProjektManagementDataStore.ctor") AndAlso s.Contains("ShowDeveloperKarteiFromMI"))
             Assert.DoesNotContain(shown, Function(s) s.StartsWith("KarteiDlg"))
         Finally
             File.Delete(path)

@@ -64,10 +64,19 @@ namespace CynoDor.Shared.Error.Views
 			Application.EnableVisualStyles();
 			// The arrow bitmaps come from resources embedded in System.Windows.Forms next to
 			// ThreadExceptionDialog.
-			_expandImage = new Bitmap((typeof(ThreadExceptionDialog)), "down.bmp");
-			_expandImage.MakeTransparent();
-			_collapseImage = new Bitmap((typeof(ThreadExceptionDialog)), "up.bmp");
-			_collapseImage.MakeTransparent();
+			try
+			{
+				_expandImage = new Bitmap((typeof(ThreadExceptionDialog)), "down.bmp");
+				_expandImage.MakeTransparent();
+				_collapseImage = new Bitmap((typeof(ThreadExceptionDialog)), "up.bmp");
+				_collapseImage.MakeTransparent();
+			}
+			catch (System.IO.FileNotFoundException)
+			{
+				// Mono's System.Windows.Forms holds no down.bmp/up.bmp: there the arrows are blank.
+				_expandImage = new Bitmap(16, 16);
+				_collapseImage = new Bitmap(16, 16);
+			}
 
 			InitializeComponent();
 			SetIcon();
