@@ -87,6 +87,11 @@ namespace CynoDor.Tests
             using (var ms = Zip.ExtractAsStream(F("t.zip"), "A.TXT", "geheim"))
                 Assert.Equal("Hallo", System.Text.Encoding.UTF8.GetString(ms.ToArray()));
 
+            Directory.CreateDirectory(F("sub"));
+            File.WriteAllText(F("sub/b.txt"), "x");
+            Zip.Create(new List<string> { F("a.txt"), F("sub/b.txt") }, _dir, F("list.zip"), true);
+            Assert.Equal(new[] { "a.txt", "sub/b.txt" }, Zip.GetAllFilenames(F("list.zip")));   // paths below the root
+
             Zip.Create(new List<FileInfo> { new FileInfo(F("a.txt")) }, F("plain.zip"), true);
             Zip.Extract(F("plain.zip"), F("out"));
             Assert.Equal("Hallo", File.ReadAllText(F("out/a.txt")));

@@ -233,7 +233,7 @@ namespace CynoDor.Shared.Tools {
 					try {
 						if (File.Exists(filename)) {
 							var filenameInTargetZip = filename.Remove(0, rootDirectory.Length);
-							zip.AddFile(filename, filenameInTargetZip);
+							zip.AddFile(filename, Path.GetDirectoryName(filenameInTargetZip));
 						} else {
 							failedFiles.Add(filename, new FileNotFoundException());
 						}
