@@ -164,10 +164,11 @@ Public Class Part005_WinTests
 
     <Fact>
     Public Sub MessageBox_Variants_ReturnTheClickedButton()
-        Dim answers As New List(Of DialogResult)
+        Dim answers As New List(Of DialogResult), captions As New List(Of String)
         OnUiThread(Sub()
                        For Each answer In {"Yes", "No", "Cancel", "Retry"}
                            Drive(Function(f)
+                                     captions.Add(f.Text)
                                      Click(f, answer)
                                      Return True
                                  End Function)
@@ -180,6 +181,8 @@ Public Class Part005_WinTests
                        Next
                    End Sub)
         Assert.Equal({DialogResult.Yes, DialogResult.No, DialogResult.Cancel, DialogResult.Retry}, answers.ToArray())
+        ' Without a caption of its own a box is titled with the product's trademark.
+        Assert.Equal({"Titel", "CynoDor", "CynoDor", "CynoDor"}, captions.ToArray())
     End Sub
 
     <Fact>
