@@ -1,7 +1,9 @@
 // Stand-in for MapInfo Pro the program (the host of the add-ins). It does the host's part only: loads an add-in
 // assembly, creates its entry class, calls Initialize with the stand-in host (MapInfo.Types.StandInMapInfoPro) and an
 // .mbx path, tells the add-in the loaded programs changed (the SDK runs AddinLoaded on that), runs HandleCommand for
-// the command names given, then Unload; after each step it prints what the add-in asked of the host.
+// the command names given, then Unload; after each step it prints what the add-in asked of the host. As MapInfo Pro
+// serves its automation object, it also sets the automation stand-in (CynoDor.Interop.MI17's MapInfo.Application)
+// running, with the same Eval answers; what the add-in asked through it is printed too.
 //
 // MapInfoPro.exe <addin.dll> [command ...] [--mbx <path>] [--eval <expression>=<value>] [--function <name>=<value>]
 //   --eval      the answer of EvalMapBasicCommand for an expression (besides the host's own SystemInfo values)
@@ -45,6 +47,9 @@ namespace MapInfoPro
                 else commands.Add(args[i]);
             }
 
+            MapInfo.Application.Start();
+            foreach (var e in host.EvalValues) MapInfo.Application.EvalValues[e.Key] = e.Value;
+
             var assembly = Assembly.LoadFrom(addinPath);
             Type entryType = null;
             Type[] exported;
@@ -84,6 +89,7 @@ namespace MapInfoPro
             Console.WriteLine($"Add-in {entryType.FullName} ({Path.GetFileName(addinPath)}), {Path.GetFileName(mbxPath)}");
             var addin = Activator.CreateInstance(entryType);
             var printed = 0;
+            var printedAutomation = 0;
             void Step(string name, Action action)
             {
                 Console.WriteLine(name);
@@ -97,6 +103,7 @@ namespace MapInfoPro
                     Console.WriteLine($"  ! {inner.GetType().Name}: {inner.Message}");
                 }
                 for (; printed < host.Log.Count; printed++) Console.WriteLine("  " + host.Log[printed]);
+                for (; printedAutomation < MapInfo.Application.Log.Count; printedAutomation++) Console.WriteLine("  automation " + MapInfo.Application.Log[printedAutomation]);
             }
 
             Step("Initialize", () => entryType.GetMethod("Initialize", new[] { typeof(IMapInfoPro), typeof(string) }).Invoke(addin, new object[] { host, mbxPath }));

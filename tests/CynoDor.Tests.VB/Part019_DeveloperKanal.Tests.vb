@@ -4,10 +4,11 @@ Imports CynoDor.Contracts.Gis
 Imports CynoDor.Data.PostgreSQL
 
 ''' <summary>
-''' The sewer tools (019 CynoDor.Developer.Kanal) as 028's EntryPoints call them (MapBasic through 042), on the MapInfo
-''' Pro stand-in (MapInfo.Types) and the PostgreSQL server of PGHOST/PGPORT/PGUSER/PGPASSWORD/PGDATABASE: a schema of
-''' their own with a small network (Kanten, Knoten, KantenBefahrungZustand, FilmObjekte), dropped afterwards; the trace functions
-''' (019 cynodor_kanten_strangverfolgung.sql) are loaded first.
+''' The sewer tools (019 CynoDor.Developer.Kanal) as 028's EntryPoints call them (MapBasic through 042), on MapInfo and
+''' 042 started as the host and 022 start them (both MapInfo stand-ins) and the PostgreSQL server of
+''' PGHOST/PGPORT/PGUSER/PGPASSWORD/PGDATABASE: a schema of their own with a small network (Kanten, Knoten,
+''' KantenBefahrungZustand, FilmObjekte), dropped afterwards; the trace functions (019 cynodor_kanten_strangverfolgung.sql)
+''' are loaded first.
 '''   A1 -AL1-> S2;  S1 -H1-> S2 -H2-> S3 -H3-> S4
 ''' </summary>
 Public Class Part019_DeveloperKanal
@@ -16,7 +17,6 @@ Public Class Part019_DeveloperKanal
 
     Private ReadOnly _schema As String = "t019_" & Guid.NewGuid().ToString("N").Substring(0, 8)
     Private ReadOnly _db As PgDatabase
-    Private ReadOnly _mapInfo As New Global.MapInfo.Types.StandInMapInfoPro()
 
     Private Shared Function Env(name As String, value As String) As String
         Dim v = Environment.GetEnvironmentVariable(name)
@@ -40,7 +40,7 @@ Public Class Part019_DeveloperKanal
             INSERT INTO {_schema}.""KantenBefahrungZustand"" (""KantenID"", ""Zustand"") VALUES (11, 'Riss');
             INSERT INTO {_schema}.""FilmObjekte"" (""Objektbezeichnung"", ""Typ"") VALUES ('S1', 1), ('S1', 1), ('S1', 4), ('S2', 1);")
         ' The card program in MapInfo Pro; its sewer layers are open from the sewer database.
-        CynoDor.ApplicationInfoWin.Init(_mapInfo, Nothing)
+        StartMapInfoAnd042()
         For Each layer In {"Schacht", "Haltung", "KantenBefahrungZustand"}
             CynoDor.ApplicationInfoWin.GetInfoWin.MixDataGis.TableManager.AddBaseTable(New CynoDor.Gis.TableManager.TableInfo With {
                 .Name = layer, .TableType = IGis.TableType.PostGis, .Schema = _schema, .DbSettings = settings})
@@ -69,7 +69,7 @@ Public Class Part019_DeveloperKanal
     End Property
 
     Private Function Sent() As List(Of String)
-        Return _mapInfo.Log.Where(Function(l) l.StartsWith("Do: ")).ToList()
+        Return Global.MapInfo.Application.Log.Where(Function(l) l.StartsWith("Do: ")).ToList()
     End Function
 
     ''' <summary>

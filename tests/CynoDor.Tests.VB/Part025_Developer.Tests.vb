@@ -21,6 +21,20 @@ Public MustInherit Class CardContextTests
         GetType(CynoDor.Project.Management.Shared.ApplicationInfo).GetField("_applicationInfo", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).SetValue(Nothing, Nothing)
     End Sub
 
+    ''' <summary>
+    ''' MapInfo running as the host example starts it (the .NET host and its automation object, both stand-ins), and 042
+    ''' started as 022's CynoDorAddIn.Initialize starts it. Under Mono 042's Caliburn bootstrapper (WPF) cannot load; it
+    ''' comes after 042 has set up its Globals over the session.
+    ''' </summary>
+    Friend Shared Sub StartMapInfoAnd042()
+        Dim host As New Global.MapInfo.Types.StandInMapInfoPro()
+        Global.MapInfo.Application.Start()
+        Try
+            Dim unused As New CynoDor.Project2.EntryPoints(host, host.RunMapBasicApplication("CynoDor.mbx"), Nothing)
+        Catch ex As TypeLoadException When Type.GetType("Mono.Runtime") IsNot Nothing
+        End Try
+    End Sub
+
 End Class
 
 ''' <summary>
@@ -84,11 +98,12 @@ Public Class Part025_Developer
     End Sub
 
     ''' <summary>
-    ''' The MapInfo stand-in (COM) as MapInfo answers the card: table Schacht with one selected record, the temp
-    ''' tables the card selects into, and the answers to its SelectionInfo/TableInfo/ColumnInfo questions.
+    ''' MapInfo and 042 started (StartMapInfoAnd042), MapInfo answering the card: table Schacht with one selected record,
+    ''' the temp tables the card selects into, and the answers to its SelectionInfo/TableInfo/ColumnInfo questions.
+    ''' Gives the card's GIS as 028's entry points join it (their context, ApplicationInfoWin).
     ''' </summary>
     Friend Shared Function MapInfoWithSelectedSchacht() As CynoDor.Gis.MainGis
-        Global.MapInfo.Application.Start()
+        StartMapInfoAnd042()
         Dim t As New Global.MapInfo.StandInTable()
         For Each f In {("ID", 3S), ("Bezeichnung", 1S), ("Saniert", 6S), ("Material", 1S)}
             t.FieldList.Add(New Global.MapInfo.StandInField With {.Name = f.Item1, .Type = f.Item2, .Width = 20})
@@ -110,10 +125,7 @@ Public Class Part025_Developer
             .Add("tmpScalar.col1", "1")
             .Add("tmpGT.col1 & ""@³"" & tmpGT.col2 & ""@³"" & tmpGT.col3 & ""@³"" & tmpGT.col4", "1@³S1@³T@³Beton")
         End With
-        ' The card's context talks to MapInfo Pro (.NET API); its data layer here goes through COM.
-        CynoDor.ApplicationInfoDev.Init(New Global.MapInfo.Types.StandInMapInfoPro(), Nothing)
-        GetType(CynoDor.Gis.MapInfo.Common).GetField("_Mi", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).SetValue(Nothing, Nothing)
-        Return New CynoDor.Gis.MainGis(New CynoDor.Gis.Mix.Data(New CynoDor.Gis.MapInfo.Data(), "1"), New CynoDor.Gis.MapInfo.Application())
+        Return DirectCast(CynoDor.ApplicationInfoWin.GetInfoWin.MainGis, CynoDor.Gis.MainGis)
     End Function
 
     <Fact>
@@ -307,7 +319,7 @@ Public Class Part028_Developer2
     Public Sub CheckConfigFile_AsMapBasicCallsIt_ChecksTheGcxAndWritesItsLockFile()
         Dim path = Part025_Developer.MakeGcx()
         Try
-            CynoDor.ApplicationInfoWin.Init(New Global.MapInfo.Types.StandInMapInfoPro(), Nothing)
+            StartMapInfoAnd042()
             Dim ep As New CynoDor.Developer2.EntryPoints()
             Assert.Equal(1, ep.CheckConfigFile("Kanal", path))
             Assert.True(File.Exists(IO.Path.Combine(IO.Path.GetDirectoryName(path), "Kanal.lock")))
@@ -320,8 +332,7 @@ Public Class Part028_Developer2
 
     <Fact>
     Public Sub AccelerateDeveloperKartei_CreatesAndFillsTheThreeWarmUpTables()
-        Global.MapInfo.Application.Start()
-        GetType(CynoDor.Gis.MapInfo.Common).GetField("_Mi", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static)?.SetValue(Nothing, Nothing)
+        StartMapInfoAnd042()
         Dim ep As New CynoDor.Developer2.EntryPoints()
         ep.AccelerateDeveloperKartei()
         Dim sent = Global.MapInfo.Application.Log.Where(Function(l) l.Contains("INSERT INTO")).ToList()
@@ -435,13 +446,11 @@ Public Class Part025_DeveloperCard
     End Sub
 
     ''' <summary>
-    ''' 028's context over the stand-in MapInfo (COM) of MapInfoWithSelectedSchacht; runs entry, answers the dialogs it
-    ''' shows modally (onForm; the form is closed after unless onForm returns False) and returns what entry returned.
+    ''' 028's entry point on the MapInfo of MapInfoWithSelectedSchacht; runs entry, answers the dialogs it shows modally
+    ''' (onForm; the form is closed after unless onForm returns False) and returns what entry returned.
     ''' </summary>
     Private Shared Function RunCard028(entry As Func(Of CynoDor.Developer2.EntryPoints, Integer), onForm As Func(Of Form, Boolean)) As Integer
         CynoDor.ApplicationInfoWin.GetInfoWin.SetAppName(Nothing)
-        GetType(CynoDor.Gis.MapInfo.Common).GetField("_Mi", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).SetValue(Nothing, Nothing)
-        Dim unused As New CynoDor.Gis.MapInfo.Data()
         Dim idle As EventHandler = Sub(sender, e)
                                        For Each f In Application.OpenForms.Cast(Of Form)().ToList()
                                            If onForm(f) Then f.Close()

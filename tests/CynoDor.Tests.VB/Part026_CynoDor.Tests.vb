@@ -87,14 +87,10 @@ Public Class Part026_CynoDor
         Dim tab As String = Nothing
         Try
             MapInfoWithSchachtTab(tab, "7")
-            ' 028's entry points work on the program's context over MapInfo Pro (.NET API stand-in).
-            Dim miPro As New Global.MapInfo.Types.StandInMapInfoPro()
-            miPro.EvalValues("TableInfo(Schacht, 19)") = tab
-            CynoDor.ApplicationInfoWin.Init(miPro, Nothing)
             Dim ep As New CynoDor.Developer2.EntryPoints()
             Assert.False(ep.InitSynchronisation("Kanal", path))
             ' The package's SyncID (7) in the start table's metadata ends it before anything else is asked.
-            Assert.Equal({"Eval: TableInfo(Schacht, 19)"}, miPro.Log.Where(Function(l) l.StartsWith("Eval")))
+            Assert.Equal({"Eval: TableInfo(Schacht, 19)"}, Global.MapInfo.Application.Log.Where(Function(l) l.StartsWith("Eval")))
         Finally
             File.Delete(path) : File.Delete(tab)
         End Try

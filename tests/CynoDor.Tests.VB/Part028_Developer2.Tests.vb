@@ -13,14 +13,10 @@ Public Class Part028_Developer2_EntryPoints
     Inherits CardContextTests
 
     ''' <summary>
-    ''' The selected Schacht record on the COM stand-in (025's fixture) under the program's context (ApplicationInfoWin),
-    ''' whose data layer then also talks to MapInfo through COM.
+    ''' MapInfo and 042 started as the host and 022 start them, MapInfo with the selected Schacht record (025's fixture).
     ''' </summary>
     Private Shared Sub ProgramOnMapInfo()
         Part025_Developer.MapInfoWithSelectedSchacht()
-        Dim program = CynoDor.ApplicationInfoWin.GetInfoWin
-        GetType(CynoDor.Gis.MapInfo.Common).GetField("_Mi", BindingFlags.NonPublic Or BindingFlags.Static).SetValue(Nothing, Nothing)
-        Dim com As New CynoDor.Gis.MapInfo.Data()
     End Sub
 
     ''' <summary>Runs the call while a timer closes each form it opens (onCard, when given, handles the card instead); gives what the forms showed.</summary>
@@ -48,7 +44,6 @@ Public Class Part028_Developer2_EntryPoints
 
     <Fact>
     Public Sub ShowDeveloperKarteiFromMI_AsMapBasicCallsIt_EndsAtTheManagementDatabase()
-        CynoDor.Project2.Globals.Init(New Global.MapInfo.Types.StandInMapInfoPro(), Nothing, Nothing)
         ProgramOnMapInfo()
         Dim path = Part025_Developer.MakeGcx()
         Try
@@ -129,7 +124,6 @@ Public Class Part028_Developer2_EntryPoints
 
     <Fact>
     Public Sub CommitTableOrGroup_AsMapBasicCallsIt_EndsAtTheManagementDatabase()
-        CynoDor.Project2.Globals.Init(New Global.MapInfo.Types.StandInMapInfoPro(), Nothing, Nothing)
         ProgramOnMapInfo()
         Dim shown As New List(Of String)
         ' The table (and its group's AutoCommit) are read from the management database: without it nothing is committed.

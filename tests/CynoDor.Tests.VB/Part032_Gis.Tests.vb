@@ -69,6 +69,8 @@ Public Class Part032_Gis
 
     <Fact>
     Public Sub ApplicationAndData_OverIMapInfoPro_RunMapBasicThroughTheAddInHost()
+        ' A host that serves no automation object: MapBasic goes through its .NET API.
+        StandInMapInfo.Stop()
         Dim host As New Global.MapInfo.Types.StandInMapInfoPro()
         host.EvalValues.Add("NumWindows()", "1")
         host.EvalValues.Add("WindowInfo(4, 13)", "88")

@@ -17,6 +17,8 @@ Public Class Part042_Project2Tests
         Directory.CreateDirectory(_dir)
         ' 040's one ApplicationInfo keeps its per-user INI in this temp folder (Mono's ApplicationData) and is dropped afterwards.
         Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", _dir)
+        ' A host that serves no automation object: 042's MapBasic goes through its .NET API.
+        Global.MapInfo.Application.Stop()
         Globals.Init(_host, Nothing, Path.Combine(_dir, "CynoDor.Resources.xml"))
     End Sub
 

@@ -59,10 +59,16 @@ Namespace MapInfo
         End Sub
 
         ''' <summary>
-        ''' In-process MapInfo Pro (031): MapBasic goes through its .NET API instead of COM.
+        ''' In-process MapInfo Pro (031). MapInfo Pro serves its automation object, one running program with miPro: the
+        ''' link is that object (tables, fields and rows need its MIMapGen). Where none is served, MapBasic goes through
+        ''' the .NET API of miPro; without a session (Nothing) the link is found as New() finds it.
         ''' </summary>
         Public Sub New(miPro As Global.MapInfo.Types.IMapInfoPro)
-            Mi = New MiProApplication(miPro)
+            Try
+                Mi = GetMapInfoObject(MapinfoPro)
+            Catch ex As Exception
+                If miPro Is Nothing Then Init() Else Mi = New MiProApplication(miPro)
+            End Try
         End Sub
 
         Public Property IsInitialized As Boolean Implements IGisCommon.IsInitialized
