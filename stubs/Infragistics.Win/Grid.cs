@@ -119,6 +119,15 @@ namespace Infragistics.Win.UltraWinGrid
             InitializeLayout?.Invoke(this, new InitializeLayoutEventArgs(DisplayLayout));
         }
 
+        /// <summary>An empty image cell shows the column's button image (a Button column's CellButtonAppearance.Image), as the grid draws a cell button; DataGridView under Mono cannot paint DBNull as an image.</summary>
+        protected override void OnCellFormatting(DataGridViewCellFormattingEventArgs e)
+        {
+            base.OnCellFormatting(e);
+            if (!(e.Value is DBNull) || e.ColumnIndex < 0 || !(Columns[e.ColumnIndex] is DataGridViewImageColumn)) return;
+            e.Value = GetColumn(Columns[e.ColumnIndex]).CellButtonAppearance.Image;
+            e.FormattingApplied = true;
+        }
+
         protected override void OnDataBindingComplete(DataGridViewBindingCompleteEventArgs e)
         {
             base.OnDataBindingComplete(e);
@@ -405,8 +414,10 @@ namespace Infragistics.Win.UltraWinGrid
     {
         // the record card (025/027)
         public Appearance CellButtonAppearance { get; set; } = new Appearance();
+        // DataGridView takes no width below 2, nor below its column's MinimumWidth (the card pins its dummy column to 1)
         public int MinWidth { get => Column.MinimumWidth; set => Column.MinimumWidth = Math.Max(2, value); }
-        public int MaxWidth { get; set; }
+        private int _maxWidth;
+        public int MaxWidth { get => _maxWidth; set => _maxWidth = Math.Max(2, value); }
         public bool LockedWidth { get => Column.Resizable == DataGridViewTriState.False; set => Column.Resizable = value ? DataGridViewTriState.False : DataGridViewTriState.NotSet; }
         public ColumnStyle Style { get; set; }
         public ButtonDisplayStyle ButtonDisplayStyle { get; set; }
@@ -428,7 +439,7 @@ namespace Infragistics.Win.UltraWinGrid
         public string Key => Column.Name;
         public ColumnHeader Header { get; }
         public bool Hidden { get => !Column.Visible; set => Column.Visible = !value; }
-        public int Width { get => Column.Width; set => Column.Width = value; }
+        public int Width { get => Column.Width; set => Column.Width = Math.Max(Column.MinimumWidth, value); }
         public string Format { get => Column.DefaultCellStyle.Format; set => Column.DefaultCellStyle.Format = value; }
         public Type DataType => Column.ValueType ?? typeof(string);
         public string MaskInput { get; set; }

@@ -44,8 +44,11 @@ End Class
 Public Class Part025_Developer
     Inherits CardContextTests
 
-    ''' <summary>A .gcx (the DataSet of 040's gcx.xsd) with one main dialog on table Schacht and its field controls.</summary>
-    Friend Shared Function MakeGcx(Optional autoStyleColumn As String = Nothing, Optional historyTable As String = Nothing) As String
+    ''' <summary>
+    ''' A .gcx (the DataSet of 040's gcx.xsd) with one main dialog on table Schacht and its field controls; with
+    ''' linkedRecordsBox a DialogBox lists the linked Haltung records (dialog 2, Schacht.ID = Haltung.SchachtID).
+    ''' </summary>
+    Friend Shared Function MakeGcx(Optional autoStyleColumn As String = Nothing, Optional historyTable As String = Nothing, Optional linkedRecordsBox As Boolean = False) As String
         Dim ds As New DataSet
         ds.ReadXmlSchema(GetType(CynoDor.Project.Management.Shared.Globals).Assembly.GetManifestResourceStream("CynoDor.Project.Management.Shared.gcx.xsd"))
         ds.Tables("Application").Rows.Add(ds.Tables("Application").NewRow().ItemArray)
@@ -67,6 +70,14 @@ Public Class Part025_Developer
         ctl(2, "EditBox", "Bezeichnung", "DEFAULTWERT=neu;READONLY=0")
         ctl(3, "CheckBox", "Saniert", "")
         ctl(4, "DropList", "Material", "LISTID=1;WIDTH=100")
+        If linkedRecordsBox Then
+            ds.Tables("Dialog").Rows.Add(ds.Tables("Dialog").NewRow().ItemArray)
+            With ds.Tables("Dialog").Rows(1)
+                .Item("Id") = 2 : .Item("Tabelle") = "Haltung" : .Item("HauptDialog") = False : .Item("Schluesselspalte") = "HID" : .Item("Ueberschrift") = "HID;Laenge"
+            End With
+            ds.Tables("Link").Rows.Add(1, "Schacht", "Haltung", "ID", "SchachtID", "Tabellen_Verbindung", "False")
+            ctl(5, "DialogBox", Nothing, "DIALOGNR=2")
+        End If
         For Each v In {"Beton", "Steinzeug", "PVC"}
             Dim lv = ds.Tables("ListValue").NewRow()
             lv("Id") = ds.Tables("ListValue").Rows.Count + 1 : lv("ListId") = 1 : lv("Value") = v : lv("Sort") = ds.Tables("ListValue").Rows.Count + 1
@@ -152,6 +163,39 @@ Public Class Part025_Developer
                 Assert.Contains(all, Function(c) c.Text = "S1")
                 Assert.True(all.OfType(Of Global.Infragistics.Win.UltraWinEditors.UltraCheckEditor)().Single().Checked)
                 Assert.Equal("Beton", all.OfType(Of Global.Infragistics.Win.UltraWinEditors.UltraComboEditor)().Single().Text)
+                dlg.Close()
+            End Using
+        Finally
+            File.Delete(path)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub Card_WithALinkedRecordsBox_OpensAndListsTheLinkedRecord()
+        Dim path = MakeGcx(linkedRecordsBox:=True)
+        Try
+            Dim gis = MapInfoWithSelectedSchacht()
+            Dim haltung As New Global.MapInfo.StandInTable()
+            For Each c In {"HID", "SchachtID", "Laenge"}
+                haltung.FieldList.Add(New Global.MapInfo.StandInField With {.Name = c, .Type = 1S, .Width = 20})
+            Next
+            haltung.RowList.Add(New Dictionary(Of String, String) From {{"HID", "H1"}, {"SchachtID", "1"}, {"Laenge", "12.5"}})
+            For Each name In {"Haltung", "tmpKarteiCtl_0_1_5"}
+                Global.MapInfo.Application.Tables(name) = haltung
+                Global.MapInfo.Application.EvalValues($"TableInfo({name}, 4)") = "3"
+                Global.MapInfo.Application.EvalValues($"TableInfo({name}, 6)") = "F"
+            Next
+            Global.MapInfo.Application.EvalValues("tmpGT.col1 & ""@³"" & tmpGT.col2 & ""@³"" & tmpGT.col3") = "H1@³1@³12.5"
+            Dim bl As New KarteiBL(True)
+            Assert.Equal(1, bl.Init(New Gcf(path), gis, 0))
+            Using dlg As New CynoDor.Developer.Win.Dialogs.KarteiDlg(bl)
+                ' The box pins its grid's dummy column to 1 pixel and draws its cell buttons.
+                dlg.InitDlg()
+                dlg.Show()
+                Application.DoEvents()
+                Assert.Contains("Do: SELECT * FROM Haltung WHERE Haltung.SchachtID IN (SELECT ID FROM tmpKarteiAkt_0_1 GROUP BY ID)   INTO tmpKarteiCtl_0_1_5 NOSELECT", Global.MapInfo.Application.Log)
+                Dim grid = Part025_DeveloperCard.AllControls(dlg).OfType(Of CynoDor.Win.Controls.BaseGrid)().Single(Function(g) g.DataSource IsNot Nothing)
+                Assert.Equal("H1", grid.DataSource.Rows.Cast(Of DataRow)().Single()("HID"))
                 dlg.Close()
             End Using
         Finally
@@ -464,7 +508,7 @@ Public Class Part025_DeveloperCard
         End Try
     End Function
 
-    Private Shared Function AllControls(c As Control) As IEnumerable(Of Control)
+    Friend Shared Function AllControls(c As Control) As IEnumerable(Of Control)
         Return {c}.Concat(c.Controls.Cast(Of Control)().SelectMany(AddressOf AllControls))
     End Function
 
