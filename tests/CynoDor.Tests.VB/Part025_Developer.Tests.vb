@@ -21,6 +21,20 @@ Public MustInherit Class CardContextTests
         GetType(CynoDor.Project.Management.Shared.ApplicationInfo).GetField("_applicationInfo", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).SetValue(Nothing, Nothing)
     End Sub
 
+    ''' <summary>
+    ''' MapInfo running as the host example starts it (the .NET host and its automation object, both stand-ins), and 042
+    ''' started as 022's CynoDorAddIn.Initialize starts it. Under Mono 042's Caliburn bootstrapper (WPF) cannot load; it
+    ''' comes after 042 has set up its Globals over the session.
+    ''' </summary>
+    Friend Shared Sub StartMapInfoAnd042()
+        Dim host As New Global.MapInfo.Types.StandInMapInfoPro()
+        Global.MapInfo.Application.Start()
+        Try
+            Dim unused As New CynoDor.Project2.EntryPoints(host, host.RunMapBasicApplication("CynoDor.mbx"), Nothing)
+        Catch ex As TypeLoadException When Type.GetType("Mono.Runtime") IsNot Nothing
+        End Try
+    End Sub
+
 End Class
 
 ''' <summary>
@@ -30,8 +44,11 @@ End Class
 Public Class Part025_Developer
     Inherits CardContextTests
 
-    ''' <summary>A .gcx (the DataSet of 040's gcx.xsd) with one main dialog on table Schacht and its field controls.</summary>
-    Friend Shared Function MakeGcx(Optional autoStyleColumn As String = Nothing, Optional historyTable As String = Nothing) As String
+    ''' <summary>
+    ''' A .gcx (the DataSet of 040's gcx.xsd) with one main dialog on table Schacht and its field controls; with
+    ''' linkedRecordsBox a DialogBox lists the linked Haltung records (dialog 2, Schacht.ID = Haltung.SchachtID).
+    ''' </summary>
+    Friend Shared Function MakeGcx(Optional autoStyleColumn As String = Nothing, Optional historyTable As String = Nothing, Optional linkedRecordsBox As Boolean = False) As String
         Dim ds As New DataSet
         ds.ReadXmlSchema(GetType(CynoDor.Project.Management.Shared.Globals).Assembly.GetManifestResourceStream("CynoDor.Project.Management.Shared.gcx.xsd"))
         ds.Tables("Application").Rows.Add(ds.Tables("Application").NewRow().ItemArray)
@@ -53,6 +70,14 @@ Public Class Part025_Developer
         ctl(2, "EditBox", "Bezeichnung", "DEFAULTWERT=neu;READONLY=0")
         ctl(3, "CheckBox", "Saniert", "")
         ctl(4, "DropList", "Material", "LISTID=1;WIDTH=100")
+        If linkedRecordsBox Then
+            ds.Tables("Dialog").Rows.Add(ds.Tables("Dialog").NewRow().ItemArray)
+            With ds.Tables("Dialog").Rows(1)
+                .Item("Id") = 2 : .Item("Tabelle") = "Haltung" : .Item("HauptDialog") = False : .Item("Schluesselspalte") = "HID" : .Item("Ueberschrift") = "HID;Laenge"
+            End With
+            ds.Tables("Link").Rows.Add(1, "Schacht", "Haltung", "ID", "SchachtID", "Tabellen_Verbindung", "False")
+            ctl(5, "DialogBox", Nothing, "DIALOGNR=2")
+        End If
         For Each v In {"Beton", "Steinzeug", "PVC"}
             Dim lv = ds.Tables("ListValue").NewRow()
             lv("Id") = ds.Tables("ListValue").Rows.Count + 1 : lv("ListId") = 1 : lv("Value") = v : lv("Sort") = ds.Tables("ListValue").Rows.Count + 1
@@ -84,11 +109,12 @@ Public Class Part025_Developer
     End Sub
 
     ''' <summary>
-    ''' The MapInfo stand-in (COM) as MapInfo answers the card: table Schacht with one selected record, the temp
-    ''' tables the card selects into, and the answers to its SelectionInfo/TableInfo/ColumnInfo questions.
+    ''' MapInfo and 042 started (StartMapInfoAnd042), MapInfo answering the card: table Schacht with one selected record,
+    ''' the temp tables the card selects into, and the answers to its SelectionInfo/TableInfo/ColumnInfo questions.
+    ''' Gives the card's GIS as 028's entry points join it (their context, ApplicationInfoWin).
     ''' </summary>
     Friend Shared Function MapInfoWithSelectedSchacht() As CynoDor.Gis.MainGis
-        Global.MapInfo.Application.Start()
+        StartMapInfoAnd042()
         Dim t As New Global.MapInfo.StandInTable()
         For Each f In {("ID", 3S), ("Bezeichnung", 1S), ("Saniert", 6S), ("Material", 1S)}
             t.FieldList.Add(New Global.MapInfo.StandInField With {.Name = f.Item1, .Type = f.Item2, .Width = 20})
@@ -110,10 +136,7 @@ Public Class Part025_Developer
             .Add("tmpScalar.col1", "1")
             .Add("tmpGT.col1 & ""@³"" & tmpGT.col2 & ""@³"" & tmpGT.col3 & ""@³"" & tmpGT.col4", "1@³S1@³T@³Beton")
         End With
-        ' The card's context talks to MapInfo Pro (.NET API); its data layer here goes through COM.
-        CynoDor.ApplicationInfoDev.Init(New Global.MapInfo.Types.StandInMapInfoPro(), Nothing)
-        GetType(CynoDor.Gis.MapInfo.Common).GetField("_Mi", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).SetValue(Nothing, Nothing)
-        Return New CynoDor.Gis.MainGis(New CynoDor.Gis.Mix.Data(New CynoDor.Gis.MapInfo.Data(), "1"), New CynoDor.Gis.MapInfo.Application())
+        Return DirectCast(CynoDor.ApplicationInfoWin.GetInfoWin.MainGis, CynoDor.Gis.MainGis)
     End Function
 
     <Fact>
@@ -140,6 +163,39 @@ Public Class Part025_Developer
                 Assert.Contains(all, Function(c) c.Text = "S1")
                 Assert.True(all.OfType(Of Global.Infragistics.Win.UltraWinEditors.UltraCheckEditor)().Single().Checked)
                 Assert.Equal("Beton", all.OfType(Of Global.Infragistics.Win.UltraWinEditors.UltraComboEditor)().Single().Text)
+                dlg.Close()
+            End Using
+        Finally
+            File.Delete(path)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub Card_WithALinkedRecordsBox_OpensAndListsTheLinkedRecord()
+        Dim path = MakeGcx(linkedRecordsBox:=True)
+        Try
+            Dim gis = MapInfoWithSelectedSchacht()
+            Dim haltung As New Global.MapInfo.StandInTable()
+            For Each c In {"HID", "SchachtID", "Laenge"}
+                haltung.FieldList.Add(New Global.MapInfo.StandInField With {.Name = c, .Type = 1S, .Width = 20})
+            Next
+            haltung.RowList.Add(New Dictionary(Of String, String) From {{"HID", "H1"}, {"SchachtID", "1"}, {"Laenge", "12.5"}})
+            For Each name In {"Haltung", "tmpKarteiCtl_0_1_5"}
+                Global.MapInfo.Application.Tables(name) = haltung
+                Global.MapInfo.Application.EvalValues($"TableInfo({name}, 4)") = "3"
+                Global.MapInfo.Application.EvalValues($"TableInfo({name}, 6)") = "F"
+            Next
+            Global.MapInfo.Application.EvalValues("tmpGT.col1 & ""@³"" & tmpGT.col2 & ""@³"" & tmpGT.col3") = "H1@³1@³12.5"
+            Dim bl As New KarteiBL(True)
+            Assert.Equal(1, bl.Init(New Gcf(path), gis, 0))
+            Using dlg As New CynoDor.Developer.Win.Dialogs.KarteiDlg(bl)
+                ' The box pins its grid's dummy column to 1 pixel and draws its cell buttons.
+                dlg.InitDlg()
+                dlg.Show()
+                Application.DoEvents()
+                Assert.Contains("Do: SELECT * FROM Haltung WHERE Haltung.SchachtID IN (SELECT ID FROM tmpKarteiAkt_0_1 GROUP BY ID)   INTO tmpKarteiCtl_0_1_5 NOSELECT", Global.MapInfo.Application.Log)
+                Dim grid = Part025_DeveloperCard.AllControls(dlg).OfType(Of CynoDor.Win.Controls.BaseGrid)().Single(Function(g) g.DataSource IsNot Nothing)
+                Assert.Equal("H1", grid.DataSource.Rows.Cast(Of DataRow)().Single()("HID"))
                 dlg.Close()
             End Using
         Finally
@@ -307,7 +363,7 @@ Public Class Part028_Developer2
     Public Sub CheckConfigFile_AsMapBasicCallsIt_ChecksTheGcxAndWritesItsLockFile()
         Dim path = Part025_Developer.MakeGcx()
         Try
-            CynoDor.ApplicationInfoWin.Init(New Global.MapInfo.Types.StandInMapInfoPro(), Nothing)
+            StartMapInfoAnd042()
             Dim ep As New CynoDor.Developer2.EntryPoints()
             Assert.Equal(1, ep.CheckConfigFile("Kanal", path))
             Assert.True(File.Exists(IO.Path.Combine(IO.Path.GetDirectoryName(path), "Kanal.lock")))
@@ -320,8 +376,7 @@ Public Class Part028_Developer2
 
     <Fact>
     Public Sub AccelerateDeveloperKartei_CreatesAndFillsTheThreeWarmUpTables()
-        Global.MapInfo.Application.Start()
-        GetType(CynoDor.Gis.MapInfo.Common).GetField("_Mi", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static)?.SetValue(Nothing, Nothing)
+        StartMapInfoAnd042()
         Dim ep As New CynoDor.Developer2.EntryPoints()
         ep.AccelerateDeveloperKartei()
         Dim sent = Global.MapInfo.Application.Log.Where(Function(l) l.Contains("INSERT INTO")).ToList()
@@ -435,13 +490,11 @@ Public Class Part025_DeveloperCard
     End Sub
 
     ''' <summary>
-    ''' 028's context over the stand-in MapInfo (COM) of MapInfoWithSelectedSchacht; runs entry, answers the dialogs it
-    ''' shows modally (onForm; the form is closed after unless onForm returns False) and returns what entry returned.
+    ''' 028's entry point on the MapInfo of MapInfoWithSelectedSchacht; runs entry, answers the dialogs it shows modally
+    ''' (onForm; the form is closed after unless onForm returns False) and returns what entry returned.
     ''' </summary>
     Private Shared Function RunCard028(entry As Func(Of CynoDor.Developer2.EntryPoints, Integer), onForm As Func(Of Form, Boolean)) As Integer
         CynoDor.ApplicationInfoWin.GetInfoWin.SetAppName(Nothing)
-        GetType(CynoDor.Gis.MapInfo.Common).GetField("_Mi", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).SetValue(Nothing, Nothing)
-        Dim unused As New CynoDor.Gis.MapInfo.Data()
         Dim idle As EventHandler = Sub(sender, e)
                                        For Each f In Application.OpenForms.Cast(Of Form)().ToList()
                                            If onForm(f) Then f.Close()
@@ -455,7 +508,7 @@ Public Class Part025_DeveloperCard
         End Try
     End Function
 
-    Private Shared Function AllControls(c As Control) As IEnumerable(Of Control)
+    Friend Shared Function AllControls(c As Control) As IEnumerable(Of Control)
         Return {c}.Concat(c.Controls.Cast(Of Control)().SelectMany(AddressOf AllControls))
     End Function
 
