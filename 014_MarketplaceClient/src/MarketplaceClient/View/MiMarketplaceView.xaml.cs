@@ -106,7 +106,7 @@ namespace MarketplaceClient.View
             // Bound late through dynamic on the browser's COM document. Returning false suppresses
             // the browser's context menu, and each navigation brings a new document that needs the
             // handler again.
-            document.oncontextmenu += (Func<bool>)(() => false);
+            document.oncontextmenu = (Func<bool>)(() => false);
         }
     }
 }
