@@ -224,6 +224,18 @@ namespace MarketplaceContentManagement
                 CurrentProgress = this.Total;
             }
 
+            if (e.Error != null || FinalResult == null)
+            {
+                this.EndTime = DateTime.Now;
+                if (e.Error != null)
+                {
+                    ProgressMessage = Resources.ProgressMessage_Error;
+                    CurrentStatus = TaskStatus.Failed;
+                    MessageBox.Show(string.Format(Resources.InstallationError_Text, Resources.InstallationError_AdditionalInfo), Resources.InstallationError_Caption, MessageBoxButton.OK, MessageBoxImage.Error);
+                }
+                return;
+            }
+
             var resultCode = FinalResult.Result;
 
             this.EndTime = DateTime.Now;
