@@ -259,7 +259,7 @@ namespace GenericEditorSchemaProvider
                         xFieldView = new xTextBox();
                         break;
                     case DisplayType.xLabel:
-                        xFieldView = new xHeader();
+                        xFieldView = new xLabel();
                         break;
                     case DisplayType.xDatePicker:
                         xFieldView = new xDatePicker();
