@@ -915,7 +915,7 @@ namespace CynoDor.Gis.MapInfo64.Ribbon
 		{
 			foreach (string resourceKey in ResourceKeys)
 			{
-				((Bitmap)ResourceManager.GetObject(resourceKey))?.Save(Path.Combine(path, resourceKey));
+				(ResourceManager.GetObject(resourceKey) as Bitmap)?.Save(Path.Combine(path, resourceKey));
 			}
 		}
 	}
