@@ -375,14 +375,13 @@ namespace CynoDor.Gis.MapInfo64.Ribbon
         {
             if (galleryControl == null || child == null) return;
 
-            // Gallery groups are matched by UniqueName but inserted under Name.
-            var miGroup = (IRibbonGalleryGroup)galleryControl.Groups.FirstOrDefault(x => x.Name == child.UniqueName);
+            // Gallery groups are matched and inserted under Name.
+            var miGroup = (IRibbonGalleryGroup)galleryControl.Groups.FirstOrDefault(x => x.Name == child.Name);
             if (miGroup == null)
             {
-                // The index limit here is the child's own control count, not the number of groups
-                // in the gallery.
+                // The index limit here is the number of groups in the gallery.
                 var index = GetIndex(child.Index,
-                    child.Controls.Count,
+                    galleryControl.Groups.Count,
                     child.MaxIndex);
                 miGroup = galleryControl.Groups.Insert(index, child.Name, child.Caption) as IRibbonGalleryGroup;
                 // New gallery groups start with filter index 0.
@@ -406,6 +405,7 @@ namespace CynoDor.Gis.MapInfo64.Ribbon
                 if (miControl == null)
                 {
                     var miCtrl = GetInsertControl(miGroup.Controls, control);
+                    if (miCtrl == null) continue;
                     miCtrl.Enabled = control.RequireFlags != 0 || control.Enabled.GetValueOrDefault(true);
                     if (control.Visible.HasValue)
                     {
