@@ -107,6 +107,14 @@ namespace CynoDor.Gis.MapInfo64.Serializer
     {
       // Nodes that are not controls are ignored, and so are controls already in the list, so
       // adding twice keeps one entry.
+      if ((xml is Control) && Xml.BackStageOptionTab == null)
+      {
+        Xml.BackStageOptionTab = new BackStageOptionTab();
+      }
+      if ((xml is Control) && Xml.BackStageOptionTab.Controls == null)
+      {
+        Xml.BackStageOptionTab.Controls = new List<Control>();
+      }
       if ((xml is Control) && !Xml.BackStageOptionTab.Controls.Contains(xml as Control))
       {
         Xml.BackStageOptionTab.Controls.Add(xml as Control);
