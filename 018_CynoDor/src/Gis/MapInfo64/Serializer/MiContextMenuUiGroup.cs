@@ -41,6 +41,10 @@ namespace CynoDor.Gis.MapInfo64.Serializer
     public override void AddChild(IMiXml xml)
     {
       // Nodes that are not context menus are ignored, and so are menus already in the list.
+      if ((xml is ContextMenu) && Xml.ContextMenus == null)
+      {
+        Xml.ContextMenus = new List<ContextMenu>();
+      }
       if ((xml is ContextMenu) && !Xml.ContextMenus.Contains(xml as ContextMenu))
       {
         Xml.ContextMenus.Add(xml as ContextMenu);
