@@ -40,6 +40,14 @@ namespace CynoDor.Gis.MapInfo64.Serializer
     {
       // Nodes that are not controls are ignored, and so are controls already in the list, so
       // adding twice keeps one entry.
+      if ((xml is Control) && Xml.MapMiniToolBar == null)
+      {
+        Xml.MapMiniToolBar = new MiniToolbar();
+      }
+      if ((xml is Control) && Xml.MapMiniToolBar.Controls == null)
+      {
+        Xml.MapMiniToolBar.Controls = new List<Control>();
+      }
       if ((xml is Control) && !Xml.MapMiniToolBar.Controls.Contains(xml as Control))
       {
         Xml.MapMiniToolBar.Controls.Add(xml as Control);
