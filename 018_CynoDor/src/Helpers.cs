@@ -53,6 +53,8 @@ namespace CynoDor
                 if (Strings.InStr(newUserName, string.Format("{0} (", postfix), Microsoft.VisualBasic.CompareMethod.Binary) > 0)
                 {
                     var _regex = new Regex(@"\((.*?)\)");
+                    // Without a numeric counter the postfix is appended again.
+                    result = string.Format("{0}{1}", newUserName, postfix);
                     foreach (Match match in _regex.Matches(newUserName))
                     {
                         var sVal = match.Value.Replace("(", "");
