@@ -744,14 +744,14 @@ namespace CynoDor.RibbonSDK
 
                 // Captions are updated in upper case only when they differ and are not empty, and
                 // never for developer tabs.
-                if (miTab.Caption != null && miTab.Caption != existingTab.Caption && !string.IsNullOrEmpty(existingTab.Caption) && !existingTab.Name.ContainsIC("DEVELOPER"))
+                if (miTab.Caption != null && miTab.Caption != tab.Caption && !string.IsNullOrEmpty(tab.Caption) && !existingTab.Name.ContainsIC("DEVELOPER"))
                 {
-                    miTab.Caption = existingTab.Caption?.ToUpper();
+                    miTab.Caption = tab.Caption?.ToUpper();
                 }
 
-                if (miTab.Visible != existingTab.Visible && existingTab.Visible.HasValue)
+                if (miTab.Visible != tab.Visible && tab.Visible.HasValue)
                 {
-                    miTab.Visible = existingTab.Visible.Value;
+                    miTab.Visible = tab.Visible.Value;
                 }
             }
         }
@@ -791,8 +791,12 @@ namespace CynoDor.RibbonSDK
             }
             else
             {
-                // An unknown parent must exist in the host; curTab is used without a null check.
+                // An unknown parent must exist in the host; otherwise no group is created.
                 var curTab = RibbonBuilder.GetMIRibbonTab(parentName.IsEqual("DEVELOPER", true) ? RibbonBuilder.GetUniqueName(TabDeveloperName, "Project") : parentName);
+                if (curTab == null)
+                {
+                    return;
+                }
 
                 var tab = new Tab() { Name = parentName, Caption = curTab.Caption, Visible = !bool.TryParse(curTab.Visible.ToString(), out var v) | v };
 
