@@ -63,9 +63,9 @@ namespace CynoDor.Shared.Tools
             public bool Lock(string filename, string lockMessage)
             {
                 var errMsg = string.Empty;
+                this.LockFileName = filename;
                 if (ExclusiveAccessPossible(ref errMsg))
                 {
-                    this.LockFileName = filename;
                     if ((LockFile == null) & !File.Exists(LockFileName))
                     {
                         // The writer stays open until Unlock. While it is open, other callers'
@@ -543,6 +543,11 @@ namespace CynoDor.Shared.Tools
             if (directoryName.EndsWith("\\") || directoryName.EndsWith("/"))
             {
                 return fileName.Substring(directoryName.Length);
+            }
+
+            if (fileName.Length <= directoryName.Length || (fileName[directoryName.Length] != '\\' && fileName[directoryName.Length] != '/'))
+            {
+                return fileName;
             }
 
             return fileName.Substring(directoryName.Length + 1);
