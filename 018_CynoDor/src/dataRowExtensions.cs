@@ -103,7 +103,7 @@ public static class DataRowExtensions
 
     public static decimal GetDecimal(this DataRow row, string field, long defaultValue = 0, DataRowVersion version = DataRowVersion.Default)
     {
-        return new decimal(Get<long>(row, field, defaultValue, version));
+        return Get<decimal>(row, field, new decimal(defaultValue), version);
     }
 
     public static bool GetBoolean(this DataRow row, string field, bool defaultValue = false, DataRowVersion version = DataRowVersion.Default)

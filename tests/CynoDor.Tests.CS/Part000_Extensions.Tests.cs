@@ -117,12 +117,14 @@ namespace CynoDor.Tests
             table.Columns.Add("Name", typeof(string));
             table.Columns.Add("Anzahl", typeof(int));
             table.Columns.Add("Datum", typeof(DateTime));
-            DataRow row = table.Rows.Add("Ort", DBNull.Value, DBNull.Value);
+            table.Columns.Add("Preis", typeof(decimal));
+            DataRow row = table.Rows.Add("Ort", DBNull.Value, DBNull.Value, 12.34m);
 
             Assert.Equal("Ort", row.GetString("Name"));
             Assert.Equal(-1, row.GetInt32("Anzahl", -1));
             Assert.Null(row.GetDateTimeNullable("Datum"));
             Assert.Equal(5L, row.Get<long>("Name", 5L));
+            Assert.Equal(12.34m, row.GetDecimal("Preis"));
         }
     }
 }
