@@ -149,10 +149,10 @@ namespace CynoDor.Data.PostgreSQL
 
         }
         /// <summary>
-        /// This keeps reference-based hashing, while Equals compares by Name. Two equal columns can
-        /// therefore hash differently, so hash-based collections will not treat them as equal.
+        /// The hash is derived from Name, matching Equals, so equal columns hash alike in
+        /// hash-based collections.
         /// </summary>
-        public override int GetHashCode() => base.GetHashCode();
+        public override int GetHashCode() => Name?.GetHashCode() ?? 0;
 
         public bool Equals(string col)
         {
