@@ -312,7 +312,7 @@ namespace CynoDor.Data.PostgreSQL
                         // Each parameter name is "@p" plus a GUID without dashes, so Replace hits
                         // only that one placeholder. The geometry text is quote-escaped and then
                         // inlined, for example ST_GeomFromText('POINT(1 2)').
-                        statement = statement.Replace(iInfo.ParameterName, GetExpression(IGisData.DbExpression.AsText, EscapeLiteral(rowv.Row[iInfo.ColumnName].ToString())));
+                        statement = statement.Replace(iInfo.ParameterName, rowv.Row.IsNull(iInfo.ColumnName) ? "NULL" : GetExpression(IGisData.DbExpression.AsText, EscapeLiteral(rowv.Row[iInfo.ColumnName].ToString())));
                     }
 
                     using (var cmd = new NpgsqlCommand(statement, Connection))
@@ -335,13 +335,13 @@ namespace CynoDor.Data.PostgreSQL
                     // Bei Geom spez. ParameterName ersetzen 
                     foreach (var uInfo in updtParamsInfo.Where(pi => pi.IsGeom))
                     {
-                        statement = statement.Replace(uInfo.ParameterName, GetExpression(IGisData.DbExpression.AsText, EscapeLiteral(rowv.Row[uInfo.ColumnName].ToString())));
+                        statement = statement.Replace(uInfo.ParameterName, rowv.Row.IsNull(uInfo.ColumnName) ? "NULL" : GetExpression(IGisData.DbExpression.AsText, EscapeLiteral(rowv.Row[uInfo.ColumnName].ToString())));
                     }
 
                     using (var cmd = new NpgsqlCommand(statement, Connection))
                     {
-                        // The WHERE clause binds the key columns with their current values. A row
-                        // whose key was edited therefore updates by its new key.
+                        // The WHERE clause binds the key columns with their original values. A row
+                        // whose key was edited is therefore still found by its old key.
                         foreach (var uInfo in updtParamsInfo.Where(pi => !pi.IsGeom).Union(keyInfos))
                         {
                             cmd.Parameters.Add(uInfo.ParameterName, uInfo.ParameterType, uInfo.Size, uInfo.ColumnName);
@@ -349,7 +349,7 @@ namespace CynoDor.Data.PostgreSQL
 
                         foreach (NpgsqlParameter prm in cmd.Parameters)
                         {
-                            prm.Value = rowv.Row[prm.SourceColumn];
+                            prm.Value = keyInfos.Any(k => k.ColumnName == prm.SourceColumn) ? rowv.Row[prm.SourceColumn, DataRowVersion.Original] : rowv.Row[prm.SourceColumn];
                         }
                         res = (cmd.ExecuteNonQuery() > 0);
                     }
@@ -587,7 +587,7 @@ namespace CynoDor.Data.PostgreSQL
                                 case "character":
                                 case "character varying":
                                 case "text":
-                                    colLength = reader.GetInt32("character_maximum_length");
+                                    colLength = reader.IsDBNull(reader.GetOrdinal("character_maximum_length")) ? 0 : reader.GetInt32("character_maximum_length");
                                     break;
                                 case "decimal":
                                 case "double precision":
@@ -611,7 +611,7 @@ namespace CynoDor.Data.PostgreSQL
                                     break;
                                 case "user-defined":
                                     colType = reader.GetString("udt_name");
-                                    colLength = reader.GetInt32("character_maximum_length");
+                                    colLength = reader.IsDBNull(reader.GetOrdinal("character_maximum_length")) ? 0 : reader.GetInt32("character_maximum_length");
                                     break;
                                 default:
                                     break;
@@ -798,7 +798,7 @@ namespace CynoDor.Data.PostgreSQL
                 using (var cmd = new NpgsqlCommand(String.Format("select constraint_type, constraint_name from information_schema.table_constraints where upper(table_name)='{0}' ", EscapeLiteral(tableName.ToUpper())), Connection))
                 {
                     cmd.CommandType = CommandType.Text;
-                    NpgsqlDataReader dr = cmd.ExecuteReader();
+                    using (NpgsqlDataReader dr = cmd.ExecuteReader())
                     if (dr.HasRows)
                     {
                         // Zeilen vorhanden
@@ -1026,9 +1026,11 @@ namespace CynoDor.Data.PostgreSQL
                     using (var cmd = new NpgsqlCommand(String.Format("select * From {0}", schemaQualifiedName), Connection))
                     {
                         cmd.CommandType = CommandType.Text;
-                        NpgsqlDataReader dr = cmd.ExecuteReader();
-                        DataTable schemaTable = dr.GetSchemaTable();
-                        _schemaTables.Add(schemaQualifiedName, schemaTable);
+                        using (NpgsqlDataReader dr = cmd.ExecuteReader())
+                        {
+                            DataTable schemaTable = dr.GetSchemaTable();
+                            _schemaTables.Add(schemaQualifiedName, schemaTable);
+                        }
                     }
                 }
                 finally
@@ -1575,7 +1577,7 @@ namespace CynoDor.Data.PostgreSQL
             String strQuery = string.Empty;
             if (idxInfo.PrimaryKey)
             {
-                var oidQuery = String.Format("SELECT oid FROM pg_class JOIN pg_catalog.pg_namespace ON relnamespace = pg_catalog.pg_namespace.oid WHERE upper(relname) = '{0}' And upper(nspname)= '{1}'", EscapeLiteral(idxInfo.TableName.ToUpper()), EscapeLiteral(GetSchema(idxInfo.TableSchema).ToUpper()));
+                var oidQuery = String.Format("SELECT pg_class.oid FROM pg_class JOIN pg_catalog.pg_namespace ON relnamespace = pg_catalog.pg_namespace.oid WHERE upper(relname) = '{0}' And upper(nspname)= '{1}'", EscapeLiteral(idxInfo.TableName.ToUpper()), EscapeLiteral(GetSchema(idxInfo.TableSchema).ToUpper()));
                 var constrQuery = String.Format("SELECT * FROM pg_constraint WHERE conrelid = ({0}) AND upper(conname) = '{1}'", oidQuery, EscapeLiteral(idxInfo.IndexName.ToUpper()));
                 if (ExecuteScalar(constrQuery) != null)
                 {
