@@ -95,14 +95,16 @@ namespace CynoDor.Data.PostgreSQL
 				case TypeCode.Single:
 					return "real";
 				case TypeCode.DateTime:
-					return "date";
+					return "timestamp";
 				case TypeCode.Int16:
 				case TypeCode.UInt16:
 				case TypeCode.Int32:
+					return "integer";
 				case TypeCode.UInt32:
 				case TypeCode.Int64:
+					return "bigint";
 				case TypeCode.UInt64:
-					return "integer";
+					return "numeric";
 				case TypeCode.Double:
 					return "double precision";
 				default:
