@@ -42,8 +42,8 @@ namespace CynoDor.Data.SQLite
 
             foreach (DataColumn column in table.Columns)
             {  
-                // A column is a key column when its name appears in table.PrimaryKey. Each such
-                // column gets PRIMARY KEY on its own definition.
+                // A column is a key column when its name appears in table.PrimaryKey. A single key
+                // column gets PRIMARY KEY on its own definition; a multi-column key is declared once.
                 var isPK = table.PrimaryKey.Any(pk => pk.ColumnName == column.ColumnName);
                 
                 string propertyType;
@@ -116,11 +116,15 @@ namespace CynoDor.Data.SQLite
 
                 // Embedded double quotes in the column name are doubled before the name is wrapped
                 // in quotes.
-                listOfColumns.Add($"{EscapeIdentifier(column.ColumnName).Quote("\"", "\"")} {propertyType} { (isPK ? " PRIMARY KEY" : "")}");
+                listOfColumns.Add($"{EscapeIdentifier(column.ColumnName).Quote("\"", "\"")} {propertyType} { (isPK && table.PrimaryKey.Length == 1 ? " PRIMARY KEY" : "")}");
                 // Names are inserted as literals with their single quotes doubled. The description
                 // is always empty.
                 fdoColumns.Add("INSERT INTO fdo_columns (f_table_name, f_column_name, f_column_desc, fdo_data_type, fdo_data_details, fdo_data_length, fdo_data_precision, fdo_data_scale) " +
                     $"VALUES ('{EscapeLiteral(tableName)}','{EscapeLiteral(column.ColumnName)}','','{fdoDataType}','{dataDetails}','{dataLength}','{precision}','{scale}');");
+            }
+            if (table.PrimaryKey.Length > 1)
+            {
+                listOfColumns.Add($"PRIMARY KEY ({string.Join(",", table.PrimaryKey.Select(pk => EscapeIdentifier(pk.ColumnName).Quote("\"", "\"")))})");
             }
             // The CREATE TABLE statement goes first so it runs before the catalog rows for its
             // columns. The list then holds one INSERT per column, in column order.

@@ -83,6 +83,23 @@ namespace CynoDor.Tests
         }
 
         [SqliteFact]
+        public void TableFromDataTable_TakesAKeyOfTwoColumns()
+        {
+            var dt = new DataTable("pairs");
+            dt.Columns.Add("a", typeof(int));
+            dt.Columns.Add("b", typeof(string));
+            dt.PrimaryKey = new[] { dt.Columns["a"], dt.Columns["b"] };
+            dt.Rows.Add(1, "x");
+            dt.Rows.Add(1, "y");
+            using (var db = NewDatabase())
+            {
+                db.CreateTableFromDatatableWithContent(dt, "pairs");
+                Assert.Equal(new[] { "a", "b" }, db.GetPrimaryKeyColumnNames("pairs"));
+                Assert.Equal(2L, db.ExecuteScalar("SELECT count(*) FROM pairs"));
+            }
+        }
+
+        [SqliteFact]
         public void Schema_ListsTablesColumnsAndTableInfo()
         {
             using (var db = NewDatabase())
