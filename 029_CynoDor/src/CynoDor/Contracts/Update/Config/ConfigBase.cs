@@ -76,7 +76,7 @@ namespace CynoDor.Contracts.Update.Config
         public ComponentConfig GetComponentByDbVersionPrefix(string key)
         {
             return _Common.Components
-                .Where(c => key.StartsWith(c.DbVersionPrefix, StringComparison.CurrentCultureIgnoreCase))
+                .Where(c => c.DbVersionPrefix != null && key.StartsWith(c.DbVersionPrefix, StringComparison.CurrentCultureIgnoreCase))
                 .First();
         }
 
