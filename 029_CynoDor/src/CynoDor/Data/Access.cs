@@ -407,6 +407,7 @@ namespace CynoDor.Data
                                                 var query = string.Format(Access.AcSelect, tblName);
                                                 adapter = new OleDbDataAdapter(query, myDataConnection);
                                                 adapter.MissingSchemaAction = MissingSchemaAction.AddWithKey;
+                                                adapter.SelectCommand.Transaction = _transaction;
                                                 adapter.Fill(table);
 
                                                 result.Tables.Add(table);
@@ -623,7 +624,7 @@ namespace CynoDor.Data
                                 // enumeration starts. It is released when enumeration ends or the
                                 // enumerator is disposed.
                                 myDataConnection = dbobj.OpenConnection();
-                                var myReportSelectCommand = new OleDbCommand(query, myDataConnection);
+                                var myReportSelectCommand = new OleDbCommand(query, myDataConnection, dbobj._transaction);
                                 dataReader = myReportSelectCommand.ExecuteReader();
 
                                 while (dataReader.Read())
@@ -660,7 +661,7 @@ namespace CynoDor.Data
                         {
                                 myDataConnection = OpenConnection();
 
-                                var myReportSelectCommand = new OleDbCommand(query, myDataConnection);
+                                var myReportSelectCommand = new OleDbCommand(query, myDataConnection, _transaction);
                                 dataReader = myReportSelectCommand.ExecuteReader();
                                 var dataValues = new List<string>();
 
@@ -943,15 +944,17 @@ namespace CynoDor.Data
                 {
                         if (_transaction.IsNotNull())
                         {
-                                // The connection is closed and the field cleared after commit, so
-                                // later calls open fresh connections again. Rollback below follows
-                                // the same order.
+                                // The connection is closed, unless it is the exclusive connection,
+                                // and the field cleared after commit, so later calls open fresh
+                                // connections again. Rollback below follows the same order.
+                                // The transaction no longer reports its connection after the commit.
+                                var con = _transaction.Connection;
                                 _transaction.Commit();
 
-                                if (_transaction.Connection.IsNotNull())
+                                if (con.IsNotNull() && con != _exclusiveConnection)
                                 {
-                                        if (_transaction.Connection.State == ConnectionState.Open)
-                                                _transaction.Connection.Close();
+                                        if (con.State == ConnectionState.Open)
+                                                con.Close();
                                 }
 
                                 _transaction = null;
@@ -965,12 +968,13 @@ namespace CynoDor.Data
                 {
                         if (_transaction.IsNotNull())
                         {
+                                var con = _transaction.Connection;
                                 _transaction.Rollback();
 
-                                if (_transaction.Connection.IsNotNull())
+                                if (con.IsNotNull() && con != _exclusiveConnection)
                                 {
-                                        if (_transaction.Connection.State == ConnectionState.Open)
-                                                _transaction.Connection.Close();
+                                        if (con.State == ConnectionState.Open)
+                                                con.Close();
                                 }
 
                                 _transaction = null;
