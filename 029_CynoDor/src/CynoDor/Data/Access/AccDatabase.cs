@@ -281,8 +281,8 @@ namespace CynoDor.Data.Access
                         // finally.
                         adp = new OleDbDataAdapter(query, con);
                         adp.MissingSchemaAction = MissingSchemaAction.AddWithKey;
-                        // This select carries no transaction. If a transaction is open on this
-                        // connection, the fill may be rejected by the provider.
+                        // This enlists the select in the open transaction, if any.
+                        adp.SelectCommand.Transaction = _transaction;
                         adp.Fill(dt);
                         ds.Tables.Add(dt);
                         dt.EndLoadData();
@@ -480,8 +480,8 @@ namespace CynoDor.Data.Access
             {
                 con = OpenConnection();
                 var cmd = new OleDbCommand(query, con);
-                // This reader carries no transaction. On an open transaction connection the
-                // provider may reject it.
+                // This enlists the reader in the open transaction, if any.
+                cmd.Transaction = _transaction;
                 reader = cmd.ExecuteReader();
                 while (reader.Read())
                 {
@@ -515,6 +515,7 @@ namespace CynoDor.Data.Access
             {
                 con = OpenConnection();
                 var cmd = new OleDbCommand(query, con);
+                cmd.Transaction = _transaction;
                 reader = cmd.ExecuteReader();
                 var lst = new List<string>();
                 while (reader.Read())
@@ -797,17 +798,17 @@ namespace CynoDor.Data.Access
         }
 
         /// <summary>
-        /// After Commit the connection is closed, even when it is the exclusive connection.
-        /// HasExclusiveConnection still reports true afterwards, and the next OpenConnection
-        /// returns that closed connection. Calling this with no transaction does nothing.
+        /// After Commit the connection is closed unless it is the exclusive connection, which
+        /// stays open until CloseExclusiveConnection. Calling this with no transaction does nothing.
         /// </summary>
         public void CommitTransaction()
         {
             if ((_transaction is not null))
             {
+                var conn = _transaction.Connection;
                 _transaction.Commit();
-                if (_transaction.Connection is not null && _transaction.Connection.State == ConnectionState.Open)
-                    _transaction.Connection.Close();
+                if (conn is not null && conn != _exclusiveConnection && conn.State == ConnectionState.Open)
+                    conn.Close();
                 _transaction = null;
             }
         }
@@ -820,9 +821,10 @@ namespace CynoDor.Data.Access
         {
             if ((_transaction is not null))
             {
+                var conn = _transaction.Connection;
                 _transaction.Rollback();
-                if (_transaction.Connection is not null && _transaction.Connection.State == ConnectionState.Open)
-                    _transaction.Connection.Close();
+                if (conn is not null && conn != _exclusiveConnection && conn.State == ConnectionState.Open)
+                    conn.Close();
                 _transaction = null;
             }
         }
