@@ -70,15 +70,15 @@ public class AccSettings : IDbSettings
     public bool UseJet
     {
         get => Engine.IsEqual(JetProvider, true);
-        // Any assignment, even false, switches the engine to Jet; there is no way to clear it.
-        set => Engine = JetProvider;
+        // Assigning true switches the engine to Jet; assigning false switches it to ACE.
+        set => Engine = value ? JetProvider : AceProvider;
     }
 
     public bool UseAce
     {
         get => Engine.IsEqual(AceProvider, true);
-        // Any assignment, even false, switches the engine to ACE.
-        set => Engine = AceProvider;
+        // Assigning true switches the engine to ACE; assigning false switches it to Jet.
+        set => Engine = value ? AceProvider : JetProvider;
     }
 
     public string Engine
