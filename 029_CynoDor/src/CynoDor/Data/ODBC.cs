@@ -480,9 +480,9 @@ namespace CynoDor.Data
                 else
                 {
                     regkey.DeleteValue(RegTrustedConnection, false);
-                    // RegistryKey.SetValue throws ArgumentNullException if the password is null.
+                    // The password is not kept in the DSN; it is supplied with the connection.
                     regkey.SetValue(RegUserName, UserName);
-                    regkey.SetValue(RegPassword, Password);
+                    regkey.DeleteValue(RegPassword, false);
                 }
                 regkey.Close();
             }
