@@ -59,6 +59,7 @@ namespace CynoDor.Data
       public OracleSettings(string dataSource) : this()
       {
         _dataSource = dataSource;
+        _server = dataSource;
         _integratedSecurity = true;
       }
 
@@ -810,7 +811,7 @@ namespace CynoDor.Data
       {
         // Rethrows with the command text appended to the message, so failing SQL can be read from
         // the exception. The original is kept as InnerException.
-        throw new Exception(ex.Message + Environment.NewLine + cmd.CommandText, ex);
+        throw new Exception(ex.Message + Environment.NewLine + cmdText, ex);
       }
       finally
       {
@@ -1070,7 +1071,8 @@ namespace CynoDor.Data
 
       // This is an iterator. Nothing is queried until enumeration starts, and the connection lives
       // until enumeration ends or is disposed.
-      using (OracleConnection con = OpenConnection())
+      OracleConnection con = OpenConnection();
+      using (_transaction.IsNull() ? con : null)
       {
         using (OracleCommand cmd = con.CreateCommand())
         {
@@ -1144,7 +1146,8 @@ namespace CynoDor.Data
 
     public IColumn GetColumn(string tableName, string columnName, string schema = "")
     {
-      using (OracleConnection con = OpenConnection())
+      OracleConnection con = OpenConnection();
+      using (_transaction.IsNull() ? con : null)
       {
         using (OracleCommand cmd = con.CreateCommand())
         {
@@ -1974,10 +1977,10 @@ namespace CynoDor.Data
     public string GetSchema(string schema)
     {
       // Precedence: an explicit schema, then the schema from the settings, then the login user
-      // name. With integrated security and no schema this ends as the user name passed in, which
-      // may be empty or "/".
+      // name. With integrated security and no schema the current schema of the session is used.
       if (schema.IsNotEmpty()) return schema;
       if (_dbSettings.Schema.IsNotEmpty()) return _dbSettings.Schema;
+      if (_dbSettings.IntegratedSecurity) return DefaultSchema();
       return _dbSettings.UserName;
     }
 
