@@ -192,7 +192,7 @@ public class OraSettings : IDbSettings
 
     /// <summary>
     /// Same low-32-bit mixing as the Access settings; a null Server, Schema, UserName or Password
-    /// throws here, and Schema is null unless the schema constructor set it.
+    /// contributes zero, and Schema is null unless the schema constructor set it.
     /// </summary>
     public override int GetHashCode()
     {
@@ -200,10 +200,10 @@ public class OraSettings : IDbSettings
         hash.Int32 = 17;
         checked
         {
-            hash.Int64 = hash.Int32 * 23L + Server.GetHashCode();
-            hash.Int64 = hash.Int32 * 23L + Schema.GetHashCode();
-            hash.Int64 = hash.Int32 * 23L + UserName.GetHashCode();
-            hash.Int64 = hash.Int32 * 23L + Password.GetHashCode();
+            hash.Int64 = hash.Int32 * 23L + (Server?.GetHashCode() ?? 0);
+            hash.Int64 = hash.Int32 * 23L + (Schema?.GetHashCode() ?? 0);
+            hash.Int64 = hash.Int32 * 23L + (UserName?.GetHashCode() ?? 0);
+            hash.Int64 = hash.Int32 * 23L + (Password?.GetHashCode() ?? 0);
             hash.Int64 = hash.Int32 * 23L + Direct.GetHashCode();
         }
 
