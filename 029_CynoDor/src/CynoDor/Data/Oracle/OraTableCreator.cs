@@ -395,9 +395,9 @@ namespace CynoDor.Data.Oracle
 
         public static string SqlGetType(DataRow schemaRow)
         {
-            // The fields are parsed from text, so a DBNull ColumnSize, precision or scale becomes
-            // "" and makes int.Parse throw.
-            return OraTableCreator.SqlGetType(schemaRow["DataType"].ToString(), int.Parse(schemaRow["ColumnSize"].ToString()), int.Parse(schemaRow["NumericPrecision"].ToString()), int.Parse(schemaRow["NumericScale"].ToString()), false, "");
+            // The fields are parsed from text, so a DBNull ColumnSize becomes "" and makes
+            // int.Parse throw; a DBNull precision or scale is passed as 0.
+            return OraTableCreator.SqlGetType(schemaRow["DataType"].ToString(), int.Parse(schemaRow["ColumnSize"].ToString()), schemaRow.IsNull("NumericPrecision") ? 0 : int.Parse(schemaRow["NumericPrecision"].ToString()), schemaRow.IsNull("NumericScale") ? 0 : int.Parse(schemaRow["NumericScale"].ToString()), false, "");
         }
 
         public static string SqlGetType(DataColumn column)
