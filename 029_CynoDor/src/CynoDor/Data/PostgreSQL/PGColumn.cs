@@ -229,7 +229,7 @@ namespace CynoDor.Data.PostgreSQL
         /// </summary>
         public override int GetHashCode()
         {
-            return base.GetHashCode();
+            return Name == null ? 0 : Name.GetHashCode();
         }
 
 
@@ -330,12 +330,15 @@ namespace CynoDor.Data.PostgreSQL
                     Type = typeof(Double);
                     Searchable = true;
                     return;
-                // Every integer width listed here is displayed as Int32.
+                // Integer widths up to 32 bits are displayed as Int32, and bigint as Int64.
                 case "int":
                 case "smallint":
                 case "integer":
-                case "bigint":
                     Type = typeof(Int32);
+                    Searchable = true;
+                    return;
+                case "bigint":
+                    Type = typeof(Int64);
                     Searchable = true;
                     return;
                 case "varchar2":
