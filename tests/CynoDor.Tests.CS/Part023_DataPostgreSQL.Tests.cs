@@ -69,6 +69,37 @@ namespace CynoDor.Tests
         }
 
         [Fact]
+        public void TableFromDataTable_KeepsTimeOfDayWideIntegersAndBytes()
+        {
+            var name = NewName();
+            var dt = new DataTable(name);
+            dt.Columns.Add("id", typeof(int));
+            dt.Columns.Add("at", typeof(DateTime));
+            dt.Columns.Add("big", typeof(long));
+            dt.Columns.Add("data", typeof(byte[]));
+            dt.Rows.Add(1, new DateTime(2024, 5, 6, 7, 8, 9), 5000000000L, new byte[] { 1, 2 });
+            using (var db = new PgDatabase(Settings()))
+            {
+                db.CreateTableFromDatatableWithContent(dt, name);
+                try
+                {
+                    var row = db.GetDataTable(name).Rows[0];
+                    Assert.Equal(new DateTime(2024, 5, 6, 7, 8, 9), row["at"]);
+                    Assert.Equal(5000000000L, row["big"]);
+                    Assert.Equal(new byte[] { 1, 2 }, row["data"]);
+                    var columns = db.GetColumns(name).ToList();
+                    Assert.Equal(typeof(long), columns.Single(c => c.Name == "big").Type);
+                    // Columns equal by name are one in hash-based sets.
+                    Assert.Equal(4, columns.Concat(db.GetColumns(name)).Distinct().Count());
+                }
+                finally
+                {
+                    db.DropTable(name);
+                }
+            }
+        }
+
+        [Fact]
         public void Schema_ListsTablesColumnsAndTableInfo()
         {
             var name = NewName();

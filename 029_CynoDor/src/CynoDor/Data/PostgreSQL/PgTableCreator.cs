@@ -87,9 +87,8 @@ namespace CynoDor.Data.PostgreSQL
                     return "smallint";
 
                 case TypeCode.DateTime:
-                    // Only the date is kept; the time of day in a DateTime is dropped by this
-                    // column type.
-                    return "date";
+                    // Both the date and the time of day in a DateTime are kept by this column type.
+                    return "timestamp";
 
                 case TypeCode.Decimal:
                     return "numeric" + ((numericDecimalPlaces > 0 || numericPrecision > 0) ? string.Format(" ({0}, {1})", numericPrecision, numericDecimalPlaces) : "");
@@ -100,12 +99,15 @@ namespace CynoDor.Data.PostgreSQL
                 case TypeCode.Int16:
                 case TypeCode.UInt16:
                 case TypeCode.Int32:
+                    // Integer widths up to 32 bits map to the 32-bit integer type; wider ones below.
+                    return "integer";
+
                 case TypeCode.UInt32:
                 case TypeCode.Int64:
+                    return "bigint";
+
                 case TypeCode.UInt64:
-                    // All integer widths map to the 32-bit integer type, so Int64 and UInt64
-                    // values above its range cannot be stored.
-                    return "integer";
+                    return "numeric";
 
                 case TypeCode.Single:
                     return "real";
@@ -121,6 +123,10 @@ namespace CynoDor.Data.PostgreSQL
                 case "guid":
                 case "system.guid":
                     return "uuid";
+                case "system.byte[]":
+                    return "bytea";
+                case "system.timespan":
+                    return "interval";
             }
 
             // An unmatched type name is returned unchanged and goes straight into the SQL as the
