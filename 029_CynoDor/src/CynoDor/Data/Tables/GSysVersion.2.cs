@@ -102,7 +102,8 @@ namespace CynoDor.Data.Tables
 				{
 					DataRow dr = dt.NewRow();
 					dr[COL_VERSION] = value;
-					dr[COL_TYPE] = type;
+					if (dt.Columns[COL_TYPE] != null)
+						dr[COL_TYPE] = type;
 					dt.Rows.Add(dr);
 				}
 				else
