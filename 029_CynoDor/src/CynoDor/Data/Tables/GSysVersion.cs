@@ -106,7 +106,8 @@ namespace CynoDor.Data.Tables
                 {
                     var row = dt.NewRow();
                     row[COL_VERSION] = value;
-                    row[COL_TYPE] = type; 
+                    if (dt.Columns[COL_TYPE] != null)
+                        row[COL_TYPE] = type; 
                     dt.Rows.Add(row);
                 }
                 else
