@@ -84,8 +84,8 @@ namespace CynoDor.Exporter.Models
                 connection = ConnectionStringsCompleted[stringFromTableInfo];
             }
             var conn = new OdbcConnection(connection);
-            // Runs exactly once; after a password is added the new connection is returned without
-            // being opened here.
+            // Runs exactly once; after a password is added the new connection is opened here
+            // before it is returned.
             for (var flag = true; flag; flag = false)
             {
                 try
@@ -104,7 +104,15 @@ namespace CynoDor.Exporter.Models
                             return null;
                         }
                         conn = new OdbcConnection(connection);
-
+                        try
+                        {
+                            conn.Open();
+                        }
+                        catch (Exception)
+                        {
+                            conn.Dispose();
+                            return null;
+                        }
                     }
                     else
                     {
