@@ -67,7 +67,19 @@ namespace CynoDor.Exporter.Views
         /// <summary>
         /// This is false for an empty path and for a path whose folder does not exist.
         /// </summary>
-        public bool Directoryexists => !string.IsNullOrEmpty(txtFilename.Text) && Directory.Exists(Path.GetDirectoryName(txtFilename.Text));
+        public bool Directoryexists => !string.IsNullOrEmpty(txtFilename.Text) && DirectoryOfFileExists(txtFilename.Text);
+
+        private static bool DirectoryOfFileExists(string fileName)
+        {
+            try
+            {
+                return Directory.Exists(Path.GetDirectoryName(fileName));
+            }
+            catch (ArgumentException)
+            {
+                return false;
+            }
+        }
 
 
         #endregion
