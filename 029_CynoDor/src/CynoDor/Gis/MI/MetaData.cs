@@ -187,6 +187,8 @@ namespace CynoDor.Gis.MI
                     int num = _items.GetUpperBound(0);
                     for (int i = 0; i <= num; i++)
                     {
+                        if (_items[i].Key == null)
+                            continue;
                         getItemsRet = (MetaData.MetaDataItem[])Utils.CopyArray(getItemsRet, new MetaData.MetaDataItem[k + 1]);
                         // Drops the backslash that FormatKey and the parser put in front of every
                         // key. Internal items are included too, with their IsReadOnly flag; the
@@ -268,7 +270,9 @@ namespace CynoDor.Gis.MI
                     _metaText = _tabText.Substring(metaDataStart);
                     // _tabText keeps only the text before the metadata block, so Update can append
                     // a freshly built block in its place.
-                    _tabText = _tabText.Substring(0, metaDataStart);
+                    _tabText = _tabText.Substring(0, metaDataStart + Environment.NewLine.Length);
+                    if (_tabText.EndsWith(Environment.NewLine + "ReadOnly" + Environment.NewLine))
+                        _tabText = _tabText.Substring(0, _tabText.Length - "ReadOnly".Length - Environment.NewLine.Length);
                 }
                 else
                 {
