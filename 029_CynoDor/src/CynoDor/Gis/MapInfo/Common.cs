@@ -422,10 +422,9 @@ namespace CynoDor.Gis.MapInfo
         // 1234,56 (de) = 1234.56 (mapinfo)
         public string CastDoubleToString(double d)
         {
-            // Swaps the two separators via a placeholder so neither replacement undoes the other;
-            // on a German culture 1234,56 becomes 1234.56, while on a culture using "." for
-            // decimals and "," for grouping, 1.234,5 would turn into 1,234.5.
-            return d.ToString().Replace(",", "--").Replace(".", ",").Replace("--", ".");
+            // Formats with the invariant culture so the decimal separator is always ".";
+            // on a German culture 1234,56 becomes 1234.56.
+            return d.ToString(System.Globalization.CultureInfo.InvariantCulture);
         }
 
         /// <summary>
@@ -555,7 +554,7 @@ namespace CynoDor.Gis.MapInfo
             {
                 // The result goes into a fixed temporary table so the first row's first column can
                 // be read back; a parallel call using the same table name would collide.
-                MIdo(string.Format("{0} INTO {1} NOSELECT Fetch First from {2}", command, TblTmpScalar, TblTmpScalar));
+                MIdo(string.Format("{0} INTO {1} NOSELECT Fetch First from {2}", command, TblTmpScalar, TblTmpScalar), showErrMsg);
                 return MIeval("tmpScalar.col1", showErrMsg);
             }
             finally
