@@ -51,6 +51,7 @@ namespace CynoDor.Gis.MapInfo
                 }
                 catch (Exception)
                 {
+                    text = null;
                 }
 
                 // The name is restored only if a map is still in front and the original name was
