@@ -51,10 +51,10 @@ namespace CynoDor.Gis.Oracle {
     }
 
     /// <summary>
-    /// Wraps the value in single quotes as is; single quotes inside the value are not doubled.
+    /// Wraps the value in single quotes; single quotes inside the value are doubled.
     /// </summary>
     public override string HandleQuotes(string val) {
-      return "'" + val + "'";
+      return "'" + (val == null ? null : val.Replace("'", "''")) + "'";
     }
 
     /// <summary>
