@@ -93,7 +93,7 @@ namespace CynoDor.Gis.SQLServer {
     /// Single quotes as for Oracle, but no len( rewrite is offered, since SQL Server accepts len.
     /// </summary>
     public override string HandleQuotes(string val) {
-      return  "'" + val + "'";
+      return  "'" + (val ?? string.Empty).Replace("'", "''") + "'";
     }
   } // end of class Common
   // --------------------------------------------------------------------------
