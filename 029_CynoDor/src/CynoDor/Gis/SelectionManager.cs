@@ -75,7 +75,9 @@ namespace CynoDor.Gis
                 return;
 
             string baseTableName = GetBaseTableName(tempTableName);
-            if (baseTableName.IsNotEmpty())
+            string mappedTempTableName;
+            if (baseTableName.IsNotEmpty() && _baseTableNames.TryGetValue(baseTableName, out mappedTempTableName)
+                && StringComparer.CurrentCultureIgnoreCase.Equals(mappedTempTableName, tempTableName))
                 _baseTableNames.Remove(baseTableName);
             if (tempTableName.IsNotEmpty())
                 _tempTableNames.Remove(tempTableName);
