@@ -158,9 +158,9 @@ namespace CynoDor.Gis
                 // unregistered.
                 var baseTableDefinition = _baseTables[baseTableName];
                 var dataGis = GetBaseTableGis(baseTableName, recursive);
-                // The table is opened by its registered Name here, while GetBaseTableInternal
-                // opens it by BaseName, which is Name when no separate base name was set.
-                return dataGis.Table(baseTableDefinition.Name, baseTableDefinition.Schema);
+                // The table is opened by BaseName here, as in GetBaseTableInternal, which is
+                // Name when no separate base name was set.
+                return dataGis.Table(baseTableDefinition.BaseName, baseTableDefinition.Schema);
             }
             catch (KeyNotFoundException)
             {
