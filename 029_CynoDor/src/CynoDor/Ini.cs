@@ -44,9 +44,9 @@ namespace CynoDor {
 		public string FileName 
 		{
 			 get {return _fileName;}
-			 // Once any read or write has run, a new path set here does not reach the cached file
-			 // object, which keeps using the earlier path.
-			 set {_fileName = value;}
+			 // A new path set here drops the cached file object, so the next read or write uses
+			 // the new path.
+			 set {_fileName = value; _iniFile = null;}
 		}
 
 		/// <summary>
@@ -56,7 +56,7 @@ namespace CynoDor {
 			get { 
 				if (_iniFile == null) {
 					// Created once, on the first read or write, from the path held at that moment.
-					// The cached object is never reset afterwards.
+					// The cached object is reset when FileName is set.
 					_iniFile = new IniFile(FileName);
 				}
 				return _iniFile;
