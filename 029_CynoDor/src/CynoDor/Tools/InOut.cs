@@ -285,9 +285,14 @@ namespace CynoDor.Tools
                 {
                     return fileName.Substring(directoryName.Length);
                 }
-                else
+                else if (fileName.Length > directoryName.Length &&
+                         (fileName[directoryName.Length] == '\\' || fileName[directoryName.Length] == '/'))
                 {
                     return fileName.Substring(directoryName.Length + 1);
+                }
+                else
+                {
+                    return fileName;
                 }
             }
             else
