@@ -435,6 +435,7 @@ namespace CynoDor
             CmdRight.TabIndex = 2;
             //CmdMiddle
             CmdMiddle.AutoSize = true;
+            CmdMiddle.DialogResult = DialogResult.OK;
             CmdMiddle.Location = new Point(262, 5);
             CmdMiddle.Margin = new Padding(0);
             CmdMiddle.Name = "CmdMiddle";
