@@ -78,6 +78,8 @@ namespace CynoDor.Win.API
                     break;
             }
 
+            if (shinfo.hIcon == IntPtr.Zero)
+                return null;
             return System.Drawing.Icon.FromHandle(shinfo.hIcon);
         }
 
