@@ -785,8 +785,24 @@ namespace CynoDor.Win.Controls
                 }
                 this.SortIndicator = SortIndicator.Ascending;
                 // The sort column is moved to visible position 1, so SortColKey must name a column
-                // of band 0.
-                this.Grid.DisplayLayout.Bands[0].Columns[this.SortColKey].Header.VisiblePosition = 1;
+                // of band 0; with no key set, the first visible column is used.
+                string key = this.SortColKey;
+                if (key == null)
+                {
+                    ColumnEnumerator enumerator = this.Grid.DisplayLayout.Bands[0].Columns.GetEnumerator();
+                    while (((DisposableObjectEnumeratorBase)enumerator).MoveNext())
+                    {
+                        if (!enumerator.Current.Hidden)
+                        {
+                            key = enumerator.Current.Key;
+                            break;
+                        }
+                    }
+                }
+                if (key != null)
+                {
+                    this.Grid.DisplayLayout.Bands[0].Columns[key].Header.VisiblePosition = 1;
+                }
             }
         }
 
