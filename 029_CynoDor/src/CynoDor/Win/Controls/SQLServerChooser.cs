@@ -60,7 +60,7 @@ namespace CynoDor.Win.Controls
         public void LoadList()
         {
             if (this.backgroundWorker.IsBusy)
-                this.backgroundWorker.CancelAsync();
+                return;
             this.backgroundWorker.RunWorkerAsync();
             
         }
