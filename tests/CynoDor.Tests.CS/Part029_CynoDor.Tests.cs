@@ -206,6 +206,38 @@ namespace CynoDor.Tests
         }
 
         [Fact]
+        public void SQLServerConfigUC_ReloadWhileSearchingAndRejectKeepTheSavedLogin()
+        {
+            var xml = new XmlINI(Path.Combine(_dir, "CynoDor.Config.xml"));
+            xml.WriteString("SQL-Server", XmlINI.ElementnameSqlUserName, Verschluesselung.VerschluesselDBMS("gis"));
+            xml.WriteString("SQL-Server", XmlINI.ElementnameSqlUserPassword, Verschluesselung.VerschluesselDBMS("geheim"));
+            string user = null, pwd = null;
+            OnUiThread(() =>
+            {
+                using (var form = new Form())
+                {
+                    var uc = new SQLServerConfigUC();
+                    form.Controls.Add(uc);
+                    form.Show();
+                    uc.Init(ref xml);
+                    Control Find(string name) => uc.Controls.Find(name, true)[0];
+                    // Init started the server search; it ends on this thread's message loop, so it still runs.
+                    ((SQLServerChooser)Find("cmbServer")).LoadList();
+
+                    Find("txtUserID").Text = "anderer";
+                    Find("txtPwd").Text = "falsch";
+                    // the question whether to save is not answered with Yes: the saved login comes back
+                    WhileModal<CynoDor.Win.Dialogs.SaveChangesDLG>(() => uc.CanClose(), dlg => { });
+                    user = Find("txtUserID").Text;
+                    pwd = Find("txtPwd").Text;
+                    form.Close();
+                }
+            });
+            Assert.Equal("gis", user);
+            Assert.Equal("geheim", pwd);
+        }
+
+        [Fact]
         public void Zip2_CreatesAndExtractsWithPassword()
         {
             var src = Directory.CreateDirectory(Path.Combine(_dir, "src")).FullName;

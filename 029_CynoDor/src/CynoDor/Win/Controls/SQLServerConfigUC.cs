@@ -206,6 +206,8 @@ namespace CynoDor.Win.Controls
 			else
 			{
 				rdoSQL.Checked = true;
+				txtUserID.Text = SqlUserName;
+				txtPwd.Text = SqlUserPassword;
 			}
 		}
 
