@@ -31,7 +31,7 @@ namespace CynoDor.Win.Dialogs
         }
 
         /// <summary>
-        /// This overload ignores the passed document and builds its own, and it skips InitDocument,
+        /// This overload shows the passed document (its own one when none is passed) and skips InitDocument,
         /// so the default margins stay as the printer reports them.
         /// </summary>
         protected BasePrintDLG(UltraPrintDocument document) : base()
@@ -41,6 +41,11 @@ namespace CynoDor.Win.Dialogs
 
             UltraPrintDocument1 = new UltraPrintDocument();
             InitializeComponent();
+            if (document != null)
+            {
+                UltraPrintDocument1 = document;
+                Document = UltraPrintDocument1;
+            }
 
             InitPageSettings();
         }
