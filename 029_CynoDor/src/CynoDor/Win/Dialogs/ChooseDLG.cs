@@ -307,6 +307,10 @@ namespace CynoDor.Win.Dialogs
                 }
             }
 
+            if (values == null)
+            {
+                return false;
+            }
             return ChooseDLG.GetChooseDLG(values, dialogTitel, title, ref selectedValue, ref j);
         }
 
@@ -331,6 +335,10 @@ namespace CynoDor.Win.Dialogs
                         j = i;
                     }
                 }
+            }
+            if (values == null)
+            {
+                return false;
             }
             return ChooseDLG.GetChooseDLG(values, dialogTitel, title, ref selectedValue, ref j);
         }
