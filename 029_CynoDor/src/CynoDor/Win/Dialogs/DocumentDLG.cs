@@ -954,7 +954,7 @@ namespace CynoDor.Win.Dialogs
             // editor's tab offset; the caller's counter is unchanged.
             ii++;
             checkBox.TabIndex = BtnBrowse.TabIndex + ii;
-            checkBox.Checked = Microsoft.VisualBasic.CompilerServices.Conversions.ToBoolean(_docData.DTTableView[_docData.Index][i]);
+            checkBox.Checked = _docData.DTTableView[_docData.Index][i] != DBNull.Value && Microsoft.VisualBasic.CompilerServices.Conversions.ToBoolean(_docData.DTTableView[_docData.Index][i]);
             checkBox.BringToFront();
         }
 
@@ -1055,12 +1055,11 @@ namespace CynoDor.Win.Dialogs
             SetDialogIcon();
             SetToolTip();
 
-            // Unknown entries drop the link label and icon entirely. The property setters unhook
-            // their events, and all later code null-checks them.
+            // Unknown entries hide the link label and icon.
             if (_doc.Typ == InOut.FileTypeProps.Type.Unknown)
             {
-                lblExecute = null;
-                picIcon = null;
+                lblExecute.Visible = false;
+                picIcon.Visible = false;
             }
         }
 
@@ -1641,7 +1640,7 @@ namespace CynoDor.Win.Dialogs
             }
             catch (Exception ex)
             {
-                // These are not null-checked here and can be null after an Unknown entry.
+                // These are not null-checked here.
                 lblExecute.Visible = false;
                 picIcon.Visible = false;
                 Fehler.Message.Show(ex);
