@@ -238,6 +238,30 @@ namespace CynoDor.Tests
         }
 
         [Fact]
+        public void StatusDLG_FailingTask_MarksTheStepAndDoesNotCloseWithOK()
+        {
+            var result = DialogResult.None;
+            int image = -1;
+            OnUiThread(() =>
+            {
+                CynoDor.Win.Dialogs.StatusDLG dlg = null;
+                CynoDor.Win.Dialogs.StatusDLG.ExecFunction task = () =>
+                {
+                    dlg.SetProcessStart("Tabellen prüfen");
+                    throw new InvalidOperationException("Tabelle fehlt");
+                };
+                // auto close is on: it must not close the dialog as a success
+                using (dlg = new CynoDor.Win.Dialogs.StatusDLG(ref task, false, null, "Prüfung", true))
+                {
+                    WhileModal<CynoDor.Win.Dialogs.StatusDLG>(() => result = dlg.ShowDialog(),
+                        d => image = ((ListView)d.Controls.Find("lsvStatus", true)[0]).Items[0].ImageIndex);
+                }
+            });
+            Assert.Equal((int)CynoDor.Win.Dialogs.StatusDLG.StatusIcons.Red, image);
+            Assert.Equal(DialogResult.Cancel, result);
+        }
+
+        [Fact]
         public void Zip2_CreatesAndExtractsWithPassword()
         {
             var src = Directory.CreateDirectory(Path.Combine(_dir, "src")).FullName;

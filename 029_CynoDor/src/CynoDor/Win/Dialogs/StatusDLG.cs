@@ -615,16 +615,18 @@ namespace CynoDor.Win.Dialogs
         private class ExecThread
         {
             private ExecFunction mExecFunction;
+            public bool Failed;
             public void Start()
             {
                 try
                 {
-                    // Exceptions from the supplied task are swallowed here. A failed step only
-                    // shows as an error if the task itself called SetProcessResult(false) first.
+                    // Exceptions from the supplied task are caught here and recorded in Failed,
+                    // which the dialog reads when Done is raised.
                     mExecFunction();
                 }
                 catch (System.Exception ex)
                 {
+                    Failed = true;
                 }
                 finally
                 {
@@ -723,6 +725,11 @@ namespace CynoDor.Win.Dialogs
                 // Clearing this first makes the close button close the dialog instead of
                 // requesting a cancel. It also lets ShowSubItemErrorText show error text again.
                 mExecuting = false;
+                if (mExecThread is not null && mExecThread.Failed)
+                {
+                    mErrorOccured = true;
+                    SetCurrentItemImage(StatusIcons.Red);
+                }
                 if (mCancel)
                 {
                     // SetCurrentItem marshals itself to the UI thread. The cancel note overwrites
