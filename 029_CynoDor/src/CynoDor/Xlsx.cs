@@ -125,9 +125,9 @@ namespace CynoDor
                             
                             case 2: // 0.00
                             case 3: // #,##0
+                            case 4: // #,##0.00
                                 break;
                             
-                            case 4:
                             case 5:
                                 t = typeof(DateTime);
                                 break;
