@@ -16,7 +16,7 @@ public sealed class DataRowExtensions
         DataRow argrow = row;
         string argfield = field;
         T defaultValue = default(T);
-        return Get<T>(argrow, argfield, defaultValue, DataRowVersion.Default);
+        return Get<T>(argrow, argfield, defaultValue, version);
     }
 
     public static T Get<T>(DataRow row, string field, T defaultValue, DataRowVersion version = DataRowVersion.Default)
@@ -95,7 +95,7 @@ public sealed class DataRowExtensions
 
     public static decimal GetDecimal(DataRow row, string field, long defaultValue = 0, DataRowVersion version = DataRowVersion.Default)
     {
-        return new decimal(Get(row, field, defaultValue, version));
+        return Get<decimal>(row, field, defaultValue, version);
     }
 
     public static bool GetBoolean(DataRow row, string field, bool defaultValue = false, DataRowVersion version = DataRowVersion.Default)
