@@ -552,7 +552,7 @@ public class DateDifferential
             earlier = earlier.AddMinutes(minutes);
             earlier = earlier.AddSeconds(seconds);
             earlier = earlier.AddMilliseconds(milliseconds);
-            diff = new DateDifferential(earlier, later, calculateMillennia, calculateCenturies, calculateDecades, calculateYears, calculateMonths, calculateWeeks, calculateDays, detail);
+            diff = new DateDifferential(later, earlier, calculateMillennia, calculateCenturies, calculateDecades, calculateYears, calculateMonths, calculateWeeks, calculateDays, detail);
         }
         else if (differentialType == DateDifferential.DateDifferentialType.Descending)
         {
@@ -569,7 +569,7 @@ public class DateDifferential
             later = later.AddMinutes(checked(-minutes));
             later = later.AddSeconds(checked(-seconds));
             later = later.AddMilliseconds(checked(-milliseconds));
-            diff = new DateDifferential(later, earlier, calculateMillennia, calculateCenturies, calculateDecades, calculateYears, calculateMonths, calculateWeeks, calculateDays, detail);
+            diff = new DateDifferential(earlier, later, calculateMillennia, calculateCenturies, calculateDecades, calculateYears, calculateMonths, calculateWeeks, calculateDays, detail);
         }
         else
         {
