@@ -578,6 +578,8 @@ namespace Infragistics.Win.UltraWinTree
 					 this.ShouldSerializeImageSize() ||
 					 this.ShouldSerializeItemHeight() ||
 					 this.ShouldSerializeLabelEdit() ||
+					 this.ShouldSerializeLabelEditAppearance() ||
+					 this.ShouldSerializeDrawImageBackground() ||
 					 this.ShouldSerializeNodeAppearance() ||
 					 this.ShouldSerializeNodeDoubleClickAction() ||
 					 this.ShouldSerializeNodeSpacingAfter() || 
@@ -872,7 +874,10 @@ namespace Infragistics.Win.UltraWinTree
 				for (int i = 0; i < cloneOverride.appearanceHolders.Length; i++)
 				{
 					if (cloneOverride.appearanceHolders[i] != null)
+					{
 						this.appearanceHolders[i] = cloneOverride.appearanceHolders[i].Clone();
+						this.appearanceHolders[i].SubObjectPropChanged += new PropChangeEventHandler(this.SubObjectPropChangeHandler);
+					}
 					else
 						this.appearanceHolders[i] = null;
 				}
