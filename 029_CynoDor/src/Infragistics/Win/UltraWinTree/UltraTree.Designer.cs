@@ -660,7 +660,7 @@ namespace Infragistics.Win.UltraWinTree
 				}
 				else
 				{
-					this.GridBagLayoutDragManager.ColumnSpanResizeDragAbort( );
+					this.GridBagLayoutDragManager.ColumnRepositionDragAbort( );
 				}
 
 				return;
@@ -971,7 +971,7 @@ namespace Infragistics.Win.UltraWinTree
 		#region SetInitialSelection
 		void ISelectionManager.SetInitialSelection(Infragistics.Shared.ISelectableItem item)
 		{
-            this.initialSelection = selectedNodes;
+            this.initialSelection = this.SelectedNodes.Clone() as SelectedNodesCollection;
         }
 		#endregion SetInitialSelection
 
