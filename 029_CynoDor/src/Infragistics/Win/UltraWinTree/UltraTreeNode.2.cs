@@ -139,7 +139,7 @@ namespace Infragistics.Win.UltraWinTree
 			}
 			else
 			{
-				ResolveAppearance( ref appData, ref requestedProps, this.IsHotTracking, this.IsActive, true, this.Expanded );
+				ResolveAppearance( ref appData, ref requestedProps, this.IsHotTracking, this.IsActive, this.ShouldDrawSelected, this.Expanded );
 			}
 
 			Font font = this.owningControl.Font;
