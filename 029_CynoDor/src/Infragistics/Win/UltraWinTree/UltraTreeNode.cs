@@ -651,7 +651,7 @@ namespace Infragistics.Win.UltraWinTree
                 }
                 // The position is relative to the current top node, so scrolling changes the
                 // result without changing any cached OverallTop.
-                return overallTop - topNode.OverallTop + areaTop;
+                return overallTop - topNode.OverallTop + areaTop + topNode.NodeSpacingBeforeResolved;
             }
         }
 
