@@ -609,6 +609,8 @@ namespace Infragistics.Win.UltraWinTree
 					//
 					if ( rebuildScrollExtents )
 					{
+						this.scrollSize.Width = 0;
+
 						// Since the scroll extents may have changed, go thru the full
 						// visible node list and update all of the visible indices as well
 						//
