@@ -882,7 +882,7 @@ namespace CynoDor.GeoTracker.Tracker
       // The circle radius is HorizontalAccuracy in metres, so metres are set as the distance unit
       // first.
       SetDistanceUnits();
-      MiDo($"{varName} = CreateCircle({position.Longitude.ToString(CultureInfo.InvariantCulture)},{position.Latitude.ToString(CultureInfo.InvariantCulture)}, {position.HorizontalAccuracy})");
+      MiDo($"{varName} = CreateCircle({position.Longitude.ToString(CultureInfo.InvariantCulture)},{position.Latitude.ToString(CultureInfo.InvariantCulture)}, {position.HorizontalAccuracy.ToString(CultureInfo.InvariantCulture)})");
       // Info 3 sets the brush of the object and Info 2 sets its pen.
       MiDo("Alter Object " + varName + " Info 3, " + GetMakeStyleFromStyleString(circleStyle, StyleType.Brush));
       MiDo("Alter Object " + varName + " Info 2, " + GetMakeStyleFromStyleString(circleStyle, StyleType.Pen));
@@ -970,7 +970,9 @@ namespace CynoDor.GeoTracker.Tracker
         if (property.PropertyType == typeof(double))
         {
           var dVal = position.GetPropertyValue<double>(columnInfo.ColName);
-          // NaN is written as an empty value instead of the text "NaN".
+          // NaN is written as an empty value instead of the text "NaN". Columns of any other type
+          // than Character are left out for NaN.
+          if (double.IsNaN(dVal) && columnInfo.ColType != ColumnType.Character) continue;
           sVal = double.IsNaN(dVal) ? "" : dVal.ToString(CultureInfo.InvariantCulture);
         }
 
