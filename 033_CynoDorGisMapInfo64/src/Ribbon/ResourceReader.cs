@@ -939,7 +939,7 @@ namespace CynoDor.Gis.MapInfo64.Ribbon
 
             // Applied last, so line spacing items never get an icon, even after a match.
             if (name.StartsWith("linespacing", StringComparison.CurrentCultureIgnoreCase)
-                && name.EndsWith("item", StringComparison.CurrentCultureIgnoreCase))
+                && name.Substring(0, name.Length - 3).EndsWith("item", StringComparison.CurrentCultureIgnoreCase))
             {
                 imageKey = null;
             }
@@ -1121,8 +1121,10 @@ namespace CynoDor.Gis.MapInfo64.Ribbon
         {
             foreach (var key in ResourceKeys)
             {
-                var image = (Bitmap)ResourceManager.GetObject(key);
+                var image = ResourceManager.GetObject(key) as Bitmap;
                 var filepath = Path.Combine(path, key);
+                if (image != null)
+                    Directory.CreateDirectory(Path.GetDirectoryName(filepath));
                 image?.Save(filepath);
             }
         }
