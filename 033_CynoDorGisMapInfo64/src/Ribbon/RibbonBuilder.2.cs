@@ -367,8 +367,8 @@ namespace CynoDor.Gis.MapInfo64.Ribbon
             if (galleryGroup == null)
             {
                 //Insert new MI control
-                var index = GetIndex(child.Index, child.Controls.Count, child.MaxIndex);
-                galleryGroup = galleryControl.Groups?.Insert(index, child.Name, child.Caption) as IRibbonGalleryGroup;
+                var index = GetIndex(child.Index, galleryControl.Groups?.Count ?? 0, child.MaxIndex);
+                galleryGroup = galleryControl.Groups?.Insert(index, child.UniqueName, child.Caption) as IRibbonGalleryGroup;
                 if (galleryGroup != null)
                     galleryGroup.FilterIndex = new int[1];
             }
