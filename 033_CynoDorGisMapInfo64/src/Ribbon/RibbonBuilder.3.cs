@@ -142,7 +142,7 @@ namespace CynoDor.Gis.MapInfo64.Ribbon
                             var btnVis = new Button
                             {
                                 Tag = new List<string> { cboxVis.Name, control.Calling, control.CallingParameters },
-                                Content = new Image { Source = new BitmapImage(GetUri(control.SmallIconName, control.IconDll)) },
+                                Content = !string.IsNullOrEmpty(control.SmallIconName) ? new Image { Source = new BitmapImage(GetUri(control.SmallIconName, control.IconDll)) } : null,
                                 Margin = new Thickness(0),
                                 Height = cboxVis.Height,
                                 BorderThickness = new Thickness(0),
