@@ -329,14 +329,14 @@ namespace CynoDor.Gis.MapInfo64.Ribbon
             {
                 return;
             }
-            // This branch also runs for a menu whose Controls list is null, in which case control
-            // is null as well.
-            if (menuXml?.Controls == null)
+            // This branch runs only when a single control is removed; a menu whose Controls list
+            // is null has nothing to remove.
+            if (menuXml == null)
             {
                 RemoveRibbonControl(control, mapInfoContextMenu.Controls);
                 return;
             }
-            foreach (var control1 in menuXml.Controls)
+            foreach (var control1 in menuXml.Controls ?? new List<Control>())
             {
                 RemoveRibbonControl(control1, mapInfoContextMenu.Controls);
             }
