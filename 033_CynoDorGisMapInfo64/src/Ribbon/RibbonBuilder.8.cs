@@ -726,7 +726,7 @@ namespace CynoDor.Gis.MapInfo64.Ribbon
                 // this mapper sets it. If several layers report "T", the last one scanned wins.
                 EditableLayer = null;
                 var WindowId = e.WindowId;
-                var frontMapper = MapInfoApplication.EvalMapBasicCommand($"mapperinfo({WindowId},10)");
+                var frontMapper = MapInfoApplication.EvalMapBasicCommand($"mapperinfo({WindowId},9)");
                 // If the mapper info cannot be parsed as a short, no layers are scanned.
                 // EditableLayer then stays null from the reset above.
                 if (short.TryParse(frontMapper, out short LayerCount))
