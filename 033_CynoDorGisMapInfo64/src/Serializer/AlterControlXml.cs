@@ -20,12 +20,12 @@ namespace CynoDor.Gis.MapInfo64.Serializer
             Selected               = main.Control.BoolEnum.None;
             Visible                = main.Control.BoolEnum.None;
             Enabled                = main.Control.BoolEnum.None;
-            RequiresSelection      = main.Control.BoolEnum.None;
-            RequiresWritable       = main.Control.BoolEnum.None;
-            RequiresEditableLayer  = main.Control.BoolEnum.None;
-            RequiresMappable       = main.Control.BoolEnum.None;
+            _requiresSelection     = null;
+            _requiresWritable      = null;
+            _requiresEditableLayer = null;
+            _requiresMappable      = null;
             RequiresTable          = null;
-            RequiresFrontWindow    = main.Control.FrontWindowEnum.None;
+            _requiresFrontWindow   = null;
         }
 
         public static AlterControlXml Deserialize(string xmlString)
