@@ -66,6 +66,16 @@ namespace CynoDor.Tests
         }
 
         [Fact]
+        public void Ribbon_HiddenControlWrittenInLowerCase_StaysHiddenAfterSave()
+        {
+            var ribbon = Ribbon.Load(RibbonXml.Replace("Type=\"Button\"", "Type=\"Button\" Visible=\"false\""));
+
+            var again = Ribbon.Load(ribbon.Serialize(""));
+
+            Assert.False(again.Tabs[0].Groups[0].Controls[0].Visible);
+        }
+
+        [Fact]
         public void SerializerV1_Format10_BecomesTheCurrentModel()
         {
             var file = TempFile("<Ribbon><Tabs><Tab Name=\"TabOld\" Caption=\"Alt\" Index=\"2\"><Groups><Group Name=\"GrpOld\" Caption=\"G\">" +

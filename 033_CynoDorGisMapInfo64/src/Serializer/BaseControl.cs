@@ -110,7 +110,7 @@ namespace CynoDor.Gis.MapInfo64.Serializer
         /// </summary>
         public bool ShouldSerializeVisibleString()
         {
-            return VisibleString == false.ToString();
+            return string.Equals(VisibleString, false.ToString(), StringComparison.OrdinalIgnoreCase);
         }
 
         [XmlIgnore]
