@@ -508,7 +508,7 @@ namespace CynoDor.Gis.MapInfo64.Serializer
             get
             {
                 return _requiresEditable != null ||
-                       _requiresFrontWindow != FrontWindowEnum.None ||
+                       RequiresFrontWindow != FrontWindowEnum.None ||
                        _requiresMappable != null ||
                        _requiresWritable != null ||
                        _requiresSelection != null ||
@@ -756,7 +756,7 @@ namespace CynoDor.Gis.MapInfo64.Serializer
             get
             {
                 if (Controls == null)
-                    yield return null;
+                    yield break;
                 else
                     foreach (var child in Controls)
                         yield return child;
