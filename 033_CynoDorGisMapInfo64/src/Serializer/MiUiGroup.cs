@@ -402,9 +402,9 @@ public abstract class MiUiGroup : IMiXml
                             where tab.Name != null&&tab.Name.IsEqual(tabName)
                             select tab)
           {
-            foreach (var group in tab?.Groups)
+            foreach (var group in tab?.Groups ?? new List<Group>())
             {
-              foreach (var grpCtrl in group?.Controls)
+              foreach (var grpCtrl in group?.Controls ?? new List<Control>())
               {
                 if (grpCtrl.Name.IsEqual(ctrl.Name))
                 {
