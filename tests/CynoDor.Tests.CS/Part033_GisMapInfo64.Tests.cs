@@ -76,6 +76,36 @@ namespace CynoDor.Tests
         }
 
         [Fact]
+        public void Ribbon_AddToAReferenceTabOrGroup_LeavesTheSharedReferenceRibbonUnchanged()
+        {
+            var reference = TempFile("<Ribbon><Tabs><Tab Name=\"TabHome\" Caption=\"Home\"><Groups><Group Name=\"GrpFile\" Caption=\"File\" />" +
+                                     "</Groups></Tab></Tabs></Ribbon>");
+            var file = TempFile(RibbonXml);
+            var withHome = TempFile(RibbonXml.Replace("TabHello", "TabHome"));
+            try
+            {
+                // A group for a tab that only the reference ribbon holds.
+                var ribbon = Ribbon.Load(file, reference, "Hello", null);
+                ribbon.AddChild(new CynoDor.Gis.MapInfo64.Serializer.Group { Name = "GrpMine", ParentControlName = "TabHome" });
+                Assert.Contains(ribbon.Tabs.Single(t => t.Name == "TabHome").Groups, g => g.Name == "GrpMine");
+                Assert.Equal("GrpFile", Ribbon.MiTabs.Single(t => t.Name == "TabHome").Groups.Single().Name);
+
+                // A control for a reference group, in a ribbon that holds a tab of the same name.
+                var other = Ribbon.Load(withHome, reference, "Hello", null);
+                other.AddChild(new CynoDor.Gis.MapInfo64.Serializer.Control { Name = "BtnMine", ParentControlName = "GrpFile" });
+                Assert.Contains(other.Tabs.Single(t => t.Name == "TabHome").Groups.Single(g => g.Name == "GrpFile").Controls, c => c.Name == "BtnMine");
+                Assert.Null(Ribbon.MiTabs.Single(t => t.Name == "TabHome").Groups.Single().Controls?.FirstOrDefault());
+            }
+            finally
+            {
+                Ribbon.MiTabs = null;
+                File.Delete(reference);
+                File.Delete(file);
+                File.Delete(withHome);
+            }
+        }
+
+        [Fact]
         public void SerializerV1_Format10_BecomesTheCurrentModel()
         {
             var file = TempFile("<Ribbon><Tabs><Tab Name=\"TabOld\" Caption=\"Alt\" Index=\"2\"><Groups><Group Name=\"GrpOld\" Caption=\"G\">" +

@@ -676,7 +676,7 @@ namespace CynoDor.Gis.MapInfo64.Serializer
             {
                 Tab ribTab = GetRibbonTab(groupXml.ParentControlName, MiTabs);
                 ribTab?.AddChild(groupXml);
-                if (ribTab != null) Tabs.Add(ribTab);
+                if (ribTab != null) { Tabs.Add(ribTab); MiTabs = null; }
             }
             else
             {
@@ -793,6 +793,7 @@ namespace CynoDor.Gis.MapInfo64.Serializer
                             {
                                 ribGrp.AddChild(controlXml);
                                 ribtab.AddChild(ribGrp);
+                                MiTabs = null;
                             }
                             else
                             {
