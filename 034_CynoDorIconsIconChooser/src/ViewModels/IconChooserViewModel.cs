@@ -194,11 +194,12 @@ namespace CynoDor.Icons.IconChooser.ViewModels
             private set
             {
                 // Reading Icons here builds the tree first when none is cached.
-                if (Equals(Icons, value))
+                if (Equals(_icons, value))
                 {
                     return;
                 }
                 _icons = value;
+                LetterNavigator.TreeViewItems = value;
                 RaisePropertyChanged(nameof(LetterNavigator));
                 RaisePropertyChanged(nameof(Icons));
             }
@@ -873,7 +874,7 @@ namespace CynoDor.Icons.IconChooser.ViewModels
         {
             DllFileName = dllFileName;
             SelectedIcon = selectedIcon;
-            if (SelectedIndex == (int) IconSources.Datei || dllFileName == null)
+            if (string.IsNullOrWhiteSpace(DllFileName))
             {
                 if (SelectedIndex != (int) IconSources.Datei)
                 {
