@@ -198,7 +198,10 @@ namespace CynoDor.Icons.IconChooser.Views
             try
             {
                 if (ViewModel?.SelectedVI?.IconSource == null)
+                {
+                    CntOk.IsEnabled = false;
                     return;
+                }
                 var imageSource = ViewModel.SelectedVI.IconSource;
                 CntOk.IsEnabled = imageSource != null;
             }
@@ -259,7 +262,7 @@ namespace CynoDor.Icons.IconChooser.Views
             else
             {
                 // Other entries are library names resolved against BaseDirectory.
-                DllFileName = Path.Combine(BaseDirectory, selValue);
+                DllFileName = Path.Combine(BaseDirectory, selValue + ".dll");
                 ViewModel.SelectedIndex = ViewModel.IconSourceTypes.IndexOf(selValue);
             }
 
