@@ -5,8 +5,8 @@ using System.Windows;
 namespace CynoDor.MapAndReport.Services
 {
     /// <summary>
-    /// Uses Ookii's save dialog; all five properties, FileName included, are set to null once the
-    /// dialog closes, whatever the result.
+    /// Uses Ookii's save dialog; the other four properties are set to null once the dialog closes,
+    /// and FileName holds the chosen path when the user confirms, otherwise null.
     /// </summary>
     class SaveFileService : ISaveFileService
     {
@@ -37,7 +37,7 @@ namespace CynoDor.MapAndReport.Services
             this.Filter = null;
             this.InitialDirectory = null;
             this.DefaultExt = null;
-            this.FileName = null;
+            this.FileName = result == true ? dialog.FileName : null;
 
             return result;
         }
