@@ -103,7 +103,7 @@ namespace CynoDor.MapAndReport.Tools {
         /// and number 3 gives "&lt;out&gt;\Plan_3.pdf", or "Plan_3-1.pdf" if that file exists.
         /// </summary>
         private string GetFileName(string outputPath, string baseFileName, string pattern, string currNum) {
-            string result = Path.Combine(outputPath, pattern);
+            string result = pattern;
             Dictionary<string, string> replacements = new Dictionary<string, string> {
                 { "#Name#", baseFileName },
                 { "#Number#", currNum },
@@ -128,8 +128,9 @@ namespace CynoDor.MapAndReport.Tools {
             // An empty result falls back to name plus number.
             if (result.IsEmpty())
             {
-                result = Path.Combine(outputPath, baseFileName + currNum);
+                result = baseFileName + currNum;
             }
+            result = Path.Combine(outputPath, result);
 
             // The pattern or column values may contain path separators, so the target folder is
             // created first.
