@@ -24,7 +24,7 @@ namespace CynoDor.MapAndReport.Tools.SSRSExport
                 {
                     var reportElement = new Rectangle {Name = "Rectangle_" + Tablix.Name};
 
-                    ReportSize borderWidth = Tablix.Style.Border.Width.Value;
+                    ReportSize borderWidth = Tablix.Style.Border != null ? Tablix.Style.Border.Width.Value : new ReportSize(0, SizeTypes.Point);
 
                     // A zero border width would leave no room for a frame, so 1 pt is used
                     // instead.
@@ -75,7 +75,7 @@ namespace CynoDor.MapAndReport.Tools.SSRSExport
                     reportElement.Style = (Style)Tablix.Style.DeepClone();
 
                     // The outer rectangle shows no border line itself.
-                    reportElement.Style.Border.Style = BorderStyles.None;
+                    if (reportElement.Style.Border != null) reportElement.Style.Border.Style = BorderStyles.None;
 
                     // A copy goes inside the rectangle, so the Tablix property keeps its page
                     // coordinates.
