@@ -140,6 +140,27 @@ TableInfo(tmpRowCount ,8) => 0
         }
 
         [Fact]
+        public void ReportBuilder_EmptyPattern_FixedBoxWithoutBorder_TablixWithMergedCells()
+        {
+            // The query box keeps its size and has no border; a tablix cell spans two columns, so the second has no contents.
+            const string merged = @"<Tablix Name=""Kopf""><TablixBody><TablixColumns><TablixColumn><Width>5cm</Width></TablixColumn><TablixColumn><Width>5cm</Width></TablixColumn></TablixColumns>
+              <TablixRows><TablixRow><Height>1cm</Height><TablixCells><TablixCell><CellContents><Textbox Name=""Zelle""><Paragraphs><Paragraph><TextRuns><TextRun><Value>#Name#</Value><Style /></TextRun></TextRuns></Paragraph></Paragraphs><Style /></Textbox><ColSpan>2</ColSpan></CellContents></TablixCell><TablixCell /></TablixCells></TablixRow></TablixRows></TablixBody></Tablix>";
+            File.WriteAllText(_template, Template.Replace("<CanGrow>true</CanGrow>", "").Replace("<Border><Style>Solid</Style></Border>", "").Replace("<Image Name=\"Karte\">", merged + "<Image Name=\"Karte\">"));
+            StartMapInfo();
+            var prompts = new ReportDefinition(_template).GetPrompts().ToList();
+            prompts[1].Value = "2500";
+            var builder = new ReportBuilder { Dpi = 150, CenterReport = true, MultiReport = true, FilePattern = "", KeepTemplateFiles = true };
+
+            builder.Export(_template, _dir, prompts);
+
+            // An empty pattern names the report after the template and its number, inside the output folder.
+            Assert.True(File.Exists(Path.Combine(_dir, "Plan1.pdf")));
+            var parsed = File.ReadAllText(Path.Combine(_dir, "Plan", "1", "Definition (All keywords parsed).rdl"));
+            Assert.Contains("<Rectangle Name=\"Rectangle_Liste\">", parsed);
+            Assert.Contains("<Value>Plan</Value>", parsed);
+        }
+
+        [Fact]
         public void Arguments_TemplateAndOutputRequired_PromptValuesAsKeyValue()
         {
             var parser = new CommandLineParser(typeof(MapAndReportArguments));

@@ -44,6 +44,10 @@ namespace CynoDor.MapAndReport.Tools.SSRSExport
         // Only body cells are searched; tablix header and corner cells are not visited.
         foreach (var tablixCell in ((Tablix) item).TablixBody.TablixRows.SelectMany(tablixRow => tablixRow.TablixCells))
         {
+          if (tablixCell.CellContents?.ReportItem == null)
+          {
+            continue;
+          }
           if (tablixCell.CellContents.ReportItem.GetType() == typeof(Image))
           {
             images.Add((Image) tablixCell.CellContents.ReportItem);
@@ -108,6 +112,10 @@ namespace CynoDor.MapAndReport.Tools.SSRSExport
       {
         foreach (var tablixCell in ((Tablix) item).TablixBody.TablixRows.SelectMany(tablixRow => tablixRow.TablixCells))
         {
+          if (tablixCell.CellContents?.ReportItem == null)
+          {
+            continue;
+          }
           if (tablixCell.CellContents.ReportItem.GetType() == typeof(Textbox))
           {
             textboxes.Add((Textbox) tablixCell.CellContents.ReportItem);
@@ -260,6 +268,10 @@ namespace CynoDor.MapAndReport.Tools.SSRSExport
         {
           foreach (var tablixCell in tablixRow.TablixCells)
           {
+            if (tablixCell.CellContents?.ReportItem == null)
+            {
+              continue;
+            }
             if (tablixCell.CellContents.ReportItem.Name == item1.Name)
             {
               // After a replacement the break leaves only the current row; later rows are still
