@@ -123,9 +123,7 @@ namespace CynoDor.Contracts.Collections
 		{
 			get
 			{
-				TKey[] keys = new TKey[this._KeyList.Count + 1];
-				this._KeyList.Keys.CopyTo(keys, 0);
-				TItem item = this._KeyList[keys[index]];
+				TItem item = base[index];
 				return item;
 			}
 		}
@@ -156,8 +154,8 @@ namespace CynoDor.Contracts.Collections
 		/// </summary>
 		public new System.Collections.IEnumerator GetEnumerator()
 		{
-			// This walks the dictionary's key and value pairs, not the items in list order.
-			return ((System.Collections.IEnumerator) _KeyList.GetEnumerator());
+			// This walks the items in list order.
+			return ((System.Collections.IEnumerator) base.GetEnumerator());
 		}
 
 		/// <summary>
