@@ -927,11 +927,25 @@ namespace CynoDor.Gis.MapInfo64
         {
             foreach (var key in ResourceKeys)
             {
-                var image = (System.Drawing.Bitmap)ResourceManager.GetObject(key);
+                var resource = ResourceManager.GetObject(key);
+                var image = resource as System.Drawing.Bitmap;
+                if (image == null && resource is Stream)
+                {
+                    try
+                    {
+                        image = new System.Drawing.Bitmap((Stream)resource);
+                    }
+                    catch (ArgumentException)
+                    {
+                        image = null;
+                    }
+                }
 
                 if (image != null)
                 {
-                    image.Save(Path.Combine(path, key));
+                    var file = Path.Combine(path, key);
+                    Directory.CreateDirectory(Path.GetDirectoryName(file));
+                    image.Save(file);
                 }
             }
         }
