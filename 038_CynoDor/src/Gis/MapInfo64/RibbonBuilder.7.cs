@@ -55,9 +55,13 @@ namespace CynoDor.Gis.MapInfo64
             // entry.
             if (!this.TableOpen.Any(f => f.Alias == e.TableAlias))
             {
-                // FirstOrDefault can yield null if the catalog does not yet list the alias, and
-                // that null is added as it stands.
-                this.TableOpen.Add(MapInfoApplication.Catalog.Tables.FirstOrDefault(f => f.Alias == e.TableAlias));
+                // FirstOrDefault can yield null if the catalog does not yet list the alias; then
+                // nothing is added.
+                var openedTable = MapInfoApplication.Catalog.Tables.FirstOrDefault(f => f.Alias == e.TableAlias);
+                if (openedTable != null)
+                {
+                    this.TableOpen.Add(openedTable);
+                }
             }
 
             this.PrintRequirements();
@@ -234,11 +238,11 @@ namespace CynoDor.Gis.MapInfo64
 
             // Layers are numbered from 1; if several report "T", the last one checked stays the
             // editable layer.
+            this.TableOpenInFrontMapper.Clear();
             for (int i = 1; i <= numOfLayers; i++)
             {
                 value = this.MapInfoApplication.EvalMapBasicCommand($"layerinfo({windowId},{i},1)");
-                // Entries are appended without clearing or checking for duplicates, so a repeated
-                // scan of the same map adds the names again.
+                // The list is cleared before the scan, so it holds only the names of this map.
                 this.TableOpenInFrontMapper.Add(value);
 
                 if (this.MapInfoApplication.EvalMapBasicCommand($"layerinfo({windowId},{i},2)") == "T")
