@@ -33,6 +33,8 @@ namespace CynoDor.Gis.MapInfo64.Serializer
             var control = xml as Control;
             // Only Control instances not already in the list are added. Other IMiXml types are
             // ignored.
+            if (control != null && this.Xml.BackStageOptionTab == null)
+                this.Xml.BackStageOptionTab = new BackStageOptionTab { Controls = new List<Control>() };
             if (control != null && !this.Xml.BackStageOptionTab.Controls.Contains(control))
                 this.Xml.BackStageOptionTab.Controls.Add(control);
         }
