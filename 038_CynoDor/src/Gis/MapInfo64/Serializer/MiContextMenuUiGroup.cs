@@ -44,6 +44,8 @@ namespace CynoDor.Gis.MapInfo64.Serializer
 
             // Only ContextMenu instances not already in the list are added. Other IMiXml types are
             // ignored.
+            if (contextMenu != null && this.Xml.ContextMenus == null)
+                this.Xml.ContextMenus = new List<ContextMenu>();
             if (contextMenu != null && !this.Xml.ContextMenus.Contains(contextMenu))
                 this.Xml.ContextMenus.Add(contextMenu);
 
