@@ -41,6 +41,10 @@ namespace CynoDor.Gis.MapInfo64.Serializer
             var control = xml as Control;
             // Only Control instances not already in the list are added. Other IMiXml types are
             // ignored.
+            if (control != null && this.Xml.MapMiniToolBar == null)
+                this.Xml.MapMiniToolBar = new MiniToolbar();
+            if (control != null && this.Xml.MapMiniToolBar.Controls == null)
+                this.Xml.MapMiniToolBar.Controls = new List<Control>();
             if (control != null && !this.Xml.MapMiniToolBar.Controls.Contains(control))
                 this.Xml.MapMiniToolBar.Controls.Add(control);
         }
