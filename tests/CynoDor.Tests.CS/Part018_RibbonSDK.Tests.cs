@@ -19,10 +19,13 @@ namespace CynoDor.Tests
             var layout = host.Windows.Add("Layout", WindowType.Layout);
 
             host.Events.RaiseWindowCreated(layout);
+            // A bound view reads the selection again on its change notice.
+            vm.PropertyChanged += (s, e) => _ = vm.SelectedMapInfoWindow;
             host.Events.RaisePreviewWindowClosing(map);
 
             Assert.Equal(new[] { "Browser", "Layout" }, vm.MapInfoWindows.Select(w => w.Name));
             Assert.Equal("Browser", vm.SelectedMapInfoWindow.Name);
+            Assert.Null(new ViewModelMain(new StandInMapInfoPro()).SelectedMapInfoWindow);
         }
     }
 }

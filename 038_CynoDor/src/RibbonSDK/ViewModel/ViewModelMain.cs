@@ -16,9 +16,9 @@ namespace CynoDor.RibbonSDK.ViewModel
         public ObservableCollection<Model.MapInfoWindow> MapInfoWindows { get; protected set; }
         public Model.MapInfoWindow SelectedMapInfoWindow
         {
-            // Falls back to the first listed window when nothing is selected, so reading this with
-            // an empty list throws.
-            get { return this._selectedMapInfoWindow ?? (this._selectedMapInfoWindow = MapInfoWindows[0]); }
+            // Falls back to the first listed window when nothing is selected, and to no selection
+            // when the list is empty.
+            get { return this._selectedMapInfoWindow ?? (this._selectedMapInfoWindow = MapInfoWindows.Count > 0 ? MapInfoWindows[0] : null); }
             set
             {
                 this._selectedMapInfoWindow = value;
@@ -56,10 +56,10 @@ namespace CynoDor.RibbonSDK.ViewModel
             {
                 var mapInfoWindow = MapInfoWindows[i];
                 if (windowInfo.WindowId != mapInfoWindow.WindowId) continue;
-                // Clears the selection before the removal, so a binding that reads it again falls
+                // Clears the selection after the removal, so a binding that reads it again falls
                 // back to the first remaining window instead of keeping the one that is closing.
-                SelectedMapInfoWindow = null;
                 MapInfoWindows.Remove(mapInfoWindow);
+                SelectedMapInfoWindow = null;
                 break;
             }
         }
