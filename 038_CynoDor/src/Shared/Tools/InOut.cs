@@ -28,9 +28,9 @@ namespace CynoDor.Shared.Tools
             {
                 var message = string.Empty;
 
+                LockFileName = filename;
                 if (ExclusiveAccessPossible(ref message))
                 {
-                    LockFileName = filename;
                     if (LockFile == null && !File.Exists(LockFileName))
                     {
                         LockFile = File.CreateText(LockFileName);
@@ -355,7 +355,7 @@ namespace CynoDor.Shared.Tools
             {
                 return fileName;
             }
-            return (directoryName.EndsWith("\\") | directoryName.EndsWith("/")) ?
+            return (directoryName.EndsWith("\\") | directoryName.EndsWith("/") | fileName.Length == directoryName.Length) ?
                 fileName.Substring(directoryName.Length) : //es wird nicht die letzte / übersprungen
                 fileName.Substring(directoryName.Length + 1);
         }
