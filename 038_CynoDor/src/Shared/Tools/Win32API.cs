@@ -14,7 +14,7 @@ namespace CynoDor.Shared.Tools
             StringBuilder execName = new StringBuilder(1024);
             long result = 0;
 
-            result = FindExecutableA(filename, string.Empty, execName);
+            result = FindExecutableA(filename, string.Empty, execName).ToInt64();
 
             if (result < 32)
             {
@@ -25,7 +25,7 @@ namespace CynoDor.Shared.Tools
 
 
         [DllImport("shell32.dll", EntryPoint = "FindExecutable")]
-        private static extern long FindExecutableA(
+        private static extern System.IntPtr FindExecutableA(
             string lpFile,
             string lpDirectory,
             StringBuilder lpResult);
