@@ -143,7 +143,7 @@ namespace CynoDor.Shared.Tools
 
                     // Cell column 1 maps to table column 0; empty cells become DBNull.
                     foreach (var cell in range)
-                        newRow[cell.Start.Column - 1] = string.IsNullOrEmpty(cell.Value?.ToString()) ? DBNull.Value : cell.Value;
+                        newRow[cell.Start.Column - 1] = string.IsNullOrEmpty(cell.Value?.ToString()) ? DBNull.Value : (dt.Columns[cell.Start.Column - 1].DataType == typeof(DateTime) && cell.Value is double ? DateTime.FromOADate((double)cell.Value) : cell.Value);
 
                     dt.Rows.Add(newRow);
                 }
