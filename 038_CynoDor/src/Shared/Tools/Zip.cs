@@ -254,7 +254,7 @@ namespace CynoDor.Shared.Tools
                     {
                         if (File.Exists(f))
                         {
-                            string folderInZip = f.Remove(0, rootDirectory.Length);
+                            string folderInZip = Path.GetDirectoryName(f.Remove(0, rootDirectory.Length));
                             zip.AddFile(f, folderInZip);
                         }
                         else
@@ -398,6 +398,7 @@ namespace CynoDor.Shared.Tools
                 {
                     var ms = new MemoryStream();
                     zipEntry.ExtractWithPassword(ms, password);
+                    ms.Position = 0;
                     return ms;
                 }
             }
@@ -406,7 +407,7 @@ namespace CynoDor.Shared.Tools
 
 
         /// <summary>
-        /// check password for zip-file, uses the first enry
+        /// check password for zip-file, uses the first encrypted file entry
         /// </summary>
         /// <param name="zipFilename"></param>
         /// <param name="password"></param>
@@ -418,7 +419,7 @@ namespace CynoDor.Shared.Tools
                 using (var archive = ZipFile.Read(zipFilename))
                 {
                     var zipEntry = archive.Entries
-                    .Select(entry => entry)
+                    .Where(entry => !entry.IsDirectory && entry.UsesEncryption)
                     .FirstOrDefault();
 
                     if (zipEntry != null)
