@@ -5,6 +5,7 @@ using System.Data;
 using System.IO;
 using System.Linq;
 using System.Reflection;
+using CynoDor.Contracts.Developer;
 using CynoDor.Extensions;
 using CynoDor.Project.Contracts.Attributes;
 using CynoDor.Project.Contracts.Config;
@@ -95,6 +96,16 @@ namespace CynoDor.Tests
             Assert.Equal(3.1, ConfigVersion.GetVersion(ds, "Kanal"));
             Assert.Equal(1, versions.Rows.Count);
             Assert.Equal(ConfigVersion.Name, ConfigVersion.GetTabInfo().TableName);
+        }
+
+        // Entries with spaces around the ';' are read past to the wanted item.
+        [Fact]
+        public void ConfigInfo_ItemsPaddedWithSpaces()
+        {
+            var controls = new DataTable();
+            controls.Columns.Add("Funktion", typeof(string));
+            var control = new ConfigControlInfo(controls.Rows.Add("Dock=Fill ; Typ=1 ; Width=20"));
+            Assert.Equal("20", control.GetFunktionItemValue(IGcfControlInfo.ItemNameEnum.Width));
         }
 
         [Fact]

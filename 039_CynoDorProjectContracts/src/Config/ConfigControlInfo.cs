@@ -173,7 +173,7 @@ namespace CynoDor.Project.Contracts.Config
             {
                 // Only entries longer than "Name=" are considered, so an entry such as "Dock="
                 // with nothing after it counts as not present.
-                if (itemValue.Length <= itemNameLength) continue;
+                if (itemValue.Trim().Length <= itemNameLength) continue;
                 if (itemValue.Trim().Substring(0, itemNameLength).IsEqual(itemNameUpperCase, true))
                 {
                     return itemValue.Trim().Substring(itemNameLength).Trim();
