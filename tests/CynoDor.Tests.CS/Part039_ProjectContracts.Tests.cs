@@ -108,6 +108,16 @@ namespace CynoDor.Tests
             Assert.Equal("20", control.GetFunktionItemValue(IGcfControlInfo.ItemNameEnum.Width));
         }
 
+        // A version table of the older schema, without a Type column, takes its first version.
+        [Fact]
+        public void ConfigVersion_SetOnTableWithoutType()
+        {
+            var ds = new DataSet();
+            ds.Tables.Add(ConfigVersion.Name).Columns.Add(ConfigVersion.ColVersion, typeof(double));
+            ConfigVersion.SetVersion(2.5, "Kanal", ds);
+            Assert.Equal(2.5, ConfigVersion.GetVersion(ds, "Kanal"));
+        }
+
         [Fact]
         public void AppSettings_LoadSaveCurrentConfig()
         {

@@ -90,7 +90,10 @@ namespace CynoDor.Project.Contracts.Config.Tables
                 {
                     DataRow dtRow = dtGSysVersion.NewRow();
                     dtRow[ColVersion] = value;
-                    dtRow[ColType] = type;
+                    if (dtGSysVersion.Columns[ColType] != null)
+                    {
+                        dtRow[ColType] = type;
+                    }
                     dtGSysVersion.Rows.Add(dtRow);
                 }
                 else
