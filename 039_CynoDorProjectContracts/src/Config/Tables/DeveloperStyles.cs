@@ -280,12 +280,12 @@ namespace CynoDor.Project.Contracts.Config.Tables
                 GisData.Table(Name).Execute($"Alter Table {Name} (add IconStatus Logical Order Objekttyp,Zielebene,SymbolUnit,ZellAnker,Breite,Hoehe,ShowUpdateDialog,Icon,IconName,IconStatus) Interactive", true);
                 loadAgain = true;
             }
-            // A StyleID of 0 is taken as rows without an assigned id, and triggers the IconName
-            // update from rowid.
+            // A StyleID of 0 is taken as rows without an assigned id; those rows get their rowid
+            // as StyleID.
             DataTable.DefaultView.RowFilter = $"{ColStyleId} = 0";
             if (DataTable.DefaultView.Count > 0)
             {
-                GisData.Table(Name).Execute($"Update {Name} SET IconName = rowid", true);
+                GisData.Table(Name).Execute($"Update {Name} SET {ColStyleId} = rowid Where {ColStyleId} = 0", true);
             }
             DataTable.DefaultView.RowFilter = "";
             if (loadAgain)
