@@ -118,6 +118,17 @@ namespace CynoDor.Tests
             Assert.Equal(2.5, ConfigVersion.GetVersion(ds, "Kanal"));
         }
 
+        // A setting kept in MetaData reaches the stored string, beside the settings already there.
+        [Fact]
+        public void DatabasePath_SettingStoredInMetaData()
+        {
+            var db = new DatabasePath { MetaData = "Direct=True" };
+            db.Port = 5433;
+            var stored = new DatabasePath { MetaData = db.MetaData };
+            Assert.Equal(5433, stored.Port);
+            Assert.True(stored.Direct);
+        }
+
         [Fact]
         public void AppSettings_LoadSaveCurrentConfig()
         {

@@ -291,6 +291,8 @@ namespace CynoDor.Project.Contracts.Entities
             {
                 param.Value = value;
             }
+
+            this.MetaData = string.Join(";", AdditionalParameters.Select(ap => ap.Name + "=" + ap.Value));
         }
 
         #endregion
