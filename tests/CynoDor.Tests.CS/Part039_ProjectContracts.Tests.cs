@@ -129,6 +129,14 @@ namespace CynoDor.Tests
             Assert.True(stored.Direct);
         }
 
+        // A file path with only a local folder finds the file there.
+        [Fact]
+        public void FilePath_LocalFolderOnly()
+        {
+            File.WriteAllText(Path.Combine(_dir, "a.mbx"), "");
+            Assert.Equal(Path.Combine(_dir, "a.mbx"), new FilePath { LocalPath = _dir }.GetFullName("a.mbx"));
+        }
+
         [Fact]
         public void AppSettings_LoadSaveCurrentConfig()
         {

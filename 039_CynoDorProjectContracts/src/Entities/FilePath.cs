@@ -91,7 +91,7 @@ namespace CynoDor.Project.Contracts.Entities
 
         public string GetFullName(string fileName)
         {
-            var fullPath = System.IO.Path.Combine(NetworkPath, fileName);
+            var fullPath = NetworkPath != null ? System.IO.Path.Combine(NetworkPath, fileName) : null;
             if (!System.IO.File.Exists(fullPath) && LocalPath != null)
             {
                 fullPath = System.IO.Path.Combine(LocalPath, fileName);
