@@ -33,13 +33,20 @@ namespace CynoDor.Project.Contracts.Entities
         [XmlElement("Table")]
         public List<MapStyleTableData> TableStyleDatas { get; set; }
 
+        private static XmlSerializer _serializer;
+
+        private static XmlSerializer GetSerializer()
+        {
+            return _serializer ?? (_serializer = new XmlSerializer(typeof(MapStyleData), typeof(MapStyleData).GetNestedTypes()));
+        }
+
         public string Serialize()
         {
             using (var textWriter = new StringWriter())
             {
                 try
                 {
-                    var serializer = new XmlSerializer(typeof(MapStyleData), typeof(MapStyleData).GetNestedTypes());
+                    var serializer = GetSerializer();
                     serializer.Serialize(textWriter, this);
                     return textWriter.ToString();
                 }
@@ -75,7 +82,7 @@ namespace CynoDor.Project.Contracts.Entities
                 {
                     try
                     {
-                        var serializer = new XmlSerializer(typeof(MapStyleData), typeof(MapStyleData).GetNestedTypes());
+                        var serializer = GetSerializer();
                         res = (MapStyleData)serializer.Deserialize(textReaderXmlTextReader);
                     }
                     catch (Exception ex)
