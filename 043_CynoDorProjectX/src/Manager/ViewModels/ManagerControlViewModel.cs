@@ -589,6 +589,8 @@ namespace CynoDor.ProjectX.Manager.ViewModels
                         // the entry added below is visible only until then.
                         this.InitializeMacros();
                         AddMacroToRibbon(newMacro);
+                        if (Macros == null)
+                            Macros = new ObservableCollection<MacroViewModel>();
                         Macros.Add(newMacroViewModel);
                         // Selecting the new macro fires CurrentChanged, which updates the detail
                         // panes.
