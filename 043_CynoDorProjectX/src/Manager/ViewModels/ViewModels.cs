@@ -190,9 +190,10 @@ namespace CynoDor.ProjectX.Manager.ViewModels
                 }
                 else if (this.Macro.Icon.IsNumeric())
                 {
-                    // Source is set here but Name stays empty, so GetUri still returns the default
-                    // icon.
+                    // Source is set here, and Dll and Name point GetUri at the bundled image.
                     this.Source = "/CynoDor.Management;component/Images/IconChooser/"+this.Macro.Icon+".png";
+                    this.Dll = "CynoDor.Management";
+                    this.Name = "Images/IconChooser/" + this.Macro.Icon + ".png";
                 }
                 else
                 {
