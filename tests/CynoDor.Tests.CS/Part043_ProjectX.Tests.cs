@@ -136,6 +136,22 @@ namespace CynoDor.Tests
             }
         }
 
+        // A join target keeps its schema, and an IN list may be typed.
+        [Fact]
+        public void QueryBuilders_JoinTargetSchemaAndTypedInList()
+        {
+            var a = new SearchTable { Name = "a", Schema = "gis" };
+            var b = new SearchTable { Name = "b", Schema = "ext" };
+            string Build(BaseQueryBuilder qb)
+            {
+                qb.SelectFromTable(a);
+                qb.AddJoinRange(new[] { new JoinClause(LinkType.LeftJoin, a, "id", ComparisonType.Equals, b, "aid") });
+                qb.AddWhere(new WhereClause(new SearchColumn("id", b), ComparisonType.In, new List<int> { 1, 2 }));
+                return qb.BuildQuery();
+            }
+            Assert.Contains("gis.a LEFT JOIN ext.b ON a.id = b.aid  WHERE (b.id IN (1, 2))", Build(new OraQueryBuilder()));
+        }
+
         [Fact]
         public void MacroViewModel_EditSaveRefreshAndGlobalGroupRules()
         {

@@ -55,7 +55,7 @@ namespace CynoDor.ProjectX.Search.QueryBuilder.Oracle
                         case LinkType.LeftJoin:   commandJoin = "LEFT JOIN"; break;
                         case LinkType.RightJoin:  commandJoin = "RIGHT JOIN"; break;
                     }
-                    commandJoin = commandJoin + " " + HandleNames(join.TargetTable.Name) + " ON ";
+                    commandJoin = commandJoin + " " + HandleNames(join.TargetTable.Schema, join.TargetTable.Name) + " ON ";
                     commandJoin = commandJoin + CreateComparisonClause(new SearchColumn(join.SourceColumn, join.SourceTable), join.ComparisonOperator, new SqlLiteral(HandleNames(join.TargetTable.Name, join.TargetColumn)));
                     sb.Append(commandJoin + " ");
                 }
@@ -217,7 +217,7 @@ namespace CynoDor.ProjectX.Search.QueryBuilder.Oracle
                     case "Decimal": strVal = Convert.ToDecimal(someValue).ToString(new System.Globalization.CultureInfo("en-US")); break;
                     case "Double": strVal = Convert.ToDouble(someValue).ToString(new System.Globalization.CultureInfo("en-US")); break;
                     case "SqlLiteral": strVal = ((SqlLiteral)someValue).Value; break;
-                    case "List`1": strVal = ((List<object>)someValue).Select(li => FormatSqlValue(li)).ToArray().Cast<object>().ToArray().Join(", "); break;
+                    case "List`1": strVal = ((System.Collections.IEnumerable)someValue).Cast<object>().Select(li => FormatSqlValue(li)).ToArray().Cast<object>().ToArray().Join(", "); break;
                     default: // anything else will be added as value (covers int)
                         strVal = someValue.ToString();
                         break;
