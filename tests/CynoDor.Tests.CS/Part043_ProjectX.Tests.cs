@@ -152,6 +152,40 @@ namespace CynoDor.Tests
             Assert.Contains("gis.a LEFT JOIN ext.b ON a.id = b.aid  WHERE (b.id IN (1, 2))", Build(new OraQueryBuilder()));
         }
 
+        // An outer join to a table outside the search path, with bool, timestamp and typed-list filters, runs on the server.
+        [Fact]
+        public void PgQueryBuilder_OuterJoinToOtherSchemaWithTypedFilters()
+        {
+            var s = "s043_" + Guid.NewGuid().ToString("N").Substring(0, 10);
+            var settings = new PgSettings(Env("PGHOST", "127.0.0.1"), int.Parse(Env("PGPORT", "5432")), Env("PGUSER", "cynodor"),
+                Env("PGPASSWORD", "cynodor"), Env("PGDATABASE", "cynodor_test"), "public");
+            using (var db = new PgDatabase(settings))
+            {
+                db.ExecuteNonQuery($"CREATE SCHEMA {s}; CREATE TABLE {s}.a (id int, flag boolean, ts timestamp); CREATE TABLE {s}.b (aid int, name text)");
+                try
+                {
+                    db.ExecuteNonQuery($"INSERT INTO {s}.a VALUES (1, true, '2024-01-01 13:00'), (2, true, '2024-01-01 11:00'), (3, false, '2024-01-01 14:00'), (4, true, '2024-01-02 00:00')");
+                    db.ExecuteNonQuery($"INSERT INTO {s}.b VALUES (1, 'x'), (2, 'x'), (3, 'x'), (4, 'x')");
+                    var a = new SearchTable { Name = "a", Schema = s };
+                    var b = new SearchTable { Name = "b", Schema = s };
+                    var qb = new PgQueryBuilder();
+                    qb.SelectFromTable(a);
+                    qb.SelectColumns(new ColumnBase[] { new SearchColumn("id", a) });
+                    qb.AddJoinRange(new[] { new JoinClause(LinkType.OuterJoin, a, "id", ComparisonType.Equals, b, "aid") });
+                    qb.AddWhere(new WhereClause(new SearchColumn("name", b), ComparisonType.Equals, "x"));
+                    qb.AddWhere(new WhereClause(new SearchColumn("flag", a), ComparisonType.Equals, true));
+                    qb.AddWhere(new WhereClause(new SearchColumn("ts", a), ComparisonType.GreaterOrEquals, new DateTime(2024, 1, 1, 12, 0, 0)));
+                    qb.AddWhere(new WhereClause(new SearchColumn("id", a), ComparisonType.In, new List<int> { 1, 2, 3 }));
+                    var rows = db.GetDataTable(string.Empty, qb.BuildQuery(), true).Rows.Cast<DataRow>();
+                    Assert.Equal(new object[] { 1 }, rows.Select(r => r["id"]).ToArray());
+                }
+                finally
+                {
+                    db.ExecuteNonQuery($"DROP SCHEMA {s} CASCADE");
+                }
+            }
+        }
+
         [Fact]
         public void MacroViewModel_EditSaveRefreshAndGlobalGroupRules()
         {

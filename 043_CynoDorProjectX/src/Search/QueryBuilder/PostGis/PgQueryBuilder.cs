@@ -77,7 +77,7 @@ namespace CynoDor.ProjectX.Search.QueryBuilder.PostGis
                             sqlQueryPart = "INNER JOIN";
                             break;
                         case LinkType.OuterJoin:
-                            sqlQueryPart = "OUTER JOIN";
+                            sqlQueryPart = "FULL OUTER JOIN";
                             break;
                         case LinkType.LeftJoin:
                             sqlQueryPart = "LEFT JOIN";
@@ -87,7 +87,7 @@ namespace CynoDor.ProjectX.Search.QueryBuilder.PostGis
                             break;
                     }
 
-                    sqlQueryPart += " " + HandleNames(jc.TargetTable.Name) + " ON ";
+                    sqlQueryPart += " " + HandleNames(jc.TargetTable.Schema, jc.TargetTable.Name) + " ON ";
                     // The target column is passed as a SqlLiteral, so it is written as a quoted
                     // identifier and not as a string literal.
                     sqlQueryPart += CreateComparisonClause(new SearchColumn(jc.SourceColumn, jc.SourceTable), jc.ComparisonOperator, new SqlLiteral(HandleNames(jc.TargetTable.Name, jc.TargetColumn)));
@@ -257,7 +257,7 @@ namespace CynoDor.ProjectX.Search.QueryBuilder.PostGis
                         break;
 
                     case ComparisonType.In:
-                        // The value is expected to be a List<object>. List {1, "a"} gives IN (1,
+                        // The value is expected to be a list. List {1, "a"} gives IN (1,
                         // E'a').
                         whereStr = col + " IN (" + FormatSqlValue(value) + ")";
                         break;
@@ -311,8 +311,8 @@ namespace CynoDor.ProjectX.Search.QueryBuilder.PostGis
             if (someValue == null) 
                 return "NULL";
 
-            // The switch matches on the short type name only. "List`1" matches any List<T>, but
-            // the cast succeeds only for List<object>.
+            // The switch matches on the short type name only. "List`1" matches any List<T>, and
+            // its items are formatted one by one.
             switch (someValue.GetType().Name)
             {
                 case "String":
@@ -320,11 +320,11 @@ namespace CynoDor.ProjectX.Search.QueryBuilder.PostGis
                     // both doubled. O'Brien\x becomes E'O''Brien\\x'.
                     return "E'" + ((string)someValue).Replace("\\", "\\\\").Replace("'", "''") + "'";
                 case "DateTime":
-                    return $"to_date('{((DateTime)someValue):yyyy-MM-dd HH:mm:ss}', 'YYYY-MM-DD HH24:MI:SS')";
+                    return $"to_timestamp('{((DateTime)someValue):yyyy-MM-dd HH:mm:ss}', 'YYYY-MM-DD HH24:MI:SS')::timestamp";
                 case "DBNull":
                     return "NULL";
                 case "Boolean":
-                    return Convert.ToBoolean(someValue) ? "1" : "0";
+                    return Convert.ToBoolean(someValue) ? "TRUE" : "FALSE";
                 case "Decimal":
                     // en-US keeps a period as the separator: 1234.5 stays "1234.5", not "1234,5".
                     return Convert.ToDecimal(someValue).ToString(new CultureInfo("en-US"));
@@ -333,7 +333,7 @@ namespace CynoDor.ProjectX.Search.QueryBuilder.PostGis
                 case "SqlLiteral":
                     return ((SqlLiteral)someValue).Value;
                 case "List`1":
-                    return (((List<object>)someValue).Select(li => FormatSqlValue(li)) as IEnumerable).Cast<object>().ToArray().Join(", ");
+                    return (((IEnumerable)someValue).Cast<object>().Select(li => FormatSqlValue(li)) as IEnumerable).Cast<object>().ToArray().Join(", ");
                 default:
                     // Integers and other types fall back to ToString() and are written unquoted.
                     return someValue.ToString();
