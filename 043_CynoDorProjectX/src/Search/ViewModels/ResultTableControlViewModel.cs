@@ -231,7 +231,7 @@ namespace CynoDor.ProjectX.Search.ViewModels
                 case TypeCode.Decimal:
                     var nudcColumn = new DataGridNumericUpDownColumn
                     {
-                        Header = column.Name,
+                        Header = column.Label,
                         HideUpDownButtons = true,
                         StringFormat = column.Format,
                         Binding = new Binding(column.Name),
@@ -242,7 +242,7 @@ namespace CynoDor.ProjectX.Search.ViewModels
                 default:
                     var tcColumn = new DataGridTextColumn
                     {
-                        Header = column.Name
+                        Header = column.Label
                     };
                     var binding = new Binding(column.Name);
                     // The converter is attached only when a format is given; otherwise the value
