@@ -149,6 +149,7 @@ namespace CynoDor.ProjectX.Search.ViewModels
             set
             {
                 if (string.Equals(_searchTerm2, value, StringComparison.Ordinal)) return;
+                FormatSearchTerm(Column, ComparisonType.Equals, value);
                 _searchTerm2 = value;
                 OnPropertyChanged(nameof(SearchTerm2));
                 OnSearchTerm2Changed();
@@ -731,7 +732,7 @@ namespace CynoDor.ProjectX.Search.ViewModels
 
                         ctl.Search += OnSearch;
                         ctl.Clear += OnClear;
-                        ctl.SetBinding(TextBox.TextProperty, new Binding(searchBinding)
+                        ctl.SetBinding(ComboBox.TextProperty, new Binding(searchBinding)
                             {
                                 ValidatesOnExceptions = true
                             }
