@@ -244,12 +244,12 @@ namespace CynoDor.ProjectX.Search.ViewModels
         private bool CloseOnFilecard => SearchConfig.Advanced.CloseOnFilecard ?? true;
 
         /// <summary>
-        /// InitSearch runs on a thread-pool thread. Its bool result is ignored, and the
-        /// continuation does nothing on the UI context.
+        /// InitSearch is queued on the current synchronization context. Its bool result is ignored,
+        /// and the continuation does nothing on the UI context.
         /// </summary>
         public void InitSearchAsync()
         {
-            Task.Factory.StartNew(InitSearch).ContinueWith((task) =>
+            Task.Factory.StartNew(InitSearch, CancellationToken.None, TaskCreationOptions.None, TaskScheduler.FromCurrentSynchronizationContext()).ContinueWith((task) =>
             {
                 // do nothing
             }, CancellationToken.None, TaskContinuationOptions.None, TaskScheduler.FromCurrentSynchronizationContext());
