@@ -29,8 +29,8 @@ namespace CynoDor.ProjectX.Search.ViewModels
 			// can bind to its own ComputedWidth and ComputedHeight.
 			SearchControl.PropertyChanged += delegate(object sender, System.ComponentModel.PropertyChangedEventArgs args)
 			{
-				if (args.PropertyName != nameof(ComputedWidth)) ComputedWidth = SearchControl.ComputedWidth;
-				if (args.PropertyName != nameof(ComputedHeight)) ComputedHeight = SearchControl.ComputedHeight;
+				ComputedWidth = SearchControl.ComputedWidth;
+				ComputedHeight = SearchControl.ComputedHeight;
 			};
 			SearchControl.RequestViewState += SearchControlRequestViewState;
 			// Config changes are handled through the model's own change notification, so every
