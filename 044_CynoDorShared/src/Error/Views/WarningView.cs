@@ -26,6 +26,11 @@ namespace CynoDor.Shared.Error.Views
 					TxtMessage.Visible = true;
 					TxtMessage.Text = value;
 				}
+				else
+				{
+					LblMessage.Visible = true;
+					TxtMessage.Visible = false;
+				}
 			}
 		}
 
@@ -153,6 +158,7 @@ namespace CynoDor.Shared.Error.Views
 				}
 			}
 			CmdMiddle.Focus();
+			base.OnVisibleChanged(e);
 		}
 	}
 }
