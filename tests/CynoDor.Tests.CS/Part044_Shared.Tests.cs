@@ -140,6 +140,18 @@ namespace CynoDor.Tests
             Assert.Equal(F("r (1).txt"), InOut.GetNextFreeFilename(F("r"), "txt", false));
         }
 
+        [Fact]
+        public void InOut_StaleLockFileAndRelativePath()
+        {
+            File.WriteAllText(F("app.lock"), "left by a crashed run");
+            using (var mode = new InOut.ExclusiveMode())
+                Assert.True(mode.Lock(F("app.lock"), "gesperrt"));
+
+            Assert.Equal(@"Maps\a.tab", InOut.GetRelativePath(@"C:\Data\Maps\a.tab", @"C:\Data"));
+            Assert.Equal(@"C:\Data2\a.tab", InOut.GetRelativePath(@"C:\Data2\a.tab", @"C:\Data"));   // a sibling folder
+            Assert.Equal(@"C:\Data", InOut.GetRelativePath(@"C:\Data", @"C:\Data"));
+        }
+
         [Theory]
         [InlineData(1024L, "1024 B")]
         [InlineData(1536L, "1 KB")]

@@ -41,9 +41,9 @@ namespace CynoDor.Shared.Tools
             {
                 string message = string.Empty;
 
+                LockFileName = filename;
                 if (ExclusiveAccessPossible(ref message))
                 {
-                    LockFileName = filename;
                     // The writer stays open for as long as the lock is held; an open handle keeps
                     // other instances from deleting the file.
                     if ((LockFile == null) && (!File.Exists(LockFileName)))
@@ -355,8 +355,11 @@ namespace CynoDor.Shared.Tools
 
             if (directoryName.EndsWith("\\") || directoryName.EndsWith("/"))
                 return fileName.Substring(directoryName.Length);
-            else
+            else if (fileName.Length > directoryName.Length &&
+                     (fileName[directoryName.Length] == '\\' || fileName[directoryName.Length] == '/'))
                 return fileName.Substring(directoryName.Length + 1);
+            else
+                return fileName;
         }
 
         public static void CopyFile(string sourceFileName, string destinationFileName, bool overwrite)
