@@ -227,5 +227,13 @@ namespace CynoDor.Tests
             Assert.NotEqual("Passwort", enc);
             Assert.Equal("Passwort", Security.Decrypt(enc, "schluessel"));
         }
+
+        [Fact]
+        public void Regexp_IsInteger()
+        {
+            Assert.True(Regexp.IsInteger("-12"));
+            Assert.False(Regexp.IsInteger("-"));
+            Assert.False(Regexp.IsInteger("1-2"));
+        }
     }
 }

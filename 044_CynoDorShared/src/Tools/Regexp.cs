@@ -75,7 +75,7 @@ namespace CynoDor.Shared.Tools
 		/// </returns>
 		public static bool IsInteger(string strIn)
 		{
-			return !string.IsNullOrEmpty(strIn) && !System.Text.RegularExpressions.Regex.IsMatch(strIn, @"[^0-9-]");
+			return !string.IsNullOrEmpty(strIn) && System.Text.RegularExpressions.Regex.IsMatch(strIn, @"^-?[0-9]+\z");
 		}
 	}
 }
