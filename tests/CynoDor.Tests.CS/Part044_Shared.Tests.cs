@@ -124,6 +124,21 @@ namespace CynoDor.Tests
         }
 
         [Fact]
+        public void Xlsx_TablesWithoutNameOrWithTheSameNameGetTheirOwnSheets()
+        {
+            var table = new DataTable();
+            table.Columns.Add("Id", typeof(int));
+            table.Rows.Add(1);
+            Assert.True(Xlsx.SaveAsXlsx(F("s.xlsx"), table, Xlsx.WritingType.Append));
+            Assert.True(Xlsx.SaveAsXlsx(F("s.xlsx"), table, Xlsx.WritingType.Append));
+            table.TableName = new string('K', 31);                                 // the longest sheet name
+            Assert.True(Xlsx.SaveAsXlsx(F("s.xlsx"), table, Xlsx.WritingType.Append));
+            Assert.True(Xlsx.SaveAsXlsx(F("s.xlsx"), table, Xlsx.WritingType.Append));
+            using (var package = new OfficeOpenXml.ExcelPackage(new FileInfo(F("s.xlsx"))))
+                Assert.Equal(new[] { "Sheet", "Sheet (2)", table.TableName, new string('K', 27) + " (2)" }, package.Workbook.Worksheets.Select(w => w.Name));
+        }
+
+        [Fact]
         public void InOut_FileTools()
         {
             Assert.True(InOut.CreateDirectory(F("neu/unter")));

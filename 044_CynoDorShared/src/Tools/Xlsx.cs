@@ -58,7 +58,18 @@ namespace CynoDor.Shared.Tools {
 
 
 			using (var xlsxPackage = new ExcelPackage(xlsxFile)) {
-				var worksheet = xlsxPackage.Workbook.Worksheets.Add(dataTable.TableName);
+				var sheetName = string.IsNullOrEmpty(dataTable.TableName) ? "Sheet" : dataTable.TableName;
+				// A sheet name keeps at most 31 characters, so the number added to a name already
+				// taken goes within them.
+				if (sheetName.Length > 31) sheetName = sheetName.Substring(0, 31);
+				var baseSheetName = sheetName;
+				int sheetNumber = 1;
+				while (xlsxPackage.Workbook.Worksheets[sheetName] != null) {
+					sheetNumber++;
+					var suffix = " (" + sheetNumber + ")";
+					sheetName = baseSheetName.Substring(0, Math.Min(baseSheetName.Length, 31 - suffix.Length)) + suffix;
+				}
+				var worksheet = xlsxPackage.Workbook.Worksheets.Add(sheetName);
 				int i = 1;
 				foreach (DataColumn dColumn in dataTable.Columns) {
 					if (dColumn.ExtendedProperties.ContainsKey("Pattern")) {
