@@ -35,7 +35,7 @@ namespace CynoDor.SharedUI.Controls.Treeview.ViewModel
         private int _indexInResultSet = -1;
         private Dictionary<int, TreeViewItemViewModel> _allNodes;
         private Dictionary<TreeViewItemViewModel, int> _nodeindexByNode;
-        private int _indexOfSelectedNode;
+        private int _indexOfSelectedNode = -1;
 
         public TreeviewFinderVM()
         {   
@@ -445,7 +445,7 @@ namespace CynoDor.SharedUI.Controls.Treeview.ViewModel
                     {
                         SetResultSet();
 
-                        if (Filter.IsEmpty() || IndexInResultSet == ResultIndexes.Count - 1) return;
+                        if (Filter.IsEmpty() || ResultIndexes.Count == 0) return;
                         int target;
                         if (IndexOfSelectedNode == -1)
                             target = ResultIndexes.First();
