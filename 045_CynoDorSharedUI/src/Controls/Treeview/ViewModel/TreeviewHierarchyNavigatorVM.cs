@@ -98,8 +98,11 @@ namespace CynoDor.SharedUI.Controls.Treeview.ViewModel
             try
             {
                 var n = _backwardStack.Pop();
-                // Pushes the node it moves to, not the one it leaves, onto the other stack.
-                _forwardStack.Push(n);
+                // Pushes the node it leaves onto the other stack; no selection is no history entry.
+                if (_selectedNode != null)
+                {
+                    _forwardStack.Push(_selectedNode);
+                }
                 SetSelectedNode(n);
                 // Setting IsSelected on the item can make the tree report a new selection back
                 // through SelectedNode.
@@ -135,7 +138,7 @@ namespace CynoDor.SharedUI.Controls.Treeview.ViewModel
             try
             {
                 var n = _forwardStack.Pop();
-                _backwardStack.Push(n);
+                _backwardStack.Push(_selectedNode);
                 SetSelectedNode(n);
                 n.IsSelected = true;
                 GoBackwardsCommand.Invalidate();
