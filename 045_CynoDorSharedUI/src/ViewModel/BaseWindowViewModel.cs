@@ -148,6 +148,7 @@ namespace CynoDor.SharedUI.ViewModel
                 // Keeps ViewHelper pointing at the attached window for code that reaches the
                 // window through the helper.
                 ViewHelper.Window = window;
+                Window = window;
             }
         }
 
