@@ -2,6 +2,8 @@ using System.Windows;
 using Caliburn.Micro;
 using CynoDor.SharedUI.Annotations;
 using System.Windows.Interop;
+using System.Windows.Threading;
+using System.Threading.Tasks;
 using System;
 using System.Collections.Generic;
 
@@ -32,9 +34,15 @@ namespace CynoDor.SharedUI.ViewModel
         {
             public Window GetView(object rootModel, bool isDialog, object context, IDictionary<string, object> settings)
             {
-                // Blocks on the asynchronous creation through Result, so callers get the Window
-                // synchronously.
-                return CreateWindowAsync(rootModel, isDialog, context, settings).Result;
+                // Pumps the dispatcher until the asynchronous creation completes, so callers get the
+                // Window synchronously.
+                var task = CreateWindowAsync(rootModel, isDialog, context, settings);
+                if (!task.IsCompleted) {
+                    var frame = new DispatcherFrame();
+                    task.ContinueWith(_ => frame.Continue = false, TaskScheduler.Default);
+                    Dispatcher.PushFrame(frame);
+                }
+                return task.GetAwaiter().GetResult();
             }
         }
 
