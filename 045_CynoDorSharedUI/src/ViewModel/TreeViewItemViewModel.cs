@@ -113,7 +113,7 @@ namespace CynoDor.SharedUI.ViewModel
         /// <summary>
         /// Builds a new list on every call; adding to or removing from it does not change Children.
         /// </summary>
-        List<ITreeViewNode> ITreeViewNode.Children => Children.Select(c => (c as ITreeViewNode)).ToList();
+        List<ITreeViewNode> ITreeViewNode.Children => Children?.Select(c => (c as ITreeViewNode)).ToList() ?? new List<ITreeViewNode>();
 
         /// <summary>
         /// It indicates whether this node still holds the placeholder child used for lazy loading
