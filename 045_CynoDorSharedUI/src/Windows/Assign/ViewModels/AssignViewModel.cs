@@ -573,8 +573,15 @@ namespace CynoDor.SharedUI.Windows.Assign.ViewModels
                 return;
             }
 
-            // Only top-level SourceData items are checked here. Any other dropped item is treated
-            // as coming from the target and moved back to the source.
+            // A dropped child is replaced by its direct parent, as the move commands do. Only
+            // top-level SourceData items are checked here. Any other dropped item is treated as
+            // coming from the target and moved back to the source.
+            var parent = item.Parent;
+            if (parent != null)
+            {
+                item = (BaseTreeViewItem)parent;
+            }
+
             if (SourceData.IndexOf(item) >= 0)
             {
                 MoveSelectedSourceToTargetAndRefresh(item);
