@@ -58,7 +58,7 @@ namespace CynoDor.SharedUI.Windows.Select.ViewModels
 
         public SelectViewModel()
         {
-            AcceptCommand = new RelayCommand(x => Accept(), x => base.CanAccept());
+            AcceptCommand = new RelayCommand(x => Accept(), x => CanAccept);
             CancelCommand = new RelayCommand(x => Cancel(), x => CanCancel());
         }
 
