@@ -218,6 +218,8 @@ namespace CynoDor.Shared.Tools
         return fileName;
       if (directoryName.EndsWith("\\") || directoryName.EndsWith("/"))
         return fileName.Substring(directoryName.Length);
+      if (fileName.Length <= directoryName.Length || (fileName[directoryName.Length] != '\\' && fileName[directoryName.Length] != '/'))
+        return fileName;
       return fileName.Substring(directoryName.Length + 1);
     }
 
@@ -434,7 +436,7 @@ namespace CynoDor.Shared.Tools
       public bool Lock(string filename, string lockMessage)
       {
         string message = string.Empty;
-        if (this.ExclusiveAccessPossible(ref message))
+        if (InOut.ExclusiveMode.ExclusiveAccessPossible(filename, ref message))
         {
           this.LockFileName = filename;
           // No new lock file is created if this instance already holds one or the file already
