@@ -36,7 +36,19 @@ namespace CynoDor.Shared.Tools
 
             using (var excelPackage = new ExcelPackage(fi))
             {
-                var sheet = excelPackage.Workbook.Worksheets.Add(dataTable.TableName);
+                var sheetName = string.IsNullOrWhiteSpace(dataTable.TableName) ? "Sheet" : dataTable.TableName;
+                // A sheet name keeps at most 31 characters, so the number added to a name already
+                // taken goes within them.
+                if (sheetName.Length > 31)
+                    sheetName = sheetName.Substring(0, 31);
+                var baseName = sheetName;
+                for (int n = 2; excelPackage.Workbook.Worksheets.Any(w => string.Equals(w.Name, sheetName, StringComparison.OrdinalIgnoreCase)); n++)
+                {
+                    var suffix = string.Format(" ({0})", n);
+                    sheetName = baseName.Substring(0, Math.Min(baseName.Length, 31 - suffix.Length)) + suffix;
+                }
+
+                var sheet = excelPackage.Workbook.Worksheets.Add(sheetName);
 
                 int colNumber = 1;
                 foreach (DataColumn col in dataTable.Columns)
