@@ -188,7 +188,7 @@ namespace CynoDor.Shared.Tools
                         if (File.Exists(file))
                         {
                             var targetFile = file.Remove(0, rootDirectory.Length);
-                            oZip.AddFile(file, targetFile);
+                            oZip.AddFile(file, Path.GetDirectoryName(targetFile));
                         }
                         else
                             error.Add(file, new FileNotFoundException());
