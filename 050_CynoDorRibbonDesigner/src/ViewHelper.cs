@@ -207,7 +207,7 @@ namespace CynoDor.RibbonDesigner
 
         public static void MiRibbonControl_Delete(object sender, MouseButtonEventArgs e)
         {
-            DeleteRibbonControl(sender as MiUiChildVI);
+            DeleteRibbonControl((sender as IMiRibbonControl)?.ViewItem as MiUiChildVI);
         }
 
         /// <summary>
