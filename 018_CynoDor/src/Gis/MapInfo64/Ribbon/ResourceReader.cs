@@ -755,7 +755,7 @@ namespace CynoDor.Gis.MapInfo64.Ribbon
 				resource = ResourceKeys.FirstOrDefault(r => r.IndexOf(resourcePath, StringComparison.CurrentCultureIgnoreCase) >= 0);
 			}
 			// Names of this form never get an icon, even if one of the searches above matched.
-			if (name.StartsWith("linespacing", StringComparison.CurrentCultureIgnoreCase) && name.EndsWith("item", StringComparison.CurrentCultureIgnoreCase))
+			if (name.StartsWith("linespacing", StringComparison.CurrentCultureIgnoreCase) && name.Substring(0, name.Length - 3).EndsWith("item", StringComparison.CurrentCultureIgnoreCase))
 			{
 				resource = null;
 			}
@@ -915,7 +915,10 @@ namespace CynoDor.Gis.MapInfo64.Ribbon
 		{
 			foreach (string resourceKey in ResourceKeys)
 			{
-				(ResourceManager.GetObject(resourceKey) as Bitmap)?.Save(Path.Combine(path, resourceKey));
+				var image = ResourceManager.GetObject(resourceKey) as Bitmap;
+				if (image != null)
+					Directory.CreateDirectory(Path.GetDirectoryName(Path.Combine(path, resourceKey)));
+				image?.Save(Path.Combine(path, resourceKey));
 			}
 		}
 	}
