@@ -771,7 +771,7 @@ namespace CynoDor.Gis.MapInfo64
 
             // Line-spacing menu items never receive an icon, even when a key was found above.
             if (name.StartsWith("linespacing", StringComparison.CurrentCultureIgnoreCase)
-                 && name.EndsWith("item", StringComparison.CurrentCultureIgnoreCase))
+                 && (name.EndsWith("item", StringComparison.CurrentCultureIgnoreCase) || name.EndsWith("item" + nameExtension, StringComparison.CurrentCultureIgnoreCase)))
             {
                 result = null;
             }
