@@ -388,6 +388,7 @@ namespace CynoDor.Gis.MapInfo64.Ribbon
                 {
                     // Create new MI control
                     var mi = GetInsertControl(galleryGroup.Controls, itm);
+                    if (mi == null) continue;
                     mi.Enabled = ((itm.RequireFlags == Serializer.Control.RequireFlagsEnum.None) && (itm.Enabled.GetValueOrDefault(true) == true)) || (itm.RequireFlags != Serializer.Control.RequireFlagsEnum.None);
 
                     if (itm.Visible != null)
