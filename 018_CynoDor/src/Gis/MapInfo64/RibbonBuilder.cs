@@ -1026,10 +1026,10 @@ namespace CynoDor.Gis.MapInfo64
                             Tag = new List<string>{cmbBox.Name, 
                                 control.Calling, 
                                 control.CallingParameters},
-                            Content = new Image()
+                            Content = !string.IsNullOrEmpty(control.SmallIconName) ? new Image()
                             {
                                 Source = new BitmapImage(GetUri(control.SmallIconName, control.IconDLL))
-                            },
+                            } : null,
                             Margin = new Thickness(0),
                             Height = cmbBox.Height,
                             BorderThickness = new Thickness(0),
