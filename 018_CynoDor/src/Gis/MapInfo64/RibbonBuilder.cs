@@ -3905,7 +3905,7 @@ namespace CynoDor.Gis.MapInfo64
                 EditableLayer = null;
                 var windowId = e.WindowId;
 
-                string layerCountString = MapInfoApplication.EvalMapBasicCommand(string.Format("mapperinfo({0},10)", windowId));
+                string layerCountString = MapInfoApplication.EvalMapBasicCommand(string.Format("mapperinfo({0},9)", windowId));
                 short layerCount;
                 if (!short.TryParse(layerCountString, out layerCount))
                 {
