@@ -3740,8 +3740,11 @@ namespace CynoDor.Gis.MapInfo64
             if (TableOpen
                 .Any(t => !string.IsNullOrEmpty(t.Alias) && t.Alias.IsEqual(e.TableAlias)) == false)
             {
-                TableOpen.Add(
-                    MapInfoApplication.Catalog.Tables.FirstOrDefault(t => t.Alias.IsEqual(e.TableAlias)));
+                var openedTable = MapInfoApplication.Catalog.Tables.FirstOrDefault(t => t.Alias.IsEqual(e.TableAlias));
+                if (openedTable != null)
+                {
+                    TableOpen.Add(openedTable);
+                }
             }
 
             PrintRequirements();
