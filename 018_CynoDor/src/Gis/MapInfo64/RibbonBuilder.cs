@@ -3915,9 +3915,10 @@ namespace CynoDor.Gis.MapInfo64
                     return;
                 }
 
-                // Layer indices run from 0 up to and including the reported count; each layer name
-                // joins the front map list, and the last layer answering "T" becomes the editable
-                // layer.
+                // Layer indices run from 0 up to and including the reported count; the front map
+                // list is cleared and then holds each layer name of this map, and the last layer
+                // answering "T" becomes the editable layer.
+                TableOpenInFrontMapper.Clear();
                 for (int i = 0; i <= layerCount; i++)
                 {
                     string layerNameString = MapInfoApplication.EvalMapBasicCommand(string.Format("layerinfo({0},{1},1)", windowId, i));
