@@ -2880,7 +2880,7 @@ namespace CynoDor.Gis.MapInfo64
                     var miContextMenu = MapInfoApplication.ContextMenus.GetContextMenu(menuId);
                     if (miContextMenu != null)
                     {
-                        foreach (var ctrl in menu.Controls)
+                        foreach (var ctrl in menu.Controls ?? new List<Control>())
                         {
                             RemoveRibbonControl(ctrl, miContextMenu.Controls);
                         }
