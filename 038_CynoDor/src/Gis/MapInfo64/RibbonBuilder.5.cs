@@ -535,7 +535,7 @@ namespace CynoDor.Gis.MapInfo64
                     IContextMenu context = MapInfoApplication.ContextMenus.GetContextMenu(contextId);
                     if (context != null)
                     {
-                        foreach (Control control in contextMenu.Controls)
+                        foreach (Control control in contextMenu.Controls ?? new List<Control>())
                         {
                             RemoveRibbonControl(control, context.Controls);
                         }
