@@ -252,7 +252,7 @@ namespace CynoDor.Gis.MapInfo64
 						var btnCmb = new Button()
 						{
 							Tag = new List<String> { cmb.Name, control.Calling, control.CallingParameters },
-							Content = new Image { Source = new System.Windows.Media.Imaging.BitmapImage(GetUri(control.SmallIconName, control.IconDLL)) },
+							Content = !string.IsNullOrEmpty(control.SmallIconName) ? new Image { Source = new System.Windows.Media.Imaging.BitmapImage(GetUri(control.SmallIconName, control.IconDLL)) } : null,
 							Margin = new System.Windows.Thickness(0),
 							Height = cmb.Height,
 							BorderThickness = new System.Windows.Thickness(0),
