@@ -106,12 +106,12 @@ namespace CynoDor.Gis.MapInfo64.Serializer
         public string VisibleString { get; set; }
 
         /// <summary>
-        /// Only a "False" value is written, matching the exact casing of bool.ToString(). "True" or
+        /// Only a "False" value is written, in any casing, as bool.Parse reads it. "True" or
         /// empty is left out, and a missing attribute reads back as null.
         /// </summary>
         public bool ShouldSerializeVisibleString()
         {
-            return VisibleString == false.ToString();
+            return string.Equals(VisibleString, false.ToString(), StringComparison.OrdinalIgnoreCase);
         }
 
         [XmlIgnore]
