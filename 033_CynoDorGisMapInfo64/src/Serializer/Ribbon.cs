@@ -784,6 +784,7 @@ namespace CynoDor.Gis.MapInfo64.Serializer
                             Tabs.Add(miTab);
                             miTab.AddChild(ribGrp);
                             ribGrp.AddChild(controlXml);
+                            MiTabs = null;
                         }
                         else
                         {
