@@ -269,18 +269,18 @@ namespace CynoDor.Gis
                         // The count is taken from the name list before the loop, so the loop
                         // bounds follow Names() and not Layers.Count.
                         int count = layerNameList.Count;
-                        // Layer indexes here run from 1 to count. With three names, Layer(1),
-                        // Layer(2) and Layer(3) are queried.
-                        for (int i = 1; i <= count; i++)
+                        // Layer indexes here run from 0 to count - 1, as Layer(int) counts
+                        // from 0. With three names, Layer(0), Layer(1) and Layer(2) are queried.
+                        for (int i = 0; i < count; i++)
                         {
-                            // Layer(i) must return a layer for every index from 1 to count,
+                            // Layer(i) must return a layer for every index from 0 to count - 1,
                             // because Selectable is read without a null check.
                             if (this.Layer(i).Selectable)
                             {
-                                // Index i maps to name position i - 1, so Layer(1) pairs with
+                                // Index i maps to name position i, so Layer(0) pairs with
                                 // layerNameList[0]. The name added comes from the list, not from
                                 // the layer object.
-                                lstSelectableLayers.Add(layerNameList[i - 1]);
+                                lstSelectableLayers.Add(layerNameList[i]);
                             }
                         }
                     }
