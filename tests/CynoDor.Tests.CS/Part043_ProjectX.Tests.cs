@@ -150,6 +150,7 @@ namespace CynoDor.Tests
                 return qb.BuildQuery();
             }
             Assert.Contains("gis.a LEFT JOIN ext.b ON a.id = b.aid  WHERE (b.id IN (1, 2))", Build(new OraQueryBuilder()));
+            Assert.Contains("[gis].[a] LEFT JOIN [ext].[b] ON [a].[id] = [b].[aid]  WHERE ([b].[id] IN (1, 2))", Build(new SqlQueryBuilder()));
         }
 
         // An outer join to a table outside the search path, with bool, timestamp and typed-list filters, runs on the server.

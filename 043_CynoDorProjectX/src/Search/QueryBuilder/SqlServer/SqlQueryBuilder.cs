@@ -60,11 +60,11 @@ namespace CynoDor.ProjectX.Search.QueryBuilder.SqlServer
                     {
                         case LinkType.JOIN:
                         case LinkType.InnerJoin:  commandJoin = "INNER JOIN"; break;
-                        case LinkType.OuterJoin:  commandJoin = "OUTER JOIN"; break;
+                        case LinkType.OuterJoin:  commandJoin = "FULL OUTER JOIN"; break;
                         case LinkType.LeftJoin:   commandJoin = "LEFT JOIN"; break;
                         case LinkType.RightJoin:  commandJoin = "RIGHT JOIN"; break;
                     }
-                    commandJoin = commandJoin + " " + HandleNames(join.TargetTable.Name) + " ON ";
+                    commandJoin = commandJoin + " " + HandleNames(join.TargetTable.Schema, join.TargetTable.Name) + " ON ";
                     commandJoin = commandJoin + CreateComparisonClause(new SearchColumn(join.SourceColumn, join.SourceTable), join.ComparisonOperator, new SqlLiteral(HandleNames(join.TargetTable.Name, join.TargetColumn)));
                     sb.Append(commandJoin + " ");
                 }
@@ -226,7 +226,7 @@ namespace CynoDor.ProjectX.Search.QueryBuilder.SqlServer
                     case "Decimal": strVal = Convert.ToDecimal(someValue).ToString(new System.Globalization.CultureInfo("en-US")); break;
                     case "Double": strVal = Convert.ToDouble(someValue).ToString(new System.Globalization.CultureInfo("en-US")); break;
                     case "SqlLiteral": strVal = ((SqlLiteral)someValue).Value; break;
-                    case "List`1": strVal = ((List<object>)someValue).Select(li => FormatSqlValue(li)).ToArray().Cast<object>().ToArray().Join(", "); break;
+                    case "List`1": strVal = ((System.Collections.IEnumerable)someValue).Cast<object>().Select(li => FormatSqlValue(li)).ToArray().Cast<object>().ToArray().Join(", "); break;
                     default: // anything else will be added as value (covers int)
                         strVal = someValue.ToString();
                         break;
