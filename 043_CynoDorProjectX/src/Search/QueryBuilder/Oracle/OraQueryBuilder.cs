@@ -51,7 +51,7 @@ namespace CynoDor.ProjectX.Search.QueryBuilder.Oracle
                     {
                         case LinkType.JOIN:
                         case LinkType.InnerJoin:  commandJoin = "INNER JOIN"; break;
-                        case LinkType.OuterJoin:  commandJoin = "OUTER JOIN"; break;
+                        case LinkType.OuterJoin:  commandJoin = "FULL OUTER JOIN"; break;
                         case LinkType.LeftJoin:   commandJoin = "LEFT JOIN"; break;
                         case LinkType.RightJoin:  commandJoin = "RIGHT JOIN"; break;
                     }
