@@ -106,6 +106,10 @@ namespace CynoDor.Tests
             controls.Columns.Add("Funktion", typeof(string));
             var control = new ConfigControlInfo(controls.Rows.Add("Dock=Fill ; Typ=1 ; Width=20"));
             Assert.Equal("20", control.GetFunktionItemValue(IGcfControlInfo.ItemNameEnum.Width));
+            var dialogs = new DataTable();
+            dialogs.Columns.Add("Report", typeof(string));
+            var dialog = new ConfigDialogInfo(dialogs.Rows.Add("Dpi=300 ; Values=1 ; Template=a.rpt"));
+            Assert.Equal("a.rpt", dialog.GetReportItemValue(IGcfDialogInfo.ReportItemType.Template));
         }
 
         // A version table of the older schema, without a Type column, takes its first version.

@@ -277,7 +277,7 @@ namespace CynoDor.Project.Contracts.Config
 
             foreach (var itemValue in reportList)
             {
-                if (itemValue.Length <= itemNameLength) continue;
+                if (itemValue.Trim().Length <= itemNameLength) continue;
                 if (itemValue.Trim().Substring(0, itemNameLength).IsEqual(itemNameUpperCase, true))
                 {
                     return itemValue.Trim().Substring(itemNameLength).Trim();
