@@ -12,6 +12,8 @@ namespace CynoDor.Project.Contracts.Entities.Defaults1
 		[XmlElement("Modules")]
 		public List<ModuleSetting> Modules { get; set; }
 
+		private static XmlSerializer _serializer;
+
 		public ModuleSettings()
 		{
 			Modules = new List<ModuleSetting>();
@@ -29,7 +31,7 @@ namespace CynoDor.Project.Contracts.Entities.Defaults1
 					// Nested types of ModuleSettings are passed as extra known types to the
 					// serializer.
 					var types = typeof(ModuleSettings).GetNestedTypes();
-					XmlSerializer serializer = new XmlSerializer(typeof(ModuleSettings), types);
+					XmlSerializer serializer = _serializer ?? (_serializer = new XmlSerializer(typeof(ModuleSettings), types));
 					serializer.Serialize(textWriter, this);
 					return textWriter.ToString();
 				}
@@ -60,7 +62,7 @@ namespace CynoDor.Project.Contracts.Entities.Defaults1
 					try
 					{
 						var types = typeof(ModuleSettings).GetNestedTypes();
-						XmlSerializer serializer = new XmlSerializer(typeof(ModuleSettings), types);
+						XmlSerializer serializer = _serializer ?? (_serializer = new XmlSerializer(typeof(ModuleSettings), types));
 						obj = (ModuleSettings)serializer.Deserialize(reader);
 					}
 					catch (Exception ex)
