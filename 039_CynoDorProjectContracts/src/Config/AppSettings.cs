@@ -26,6 +26,8 @@ namespace CynoDor.Project.Contracts.Config
             remove => _hasSavedHandler -= value;
         }
 
+        private static XmlSerializer _xmlSerializer;
+
         [XmlIgnore]
         private ManagementConfiguration _currentConfig;
 
@@ -181,7 +183,7 @@ namespace CynoDor.Project.Contracts.Config
                 try
                 {
                     // Passing the nested types lets the serializer know them in advance.
-                    var xmlSerializer = new XmlSerializer(typeof(AppSettings), typeof(AppSettings).GetNestedTypes());
+                    var xmlSerializer = _xmlSerializer ?? (_xmlSerializer = new XmlSerializer(typeof(AppSettings), typeof(AppSettings).GetNestedTypes()));
                     xmlSerializer.Serialize(sw, this);
                     return sw.ToString();
                 }
@@ -211,8 +213,8 @@ namespace CynoDor.Project.Contracts.Config
                         xtr.XmlResolver = null;
                         try
                         {
-                            var xmlSerializer = new XmlSerializer(typeof(AppSettings),
-                                typeof(AppSettings).GetNestedTypes());
+                            var xmlSerializer = _xmlSerializer ?? (_xmlSerializer = new XmlSerializer(typeof(AppSettings),
+                                typeof(AppSettings).GetNestedTypes()));
                             settings = (AppSettings)xmlSerializer.Deserialize(xtr);
                         }
                         catch (Exception exp)
