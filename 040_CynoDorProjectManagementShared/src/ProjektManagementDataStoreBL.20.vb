@@ -199,6 +199,8 @@ Partial Public Class ProjektManagementDataStoreBL
         If InStr(newUserName, " - Kopie") > 0 Then
             If InStr(newUserName, " - Kopie (") > 0 Then
                 Dim copyNumberRegex As Regex = New [RegularExpressions].Regex("\((.*?)\)")
+                ' Without a numeric counter " - Kopie" is appended again.
+                str = newUserName & " - Kopie"
                 For Each mStr As Match In copyNumberRegex.Matches(newUserName)
                     Dim strCopy As String = mStr.Value.Replace("(", "")
                     strCopy = strCopy.Replace(")", "")

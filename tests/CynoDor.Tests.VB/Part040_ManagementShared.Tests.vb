@@ -119,6 +119,7 @@ Public Class Part040_ManagementSharedTests
         Assert.Equal("Plan - Kopie", ProjektManagementDataStoreBL.GetNextFreeCopyName("Plan"))
         Assert.Equal("Plan - Kopie (2)", ProjektManagementDataStoreBL.GetNextFreeCopyName("Plan - Kopie"))
         Assert.Equal("Plan - Kopie (3)", ProjektManagementDataStoreBL.GetNextFreeCopyName("Plan - Kopie (2)"))
+        Assert.Equal("Plan - Kopie (abc) - Kopie", ProjektManagementDataStoreBL.GetNextFreeCopyName("Plan - Kopie (abc)"))
         Assert.Equal("Kosten_Übersicht", Helper.GetTableAliasName("Kosten-Übersicht"))
         Assert.Equal("_1st_table", Helper.GetTableAliasName("1st table"))
         Assert.Equal("_Selection", Helper.GetTableAliasName("Selection"))
