@@ -123,6 +123,22 @@ Public Class Part016_ContractsTests
         Assert.Equal("Add,Add,Replace,Remove", String.Join(",", actions))
     End Sub
 
+    <Fact>
+    Public Sub ObservableKeyCollection_IndexAndForEachGoByListOrder()
+        Dim col As New ObservableKeyCollection(Of String, Item)()
+        For Each k In {"a", "b", "c"}
+            col.Add(New Item(k))
+        Next
+        col.Remove("a")
+        col.Add(New Item("d"))
+        Dim keys As New List(Of String)
+        For Each it As Item In col
+            keys.Add(it.Key)
+        Next
+        Assert.Equal("b,c,d", String.Join(",", keys))
+        Assert.Equal("d", col(2).Key)
+    End Sub
+
     <Theory>
     <InlineData(IGis.TableType.MapInfo, False, True, False)>
     <InlineData(IGis.TableType.PostGis, False, False, True)>

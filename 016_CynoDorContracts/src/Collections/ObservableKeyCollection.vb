@@ -85,11 +85,8 @@ Namespace Collections
 
         Default Public Overloads ReadOnly Property Item(index As Integer) As TItem
             Get
-                ' Positions follow the dictionary's key order, not the order of the observable
-                ' list.
-                Dim myKeyArray(_KeyList.Count) As TKey
-                _KeyList.Keys.CopyTo(myKeyArray, 0)
-                Return _KeyList.Item(myKeyArray(index))
+                ' Positions follow the order of the observable list.
+                Return MyBase.Item(index)
             End Get
         End Property
 
@@ -107,7 +104,7 @@ Namespace Collections
         End Property
 
         Public Shadows Function GetEnumerator() As System.Collections.IEnumerator
-            Return DirectCast(_KeyList.GetEnumerator(), IEnumerator)
+            Return MyBase.GetEnumerator()
         End Function
 
         ''' <summary>
