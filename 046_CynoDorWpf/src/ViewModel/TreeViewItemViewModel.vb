@@ -80,6 +80,7 @@ Namespace ViewModel
         ''' </summary>
         Private ReadOnly Property ITreeViewNode_Children As List(Of ITreeViewNode) Implements ITreeViewNode.Children
             Get
+                If Children Is Nothing Then Return New List(Of ITreeViewNode)
                 Return (From c As ITreeViewNode In Children Select c).ToList()
             End Get
         End Property
