@@ -526,13 +526,14 @@ Public Class AssignmentWindowVM
     End Sub
     Public Overridable Sub Drop(ByVal dropInfo As CynoDor.SharedUI.DragDrop.IDropInfo) Implements IDropTarget.Drop
 
-        ' Unlike the buttons, a drop moves the dragged item itself and does not climb to its
-        ' parent.
+        ' Like the buttons, a dropped child moves as its parent.
         Dim item As BaseTreeViewItem = TryCast(dropInfo.Data, BaseTreeViewItem)
         If item IsNot Nothing Then
+            Dim parent = item.Parent
+            If parent.IsNotNull Then item = parent
 
             ' Only a top-level item of SourceData counts as coming from the source. Every other
-            ' item, children included, takes the target-to-source path.
+            ' item takes the target-to-source path.
             If SourceData.IndexOf(item) >= 0 Then
                 'Item is part of the source collection
                 MoveSelectedSourceToTargetAndRefresh(item)
