@@ -415,8 +415,11 @@ Public Class AssignmentWindowVM
 	Public Overridable Sub Drop(dropInfo As IDropInfo) Implements IDropTarget.Drop
 		Dim d = TryCast(dropInfo.Data, BaseTreeViewItem)
 		If d.IsNotNull Then
-			' Direction depends on top-level membership in SourceData only; any other item, nested
-			' ones included, goes target-to-source.
+			' Like the buttons, a dropped child moves as its parent.
+			Dim p = d.Parent
+			If p.IsNotNull Then d = p
+			' Direction depends on top-level membership in SourceData only; any other item goes
+			' target-to-source.
 			If SourceData.IndexOf(d) >= 0 Then
 				MoveSelectedSourceToTargetAndRefresh(d)
 			Else
