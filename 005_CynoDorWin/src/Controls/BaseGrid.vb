@@ -553,8 +553,17 @@ Public Class BaseGrid
         If SortIndicator <> 0 Then Exit Sub
         If Not colName Is Nothing Then SortColKey = colName
         SortIndicator = SortIndicator.Ascending
-        ' Moves the sort column to the second visible position.
-        Grid.DisplayLayout.Bands(0).Columns(SortColKey).Header.VisiblePosition = 1
+        ' Moves the sort column to the second visible position; with no sort key, the first
+        ' visible column (as in SetSortIndicator).
+        Dim colKey As String = SortColKey
+        If colKey Is Nothing Then
+            For Each col As UltraGridColumn In Grid.DisplayLayout.Bands(0).Columns()
+                If col.Hidden Then Continue For
+                colKey = col.Key
+                Exit For
+            Next
+        End If
+        If Not colKey Is Nothing Then Grid.DisplayLayout.Bands(0).Columns(colKey).Header.VisiblePosition = 1
     End Sub
 
     Private Sub SetSortIndicator()
