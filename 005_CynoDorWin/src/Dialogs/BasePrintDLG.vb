@@ -44,8 +44,8 @@ Namespace Dialogs
         End Sub
 
         ''' <summary>
-        ''' No InitDocument here, so the cached values use the document's own default margins
-        ''' instead of the presets.
+        ''' Shows the passed document (the dialog's own when it is Nothing). No InitDocument here,
+        ''' so the cached values use the document's own default margins instead of the presets.
         ''' </summary>
         Protected Sub New(ByVal document As Infragistics.Win.Printing.UltraPrintDocument)
             MyBase.New()
@@ -53,6 +53,10 @@ Namespace Dialogs
             Me.UltraPrintDocument1 = New Infragistics.Win.Printing.UltraPrintDocument()
 
             InitializeComponent()
+            If document IsNot Nothing Then
+                Me.UltraPrintDocument1 = document
+                Me.Document = Me.UltraPrintDocument1
+            End If
             ' Initialisieren geerbter Member
             InitPageSettings()
         End Sub
