@@ -257,6 +257,29 @@ Public Class Part005_WinTests
     End Sub
 
     <Fact>
+    Public Sub DocumentDLG_EmptyBooleanField_OpensUnchecked()
+        Dim dt As New DataTable("Dokumente")
+        dt.Columns.Add("ID", GetType(Integer))
+        dt.Columns.Add("Pfad")
+        dt.Columns.Add("Erledigt", GetType(Boolean))
+        dt.Columns.Add("Ende")
+        dt.Rows.Add(1, "", DBNull.Value, "")
+        Dim docData As New DocumentDLG.DocumentData With {.Caption = "Dokumente", .Path = Path.GetTempPath(), .Title = "Dokument",
+            .Index = 0, .AllowEdits = True, .AllowDelete = True, .DTTableView = dt.DefaultView}
+        Dim shown = False, checkBoxes As New List(Of Boolean)
+        OnUiThread(Sub()
+                       Using dlg As New DocumentDLG(docData, Nothing, New List(Of String), "ID")
+                           dlg.Show()
+                           shown = dlg.Visible
+                           checkBoxes.AddRange(dlg.EditableControls.OfType(Of CheckBox).Select(Function(c) c.Checked))
+                       End Using
+                   End Sub)
+        ' the load must not stop at the empty field
+        Assert.True(shown)
+        Assert.Equal({False}, checkBoxes)
+    End Sub
+
+    <Fact>
     Public Sub BaseGrid_BoundTable_RaisesEvents_Sorts_RemembersWidths()
         Dim dt As New DataTable("Leitungen")
         dt.Columns.Add("RowID", GetType(Integer))

@@ -403,9 +403,8 @@ Public Class DocumentDLG
         cb.TabStop = True
         ii += 1
         cb.TabIndex = BtnBrowse.TabIndex + ii
-        ' Unlike the other editors there is no DBNull check here, so the column must hold a
-        ' Boolean value.
-        cb.Checked = CBool(_docData.DTTableView(_docData.Index).Item(i))
+        ' An empty (DBNull) value leaves the box unchecked.
+        cb.Checked = _docData.DTTableView(_docData.Index).Item(i) IsNot DBNull.Value AndAlso CBool(_docData.DTTableView(_docData.Index).Item(i))
         cb.BringToFront()
     End Sub
 
@@ -492,10 +491,9 @@ Public Class DocumentDLG
         SetDialogIcon()
         SetToolTip()
         If _doc.Typ = FileTypeProps.Type.Unknow2 Then
-            ' After this, lblExecute and picIcon stay Nothing for the life of the dialog. That is
-            ' why the code around them tests for Nothing.
-            lblExecute = Nothing
-            picIcon = Nothing
+            ' Unknown entries hide the link label and icon.
+            lblExecute.Visible = False
+            picIcon.Visible = False
         End If
     End Sub
 
