@@ -209,6 +209,17 @@ Public Class Part041_ManagementDataTests
     Assert.False(empty.HauptDialog)
   End Sub
 
+  ''' <summary>Entries with spaces around the ';' are read past to the wanted item.</summary>
+  <Fact>
+  Public Sub GcfInfo_ItemsPaddedWithSpaces()
+    Dim dt As New DataTable("Control")
+    dt.Columns.Add("Funktion", GetType(String))
+    dt.Columns.Add("Report", GetType(String))
+    Dim row = dt.Rows.Add("Dock=Fill ; Typ=1 ; Width=20", "Dpi=300 ; Values=1 ; Template=a.rpt")
+    Assert.Equal("20", New Config.GcfControlInfo(row).GetFunktionItemValue(CynoDor.Contracts.Developer.IGcfControlInfo.ItemNameEnum.Width))
+    Assert.Equal("a.rpt", New Config.GcfDialogInfo(row).GetReportItemValue(CynoDor.Contracts.Developer.IGcfDialogInfo.ReportItemType.Template))
+  End Sub
+
   ''' <summary>The relationships the navigation properties name are declared: setting one end fills the other.</summary>
   <Fact>
   Public Sub Relationships_SetOneEndFillTheOther()

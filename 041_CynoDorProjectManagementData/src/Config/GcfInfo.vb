@@ -369,14 +369,14 @@ Public Class GcfDialogInfo
     ''' </summary>
     Public Function GetReportItemValue(itemName As IGcfDialogInfo.ReportItemType) As String Implements IGcfDialogInfo.GetReportItemValue
 
-        Dim reportList As String() = ReportList
+        Dim reportList As String() = Me.ReportList
 
         Dim s As String = itemName.ToString.ToUpper & "="
         Dim len As Integer = itemName.ToString.Length + 1
 
         For Each r As String In reportList
 
-            If r.Length > len Then
+            If r.Trim.Length > len Then
 
                 If r.Trim.Substring(0, len).IsEqual(s, True) Then
                     Return r.Trim.Substring(len).Trim
@@ -623,7 +623,7 @@ Public Class GcfControlInfo
 
         For Each f As String In FunktionList
 
-            If f.Length > len Then
+            If f.Trim.Length > len Then
 
                 If f.Trim.Substring(0, len).IsEqual(s, True) Then
                     Return f.Trim.Substring(len).Trim
