@@ -87,6 +87,14 @@ Public Class DatabasePath
         entity.DatabaseName = databaseName
         Return entity
     End Function
+
+    ''' <summary>
+    ''' Stores the setting and rebuilds MetaData from all settings, so the change is saved.
+    ''' </summary>
+    Private Sub SetAdditionalSetting(key As DatabasePathMetaDataKey, value As String)
+        AdditionalSettings.SetValue(key.ToString, value)
+        MetaData = String.Join(";", AdditionalSettings.Select(Function(s) s.Key & "=" & s.Value))
+    End Sub
 #End Region
 
 #Region "Properties"
@@ -203,7 +211,7 @@ Public Class DatabasePath
             Return AdditionalSettings.GetValue(baseDefault.ToString, defaultValue).ConvertToInt(-1)
         End Get
         Set(ByVal value As Integer)
-            AdditionalSettings.SetValue(DatabasePathMetaDataKey.OdbcClientVersion.ToString, value.ToString())
+            SetAdditionalSetting(DatabasePathMetaDataKey.OdbcClientVersion, value.ToString())
         End Set
     End Property
 
@@ -213,7 +221,7 @@ Public Class DatabasePath
             Return AdditionalSettings.GetValue(DatabasePathMetaDataKey.Schema.ToString, defaultValue)
         End Get
         Set(ByVal value As String)
-            AdditionalSettings.SetValue(DatabasePathMetaDataKey.Schema.ToString, value)
+            SetAdditionalSetting(DatabasePathMetaDataKey.Schema, value)
         End Set
     End Property
 
@@ -224,7 +232,7 @@ Public Class DatabasePath
             Return AdditionalSettings.GetValue(DatabasePathMetaDataKey.Direct.ToString).ConvertTO(Of String)(defaultValue).ConvertToBoolean(False)
         End Get
         Set(ByVal value As Boolean)
-            AdditionalSettings.SetValue(DatabasePathMetaDataKey.Direct.ToString, value.ToString())
+            SetAdditionalSetting(DatabasePathMetaDataKey.Direct, value.ToString())
         End Set
     End Property
 
@@ -237,7 +245,7 @@ Public Class DatabasePath
 
         End Get
         Set(ByVal value As Integer)
-            AdditionalSettings.SetValue(DatabasePathMetaDataKey.Port.ToString, value.ToString())
+            SetAdditionalSetting(DatabasePathMetaDataKey.Port, value.ToString())
         End Set
     End Property
 

@@ -106,6 +106,16 @@ Public Class Part041_ManagementDataTests
     End If
   End Sub
 
+  ''' <summary>A setting kept in MetaData reaches the stored string, beside the settings already there.</summary>
+  <Fact>
+  Public Sub DatabasePath_SettingStoredInMetaData()
+    Dim dbPath As New DatabasePath With {.MetaData = "Direct=True"}
+    dbPath.Port = 5433
+    Dim stored As New DatabasePath With {.MetaData = dbPath.MetaData}
+    Assert.Equal(5433, stored.Port)
+    Assert.True(stored.Direct)
+  End Sub
+
   <Fact>
   Public Sub MITabFileInfo_ReadsColumnsTypeAndMappability()
     Dim dir = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "p041_" & Guid.NewGuid().ToString("N"))).FullName
