@@ -207,7 +207,7 @@ Public Class GcfControlInfo : Inherits GcfInfo
         Dim searchText As String = String.Format("{0}=", itemName.ToString.ToUpper)
         Dim searchlen As Integer = itemName.ToString.Length + 1
         For Each funk In FunktionList
-            If funk.Length > searchlen Then
+            If funk.Trim.Length > searchlen Then
                 If funk.Trim.Substring(0, searchlen).IsEqual(searchText) Then
                     Return funk.Trim.Substring(searchlen).Trim
                 End If
