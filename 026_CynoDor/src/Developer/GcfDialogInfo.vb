@@ -315,7 +315,7 @@ Public Class GcfDialogInfo : Inherits GcfInfo
         Dim searchlen As Integer = itemName.ToString.Length + 1
 
         For Each reportItem In reportItems
-            If reportItem.Length > searchlen Then
+            If reportItem.Trim.Length > searchlen Then
                 If reportItem.Trim.Substring(0, searchlen).IsEqual(searchText) Then
                     Return reportItem.Trim.Substring(searchlen).Trim
                 End If
