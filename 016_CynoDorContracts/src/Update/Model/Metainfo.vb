@@ -4,6 +4,8 @@ Imports System.Xml.Schema
 
 Namespace Update.Model
   Public Class Metainfo
+    Private Shared ReadOnly _serializer As New Lazy(Of XmlSerializer)(Function() New XmlSerializer(GetType(Metainfo), GetType(Metainfo).GetNestedTypes))
+
     ''' <summary>
     ''' The nested types are passed as extra known types. The stream is closed even when
     ''' deserialization throws, and a missing file throws FileNotFoundException.
@@ -12,7 +14,7 @@ Namespace Update.Model
       Dim stream As FileStream = Nothing
       Try
         stream = New FileStream(filename, FileMode.Open, FileAccess.Read)
-        Dim Serializer As New XmlSerializer(GetType(Metainfo), GetType(Metainfo).GetNestedTypes)
+        Dim Serializer As XmlSerializer = _serializer.Value
         Return CType(Serializer.Deserialize(stream), Metainfo)
       Finally
         If Not IsNothing(stream) Then stream.Close()
@@ -25,7 +27,7 @@ Namespace Update.Model
         ' FileMode.Create overwrites an existing file, so earlier content is lost even if
         ' serialization later fails.
         stream = New FileStream(filename, FileMode.Create, FileAccess.Write)
-        Dim Serializer As New XmlSerializer(GetType(Metainfo), GetType(Metainfo).GetNestedTypes)
+        Dim Serializer As XmlSerializer = _serializer.Value
         Serializer.Serialize(stream, info)
         stream.Flush()
       Finally
