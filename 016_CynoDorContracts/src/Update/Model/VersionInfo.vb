@@ -9,12 +9,14 @@ Namespace Update.Model
   ''' </summary>
   <XmlRoot("Versioninfo")>
   Public Class VersionInfo
+    Private Shared ReadOnly _serializer As New Lazy(Of XmlSerializer)(Function() New XmlSerializer(GetType(VersionInfo), GetType(VersionInfo).GetNestedTypes))
+
     Public Shared Function DeserializeFromXml(filename As String) As VersionInfo
       Dim stream As FileStream = Nothing
       Try
         stream = New FileStream(filename, FileMode.Open, FileAccess.Read)
         ' The stream is closed in Finally even when deserialization throws.
-        Dim Serializer As New XmlSerializer(GetType(VersionInfo), GetType(VersionInfo).GetNestedTypes)
+        Dim Serializer As XmlSerializer = _serializer.Value
         Return CType(Serializer.Deserialize(stream), VersionInfo)
       Finally
         If Not IsNothing(stream) Then stream.Close()
@@ -26,7 +28,7 @@ Namespace Update.Model
       Try
         ' FileMode.Create overwrites any existing file at this path.
         stream = New FileStream(filename, FileMode.Create, FileAccess.Write)
-        Dim Serializer As New XmlSerializer(GetType(VersionInfo), GetType(VersionInfo).GetNestedTypes)
+        Dim Serializer As XmlSerializer = _serializer.Value
         Serializer.Serialize(stream, info)
         stream.Flush()
       Finally
