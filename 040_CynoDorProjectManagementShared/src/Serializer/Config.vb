@@ -9,6 +9,7 @@ Namespace Serializer
 	<[Serializable]>
 	Public Class Config
 		Private HasSavedHandler As EventHandler
+		Private Shared ReadOnly _serializer As New Lazy(Of XmlSerializer)(Function() New XmlSerializer(GetType(Config), GetType(Config).GetNestedTypes()))
 
 		''' <summary>
 		''' RaiseEvent is empty. Save invokes the stored delegate directly.
@@ -185,7 +186,7 @@ Namespace Serializer
 				Try
 					' Nested types are passed as extra known types. On failure the error is logged
 					' and Nothing is returned.
-					Dim serializer As New XmlSerializer(GetType(Config), GetType(Config).GetNestedTypes())
+					Dim serializer As XmlSerializer = _serializer.Value
 					serializer.Serialize(writer, Me)
 					Return writer.ToString
 				Catch ex As Exception
@@ -206,7 +207,7 @@ Namespace Serializer
 						' returns Nothing.
 						myXmlReader.DtdProcessing = System.Xml.DtdProcessing.Prohibit
 						Try
-							Dim serializer As New XmlSerializer(GetType(Config), GetType(Config).GetNestedTypes())
+							Dim serializer As XmlSerializer = _serializer.Value
 							config = DirectCast(serializer.Deserialize(myXmlReader), Config)
 						Catch ex As Exception
 							ApplicationInfo.GetInfo.Protocol.Write(ex)
