@@ -8,6 +8,8 @@ Imports CynoDor.Project.ManagementData
 Public Class CynoDorUpdateInfo
     Inherits CynoDor.UpdateBaseLib.Model.ClientCynoDorInfo
 
+    Private Shared ReadOnly _serializer As New Lazy(Of XmlSerializer)(Function() New XmlSerializer(GetType(CynoDor.UpdateBaseLib.Model.UpdateServiceInfo), GetType(CynoDor.UpdateBaseLib.Model.UpdateServiceInfo).GetNestedTypes))
+
     Sub CompleteInstallation()
         ' LastCheck is cleared before saving, so the stored row has no last-check time after
         ' installation.
@@ -51,7 +53,7 @@ Public Class CynoDorUpdateInfo
     ''' The info as XML without declaration (RefreshServiceInfo reads it back from ASCII bytes).
     ''' </summary>
     Private Function GetXmlFromInfo() As String
-        Dim serializer = New XmlSerializer(GetType(CynoDor.UpdateBaseLib.Model.UpdateServiceInfo), GetType(CynoDor.UpdateBaseLib.Model.UpdateServiceInfo).GetNestedTypes)
+        Dim serializer = _serializer.Value
         Using writer As New IO.StringWriter()
             Using xmlWriter = System.Xml.XmlWriter.Create(writer, New System.Xml.XmlWriterSettings With {.OmitXmlDeclaration = True})
                 serializer.Serialize(xmlWriter, _Info)
@@ -79,7 +81,7 @@ Public Class CynoDorUpdateInfo
                 Dim stream = New IO.MemoryStream(byteArray)
                 ' The nested types of UpdateServiceInfo are passed as extra types so the
                 ' serializer can handle them.
-                Dim serializer = New XmlSerializer(GetType(CynoDor.UpdateBaseLib.Model.UpdateServiceInfo), GetType(CynoDor.UpdateBaseLib.Model.UpdateServiceInfo).GetNestedTypes)
+                Dim serializer = _serializer.Value
                 _Info = TryCast(serializer.Deserialize(stream), CynoDor.UpdateBaseLib.Model.UpdateServiceInfo)
                 stream.Close()
 
