@@ -161,6 +161,7 @@ namespace CynoDor.Contracts.Update.Model
             private string _NotInstallingMessage;
             private bool _ReactivateHint;
             private List<string> _FilesToDelete;
+            private static XmlSerializer _serializer;
             #endregion
 
             /// <summary>
@@ -175,7 +176,7 @@ namespace CynoDor.Contracts.Update.Model
                 {
                     fsSchema = new FileStream(filename, FileMode.Open, FileAccess.Read);
                     // Any public nested types are passed as extra types the serializer may meet.
-                    var serializer = new XmlSerializer(typeof(Metainfo), typeof(Metainfo).GetNestedTypes());
+                    var serializer = _serializer ?? (_serializer = new XmlSerializer(typeof(Metainfo), typeof(Metainfo).GetNestedTypes()));
                     return serializer.Deserialize(fsSchema) as Metainfo;
                 }
                 finally
@@ -205,7 +206,7 @@ namespace CynoDor.Contracts.Update.Model
             try
             {
                 fsSchema = new FileStream(filename, FileMode.Create, FileAccess.Write);
-                var serializer = new XmlSerializer(typeof(Metainfo), typeof(Metainfo).GetNestedTypes());
+                var serializer = _serializer ?? (_serializer = new XmlSerializer(typeof(Metainfo), typeof(Metainfo).GetNestedTypes()));
                 serializer.Serialize(fsSchema, info);
                 // Flushed before the finally block closes the stream.
                 fsSchema.Flush();
@@ -283,6 +284,7 @@ namespace CynoDor.Contracts.Update.Model
 
         private string _Version;
             private string _Type;
+            private static XmlSerializer _serializer;
             #endregion
 
         /// <summary>
@@ -294,7 +296,7 @@ namespace CynoDor.Contracts.Update.Model
             try
             {
                 fsSchema = new FileStream(filename, FileMode.Open, FileAccess.Read);
-                var serializer = new XmlSerializer(typeof(VersionInfo), typeof(VersionInfo).GetNestedTypes());
+                var serializer = _serializer ?? (_serializer = new XmlSerializer(typeof(VersionInfo), typeof(VersionInfo).GetNestedTypes()));
                 return serializer.Deserialize(fsSchema) as VersionInfo;
             }
             finally
@@ -313,7 +315,7 @@ namespace CynoDor.Contracts.Update.Model
             try
             {
                 fsSchema = new FileStream(filename, FileMode.Create, FileAccess.Write);
-                var serializer = new XmlSerializer(typeof(VersionInfo), typeof(VersionInfo).GetNestedTypes());
+                var serializer = _serializer ?? (_serializer = new XmlSerializer(typeof(VersionInfo), typeof(VersionInfo).GetNestedTypes()));
                 serializer.Serialize(fsSchema, info);
                 fsSchema.Flush();
             }
