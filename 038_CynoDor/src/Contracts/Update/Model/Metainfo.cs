@@ -19,6 +19,7 @@ namespace CynoDor.Contracts.Update.Model
         private string _NotInstallingMessage;
         private bool _ReactivateHint;
         private List<string> _FilesToDelete;
+        private static XmlSerializer _serializer;
         public Metainfo()
         {
             // FilesToDelete has no setter, so the list must exist here. XmlSerializer adds the
@@ -37,7 +38,7 @@ namespace CynoDor.Contracts.Update.Model
             {
                 fstr = new FileStream(filename, FileMode.Open, FileAccess.Read);
 
-                XmlSerializer ser = new XmlSerializer(typeof(Metainfo), typeof(Metainfo).GetNestedTypes());
+                XmlSerializer ser = _serializer ?? (_serializer = new XmlSerializer(typeof(Metainfo), typeof(Metainfo).GetNestedTypes()));
                 return (Metainfo)ser.Deserialize(fstr);
             }
             finally
@@ -59,7 +60,7 @@ namespace CynoDor.Contracts.Update.Model
             try
             {
                 fstr = new FileStream(filename, FileMode.Create, FileAccess.Write);
-                XmlSerializer ser = new XmlSerializer(typeof(Metainfo), typeof(Metainfo).GetNestedTypes());
+                XmlSerializer ser = _serializer ?? (_serializer = new XmlSerializer(typeof(Metainfo), typeof(Metainfo).GetNestedTypes()));
 
                 ser.Serialize(fstr, info);
                 fstr.Flush();
