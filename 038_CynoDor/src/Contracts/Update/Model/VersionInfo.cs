@@ -15,6 +15,7 @@ namespace CynoDor.Contracts.Update.Model
     {
         private string _Version;
         private string _Type;
+        private static XmlSerializer _serializer;
         public VersionInfo()
         {
         }
@@ -30,7 +31,7 @@ namespace CynoDor.Contracts.Update.Model
             {
                 fstr = new FileStream(filename, FileMode.Open, FileAccess.Read);
 
-                XmlSerializer ser = new XmlSerializer(typeof(VersionInfo), typeof(VersionInfo).GetNestedTypes());
+                XmlSerializer ser = _serializer ?? (_serializer = new XmlSerializer(typeof(VersionInfo), typeof(VersionInfo).GetNestedTypes()));
                 return (VersionInfo)ser.Deserialize(fstr);
             }
             finally
@@ -51,7 +52,7 @@ namespace CynoDor.Contracts.Update.Model
             try
             {
                 fstr = new FileStream(filename, FileMode.Create, FileAccess.Write);
-                XmlSerializer ser = new XmlSerializer(typeof(VersionInfo), typeof(VersionInfo).GetNestedTypes());
+                XmlSerializer ser = _serializer ?? (_serializer = new XmlSerializer(typeof(VersionInfo), typeof(VersionInfo).GetNestedTypes()));
 
                 ser.Serialize(fstr, info);
                 fstr.Flush();
