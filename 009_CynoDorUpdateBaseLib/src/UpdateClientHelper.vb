@@ -14,6 +14,8 @@ Imports CynoDor.UpdateBaseLib.ViewModel
 ''' </summary>
 Public Class UpdateClientHelper
 
+    Private Shared ReadOnly _metainfoSerializer As New Lazy(Of XmlSerializer)(Function() New XmlSerializer(GetType(Metainfo), GetType(Metainfo).GetNestedTypes))
+
     ''' <summary>
     ''' Zielversion aus dem Dateinamen nach ClientConfig.RegexTargetVersion (Groß-/Kleinschreibung egal), ohne
     ''' die ersten RegexPrefixLength Zeichen: "…_7.8ToB8.0.zip" gibt Beta 8.0. Nothing, wenn nichts passt.
@@ -33,7 +35,7 @@ Public Class UpdateClientHelper
         If entry Is Nothing Then Return Nothing
         Using stream As MemoryStream = Zip.ExtractAsStream(zipFile, entry, Nothing)
             stream.Position = 0
-            Return CType(New XmlSerializer(GetType(Metainfo), GetType(Metainfo).GetNestedTypes).Deserialize(stream), Metainfo)
+            Return CType(_metainfoSerializer.Value.Deserialize(stream), Metainfo)
         End Using
     End Function
 
