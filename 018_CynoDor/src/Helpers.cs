@@ -126,6 +126,10 @@ namespace CynoDor
             }
         }
 
+        private static class XmlSerializerCache<T>
+        {
+            public static System.Xml.Serialization.XmlSerializer Serializer;
+        }
 
         /// <summary>
         /// Erzeugt eine Instanz aus XML
@@ -150,7 +154,7 @@ namespace CynoDor
                     {
                         // Nested types are registered so members typed as nested classes can be
                         // read.
-                        var serializer = new System.Xml.Serialization.XmlSerializer(typeof(T), typeof(T).GetNestedTypes());
+                        var serializer = XmlSerializerCache<T>.Serializer ?? (XmlSerializerCache<T>.Serializer = new System.Xml.Serialization.XmlSerializer(typeof(T), typeof(T).GetNestedTypes()));
                         return (T)serializer.Deserialize(reader);
                     }
                     catch (Exception ex)
