@@ -125,7 +125,8 @@ Public MustInherit Class BaseApplicationGis
 
         ''' <summary>
         ''' Computed on every read with nothing cached. Nothing when no name list is available;
-        ''' layer indexes run from 1 to the name count, Layer(i) pairs with name i - 1.
+        ''' layer indexes run from 0 to the name count - 1, as Layer(index) counts from 0, and
+        ''' Layer(i) pairs with name i.
         ''' </summary>
         Public ReadOnly Property SelectableLayers As List(Of String) Implements IMapper.SelectableLayers
             Get
@@ -135,9 +136,9 @@ Public MustInherit Class BaseApplicationGis
                 If layerNameList IsNot Nothing Then
                     lstSelectableLayers = New List(Of String)
                     Dim count As Integer = layerNameList.Count
-                    For i As Integer = 1 To count
+                    For i As Integer = 0 To count - 1
                         If Me.Layer(i).Selectable Then
-                            lstSelectableLayers.Add(layerNameList(i - 1))
+                            lstSelectableLayers.Add(layerNameList(i))
                         End If
                     Next
                 End If

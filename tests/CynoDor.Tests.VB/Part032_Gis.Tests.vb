@@ -50,6 +50,18 @@ Public Class Part032_Gis
     End Sub
 
     <Fact>
+    Public Sub Mapper_SelectableLayers_NamesTheLayersThatCanBeSelected()
+        Dim app = ComMapInfo()
+        With StandInMapInfo.EvalValues
+            .Add("MapperInfo(5,9)", "2")
+            .Add("LayerInfo(5,1,1) & "";"" & LayerInfo(5,2,1)", "Flur;Wege")
+            .Add("LayerInfo(5, 1, 3)", "F")
+            .Add("LayerInfo(5, 2, 3)", "T")
+        End With
+        Assert.Equal({"Wege"}, app.Map(5).SelectableLayers)
+    End Sub
+
+    <Fact>
     Public Sub Application_InitMenu_SetsTheMenuStringOfTheMapBasicApplication()
         Dim app = ComMapInfo()
         Dim mbApp As New Global.MapInfo.StandInMBApplication With {.FullName = "CynoDor.mbx"}
