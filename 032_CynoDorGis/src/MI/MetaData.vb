@@ -227,7 +227,12 @@ Namespace MI
             aktPos = InStr(_tabText, meta) - 1
             If aktPos > 0 Then
                 _metaText = _tabText.Substring(aktPos)
-                _tabText = _tabText.Substring(0, aktPos)
+                ' _tabText keeps the line break before the block but not the "ReadOnly" line
+                ' that Update writes again.
+                _tabText = _tabText.Substring(0, aktPos + Environment.NewLine.Length)
+                If _tabText.EndsWith(Environment.NewLine & "ReadOnly" & Environment.NewLine) Then
+                    _tabText = _tabText.Substring(0, _tabText.Length - "ReadOnly".Length - Environment.NewLine.Length)
+                End If
             Else
                 ' A file without a block gets a default with \IsReadOnly = FALSE.
                 _metaText = "ReadOnly" & Environment.NewLine &
