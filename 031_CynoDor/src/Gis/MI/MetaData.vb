@@ -226,7 +226,10 @@ Public Class MetaData
     i = InStr(_tabText, s) - 1
     If i > 0 Then
       _metaText = _tabText.Substring(i)
-      _tabText = _tabText.Substring(0, i)
+      ' _tabText keeps the line break before the block but not the "ReadOnly" line that Update
+      ' writes again.
+      _tabText = _tabText.Substring(0, i + Environment.NewLine.Length)
+      If _tabText.EndsWith(Environment.NewLine & "ReadOnly" & Environment.NewLine) Then _tabText = _tabText.Substring(0, _tabText.Length - "ReadOnly".Length - Environment.NewLine.Length)
     Else
       ' The default block holds one internal entry, so _items is not Nothing afterwards and
       ' SetValue can add keys.
