@@ -530,7 +530,7 @@ Public Class Part025_DeveloperCard
                 .Item("tmpGT.col1 & ""@³"" & tmpGT.col2 & ""@³"" & tmpGT.col3 & ""@³"" & tmpGT.col4 & ""@³"" & tmpGT.col5") = "Schacht@³Schacht@³0@³@³0"
             End With
             Dim offered As String() = Nothing, shown As New List(Of String)
-            ' The program's culture: 032's CastDoubleToString swaps the separators of the German number format.
+            ' The program's culture is German; 032's CastDoubleToString writes its numbers with a point in any culture.
             Dim culture = Threading.Thread.CurrentThread.CurrentCulture
             Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
             Dim r As Integer

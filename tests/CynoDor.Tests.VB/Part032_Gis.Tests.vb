@@ -155,6 +155,20 @@ Public Class Part032_Gis
         Assert.Equal(4, data.Selection.RowCount)
     End Sub
 
+    <Fact>
+    Public Sub Data_CreateTempTableByCircle_SendsItsNumbersWithAPointInAPointCulture()
+        ComMapInfo()
+        Dim data As New CynoDor.Gis.MapInfo.Data()
+        Dim culture = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-US")
+        Try
+            data.CreateTempTableByCircle("Schacht", "tmpKreis", 3500000.5, 5700000.25, 2.5)
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = culture
+        End Try
+        Assert.Contains("Do: dim TmpDotNetPoint as object  Set Distance Units ""m"" TmpDotNetPoint=CreateCircle(3500000.5,5700000.25,2.5)", Sent())
+    End Sub
+
     Private Shared Function Env(name As String, value As String) As String
         Dim v = Environment.GetEnvironmentVariable(name)
         Return If(String.IsNullOrEmpty(v), value, v)

@@ -341,10 +341,9 @@ Namespace MapInfo
         ''' <param name="d">double Zahl</param>
         ''' <returns>string file formats</returns>
         Public Function CastDoubleToString(d As Double) As String
-            ' Swaps "." and "," through the "--" placeholder so the two replacements do not
-            ' collide. The result depends on the current culture: "1234.5" becomes "1234,5" and
-            ' "1234,5" becomes "1234.5".
-            Return d.ToString().Replace(",", "--").Replace(".", ",").Replace("--", ".")
+            ' MapBasic reads "." as the decimal separator in every culture: 1234,5 (de) gives
+            ' 1234.5.
+            Return d.ToString(Globalization.CultureInfo.InvariantCulture)
         End Function
 
         ''' <summary>
@@ -482,9 +481,8 @@ Namespace MapInfo
         Public Function ExecuteScalar(command As String, Optional showErrMsg As Boolean = True) As String
             Try
                 ' The result always goes into the fixed table TmpScalar, so two overlapping calls
-                ' use the same table. showErrMsg affects only the read; a failing command always
-                ' throws.
-                MiDo($"{command} INTO {TblTmpScalar} NOSELECT Fetch First from {TblTmpScalar}")
+                ' use the same table. showErrMsg applies to the command and to the read.
+                MiDo($"{command} INTO {TblTmpScalar} NOSELECT Fetch First from {TblTmpScalar}", showErrMsg)
                 Return MiEval("tmpScalar.col1", showErrMsg)
             Finally
                 ' Runs even after a failure. Errors are suppressed so a missing TmpScalar cannot
