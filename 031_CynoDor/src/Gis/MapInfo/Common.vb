@@ -201,13 +201,8 @@ Public Class Common
   End Function
 
   Public Function CastDoubleToString(d As Double) As String
-    ' Swaps comma and period by way of a "--" placeholder, e.g. "1234,5" becomes "1234.5" and
-    ' "1234.5" becomes "1234,5".
-    Dim s As String = d.ToString
-    s = s.Replace(",", "--")
-    s = s.Replace(".", ",")
-    s = s.Replace("--", ".")
-    Return s
+    ' MapBasic reads "." as the decimal separator in every culture, e.g. 1234,5 (de) gives 1234.5.
+    Return d.ToString(Globalization.CultureInfo.InvariantCulture)
   End Function
 
   ''' <summary>
@@ -290,8 +285,8 @@ Public Class Common
   Public Function ExecuteScalar(command As String, Optional showErrMsg As Boolean = True) As String Implements IGisCommon.ExecuteScalar
     Try
       ' The command must accept a trailing INTO clause, and only col1 of the first row is
-      ' returned. This step always raises on error; showErrMsg applies only to reading the value.
-      MiDo($"{command} INTO {TblTmpScalar} NOSELECT Fetch First from {TblTmpScalar}")
+      ' returned. showErrMsg applies to this step and to reading the value.
+      MiDo($"{command} INTO {TblTmpScalar} NOSELECT Fetch First from {TblTmpScalar}", showErrMsg)
       Return MiEval($"tmpScalar.col1", showErrMsg)
     Finally
       ' Runs without raising, so a temporary table that was never created does not hide the
