@@ -389,6 +389,22 @@ Set Legend
     End Sub
 
     <Fact>
+    Public Sub WorkspaceExporter_AFailedExportGivesNothingNotTheFileOfAnOlderOne()
+        Dim app = ComMapInfo()
+        StandInMapInfo.EvalValues.Add("FrontWindow()", "102")
+        StandInMapInfo.EvalValues.Add("windowinfo(FrontWindow(), 3)", "1")
+        Dim worFile = Path.Combine(Project.Contracts.Globals.Info.TempPath, "tmpMapWindow.wor")
+        Directory.CreateDirectory(Path.GetDirectoryName(worFile))
+        File.WriteAllText(worFile, "Map From Alt")
+        ' MapInfo cannot tell its windows, so the project window is not found and nothing is exported.
+        Try
+            Assert.Null(CynoDor.Gis.MapInfo.MiWorkspaceExporter.ExportWorkspace(app))
+        Finally
+            File.Delete(worFile)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub MetaData_ReadsChangesAndWritesTheMetadataBlockOfATabFile()
         Dim nl = Environment.NewLine
         Dim definition = $"!table{nl}!version 300{nl}!charset WindowsLatin1{nl}{nl}Definition Table{nl}  Type NATIVE Charset ""WindowsLatin1""{nl}  Fields 1{nl}    Name Char (20) ;"

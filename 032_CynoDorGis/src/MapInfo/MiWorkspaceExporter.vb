@@ -7,7 +7,8 @@ Namespace MapInfo
     Public Class MiWorkspaceExporter
 
         Public Shared Function ExportWorkspace(mapinfoApplication As Application, Optional windowId As Integer = 0, Optional renameMainWindow As Boolean = True) As String
-            ' Nothing is exported and Nothing is returned unless the front map alias is positive.
+            ' Nothing is exported and Nothing is returned unless the front map alias is positive,
+            ' and Nothing is returned when the export fails.
             If CInt(mapinfoApplication.FrontMapAlias()) > 0 Then
 
                 Dim renamedWindowName As String = Nothing
@@ -36,6 +37,7 @@ Namespace MapInfo
                     End If
 
                 Catch ex As Exception
+                    wormi = Nothing
                 End Try
                 ' Restore only when a name was captured; it stays Nothing when renaming is off or
                 ' fails before capture.
