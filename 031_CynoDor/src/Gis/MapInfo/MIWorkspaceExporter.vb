@@ -6,8 +6,8 @@ Namespace Gis.MapInfo
 Public Class MIWorkspaceExporter
 
   ''' <summary>
-  ''' Returns Nothing when no map is in front. Otherwise the path is always returned, even if
-  ''' writing the file failed, since exceptions are swallowed.
+  ''' Returns Nothing when no map is in front or when writing the file failed. Otherwise the path
+  ''' is returned.
   ''' </summary>
   Public Shared Function ExportWorkspace(mapinfoApplication As Application, windowId As Integer) As String
     Dim mapName As String = Nothing
@@ -34,6 +34,7 @@ Public Class MIWorkspaceExporter
         mapinfoApplication.ExportWorkspace(workspacePath)
       End If
     Catch ex As Exception
+      workspacePath = Nothing
     Finally
       If CInt(mapinfoApplication.FrontMapAlias()) > 0 AndAlso Not String.IsNullOrEmpty(mapName) Then
         mapinfoApplication.Window(winId).Name = mapName
