@@ -43,7 +43,7 @@ Public Class SelectionManager
 
         If _tempTableNames.ContainsKey(tempTableName) Then
             Dim baseTableName = GetBaseTableName(tempTableName)
-            If baseTableName.IsNotEmpty Then _baseTableNames.Remove(baseTableName)
+            If baseTableName.IsNotEmpty AndAlso tempTableName.IsEqual(_baseTableNames.GetValue(baseTableName), True) Then _baseTableNames.Remove(baseTableName)
             If tempTableName.IsNotEmpty Then _tempTableNames.Remove(tempTableName)
         End If
 

@@ -486,6 +486,15 @@ Set Legend
     End Sub
 
     <Fact>
+    Public Sub SelectionManager_RemovingTheSecondSelectionTableKeepsTheFirstForItsBaseTable()
+        Dim sm As New SelectionManager()
+        sm.Add("selA", "Schacht")
+        sm.Add("selB", "Schacht")
+        sm.Remove("selB")
+        Assert.Equal("selA", sm.GetTempTableName("Schacht"))
+    End Sub
+
+    <Fact>
     Public Sub GisExtensions_MapBasicKeywordsAndHiddenColumns()
         Assert.Equal("On Off Off", $"{True.ToOnOff()} {False.ToOnOff()} {CType(Nothing, Boolean?).ToOnOff()}")
         Assert.Equal("Ja Nein", $"{True.ToJaNein()} {False.ToJaNein()}")
