@@ -57,8 +57,8 @@ Public Class SelectionManager
 
             Dim baseTableName As String = Me.GetBaseTableName(tempTableName)
 
-            ' Removes the base's reverse entry whichever temp table it currently points to.
-            If baseTableName.IsNotEmpty Then _baseTableNames.Remove(baseTableName)
+            ' Removes the base's reverse entry only when it points to this temp table.
+            If baseTableName.IsNotEmpty AndAlso tempTableName.IsEqual(_baseTableNames.GetValue(baseTableName), True) Then _baseTableNames.Remove(baseTableName)
             If tempTableName.IsNotEmpty Then _tempTableNames.Remove(tempTableName)
         End If
 
