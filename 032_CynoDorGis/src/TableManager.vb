@@ -116,10 +116,10 @@ Public Class TableManager
 
         Try
             ' A missing registration surfaces as a WarningException rather than
-            ' KeyNotFoundException. Unlike GetBaseTableInternal, this uses Name rather than
-            ' BaseName.
+            ' KeyNotFoundException. As GetBaseTableInternal, this uses BaseName, which is Name
+            ' when no separate base name was set.
             With _baseTables(baseTableName)
-                Return GetBaseTableGis(baseTableName, recursive).Table(.Name, .Schema)
+                Return GetBaseTableGis(baseTableName, recursive).Table(.BaseName, .Schema)
             End With
         Catch ex As KeyNotFoundException
             Throw New WarningException($"Die Tabelle [{baseTableName}] ist nicht registriert.{Environment.NewLine}Eventuell existiert diese nicht. (TableManager)", 0)

@@ -465,6 +465,15 @@ Set Legend
     End Sub
 
     <Fact>
+    Public Sub TableManager_GetBaseTable_GivesTheDatabaseTableOfItsBaseName()
+        ' As Mix registers a database table that MapInfo opened under another name.
+        Dim gis = PgGis()
+        Dim name = "t032h" & Guid.NewGuid().ToString("N").Substring(0, 6)
+        gis.TableManager.AddBaseTable(New TableManager.TableInfo With {.Name = name.ToUpper(), .BaseName = name, .Schema = "public", .DataGis = gis})
+        Assert.Equal(name, gis.TableManager.GetBaseTable(name.ToUpper()).UserTableName)
+    End Sub
+
+    <Fact>
     Public Sub SelectionManager_KeepsOneSelectionTablePerBaseTable()
         Dim sm As New SelectionManager()
         sm.Add("selA", "Schacht")
