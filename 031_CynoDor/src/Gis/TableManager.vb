@@ -92,7 +92,7 @@ Public Class TableManager
 
         Try
             Dim baseTableInfo As TableInfo = _baseTables(baseTableName)
-            Return Me.GetBaseTableGis(baseTableName, recursive).Table(baseTableInfo.Name, baseTableInfo.Schema)
+            Return Me.GetBaseTableGis(baseTableName, recursive).Table(baseTableInfo.BaseName, baseTableInfo.Schema)
 
         Catch kex As KeyNotFoundException
             ' Only a missing registration becomes a WarningException; other errors pass through.
@@ -106,7 +106,7 @@ Public Class TableManager
 
         Dim baseTableName As String = Me.GetBaseTableName(tableName, True)
         Dim baseTableInfo As TableInfo = _baseTables.GetValue(baseTableName)
-        ' Uses BaseName, which falls back to Name, whereas GetBaseTable passes Name.
+        ' Uses BaseName, which falls back to Name, as GetBaseTable does.
         Return baseTableInfo.DataGis.Table(baseTableInfo.BaseName, baseTableInfo.Schema)
 
     End Function
