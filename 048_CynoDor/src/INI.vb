@@ -4,7 +4,7 @@ Namespace CynoDor
 ''' </summary>
 <CLSCompliant(True)> Public Class INI
     ''' <summary>
-    ''' Kept apart from _iniFile, so it can differ from the name the cached instance was built with.
+    ''' Kept apart from _iniFile, which is built from it when first needed.
     ''' </summary>
     Private _fileName As String
     ''' <summary>
@@ -30,17 +30,17 @@ Namespace CynoDor
             Return _fileName
         End Get
         Set(value As String)
-            ' Only the stored name changes here; once a read or write has created the IniFile, it
-            ' keeps the name it was built with.
+            ' The cached IniFile is dropped, so the next read or write uses the new name.
             _fileName = value
+            _iniFile = Nothing
         End Set
     End Property
 
     Private ReadOnly Property IniFile() As IniFile
         Get
             If _iniFile Is Nothing Then
-                ' The IniFile is built once, on first use, from the FileName in effect at that
-                ' moment, and is reused for every later call.
+                ' The IniFile is built on first use, from the FileName in effect at that moment,
+                ' and is reused until FileName is set.
                 _iniFile = New IniFile(FileName)
             End If
             Return _iniFile

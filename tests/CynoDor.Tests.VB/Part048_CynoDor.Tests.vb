@@ -53,6 +53,16 @@ Public Class Part048_CynoDorTests
         Assert.Equal("fehlt", again.GetString("Allgemein", "Unbekannt", "fehlt"))
     End Sub
 
+    <Fact>
+    Public Sub INI_AfterANewFileNameReadsAndWritesTheNewFile()
+        Dim ini As New INI(Path.Combine(_dir, "Alt.ini"))
+        ini.WriteString("Allgemein", "Wert", "alt")
+        ini.FileName = Path.Combine(_dir, "Neu.ini")
+        Assert.Equal("fehlt", ini.GetString("Allgemein", "Wert", "fehlt"))
+        ini.WriteString("Allgemein", "Wert", "neu")
+        Assert.Equal("alt", New INI(Path.Combine(_dir, "Alt.ini")).GetString("Allgemein", "Wert", ""))
+    End Sub
+
     <Theory>
     <InlineData("abc")>
     <InlineData("einSehrLangerSchluessel")>
