@@ -485,9 +485,8 @@ public class DateDifferential
 			beginningDate = beginningDate.AddMinutes(minutes);
 			beginningDate = beginningDate.AddSeconds(seconds);
 			beginningDate = beginningDate.AddMilliseconds(milliseconds);
-			// The later date goes first, so the result's Type is Descending even though Ascending
-			// was asked for.
-			retValue = new DateDifferential(beginningDate, endingDate, calculateMillennia, calculateCenturies, calculateDecades, calculateYears, calculateMonths, calculateWeeks, calculateDays, detail);
+			// The earlier date goes first, so the result's Type is Ascending, as asked for.
+			retValue = new DateDifferential(endingDate, beginningDate, calculateMillennia, calculateCenturies, calculateDecades, calculateYears, calculateMonths, calculateWeeks, calculateDays, detail);
 		} else if (differentialType == DateDifferentialType.Descending) {
 			endingDate = endingDate.AddYears((0-millennia) * 1000); 
 			endingDate = endingDate.AddYears((0-centuries) * 100);
@@ -500,8 +499,8 @@ public class DateDifferential
 			endingDate = endingDate.AddMinutes(0 - minutes);
 			endingDate = endingDate.AddSeconds(0 - seconds);
 			endingDate = endingDate.AddMilliseconds(0 - milliseconds);
-			// The earlier date goes first, so the result's Type is Ascending.
-			retValue =new DateDifferential(endingDate, beginningDate, calculateMillennia, calculateCenturies, calculateDecades, calculateYears, calculateMonths, calculateWeeks, calculateDays, detail);
+			// The later date goes first, so the result's Type is Descending, as asked for.
+			retValue =new DateDifferential(beginningDate, endingDate, calculateMillennia, calculateCenturies, calculateDecades, calculateYears, calculateMonths, calculateWeeks, calculateDays, detail);
 		} else {
 			// Any other type uses startingDate for both dates and gives an Equal result with no
 			// parts set.

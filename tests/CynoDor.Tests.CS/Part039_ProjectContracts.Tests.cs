@@ -204,5 +204,17 @@ namespace CynoDor.Tests
             Assert.Equal(nameof(TableMetaData), table.Description);
             Assert.Equal("≠", ComparisonType.NotEquals.GetEnumAttribute<ToolTipAttribute>().Description);
         }
+
+        // --- DateDifferential (018_CynoDor/src/DateDifferential.cs) ---
+
+        [Theory]
+        [InlineData(DateDifferential.DateDifferentialType.Ascending)]
+        [InlineData(DateDifferential.DateDifferentialType.Descending)]
+        public void DateDifferential_CreateDifferentialGivesTheTypeAskedFor(DateDifferential.DateDifferentialType type)
+        {
+            var diff = DateDifferential.CreateDifferential(0, 0, 0, 1, 0, 0, 2, 0, 0, 0, 0, type, DateDifferential.DetailType.Days, new DateTime(2020, 3, 10));
+            Assert.Equal(type, diff.Type);
+            Assert.Equal(new int?[] { 1, 2 }, new[] { diff.Years, diff.Days });
+        }
     }
 }
