@@ -89,7 +89,7 @@ namespace CynoDor.Data
 				{
 					return this.Engine.IsEqual(JetProvider);
 				}
-				set { this.Engine = JetProvider; }
+				set { this.Engine = value ? JetProvider : AceProvider; }
 			}
 
 			/// <summary>
@@ -101,7 +101,7 @@ namespace CynoDor.Data
 				{
 					return this.Engine.IsEqual(AceProvider);
 				}
-				set { this.Engine = AceProvider; }
+				set { this.Engine = value ? AceProvider : JetProvider; }
 			}
 
 			/// <summary>
