@@ -37,11 +37,12 @@ public class OraSettings : IDbSettings
 
 
     /// <summary>
-    /// With only a data source, integrated security is used and Server stays null.
+    /// With only a data source, integrated security is used and the data source is the server.
     /// </summary>
     public OraSettings(string? dataSource) : this()
     {
         _dataSource = dataSource;
+        _Server = dataSource;
         _IntegratedSecurity = true;
     }
 
