@@ -389,7 +389,8 @@ namespace CynoDor.Data.Oracle
             string sql;
             int ord = 0;
             string schemaName = GetSchema(schema);
-            using (OracleConnection OraConn = OpenConnection())
+            OracleConnection OraConn = OpenConnection();
+            using (_transaction.IsNull() ? OraConn : null)
             {
                 using (OracleCommand oraCommand = OraConn.CreateCommand())
                 {
@@ -471,7 +472,8 @@ namespace CynoDor.Data.Oracle
         {
             string sql;
             string schemaName = GetSchema(schema);
-            using (OracleConnection OraConn = OpenConnection())
+            OracleConnection OraConn = OpenConnection();
+            using (_transaction.IsNull() ? OraConn : null)
             {
                 using (OracleCommand oraCommand = OraConn.CreateCommand())
                 {
@@ -1104,8 +1106,9 @@ namespace CynoDor.Data.Oracle
         }
 
         /// <summary>
-        /// Resolution order: the explicit schema, then the configured schema, then the login user
-        /// name, since an Oracle user's own schema has that name.
+        /// Resolution order: the explicit schema, then the configured schema, then (with OS
+        /// authentication) the session's current schema, else the login user name, since an Oracle
+        /// user's own schema has that name.
         /// </summary>
         public string GetSchema(string schema)
         {
@@ -1113,6 +1116,8 @@ namespace CynoDor.Data.Oracle
                 return schema;
             else if (DbSettings.Schema.IsNotEmpty())
                 return DbSettings.Schema;
+            else if (DbSettings.IntegratedSecurity)
+                return DefaultSchema();
             else
                 return DbSettings.UserName;
         }
