@@ -239,13 +239,15 @@ namespace CynoDor.Data.PostgreSQL
                     Type = typeof(double);
                     Searchable = true;
                     break;
-                // All integer widths, including bigint, map to int, so bigint values beyond the
-                // int range will not fit this Type.
+                // Integer widths up to 32 bits map to int, and bigint to long.
                 case "int":
                 case "smallint":
                 case "integer":
-                case "bigint":
                     Type = typeof(int);
+                    Searchable = true;
+                    break;
+                case "bigint":
+                    Type = typeof(long);
                     Searchable = true;
                     break;
                 case "varchar2":
