@@ -115,6 +115,10 @@ namespace CynoDor.Data.PostgreSQL
 						case "guid":
 						case "system.guid":
 							return "uuid";
+						case "system.byte[]":
+							return "bytea";
+						case "system.timespan":
+							return "interval";
 						default:
 							// Unrecognised type names are passed through unchanged and become the
 							// column type text in the CREATE TABLE statement.
