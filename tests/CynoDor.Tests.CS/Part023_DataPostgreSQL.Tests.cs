@@ -186,6 +186,50 @@ namespace CynoDor.Tests
         }
 
         [Fact]
+        public void UpdateDataTableGeom_FindsARowWhoseKeyWasEditedByItsOriginalKey()
+        {
+            var name = NewName();
+            using (var db = new PgDatabase(Settings()))
+            {
+                db.CreateTableFromDatatableWithContent(Persons(name), name);
+                try
+                {
+                    var dt = db.GetDataTableGeom(name, "");
+                    var row = dt.Rows.Find(1);
+                    row["id"] = 5;
+                    row["name"] = "Carl";
+                    Assert.True(db.UpdateDataTableGeom(dt));
+                    Assert.Equal("Carl", Scalar(db, $"SELECT name FROM {db.HandleTableName(name)} WHERE id = @id", 1));
+                }
+                finally
+                {
+                    db.DropTable(name);
+                }
+            }
+        }
+
+        [Fact]
+        public void Transaction_SchemaLookupLeavesTheConnectionFree()
+        {
+            var name = NewName();
+            using (var db = new PgDatabase(Settings()))
+            {
+                db.CreateTableFromDatatableWithContent(Persons(name), name);
+                try
+                {
+                    db.BeginTransaction();
+                    Assert.Equal(typeof(string).FullName, db.GetColumnDataType(name, "name"));
+                    Assert.Equal(2L, db.ExecuteScalar($"SELECT count(*) FROM {db.HandleTableName(name)}"));
+                    db.RollbackTransaction();
+                }
+                finally
+                {
+                    db.DropTable(name);
+                }
+            }
+        }
+
+        [Fact]
         public void Ddl_CreateTableFromTableInfoAndChangeColumnsAndIndex()
         {
             var name = NewName();

@@ -389,9 +389,9 @@ namespace CynoDor.Data.PostgreSQL
 
                     using (var updateCommand = new NpgsqlCommand(workingUpdateCommand, this.Connection))
                     {
-                        // Key parameters are bound from the Current version of the row. A row
-                        // whose key value itself was changed is therefore matched by its new key
-                        // and not by the original one.
+                        // Key parameters are bound from the Original version of the row. A row
+                        // whose key value itself was changed is therefore still matched by its
+                        // original key.
                         foreach (var info in valueInfos.Where(pi => !pi.IsGeom).Union(keysInfos))
                         {
                             updateCommand.Parameters.Add(info.ParameterName, info.ParameterType, info.Size, info.ColumnName);
@@ -399,7 +399,7 @@ namespace CynoDor.Data.PostgreSQL
 
                         foreach (NpgsqlParameter param in updateCommand.Parameters)
                         {
-                            param.Value = modifiedDataRow.Row[param.SourceColumn];
+                            param.Value = keysInfos.Any(k => k.ColumnName == param.SourceColumn) ? modifiedDataRow.Row[param.SourceColumn, DataRowVersion.Original] : modifiedDataRow.Row[param.SourceColumn];
                         }
 
                         foreach (var info in valueInfos.Where(pi => pi.IsGeom))
@@ -1233,10 +1233,13 @@ namespace CynoDor.Data.PostgreSQL
                     using (var command = new NpgsqlCommand($"select * From {tableNameFull}", this.Connection))
                     {
                         command.CommandType = CommandType.Text;
-                        // The reader is not disposed. The schema table is taken from the reader
-                        // while the connection is still open.
-                        var tbl = command.ExecuteReader().GetSchemaTable();
-                        this._schemaTables.Add(tableNameFull, tbl);
+                        // The schema table is taken from the reader while the connection is still
+                        // open; the reader is then disposed, freeing the connection.
+                        using (var reader = command.ExecuteReader())
+                        {
+                            var tbl = reader.GetSchemaTable();
+                            this._schemaTables.Add(tableNameFull, tbl);
+                        }
                     }
                 }
                 finally
