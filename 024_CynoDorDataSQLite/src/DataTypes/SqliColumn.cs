@@ -130,7 +130,7 @@ namespace CynoDor.Data.SQLite.DataTypes
 
 		public override int GetHashCode()
 		{
-			return base.GetHashCode();
+			return Name == null ? 0 : Name.GetHashCode();
 		}
 	}
 }
