@@ -525,6 +525,11 @@ namespace CynoDor.Data
         return Equals(obj as Column);
       }
 
+      public override int GetHashCode()
+      {
+        return Name == null ? 0 : Name.GetHashCode();
+      }
+
 
       #endregion
 
