@@ -227,6 +227,11 @@ namespace CynoDor.Data.SqlServer
                     return false;
             }
         }
+
+        public override int GetHashCode()
+        {
+            return (Name ?? "").GetHashCode();
+        }
         #endregion
         
 
