@@ -148,6 +148,8 @@ public class OraColumn : IColumn
         return obj == null ? false : obj is string ? Equals(Conversions.ToString(obj)) : Equals(obj as OraColumn);
     }
 
+    public override int GetHashCode() => (Name ?? "").GetHashCode();
+
     #endregion
 
     #region Helper
