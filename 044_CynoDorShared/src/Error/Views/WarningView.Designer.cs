@@ -131,6 +131,7 @@ namespace CynoDor.Shared.Error.Views
 			// CmdMiddle
 			//
 			this.CmdMiddle.AutoSize = true;
+			this.CmdMiddle.DialogResult = System.Windows.Forms.DialogResult.OK;
 			this.CmdMiddle.Location = new System.Drawing.Point(262, 5);
 			this.CmdMiddle.Margin = new System.Windows.Forms.Padding(0);
 			this.CmdMiddle.Name = "CmdMiddle";
