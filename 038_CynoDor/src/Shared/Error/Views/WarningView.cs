@@ -58,7 +58,11 @@ namespace CynoDor.Shared.Error.Views
                 // A label over 67 pixels high after wrapping is replaced by the scrolling
                 // read-only text box.
                 if (LblMessage.Height <= 67)
+                {
+                    LblMessage.Visible = true;
+                    TxtMessage.Visible = false;
                     return;
+                }
 
                 LblMessage.Visible = false;
                 TxtMessage.Visible = true;
@@ -180,6 +184,7 @@ namespace CynoDor.Shared.Error.Views
             }
             // The OK button gets focus on every visibility change.
             CmdMiddle.Focus();
+            base.OnVisibleChanged(e);
         }
 
         protected override void Dispose(bool disposing)
