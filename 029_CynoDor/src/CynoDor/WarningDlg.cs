@@ -302,6 +302,11 @@ namespace CynoDor
                     TxtMessage.Visible = true;
                     TxtMessage.Text = value;
                 }
+                else
+                {
+                    LblMessage.Visible = true;
+                    TxtMessage.Visible = false;
+                }
             }
         }
 
@@ -625,6 +630,7 @@ namespace CynoDor
 
             // This runs on hide as well as on show.
             CmdMiddle.Focus();
+            base.OnVisibleChanged(e);
         }
     }
 }
