@@ -355,6 +355,11 @@ namespace CynoDor.Shared.Tools
             {
                 return fileName;
             }
+            if (!directoryName.EndsWith("\\") && !directoryName.EndsWith("/") && fileName.Length > directoryName.Length &&
+                fileName[directoryName.Length] != '\\' && fileName[directoryName.Length] != '/')
+            {
+                return fileName;
+            }
             return (directoryName.EndsWith("\\") | directoryName.EndsWith("/") | fileName.Length == directoryName.Length) ?
                 fileName.Substring(directoryName.Length) : //es wird nicht die letzte / übersprungen
                 fileName.Substring(directoryName.Length + 1);
