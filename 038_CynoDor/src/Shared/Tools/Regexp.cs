@@ -36,7 +36,7 @@ namespace CynoDor.Shared.Tools
 
         public static bool IsInteger(string strIn)
         {
-            return !string.IsNullOrEmpty(strIn) ? !Regex.IsMatch(strIn, "[^0-9-]") : false;
+            return !string.IsNullOrEmpty(strIn) ? Regex.IsMatch(strIn, @"^-?[0-9]+\z") : false;
         }
     }
 }
