@@ -33,7 +33,7 @@ namespace CynoDor.Shared.Tools
         public static bool IsInteger(string strIn)
         {
             if (!string.IsNullOrEmpty(strIn))
-                return !Regex.IsMatch(strIn, @"[^0-9-]");
+                return Regex.IsMatch(strIn, @"^-?[0-9]+\z");
 
             return false;
         }
