@@ -53,7 +53,7 @@ namespace CynoDor.Tools
 
 
         /// <summary>
-        /// Prüft ob ein eingehender String nur Ziffern und Bindestriche enthält
+        /// Prüft ob ein eingehender String eine ganze Zahl ist: nur Ziffern, davor höchstens ein Minus
         /// </summary>
         public static bool IsInteger(string strIn)
         {
@@ -61,7 +61,7 @@ namespace CynoDor.Tools
             {
                 return false;
             }
-            return !Regex.IsMatch(strIn, @"[^0-9-]");
+            return Regex.IsMatch(strIn, @"^-?[0-9]+\z");
         }
 
         /// <summary>
