@@ -14,7 +14,7 @@ namespace CynoDor.Shared.Tools
 		/// The f ind executable a.
 		/// </summary>
 		[DllImport("shell32.dll", EntryPoint = "FindExecutable")]
-		private static extern long FindExecutableA(string lpFile, string lpDirectory, StringBuilder lpResult);
+		private static extern System.IntPtr FindExecutableA(string lpFile, string lpDirectory, StringBuilder lpResult);
 
 		#endregion
 
@@ -32,7 +32,7 @@ namespace CynoDor.Shared.Tools
 		public static string FindExecutable(string filename)
 		{
 			var sb = new StringBuilder(1024);
-			long result = FindExecutableA(filename, string.Empty, sb);
+			long result = FindExecutableA(filename, string.Empty, sb).ToInt64();
 
 			// Return code <32 is an error value
 			if (result < 32) 
