@@ -404,8 +404,7 @@ namespace CynoDor.Shared.Tools
 
         /// <summary>
         /// Matches the stored entry name, with forward slashes, case-insensitively. Returns null if
-        /// there is no match. The stream is left positioned at its end, so the caller must rewind
-        /// it and owns disposing it.
+        /// there is no match. The stream is rewound to its start; the caller owns disposing it.
         /// </summary>
         public static MemoryStream ExtractAsStream(string zipFilename, string fileToZip, string password)
         {
@@ -416,6 +415,7 @@ namespace CynoDor.Shared.Tools
                 {
                     MemoryStream stream = new MemoryStream();
                     entry.ExtractWithPassword(stream, password);
+                    stream.Position = 0;
 
                     return stream;
                 }
@@ -425,8 +425,8 @@ namespace CynoDor.Shared.Tools
         }
 
         /// <summary>
-        /// Only the first entry is test-extracted. An archive with no entries gives true, and any
-        /// failure, including an unreadable file, gives false.
+        /// Only the first encrypted file entry is test-extracted. An archive with none gives true, and
+        /// any failure, including an unreadable file, gives false.
         /// </summary>
         public static bool CheckPassword(string zipFilename, string password)
         {
@@ -435,7 +435,7 @@ namespace CynoDor.Shared.Tools
                 using (ZipFile zip = ZipFile.Read(zipFilename))
                 {
 
-                    var entry = zip.Entries.Select(entry => entry).FirstOrDefault();
+                    var entry = zip.Entries.Where(entry => !entry.IsDirectory && entry.UsesEncryption).FirstOrDefault();
 
                     if (entry != null)
                     {
