@@ -364,8 +364,8 @@ namespace CynoDor.Tools
                 {
                     MemoryStream memoryStream = new System.IO.MemoryStream();
                     e.ExtractWithPassword(memoryStream, password);
-                    // The caller owns the stream. Its position is at the end after writing, so it
-                    // must be rewound before reading.
+                    // The caller owns the stream, rewound to its start.
+                    memoryStream.Position = 0;
                     return memoryStream;
                 }
                 else return null;
@@ -373,8 +373,8 @@ namespace CynoDor.Tools
         }
 
         /// <summary>
-        /// Only the first entry is test-extracted. An empty archive counts as a match, and any
-        /// exception, including a missing file, gives false.
+        /// Only the first encrypted file entry is test-extracted. An archive with none counts as a
+        /// match, and any exception, including a missing file, gives false.
         /// </summary>
         public static bool CheckPassword(string zipFilename, string password)
         {
@@ -382,7 +382,7 @@ namespace CynoDor.Tools
             {
                 using (ZipFile zip1 = ZipFile.Read(zipFilename))
                 {
-                    ZipEntry e = zip1.Entries.Select(entry => entry).FirstOrDefault();
+                    ZipEntry e = zip1.Entries.Where(entry => !entry.IsDirectory && entry.UsesEncryption).FirstOrDefault();
                     if (!Microsoft.VisualBasic.Information.IsNothing(e))
                     {
                         MemoryStream memoryStream = new System.IO.MemoryStream();
