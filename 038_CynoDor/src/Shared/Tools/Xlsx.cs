@@ -58,9 +58,19 @@ namespace CynoDor.Shared.Tools
             // the ones already there.
             using (ExcelPackage package = new ExcelPackage(existingFile))
             {
-                // The sheet is named after the table; a table name already used by a sheet in an
-                // appended file makes this call fail.
-                var ws = package.Workbook.Worksheets.Add(dataTable.TableName);
+                // The sheet is named after the table ("Sheet" without a name); a name already used
+                // by a sheet in an appended file gets " (2)", " (3)", ... within the 31 characters
+                // a sheet name keeps.
+                var baseName = string.IsNullOrEmpty(dataTable.TableName) ? "Sheet" : dataTable.TableName;
+                if (baseName.Length > 31)
+                    baseName = baseName.Substring(0, 31);
+                var sheetName = baseName;
+                for (int n = 2; package.Workbook.Worksheets[sheetName] != null; n++)
+                {
+                    var suffix = $" ({n})";
+                    sheetName = baseName.Substring(0, Math.Min(baseName.Length, 31 - suffix.Length)) + suffix;
+                }
+                var ws = package.Workbook.Worksheets.Add(sheetName);
                 int i = 1;
                 foreach (DataColumn tc in dataTable.Columns)
                 {
@@ -123,12 +133,11 @@ namespace CynoDor.Shared.Tools
                         var format = cell.Style.Numberformat;
                         Type t = typeof(string);
                         // The type is guessed from the first row's number format: format 1 with
-                        // pattern "0" gives Int32, otherwise Single; formats 4 and 5 give
-                        // DateTime, everything else string.
+                        // pattern "0" gives Int32, otherwise Single; format 5 gives DateTime,
+                        // everything else string.
                         switch (format.NumFmtID)
                         {
                             case 1: t = (format.Format.Trim() == "0") ? typeof(Int32) : typeof(Single); break;
-                            case 4:
                             case 5: t = typeof(DateTime); break;
                         }
                         dt.Columns.Add(hasHeader ? cell.Text : $"Column {cell.Start.Column}", t);
