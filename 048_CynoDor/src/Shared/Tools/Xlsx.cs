@@ -126,6 +126,7 @@ namespace CynoDor.Shared.Tools
                             case 3:
                                 break;
                             case 4:
+                                break;
                             case 5:
                                 type = typeof(DateTime);
                                 break;
@@ -140,7 +141,7 @@ namespace CynoDor.Shared.Tools
                     var row = sheet.Cells[i, 1, i, sheet.Dimension.End.Column];
                     var newRow = table.NewRow();
                     foreach (var cell in row)
-                        newRow[cell.Start.Column - 1] = string.IsNullOrEmpty(cell.Value?.ToString()) ? System.DBNull.Value : cell.Value;
+                        newRow[cell.Start.Column - 1] = string.IsNullOrEmpty(cell.Value?.ToString()) ? System.DBNull.Value : (table.Columns[cell.Start.Column - 1].DataType == typeof(DateTime) && cell.Value is double ? DateTime.FromOADate((double)cell.Value) : cell.Value);
 
                     table.Rows.Add(newRow);
                 }
