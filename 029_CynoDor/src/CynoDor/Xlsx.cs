@@ -29,7 +29,7 @@ namespace CynoDor
 
             using (OfficeOpenXml.ExcelPackage excelPackage = new OfficeOpenXml.ExcelPackage())
             {
-                OfficeOpenXml.ExcelWorksheet workSheet = excelPackage.Workbook.Worksheets.Add(dataTable.TableName);
+                OfficeOpenXml.ExcelWorksheet workSheet = excelPackage.Workbook.Worksheets.Add(string.IsNullOrEmpty(dataTable.TableName) ? "Sheet" : dataTable.TableName);
 
                 int colIndex = 1;
                 foreach (System.Data.DataColumn dataColumn in dataTable.Columns)
@@ -143,7 +143,7 @@ namespace CynoDor
                     System.Data.DataRow row = workingDataTable.NewRow();
                     foreach (OfficeOpenXml.ExcelRangeBase cell in wsRow)
                     {
-                        row[cell.Start.Column - 1] = (cell.Value != null && cell.Value.ToString() != "" ? cell.Value : DBNull.Value);
+                        row[cell.Start.Column - 1] = (cell.Value != null && cell.Value.ToString() != "" ? (workingDataTable.Columns[cell.Start.Column - 1].DataType == typeof(DateTime) && cell.Value is double ? DateTime.FromOADate((double)cell.Value) : cell.Value) : DBNull.Value);
                     }
                     workingDataTable.Rows.Add(row);
                 }
