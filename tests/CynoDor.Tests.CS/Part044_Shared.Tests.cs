@@ -98,6 +98,21 @@ namespace CynoDor.Tests
         }
 
         [Fact]
+        public void Xlsx_LoadDatesAndNumberFormats()
+        {
+            var table = new DataTable("Daten");
+            table.Columns.Add("Betrag", typeof(double)).ExtendedProperties["Pattern"] = "#,##0.00";
+            table.Columns.Add("Datum", typeof(DateTime));
+            table.Rows.Add(1234.5, new DateTime(2024, 5, 17));
+            Assert.True(Xlsx.SaveAsXlsx(F("t.xlsx"), table, true, false));
+
+            // the sheet holds the date as a number; the table's DateTime column gets the date
+            Assert.Equal(new DateTime(2024, 5, 17), Xlsx.LoadFromXlsx(F("t.xlsx"), table.Clone(), false).Rows[0]["Datum"]);
+            // #,##0.00 (built-in format 4) is no date format
+            Assert.Equal(typeof(string), Xlsx.LoadFromXlsx(F("t.xlsx"), null, false).Columns[0].DataType);
+        }
+
+        [Fact]
         public void Xlsx_SaveAndLoadDataTable()
         {
             var table = new DataTable("Daten");

@@ -181,7 +181,6 @@ namespace CynoDor.Shared.Tools {
 						case 1:
 							dColumn = (numFormat.Format.Trim() == "0") ? typeof(int) : typeof(float);
 							break;
-						case 4:
 						case 5:
 							dColumn = typeof(DateTime);
 							break;
@@ -197,7 +196,7 @@ namespace CynoDor.Shared.Tools {
 					var line = worksheet.Cells[@row, 1, @row, worksheet.Dimension.End.Column];
 					var dataRow = resultTable.NewRow();
 					foreach (var cell in line) {
-						dataRow[cell.Start.Column - 1] = string.IsNullOrEmpty(cell.Value?.ToString()) ? DBNull.Value : cell.Value;
+						dataRow[cell.Start.Column - 1] = string.IsNullOrEmpty(cell.Value?.ToString()) ? DBNull.Value : (resultTable.Columns[cell.Start.Column - 1].DataType == typeof(DateTime) && cell.Value is double ? DateTime.FromOADate((double)cell.Value) : cell.Value);
 					}
 					resultTable.Rows.Add(dataRow);
 				}
