@@ -72,6 +72,20 @@ namespace CynoDor.Tests
         }
 
         [Fact]
+        public void Zip_CheckPasswordAndStreamOfAFolder()
+        {
+            Directory.CreateDirectory(F("dir"));
+            File.WriteAllText(F("dir/a.txt"), "Hallo");
+            var files = new Zip.Entry4ZipCollection();
+            files.AddDirectory(F("dir"), "dir");                                   // the folder entry comes first
+            Zip.Create(files, F("d.zip"), "geheim", true);
+            Assert.True(Zip.CheckPassword(F("d.zip"), "geheim"));
+            Assert.False(Zip.CheckPassword(F("d.zip"), "falsch"));
+            using (var ms = Zip.ExtractAsStream(F("d.zip"), "dir/a.txt", "geheim"))
+                Assert.Equal("Hallo", new StreamReader(ms).ReadToEnd());
+        }
+
+        [Fact]
         public void Zip_CreateWithPasswordAndExtract()
         {
             File.WriteAllText(F("a.txt"), "Hallo");

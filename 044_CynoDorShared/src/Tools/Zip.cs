@@ -371,6 +371,7 @@ namespace CynoDor.Shared.Tools {
 				if (entry != null) {
 					var result = new MemoryStream();
 					entry.ExtractWithPassword(result, password);
+					result.Position = 0;
 					return result;
 				}
 			}
@@ -380,7 +381,7 @@ namespace CynoDor.Shared.Tools {
 		public static bool CheckPassword(string zipFilename, string password) {
 			try {
 				using (var zip = ZipFile.Read(zipFilename)) {
-					var entry = zip.Entries.Select(zipEntry => zipEntry).FirstOrDefault();
+					var entry = zip.Entries.Where(zipEntry => !zipEntry.IsDirectory && zipEntry.UsesEncryption).FirstOrDefault();
 					if (entry != null) {
 						var result = new MemoryStream();
 						entry.ExtractWithPassword(result, password);
