@@ -121,4 +121,13 @@ Public Class Part048_CynoDorTests
         Assert.Equal(2, c.Count)
         Assert.Same(b, c.NextElement)
     End Sub
+
+    <Fact>
+    Public Sub Tools_RelativePathOfASiblingFolderAndIntegerText()
+        Assert.Equal("a.tab", InOut.GetRelativePath("/daten/a.tab", "/daten"))
+        Assert.Equal("/daten2/a.tab", InOut.GetRelativePath("/daten2/a.tab", "/daten"))
+        Assert.True(RegExp.IsInteger("-12"))
+        Assert.False(RegExp.IsInteger("-"))
+        Assert.False(RegExp.IsInteger("1-2"))
+    End Sub
 End Class

@@ -208,7 +208,7 @@ Namespace CynoDor.Tools
                 If fileName.StartsWith(directoryName, StringComparison.CurrentCultureIgnoreCase) Then
                     If directoryName.EndsWith("\") OrElse directoryName.EndsWith("/") Then
                         relativePath = fileName.Substring(directoryName.Length)
-                    Else
+                    ElseIf fileName.Length > directoryName.Length AndAlso (fileName(directoryName.Length) = "\"c OrElse fileName(directoryName.Length) = "/"c) Then
                         relativePath = fileName.Substring(directoryName.Length + 1)
                     End If
                 End If
