@@ -33,7 +33,7 @@ Namespace CynoDor.Tools
 
         Public Shared Function IsInteger(ByVal strIn As String) As Boolean
             If strIn = Nothing Or strIn = "" Then Return False
-            Return Not Regex.IsMatch(strIn, "[^0-9-]")
+            Return Regex.IsMatch(strIn, "^-?[0-9]+\z")
         End Function
 
         ''' <summary>
