@@ -235,6 +235,7 @@ Public Class AccDatabase
                     dataAdapter = New OleDbDataAdapter(tabName, conn) With {
                     .MissingSchemaAction = MissingSchemaAction.AddWithKey
                 }
+                    dataAdapter.SelectCommand.Transaction = _transaction
 
                     dataAdapter.Fill(d)
 
@@ -399,7 +400,7 @@ Public Class AccDatabase
         Try
             conn = OpenConnection()
 
-            Dim cmd As New OleDbCommand(query, conn)
+            Dim cmd As New OleDbCommand(query, conn) With {.Transaction = _transaction}
             reader = cmd.ExecuteReader
             Dim result As New List(Of String)
             While reader.Read
@@ -597,29 +598,32 @@ Public Class AccDatabase
     End Sub
 
     ''' <summary>
-    ''' Closes the connection the transaction ran on after committing. Calling this without a
-    ''' transaction does nothing.
+    ''' Closes the connection the transaction ran on after committing, unless it is the exclusive
+    ''' connection. Calling this without a transaction does nothing.
     ''' </summary>
     Public Sub CommitTransaction() Implements IDatabase.CommitTransaction
         If _transaction IsNot Nothing Then
+            ' After the commit the transaction no longer reports its connection.
+            Dim conn As OleDbConnection = _transaction.Connection
             _transaction.Commit()
-            If _transaction.Connection IsNot Nothing AndAlso _transaction.Connection.State = ConnectionState.Open Then
-                _transaction.Connection.Close()
+            If conn IsNot Nothing AndAlso conn IsNot _exclusiveConnection AndAlso conn.State = ConnectionState.Open Then
+                conn.Close()
             End If
             _transaction = Nothing
         End If
     End Sub
 
     ''' <summary>
-    ''' Closes the transaction's connection after rolling back. Calling this without a
-    ''' transaction does nothing.
+    ''' Closes the transaction's connection after rolling back, unless it is the exclusive
+    ''' connection. Calling this without a transaction does nothing.
     ''' </summary>
     Public Sub RollbackTransaction() Implements IDatabase.RollbackTransaction
         If _transaction IsNot Nothing Then
+            Dim conn As OleDbConnection = _transaction.Connection
             _transaction.Rollback()
-            If _transaction.Connection IsNot Nothing AndAlso
-                            _transaction.Connection.State = ConnectionState.Open Then
-                _transaction.Connection.Close()
+            If conn IsNot Nothing AndAlso conn IsNot _exclusiveConnection AndAlso
+                            conn.State = ConnectionState.Open Then
+                conn.Close()
             End If
             _transaction = Nothing
         End If
@@ -915,7 +919,7 @@ Public Class AccDatabase
         Try
             conn = OpenConnection()
 
-            Dim cmd As New OleDbCommand(query, conn)
+            Dim cmd As New OleDbCommand(query, conn) With {.Transaction = _transaction}
             reader = cmd.ExecuteReader
             While reader.Read
                 If Not reader.IsDBNull(0) Then
