@@ -236,7 +236,8 @@ Public Class Odbc
             Else
                 myKey.DeleteValue(RegTrustedConnection, False)
                 myKey.SetValue(RegUserName, UserName)
-                myKey.SetValue(RegPassword, Password)
+                ' The password is not kept in the DSN; it is supplied with the connection.
+                myKey.DeleteValue(RegPassword, False)
             End If
             myKey.Close()
         End If
