@@ -26,11 +26,12 @@ Public Class OraSettings
 	End Sub
 
 	''' <summary>
-	''' Nur mit Datenquelle: integrierte Sicherheit, Server bleibt Nothing.
+	''' Nur mit Datenquelle: integrierte Sicherheit, die Datenquelle ist der Server.
 	''' </summary>
 	Public Sub New(dataSource As String)
 		Me.New()
 		_dataSource = dataSource
+		_server = dataSource
 		_integratedSecurity = True
 	End Sub
 

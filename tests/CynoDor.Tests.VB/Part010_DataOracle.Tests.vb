@@ -20,6 +20,7 @@ Public Class Part010_DataOracleTests
     Assert.Contains("User Id=/", osLogin)
     Assert.Contains("Server=tns_alias", osLogin)
     Assert.DoesNotContain("Password", osLogin)
+    Assert.Contains("Server=tns_alias", New OraSettings("tns_alias").OracleConnectionDirect.ConnectionString)
   End Sub
 
   <Theory>
