@@ -341,7 +341,8 @@ Public Class OraDatabase
 	''' </summary>
 	Public Function GetColumn(tableName As String, columnName As String, Optional schema As String = "") As IColumn
 		Dim owner As String = GetSchema(schema)
-		Using c As OracleConnection = OpenConnection()
+		Dim c As OracleConnection = OpenConnection()
+		Using If(_transaction Is Nothing, c, Nothing)
 			Using scmd As OracleCommand = c.CreateCommand()
 				scmd.CommandText = String.Format("SELECT COLUMN_NAME, DATA_TYPE, DATA_LENGTH, DATA_PRECISION, DATA_SCALE FROM ALL_TAB_COLUMNS WHERE TABLE_NAME = '{0}' AND OWNER = '{1}' AND COLUMN_NAME = '{2}'", tableName.ToUpper.Replace("'", "''"), owner.ToUpper.Replace("'", "''"), columnName.ToUpper.Replace("'", "''"))
 				Dim primaryKeyColumnName As String = GetPrimaryKeyColumnNames(tableName, owner).FirstOrDefault
@@ -869,7 +870,8 @@ Public Class OraDatabase
 #Region "Hilfsfunktionen"
 
 	''' <summary>
-	''' Precedence is explicit argument, then the configured schema, then the login user name.
+	''' Precedence is explicit argument, then the configured schema, then (with OS authentication)
+	''' the session's current schema, else the login user name.
 	''' For example, with no schema configured and user "gis", GetSchema("") returns "gis".
 	''' </summary>
 	Public Function GetSchema(schema As String) As String
@@ -877,6 +879,8 @@ Public Class OraDatabase
 			Return schema
 		ElseIf DbSettings.Schema.IsNotEmpty Then
 			Return DbSettings.Schema
+		ElseIf DbSettings.IntegratedSecurity Then
+			Return DefaultSchema()
 		Else
 			Return DbSettings.UserName
 		End If
@@ -1065,7 +1069,8 @@ Public Class OraDatabase
 	''' </summary>
 	Public Iterator Function GetColumns(tableName As String, Optional schema As String = "") As IEnumerable(Of IColumn) Implements IDatabase.GetColumns
 		Dim owner As String = GetSchema(schema)
-		Using c As OracleConnection = OpenConnection()
+		Dim c As OracleConnection = OpenConnection()
+		Using If(_transaction Is Nothing, c, Nothing)
 			Using scmd As OracleCommand = c.CreateCommand()
 
 				scmd.CommandText = String.Format("SELECT COLUMN_NAME, DATA_TYPE, DATA_LENGTH, DATA_PRECISION, DATA_SCALE FROM ALL_TAB_COLUMNS WHERE TABLE_NAME = '{0}' AND OWNER = '{1}' ORDER BY Column_ID", tableName.ToUpper.Replace("'", "''"), owner.ToUpper.Replace("'", "''"))
