@@ -184,9 +184,9 @@ Public Class OraTableCreator
   End Function
 
   Public Shared Function SqlGetType(schemaRow As DataRow) As String
-    ' A DBNull size or precision gives "", and Integer.Parse then throws. Unicode is always
-    ' False here, so strings map to VARCHAR2.
-    Return SqlGetType(schemaRow("DataType").ToString, Integer.Parse(schemaRow("ColumnSize").ToString), Integer.Parse(schemaRow("NumericPrecision").ToString), Integer.Parse(schemaRow("NumericScale").ToString), False, "")
+    ' A DBNull size gives "", and Integer.Parse then throws; a DBNull precision or scale is
+    ' passed as 0. Unicode is always False here, so strings map to VARCHAR2.
+    Return SqlGetType(schemaRow("DataType").ToString, Integer.Parse(schemaRow("ColumnSize").ToString), If(schemaRow.IsNull("NumericPrecision"), 0, Integer.Parse(schemaRow("NumericPrecision").ToString)), If(schemaRow.IsNull("NumericScale"), 0, Integer.Parse(schemaRow("NumericScale").ToString)), False, "")
   End Function
   Public Shared Function SqlGetType(column As DataColumn) As String
     Dim meta As String = If(column.ExtendedProperties.Count > 0, column.ExtendedProperties("DataType").ToString, "")

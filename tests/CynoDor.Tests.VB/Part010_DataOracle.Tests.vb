@@ -53,6 +53,8 @@ Public Class Part010_DataOracleTests
     Assert.Equal("CREATE TABLE GIS.T (" & vbLf & vbTab & "ID NUMBER(10) NOT NULL," & vbLf & vbTab & "NAME VARCHAR2(50)," & vbLf & vbTab & "BETRAG NUMBER(12, 2)" & vbLf &
                  ", CONSTRAINT T_PK PRIMARY KEY (ID) ENABLE" & vbLf & ")",
                  OraTableCreator.GetCreateSql("T", "GIS", schema, {}))
+    ' A text column's schema row has no precision or scale.
+    Assert.Equal("VARCHAR2(20)", OraTableCreator.SqlGetType(schema.Rows.Add("TEXT", GetType(String).FullName, 20, DBNull.Value, DBNull.Value, False, True)))
   End Sub
 
   <Fact>
