@@ -154,10 +154,10 @@ Public Class SqlTableCreator
     End Function
 
     Public Shared Function SqlGetType(schemaRow As DataRow) As String
-        ' The row must hold integer ColumnSize, NumericPrecision and NumericScale values, because
-        ' a DBNull value becomes "" and Int32.Parse throws. Unicode is always False here, so
-        ' strings map to varchar.
-        Return SqlGetType(schemaRow("DataType").ToString, Int32.Parse(schemaRow("ColumnSize").ToString), Int32.Parse(schemaRow("NumericPrecision").ToString), Int32.Parse(schemaRow("NumericScale").ToString), False, "")
+        ' The row must hold an integer ColumnSize, because a DBNull value becomes "" and
+        ' Int32.Parse throws; a DBNull NumericPrecision or NumericScale is passed as 0. Unicode is
+        ' always False here, so strings map to varchar.
+        Return SqlGetType(schemaRow("DataType").ToString, Int32.Parse(schemaRow("ColumnSize").ToString), If(schemaRow.IsNull("NumericPrecision"), 0, Int32.Parse(schemaRow("NumericPrecision").ToString)), If(schemaRow.IsNull("NumericScale"), 0, Int32.Parse(schemaRow("NumericScale").ToString)), False, "")
     End Function
 
     Public Shared Function SqlGetType(column As DataColumn) As String

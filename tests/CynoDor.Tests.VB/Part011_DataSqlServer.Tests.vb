@@ -41,6 +41,12 @@ Public Class Part011_DataSqlServerTests
     Assert.StartsWith("CREATE TABLE  [dbo].[T]]1]", sql)
     Assert.Contains("[Na]]me] [varchar](40)", sql)
     Assert.Contains("CONSTRAINT [PK_T]]1] PRIMARY KEY CLUSTERED ([Id])", sql)
+    ' A text column's schema row has no precision or scale.
+    Dim schema As New DataTable
+    For Each c In {"DataType", "ColumnSize", "NumericPrecision", "NumericScale"}
+      schema.Columns.Add(c)
+    Next
+    Assert.Equal("[varchar](20)", SqlTableCreator.SqlGetType(schema.Rows.Add(GetType(String).FullName, 20, DBNull.Value, DBNull.Value)))
   End Sub
 
   <Fact>
