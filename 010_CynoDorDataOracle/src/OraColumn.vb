@@ -77,6 +77,10 @@ Public Class OraColumn
 		Return Equals(TryCast(obj, OraColumn))
 	End Function
 
+	Public Overrides Function GetHashCode() As Integer
+		Return If(Name, "").GetHashCode
+	End Function
+
 	''' <summary>
 	''' NUMBER ohne Nachkommastellen richtet sich nach der Genauigkeit (10 = Integer, 19 = Long);
 	''' unbekannte Typen sind nicht durchsuchbarer Text.

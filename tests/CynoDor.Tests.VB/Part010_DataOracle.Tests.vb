@@ -69,6 +69,11 @@ Public Class Part010_DataOracleTests
   End Sub
 
   <Fact>
+  Public Sub Column_EqualByName_OneInHashSet()
+    Assert.Single(New HashSet(Of OraColumn) From {New OraColumn("ID"), New OraColumn("ID")})
+  End Sub
+
+  <Fact>
   Public Sub NoServer_CallsFailWithConnectionMessage()
     Dim db As New OraDatabase(New OraSettings("dbhost/orcl", "scott", "tiger", True, "GIS"))
     Dim ex = Assert.ThrowsAny(Of Exception)(Function() db.GetDataTable("roads", ""))
