@@ -75,6 +75,9 @@ Public Class SqlColumn
     Dim res = other.IsNotNull()
     Return res AndAlso Equals(other)
   End Function
+  Public Overrides Function GetHashCode() As Integer
+    Return If(Name, "").GetHashCode
+  End Function
 
   Private Sub GetFormat()
     ' Lowercasing makes the match case-insensitive. Only the two date branches assign Format, so

@@ -50,6 +50,11 @@ Public Class Part011_DataSqlServerTests
   End Sub
 
   <Fact>
+  Public Sub Column_EqualByName_OneInHashSet()
+    Assert.Single(New HashSet(Of SqlColumn) From {New SqlColumn("Id"), New SqlColumn("Id")})
+  End Sub
+
+  <Fact>
   Public Sub SqlDatabase_NamesLiteralsExpressions()
     Dim db As New SqlDatabase(New SqlSettings("127.0.0.1", "db"))
     Assert.Equal("[gi]]s].[Str]]assen]", db.HandleTableName("gi]s", "Str]assen"))
