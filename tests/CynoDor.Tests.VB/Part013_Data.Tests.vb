@@ -159,6 +159,12 @@ Public Class Part013_DataTests
         Assert.Throws(Of InvalidOperationException)(Function() New TestUpgrade(db, 1.7, item, True, failAfterChecks:=True))
         Assert.Equal(1.6, Tables.GSysVersion.GetVersion(db, TestUpgrade.Type))
         Assert.False(db.HasTransaction)
+
+        ' an older, empty version table without the Type column takes the version
+        Dim tbl = db.HandleTableName(schema, Tables.GSysVersion.TBL_NAME)
+        db.ExecuteNonQuery($"DROP TABLE {tbl}; CREATE TABLE {tbl} (""Version"" float8 PRIMARY KEY)")
+        Tables.GSysVersion.SetVersion(2.0, TestUpgrade.Type, db)
+        Assert.Equal(2.0, Tables.GSysVersion.GetVersion(db, TestUpgrade.Type))
       Finally
         db.ExecuteNonQuery($"DROP SCHEMA {schema} CASCADE")
       End Try

@@ -91,7 +91,7 @@ Namespace Tables
                 If dtGSysVersion.DefaultView.Count = 0 Then
                     Dim drGSysVersion = dtGSysVersion.NewRow()
                     drGSysVersion(COL_VERSION) = value
-                    drGSysVersion(COL_TYPE) = type
+                    If dtGSysVersion.Columns(COL_TYPE) IsNot Nothing Then drGSysVersion(COL_TYPE) = type
                     dtGSysVersion.Rows.Add(drGSysVersion)
                 Else
                     Dim drv = dtGSysVersion.DefaultView(0)
