@@ -75,6 +75,9 @@ Public Class Part016_ContractsTests
         Assert.Same(customer, cfg.GetComponentByDbVersionPrefix(customer.GetDbVersionKey("1.2").ToLower()))
         ' RibbonSdk's empty prefix takes every key no other prefix starts.
         Assert.Equal("RibbonSdk", cfg.GetComponentByDbVersionPrefix("Fremd 1.0").Name)
+        ' A component read without a prefix is passed over.
+        cfg.Components.Insert(0, New ComponentConfig With {.Name = "OhnePrefix"})
+        Assert.Same(customer, cfg.GetComponentByDbVersionPrefix("CustUpdate 1.2"))
         Assert.Throws(Of NullReferenceException)(Function() cfg.GetFolder("Fehlt"))
     End Sub
 

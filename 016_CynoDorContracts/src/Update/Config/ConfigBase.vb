@@ -85,7 +85,7 @@ Public MustInherit Class ConfigBase
     ''' decides. No match throws InvalidOperationException.
     ''' </summary>
     Public Function GetComponentByDbVersionPrefix(key As String) As ComponentConfig
-      Return Common.Components.Where(Function(c) key.StartsWith(c.DbVersionPrefix, StringComparison.CurrentCultureIgnoreCase)).First
+      Return Common.Components.Where(Function(c) c.DbVersionPrefix IsNot Nothing AndAlso key.StartsWith(c.DbVersionPrefix, StringComparison.CurrentCultureIgnoreCase)).First
     End Function
 
     Public Function GetFullyQualifiedFileName(filePath As String,
