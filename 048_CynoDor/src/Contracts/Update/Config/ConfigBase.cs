@@ -70,7 +70,7 @@ namespace CynoDor.Contracts.Update.Config
             // Matches when the key starts with a component's prefix, ignoring case under the
             // current culture. The first match in list order wins, and First throws when no
             // component matches.
-            return _Common.Components.Where(c => key.StartsWith(c.DbVersionPrefix, StringComparison.CurrentCultureIgnoreCase)).First();
+            return _Common.Components.Where(c => c.DbVersionPrefix != null && key.StartsWith(c.DbVersionPrefix, StringComparison.CurrentCultureIgnoreCase)).First();
         }
 
         public string GetFullyQualifiedFileName(string filePath, string baseFileName, string appName, string appComponentName, string installedVersion, string targetVersion, string extension)
