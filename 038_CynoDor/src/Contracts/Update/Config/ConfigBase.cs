@@ -61,9 +61,10 @@ namespace CynoDor.Contracts.Update.Config
 
         public ComponentConfig GetComponentByDbVersionPrefix(string key)
         {
-            // StartsWith throws on a null key or a null prefix; an empty prefix matches any key.
+            // StartsWith throws on a null key; a component without a prefix is skipped, and an
+            // empty prefix matches any key.
             var query = from c in _Common.Components
-                        where key.StartsWith(c.DbVersionPrefix, StringComparison.CurrentCultureIgnoreCase)
+                        where c.DbVersionPrefix != null && key.StartsWith(c.DbVersionPrefix, StringComparison.CurrentCultureIgnoreCase)
                         select c;
             // First throws InvalidOperationException when nothing matches; with several matches,
             // collection order decides.
