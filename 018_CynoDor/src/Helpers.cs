@@ -53,6 +53,8 @@ namespace CynoDor
                 if (Strings.InStr(newUserName, string.Format("{0} (", postfix), Microsoft.VisualBasic.CompareMethod.Binary) > 0)
                 {
                     var _regex = new Regex(@"\((.*?)\)");
+                    // Without a numeric counter the postfix is appended again.
+                    result = string.Format("{0}{1}", newUserName, postfix);
                     foreach (Match match in _regex.Matches(newUserName))
                     {
                         var sVal = match.Value.Replace("(", "");
@@ -124,6 +126,10 @@ namespace CynoDor
             }
         }
 
+        private static class XmlSerializerCache<T>
+        {
+            public static System.Xml.Serialization.XmlSerializer Serializer;
+        }
 
         /// <summary>
         /// Erzeugt eine Instanz aus XML
@@ -148,7 +154,7 @@ namespace CynoDor
                     {
                         // Nested types are registered so members typed as nested classes can be
                         // read.
-                        var serializer = new System.Xml.Serialization.XmlSerializer(typeof(T), typeof(T).GetNestedTypes());
+                        var serializer = XmlSerializerCache<T>.Serializer ?? (XmlSerializerCache<T>.Serializer = new System.Xml.Serialization.XmlSerializer(typeof(T), typeof(T).GetNestedTypes()));
                         return (T)serializer.Deserialize(reader);
                     }
                     catch (Exception ex)

@@ -149,10 +149,10 @@ namespace CynoDor.Data.PostgreSQL
 
         }
         /// <summary>
-        /// This keeps reference-based hashing, while Equals compares by Name. Two equal columns can
-        /// therefore hash differently, so hash-based collections will not treat them as equal.
+        /// The hash is derived from Name, matching Equals, so equal columns hash alike in
+        /// hash-based collections.
         /// </summary>
-        public override int GetHashCode() => base.GetHashCode();
+        public override int GetHashCode() => Name?.GetHashCode() ?? 0;
 
         public bool Equals(string col)
         {
@@ -239,13 +239,15 @@ namespace CynoDor.Data.PostgreSQL
                     Type = typeof(double);
                     Searchable = true;
                     break;
-                // All integer widths, including bigint, map to int, so bigint values beyond the
-                // int range will not fit this Type.
+                // Integer widths up to 32 bits map to int, and bigint to long.
                 case "int":
                 case "smallint":
                 case "integer":
-                case "bigint":
                     Type = typeof(int);
+                    Searchable = true;
+                    break;
+                case "bigint":
+                    Type = typeof(long);
                     Searchable = true;
                     break;
                 case "varchar2":

@@ -69,6 +69,37 @@ namespace CynoDor.Tests
         }
 
         [Fact]
+        public void TableFromDataTable_KeepsTimeOfDayWideIntegersAndBytes()
+        {
+            var name = NewName();
+            var dt = new DataTable(name);
+            dt.Columns.Add("id", typeof(int));
+            dt.Columns.Add("at", typeof(DateTime));
+            dt.Columns.Add("big", typeof(long));
+            dt.Columns.Add("data", typeof(byte[]));
+            dt.Rows.Add(1, new DateTime(2024, 5, 6, 7, 8, 9), 5000000000L, new byte[] { 1, 2 });
+            using (var db = new PgDatabase(Settings()))
+            {
+                db.CreateTableFromDatatableWithContent(dt, name);
+                try
+                {
+                    var row = db.GetDataTable(name).Rows[0];
+                    Assert.Equal(new DateTime(2024, 5, 6, 7, 8, 9), row["at"]);
+                    Assert.Equal(5000000000L, row["big"]);
+                    Assert.Equal(new byte[] { 1, 2 }, row["data"]);
+                    var columns = db.GetColumns(name).ToList();
+                    Assert.Equal(typeof(long), columns.Single(c => c.Name == "big").Type);
+                    // Columns equal by name are one in hash-based sets.
+                    Assert.Equal(4, columns.Concat(db.GetColumns(name)).Distinct().Count());
+                }
+                finally
+                {
+                    db.DropTable(name);
+                }
+            }
+        }
+
+        [Fact]
         public void Schema_ListsTablesColumnsAndTableInfo()
         {
             var name = NewName();
@@ -146,6 +177,50 @@ namespace CynoDor.Tests
                     dt.Rows.Add(2, "LINESTRING(0 0,1 1)");
                     Assert.True(db.UpdateDataTableGeom(dt));
                     Assert.Equal(new[] { "POINT(3 4)", "LINESTRING(0 0,1 1)" }, db.GetList($"SELECT ST_AsText(geom) FROM {db.HandleTableName(name)} ORDER BY id"));
+                }
+                finally
+                {
+                    db.DropTable(name);
+                }
+            }
+        }
+
+        [Fact]
+        public void UpdateDataTableGeom_FindsARowWhoseKeyWasEditedByItsOriginalKey()
+        {
+            var name = NewName();
+            using (var db = new PgDatabase(Settings()))
+            {
+                db.CreateTableFromDatatableWithContent(Persons(name), name);
+                try
+                {
+                    var dt = db.GetDataTableGeom(name, "");
+                    var row = dt.Rows.Find(1);
+                    row["id"] = 5;
+                    row["name"] = "Carl";
+                    Assert.True(db.UpdateDataTableGeom(dt));
+                    Assert.Equal("Carl", Scalar(db, $"SELECT name FROM {db.HandleTableName(name)} WHERE id = @id", 1));
+                }
+                finally
+                {
+                    db.DropTable(name);
+                }
+            }
+        }
+
+        [Fact]
+        public void Transaction_SchemaLookupLeavesTheConnectionFree()
+        {
+            var name = NewName();
+            using (var db = new PgDatabase(Settings()))
+            {
+                db.CreateTableFromDatatableWithContent(Persons(name), name);
+                try
+                {
+                    db.BeginTransaction();
+                    Assert.Equal(typeof(string).FullName, db.GetColumnDataType(name, "name"));
+                    Assert.Equal(2L, db.ExecuteScalar($"SELECT count(*) FROM {db.HandleTableName(name)}"));
+                    db.RollbackTransaction();
                 }
                 finally
                 {

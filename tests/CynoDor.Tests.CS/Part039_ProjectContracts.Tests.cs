@@ -5,6 +5,7 @@ using System.Data;
 using System.IO;
 using System.Linq;
 using System.Reflection;
+using CynoDor.Contracts.Developer;
 using CynoDor.Extensions;
 using CynoDor.Project.Contracts.Attributes;
 using CynoDor.Project.Contracts.Config;
@@ -97,6 +98,49 @@ namespace CynoDor.Tests
             Assert.Equal(ConfigVersion.Name, ConfigVersion.GetTabInfo().TableName);
         }
 
+        // Entries with spaces around the ';' are read past to the wanted item.
+        [Fact]
+        public void ConfigInfo_ItemsPaddedWithSpaces()
+        {
+            var controls = new DataTable();
+            controls.Columns.Add("Funktion", typeof(string));
+            var control = new ConfigControlInfo(controls.Rows.Add("Dock=Fill ; Typ=1 ; Width=20"));
+            Assert.Equal("20", control.GetFunktionItemValue(IGcfControlInfo.ItemNameEnum.Width));
+            var dialogs = new DataTable();
+            dialogs.Columns.Add("Report", typeof(string));
+            var dialog = new ConfigDialogInfo(dialogs.Rows.Add("Dpi=300 ; Values=1 ; Template=a.rpt"));
+            Assert.Equal("a.rpt", dialog.GetReportItemValue(IGcfDialogInfo.ReportItemType.Template));
+        }
+
+        // A version table of the older schema, without a Type column, takes its first version.
+        [Fact]
+        public void ConfigVersion_SetOnTableWithoutType()
+        {
+            var ds = new DataSet();
+            ds.Tables.Add(ConfigVersion.Name).Columns.Add(ConfigVersion.ColVersion, typeof(double));
+            ConfigVersion.SetVersion(2.5, "Kanal", ds);
+            Assert.Equal(2.5, ConfigVersion.GetVersion(ds, "Kanal"));
+        }
+
+        // A setting kept in MetaData reaches the stored string, beside the settings already there.
+        [Fact]
+        public void DatabasePath_SettingStoredInMetaData()
+        {
+            var db = new DatabasePath { MetaData = "Direct=True" };
+            db.Port = 5433;
+            var stored = new DatabasePath { MetaData = db.MetaData };
+            Assert.Equal(5433, stored.Port);
+            Assert.True(stored.Direct);
+        }
+
+        // A file path with only a local folder finds the file there.
+        [Fact]
+        public void FilePath_LocalFolderOnly()
+        {
+            File.WriteAllText(Path.Combine(_dir, "a.mbx"), "");
+            Assert.Equal(Path.Combine(_dir, "a.mbx"), new FilePath { LocalPath = _dir }.GetFullName("a.mbx"));
+        }
+
         [Fact]
         public void AppSettings_LoadSaveCurrentConfig()
         {
@@ -159,6 +203,18 @@ namespace CynoDor.Tests
             Assert.Equal(MetaDataTable.Table, table.MetaDataTable);
             Assert.Equal(nameof(TableMetaData), table.Description);
             Assert.Equal("≠", ComparisonType.NotEquals.GetEnumAttribute<ToolTipAttribute>().Description);
+        }
+
+        // --- DateDifferential (018_CynoDor/src/DateDifferential.cs) ---
+
+        [Theory]
+        [InlineData(DateDifferential.DateDifferentialType.Ascending)]
+        [InlineData(DateDifferential.DateDifferentialType.Descending)]
+        public void DateDifferential_CreateDifferentialGivesTheTypeAskedFor(DateDifferential.DateDifferentialType type)
+        {
+            var diff = DateDifferential.CreateDifferential(0, 0, 0, 1, 0, 0, 2, 0, 0, 0, 0, type, DateDifferential.DetailType.Days, new DateTime(2020, 3, 10));
+            Assert.Equal(type, diff.Type);
+            Assert.Equal(new int?[] { 1, 2 }, new[] { diff.Years, diff.Days });
         }
     }
 }

@@ -72,6 +72,20 @@ namespace CynoDor.Tests
         }
 
         [Fact]
+        public void Zip_CheckPasswordAndStreamOfAFolder()
+        {
+            Directory.CreateDirectory(F("dir"));
+            File.WriteAllText(F("dir/a.txt"), "Hallo");
+            var files = new Zip.Entry4ZipCollection();
+            files.AddDirectory(F("dir"), "dir");                                   // the folder entry comes first
+            Zip.Create(files, F("d.zip"), "geheim", true);
+            Assert.True(Zip.CheckPassword(F("d.zip"), "geheim"));
+            Assert.False(Zip.CheckPassword(F("d.zip"), "falsch"));
+            using (var ms = Zip.ExtractAsStream(F("d.zip"), "dir/a.txt", "geheim"))
+                Assert.Equal("Hallo", new StreamReader(ms).ReadToEnd());
+        }
+
+        [Fact]
         public void Zip_CreateWithPasswordAndExtract()
         {
             File.WriteAllText(F("a.txt"), "Hallo");
@@ -95,6 +109,21 @@ namespace CynoDor.Tests
             Zip.Create(new List<FileInfo> { new FileInfo(F("a.txt")) }, F("plain.zip"), true);
             Zip.Extract(F("plain.zip"), F("out"));
             Assert.Equal("Hallo", File.ReadAllText(F("out/a.txt")));
+        }
+
+        [Fact]
+        public void Xlsx_LoadDatesAndNumberFormats()
+        {
+            var table = new DataTable("Daten");
+            table.Columns.Add("Betrag", typeof(double)).ExtendedProperties["Pattern"] = "#,##0.00";
+            table.Columns.Add("Datum", typeof(DateTime));
+            table.Rows.Add(1234.5, new DateTime(2024, 5, 17));
+            Assert.True(Xlsx.SaveAsXlsx(F("t.xlsx"), table, true, false));
+
+            // the sheet holds the date as a number; the table's DateTime column gets the date
+            Assert.Equal(new DateTime(2024, 5, 17), Xlsx.LoadFromXlsx(F("t.xlsx"), table.Clone(), false).Rows[0]["Datum"]);
+            // #,##0.00 (built-in format 4) is no date format
+            Assert.Equal(typeof(string), Xlsx.LoadFromXlsx(F("t.xlsx"), null, false).Columns[0].DataType);
         }
 
         [Fact]
@@ -124,6 +153,21 @@ namespace CynoDor.Tests
         }
 
         [Fact]
+        public void Xlsx_TablesWithoutNameOrWithTheSameNameGetTheirOwnSheets()
+        {
+            var table = new DataTable();
+            table.Columns.Add("Id", typeof(int));
+            table.Rows.Add(1);
+            Assert.True(Xlsx.SaveAsXlsx(F("s.xlsx"), table, Xlsx.WritingType.Append));
+            Assert.True(Xlsx.SaveAsXlsx(F("s.xlsx"), table, Xlsx.WritingType.Append));
+            table.TableName = new string('K', 31);                                 // the longest sheet name
+            Assert.True(Xlsx.SaveAsXlsx(F("s.xlsx"), table, Xlsx.WritingType.Append));
+            Assert.True(Xlsx.SaveAsXlsx(F("s.xlsx"), table, Xlsx.WritingType.Append));
+            using (var package = new OfficeOpenXml.ExcelPackage(new FileInfo(F("s.xlsx"))))
+                Assert.Equal(new[] { "Sheet", "Sheet (2)", table.TableName, new string('K', 27) + " (2)" }, package.Workbook.Worksheets.Select(w => w.Name));
+        }
+
+        [Fact]
         public void InOut_FileTools()
         {
             Assert.True(InOut.CreateDirectory(F("neu/unter")));
@@ -138,6 +182,18 @@ namespace CynoDor.Tests
             Assert.False(InOut.FileDelete(F("neu/b.txt")));
             File.WriteAllText(F("r.txt"), "");
             Assert.Equal(F("r (1).txt"), InOut.GetNextFreeFilename(F("r"), "txt", false));
+        }
+
+        [Fact]
+        public void InOut_StaleLockFileAndRelativePath()
+        {
+            File.WriteAllText(F("app.lock"), "left by a crashed run");
+            using (var mode = new InOut.ExclusiveMode())
+                Assert.True(mode.Lock(F("app.lock"), "gesperrt"));
+
+            Assert.Equal(@"Maps\a.tab", InOut.GetRelativePath(@"C:\Data\Maps\a.tab", @"C:\Data"));
+            Assert.Equal(@"C:\Data2\a.tab", InOut.GetRelativePath(@"C:\Data2\a.tab", @"C:\Data"));   // a sibling folder
+            Assert.Equal(@"C:\Data", InOut.GetRelativePath(@"C:\Data", @"C:\Data"));
         }
 
         [Theory]
@@ -214,6 +270,14 @@ namespace CynoDor.Tests
             string enc = Security.Encrypt("Passwort", "schluessel");
             Assert.NotEqual("Passwort", enc);
             Assert.Equal("Passwort", Security.Decrypt(enc, "schluessel"));
+        }
+
+        [Fact]
+        public void Regexp_IsInteger()
+        {
+            Assert.True(Regexp.IsInteger("-12"));
+            Assert.False(Regexp.IsInteger("-"));
+            Assert.False(Regexp.IsInteger("1-2"));
         }
     }
 }

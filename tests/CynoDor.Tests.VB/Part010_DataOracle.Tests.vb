@@ -20,6 +20,7 @@ Public Class Part010_DataOracleTests
     Assert.Contains("User Id=/", osLogin)
     Assert.Contains("Server=tns_alias", osLogin)
     Assert.DoesNotContain("Password", osLogin)
+    Assert.Contains("Server=tns_alias", New OraSettings("tns_alias").OracleConnectionDirect.ConnectionString)
   End Sub
 
   <Theory>
@@ -52,6 +53,8 @@ Public Class Part010_DataOracleTests
     Assert.Equal("CREATE TABLE GIS.T (" & vbLf & vbTab & "ID NUMBER(10) NOT NULL," & vbLf & vbTab & "NAME VARCHAR2(50)," & vbLf & vbTab & "BETRAG NUMBER(12, 2)" & vbLf &
                  ", CONSTRAINT T_PK PRIMARY KEY (ID) ENABLE" & vbLf & ")",
                  OraTableCreator.GetCreateSql("T", "GIS", schema, {}))
+    ' A text column's schema row has no precision or scale.
+    Assert.Equal("VARCHAR2(20)", OraTableCreator.SqlGetType(schema.Rows.Add("TEXT", GetType(String).FullName, 20, DBNull.Value, DBNull.Value, False, True)))
   End Sub
 
   <Fact>
@@ -63,6 +66,11 @@ Public Class Part010_DataOracleTests
     dt.PrimaryKey = {dt.Columns("ID")}
     Dim sql = OraTableCreator.GetCreateFromDataTableSql("T", "GIS", dt)
     Assert.Equal("CREATE TABLE GIS.T (" & Environment.NewLine & "ID NUMBER(19)," & vbLf & "AKTIV Number (1)," & vbLf & "UID RAW(16)" & Environment.NewLine & ", CONSTRAINT T_PK PRIMARY KEY (ID) ENABLE)", sql)
+  End Sub
+
+  <Fact>
+  Public Sub Column_EqualByName_OneInHashSet()
+    Assert.Single(New HashSet(Of OraColumn) From {New OraColumn("ID"), New OraColumn("ID")})
   End Sub
 
   <Fact>

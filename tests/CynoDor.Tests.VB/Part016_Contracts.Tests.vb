@@ -75,6 +75,9 @@ Public Class Part016_ContractsTests
         Assert.Same(customer, cfg.GetComponentByDbVersionPrefix(customer.GetDbVersionKey("1.2").ToLower()))
         ' RibbonSdk's empty prefix takes every key no other prefix starts.
         Assert.Equal("RibbonSdk", cfg.GetComponentByDbVersionPrefix("Fremd 1.0").Name)
+        ' A component read without a prefix is passed over.
+        cfg.Components.Insert(0, New ComponentConfig With {.Name = "OhnePrefix"})
+        Assert.Same(customer, cfg.GetComponentByDbVersionPrefix("CustUpdate 1.2"))
         Assert.Throws(Of NullReferenceException)(Function() cfg.GetFolder("Fehlt"))
     End Sub
 
@@ -121,6 +124,22 @@ Public Class Part016_ContractsTests
         Assert.Equal(1, col.Count)
         Assert.Throws(Of KeyNotFoundException)(Function() col.Remove("a"))
         Assert.Equal("Add,Add,Replace,Remove", String.Join(",", actions))
+    End Sub
+
+    <Fact>
+    Public Sub ObservableKeyCollection_IndexAndForEachGoByListOrder()
+        Dim col As New ObservableKeyCollection(Of String, Item)()
+        For Each k In {"a", "b", "c"}
+            col.Add(New Item(k))
+        Next
+        col.Remove("a")
+        col.Add(New Item("d"))
+        Dim keys As New List(Of String)
+        For Each it As Item In col
+            keys.Add(it.Key)
+        Next
+        Assert.Equal("b,c,d", String.Join(",", keys))
+        Assert.Equal("d", col(2).Key)
     End Sub
 
     <Theory>

@@ -50,6 +50,18 @@ Public Class Part032_Gis
     End Sub
 
     <Fact>
+    Public Sub Mapper_SelectableLayers_NamesTheLayersThatCanBeSelected()
+        Dim app = ComMapInfo()
+        With StandInMapInfo.EvalValues
+            .Add("MapperInfo(5,9)", "2")
+            .Add("LayerInfo(5,1,1) & "";"" & LayerInfo(5,2,1)", "Flur;Wege")
+            .Add("LayerInfo(5, 1, 3)", "F")
+            .Add("LayerInfo(5, 2, 3)", "T")
+        End With
+        Assert.Equal({"Wege"}, app.Map(5).SelectableLayers)
+    End Sub
+
+    <Fact>
     Public Sub Application_InitMenu_SetsTheMenuStringOfTheMapBasicApplication()
         Dim app = ComMapInfo()
         Dim mbApp As New Global.MapInfo.StandInMBApplication With {.FullName = "CynoDor.mbx"}
@@ -141,6 +153,20 @@ Public Class Part032_Gis
         Assert.Equal("Schacht", data.Selection.BaseTableName)
         Assert.Equal("Query3", data.Selection.Name)
         Assert.Equal(4, data.Selection.RowCount)
+    End Sub
+
+    <Fact>
+    Public Sub Data_CreateTempTableByCircle_SendsItsNumbersWithAPointInAPointCulture()
+        ComMapInfo()
+        Dim data As New CynoDor.Gis.MapInfo.Data()
+        Dim culture = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-US")
+        Try
+            data.CreateTempTableByCircle("Schacht", "tmpKreis", 3500000.5, 5700000.25, 2.5)
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = culture
+        End Try
+        Assert.Contains("Do: dim TmpDotNetPoint as object  Set Distance Units ""m"" TmpDotNetPoint=CreateCircle(3500000.5,5700000.25,2.5)", Sent())
     End Sub
 
     Private Shared Function Env(name As String, value As String) As String
@@ -363,6 +389,22 @@ Set Legend
     End Sub
 
     <Fact>
+    Public Sub WorkspaceExporter_AFailedExportGivesNothingNotTheFileOfAnOlderOne()
+        Dim app = ComMapInfo()
+        StandInMapInfo.EvalValues.Add("FrontWindow()", "102")
+        StandInMapInfo.EvalValues.Add("windowinfo(FrontWindow(), 3)", "1")
+        Dim worFile = Path.Combine(Project.Contracts.Globals.Info.TempPath, "tmpMapWindow.wor")
+        Directory.CreateDirectory(Path.GetDirectoryName(worFile))
+        File.WriteAllText(worFile, "Map From Alt")
+        ' MapInfo cannot tell its windows, so the project window is not found and nothing is exported.
+        Try
+            Assert.Null(CynoDor.Gis.MapInfo.MiWorkspaceExporter.ExportWorkspace(app))
+        Finally
+            File.Delete(worFile)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub MetaData_ReadsChangesAndWritesTheMetadataBlockOfATabFile()
         Dim nl = Environment.NewLine
         Dim definition = $"!table{nl}!version 300{nl}!charset WindowsLatin1{nl}{nl}Definition Table{nl}  Type NATIVE Charset ""WindowsLatin1""{nl}  Fields 1{nl}    Name Char (20) ;"
@@ -392,6 +434,22 @@ Set Legend
     End Sub
 
     <Fact>
+    Public Sub MetaData_UpdateWritesTheTabFileOfMapInfoBackAsItWas()
+        ' MapInfo writes a "ReadOnly" line before the block; each Update writes it once, on its own line.
+        Dim nl = Environment.NewLine
+        Dim tab = $"!table{nl}!version 300{nl}{nl}Definition Table{nl}  Fields 1{nl}    Name Char (20) ;{nl}ReadOnly{nl}begin_metadata{nl}""\IsReadOnly"" = ""FALSE""{nl}end_metadata{nl}"
+        Dim tabFile = Path.Combine(Path.GetTempPath(), $"t032_{Guid.NewGuid():N}.TAB")
+        File.WriteAllText(tabFile, tab, Text.Encoding.GetEncoding(1252))
+        Try
+            Assert.True(New CynoDor.Gis.MI.MetaData(tabFile).Update())
+            Assert.True(New CynoDor.Gis.MI.MetaData(tabFile).Update())
+            Assert.Equal(tab, File.ReadAllText(tabFile, Text.Encoding.GetEncoding(1252)))
+        Finally
+            File.Delete(tabFile)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub TableManager_ResolvesTempTablesOfTempTablesToTheirBaseTable()
         ComMapInfo()
         Dim mix As New CynoDor.Gis.Mix.Data(New CynoDor.Gis.MapInfo.Data(), "s032")
@@ -404,6 +462,15 @@ Set Legend
         Assert.Equal("Schacht", mix.TableManager.GetBaseTable("TMPERSTER", True).Name)
         Assert.Equal("Schacht", mix.TableManager.GetBaseTable("tmpTief").Name)
         Assert.Throws(Of CynoDor.Shared.Error.WarningException)(Function() mix.TableManager.GetBaseTable("tmpErster"))
+    End Sub
+
+    <Fact>
+    Public Sub TableManager_GetBaseTable_GivesTheDatabaseTableOfItsBaseName()
+        ' As Mix registers a database table that MapInfo opened under another name.
+        Dim gis = PgGis()
+        Dim name = "t032h" & Guid.NewGuid().ToString("N").Substring(0, 6)
+        gis.TableManager.AddBaseTable(New TableManager.TableInfo With {.Name = name.ToUpper(), .BaseName = name, .Schema = "public", .DataGis = gis})
+        Assert.Equal(name, gis.TableManager.GetBaseTable(name.ToUpper()).UserTableName)
     End Sub
 
     <Fact>
@@ -425,6 +492,15 @@ Set Legend
         sm.AddModifiedTable("Schacht")
         sm.AddModifiedTables(New List(Of String) From {"Schacht", "Haltung"})
         Assert.Equal({"Schacht", "Haltung"}, sm.GetModifiedTableNames())
+    End Sub
+
+    <Fact>
+    Public Sub SelectionManager_RemovingTheSecondSelectionTableKeepsTheFirstForItsBaseTable()
+        Dim sm As New SelectionManager()
+        sm.Add("selA", "Schacht")
+        sm.Add("selB", "Schacht")
+        sm.Remove("selB")
+        Assert.Equal("selA", sm.GetTempTableName("Schacht"))
     End Sub
 
     <Fact>

@@ -106,6 +106,16 @@ Public Class Part041_ManagementDataTests
     End If
   End Sub
 
+  ''' <summary>A setting kept in MetaData reaches the stored string, beside the settings already there.</summary>
+  <Fact>
+  Public Sub DatabasePath_SettingStoredInMetaData()
+    Dim dbPath As New DatabasePath With {.MetaData = "Direct=True"}
+    dbPath.Port = 5433
+    Dim stored As New DatabasePath With {.MetaData = dbPath.MetaData}
+    Assert.Equal(5433, stored.Port)
+    Assert.True(stored.Direct)
+  End Sub
+
   <Fact>
   Public Sub MITabFileInfo_ReadsColumnsTypeAndMappability()
     Dim dir = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "p041_" & Guid.NewGuid().ToString("N"))).FullName
@@ -207,6 +217,17 @@ Public Class Part041_ManagementDataTests
     Assert.Equal(0L, empty.Id)
     Assert.Equal("", empty.Titel)
     Assert.False(empty.HauptDialog)
+  End Sub
+
+  ''' <summary>Entries with spaces around the ';' are read past to the wanted item.</summary>
+  <Fact>
+  Public Sub GcfInfo_ItemsPaddedWithSpaces()
+    Dim dt As New DataTable("Control")
+    dt.Columns.Add("Funktion", GetType(String))
+    dt.Columns.Add("Report", GetType(String))
+    Dim row = dt.Rows.Add("Dock=Fill ; Typ=1 ; Width=20", "Dpi=300 ; Values=1 ; Template=a.rpt")
+    Assert.Equal("20", New Config.GcfControlInfo(row).GetFunktionItemValue(CynoDor.Contracts.Developer.IGcfControlInfo.ItemNameEnum.Width))
+    Assert.Equal("a.rpt", New Config.GcfDialogInfo(row).GetReportItemValue(CynoDor.Contracts.Developer.IGcfDialogInfo.ReportItemType.Template))
   End Sub
 
   ''' <summary>The relationships the navigation properties name are declared: setting one end fills the other.</summary>

@@ -53,6 +53,16 @@ Public Class Part048_CynoDorTests
         Assert.Equal("fehlt", again.GetString("Allgemein", "Unbekannt", "fehlt"))
     End Sub
 
+    <Fact>
+    Public Sub INI_AfterANewFileNameReadsAndWritesTheNewFile()
+        Dim ini As New INI(Path.Combine(_dir, "Alt.ini"))
+        ini.WriteString("Allgemein", "Wert", "alt")
+        ini.FileName = Path.Combine(_dir, "Neu.ini")
+        Assert.Equal("fehlt", ini.GetString("Allgemein", "Wert", "fehlt"))
+        ini.WriteString("Allgemein", "Wert", "neu")
+        Assert.Equal("alt", New INI(Path.Combine(_dir, "Alt.ini")).GetString("Allgemein", "Wert", ""))
+    End Sub
+
     <Theory>
     <InlineData("abc")>
     <InlineData("einSehrLangerSchluessel")>
@@ -110,5 +120,14 @@ Public Class Part048_CynoDorTests
         a.Remove()
         Assert.Equal(2, c.Count)
         Assert.Same(b, c.NextElement)
+    End Sub
+
+    <Fact>
+    Public Sub Tools_RelativePathOfASiblingFolderAndIntegerText()
+        Assert.Equal("a.tab", InOut.GetRelativePath("/daten/a.tab", "/daten"))
+        Assert.Equal("/daten2/a.tab", InOut.GetRelativePath("/daten2/a.tab", "/daten"))
+        Assert.True(RegExp.IsInteger("-12"))
+        Assert.False(RegExp.IsInteger("-"))
+        Assert.False(RegExp.IsInteger("1-2"))
     End Sub
 End Class

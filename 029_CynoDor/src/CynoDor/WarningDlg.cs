@@ -302,6 +302,11 @@ namespace CynoDor
                     TxtMessage.Visible = true;
                     TxtMessage.Text = value;
                 }
+                else
+                {
+                    LblMessage.Visible = true;
+                    TxtMessage.Visible = false;
+                }
             }
         }
 
@@ -435,6 +440,7 @@ namespace CynoDor
             CmdRight.TabIndex = 2;
             //CmdMiddle
             CmdMiddle.AutoSize = true;
+            CmdMiddle.DialogResult = DialogResult.OK;
             CmdMiddle.Location = new Point(262, 5);
             CmdMiddle.Margin = new Padding(0);
             CmdMiddle.Name = "CmdMiddle";
@@ -624,6 +630,7 @@ namespace CynoDor
 
             // This runs on hide as well as on show.
             CmdMiddle.Focus();
+            base.OnVisibleChanged(e);
         }
     }
 }

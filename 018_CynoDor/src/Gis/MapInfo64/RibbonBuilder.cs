@@ -1026,10 +1026,10 @@ namespace CynoDor.Gis.MapInfo64
                             Tag = new List<string>{cmbBox.Name, 
                                 control.Calling, 
                                 control.CallingParameters},
-                            Content = new Image()
+                            Content = !string.IsNullOrEmpty(control.SmallIconName) ? new Image()
                             {
                                 Source = new BitmapImage(GetUri(control.SmallIconName, control.IconDLL))
-                            },
+                            } : null,
                             Margin = new Thickness(0),
                             Height = cmbBox.Height,
                             BorderThickness = new Thickness(0),
@@ -2880,7 +2880,7 @@ namespace CynoDor.Gis.MapInfo64
                     var miContextMenu = MapInfoApplication.ContextMenus.GetContextMenu(menuId);
                     if (miContextMenu != null)
                     {
-                        foreach (var ctrl in menu.Controls)
+                        foreach (var ctrl in menu.Controls ?? new List<Control>())
                         {
                             RemoveRibbonControl(ctrl, miContextMenu.Controls);
                         }
@@ -3740,8 +3740,11 @@ namespace CynoDor.Gis.MapInfo64
             if (TableOpen
                 .Any(t => !string.IsNullOrEmpty(t.Alias) && t.Alias.IsEqual(e.TableAlias)) == false)
             {
-                TableOpen.Add(
-                    MapInfoApplication.Catalog.Tables.FirstOrDefault(t => t.Alias.IsEqual(e.TableAlias)));
+                var openedTable = MapInfoApplication.Catalog.Tables.FirstOrDefault(t => t.Alias.IsEqual(e.TableAlias));
+                if (openedTable != null)
+                {
+                    TableOpen.Add(openedTable);
+                }
             }
 
             PrintRequirements();
@@ -3905,16 +3908,17 @@ namespace CynoDor.Gis.MapInfo64
                 EditableLayer = null;
                 var windowId = e.WindowId;
 
-                string layerCountString = MapInfoApplication.EvalMapBasicCommand(string.Format("mapperinfo({0},10)", windowId));
+                string layerCountString = MapInfoApplication.EvalMapBasicCommand(string.Format("mapperinfo({0},9)", windowId));
                 short layerCount;
                 if (!short.TryParse(layerCountString, out layerCount))
                 {
                     return;
                 }
 
-                // Layer indices run from 0 up to and including the reported count; each layer name
-                // joins the front map list, and the last layer answering "T" becomes the editable
-                // layer.
+                // Layer indices run from 0 up to and including the reported count; the front map
+                // list is cleared and then holds each layer name of this map, and the last layer
+                // answering "T" becomes the editable layer.
+                TableOpenInFrontMapper.Clear();
                 for (int i = 0; i <= layerCount; i++)
                 {
                     string layerNameString = MapInfoApplication.EvalMapBasicCommand(string.Format("layerinfo({0},{1},1)", windowId, i));
