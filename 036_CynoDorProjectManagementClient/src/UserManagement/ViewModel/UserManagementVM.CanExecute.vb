@@ -5,7 +5,7 @@ Imports BaseTreeViewItem = CynoDor.Project.Management.Client.ViewModel.BaseTreeV
 Namespace UserManagement.ViewModel
 
   ''' <summary>
-  ''' The can-execute rules of the commands in UserManagementVM.7.vb and removing a group right.
+  ''' The can-execute rules of the commands in UserManagementVM.PropertiesAndCommands.vb and removing a group right.
   ''' </summary>
   Partial Public Class UserManagementVM
 

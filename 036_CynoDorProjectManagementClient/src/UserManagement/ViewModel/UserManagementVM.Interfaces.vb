@@ -15,7 +15,7 @@ Partial Public Class UserManagementVM
 
 #Region "Interfaces"
 
-    ' Interfaces: the notifying property stands in UserManagementVM.7.vb.
+    ' Interfaces: the notifying property stands in UserManagementVM.PropertiesAndCommands.vb.
 
 #End Region
 

@@ -23,7 +23,7 @@ Namespace UserManagement.ViewModel
         Implements CynoDor.SharedUI.DragDrop.IDropTarget
 
 #Region "Properties"
-        ' SelectedTreeViewItem: the full property with its setter stands in UserManagementVM.5.vb.
+        ' SelectedTreeViewItem: the full property with its setter stands in UserManagementVM.DataAndSelection.vb.
         Public Property IsUsergroupSelected As Boolean
             Get
                 Return _isUsergroupSelected
