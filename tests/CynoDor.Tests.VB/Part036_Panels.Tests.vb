@@ -7,7 +7,7 @@ Imports XmlModel = CynoDor.Project.Management.Client.ImExport.Xml
 Imports StandInMapInfo = MapInfo.Application
 
 ''' <summary>
-''' 036 CynoDor.Management panels [F9]. Mono has no WPF: every view model and tree item of the panels
+''' 036 CynoDor.Management panels. Mono has no WPF: every view model and tree item of the panels
 ''' stands on SharedUI's ViewModelBase (a Brush field) and does not load here; groups, users, paths,
 ''' macros, archiving and the PDF reports read and write the SQL Server management database (EF).
 ''' What runs here is the import/export package: a group's XML tree written into a .geozip (with and
