@@ -16,15 +16,15 @@ Public Class ProgressControl
     ''' </summary>
     Public Shared ReadOnly MaximumProperty As DependencyProperty =
         DependencyProperty.Register("Maximum", GetType(Integer), GetType(ProgressControl),
-            New PropertyMetadata(CType(0, Integer), New PropertyChangedCallback(AddressOf OnMaximumChanged)))
+            New PropertyMetadata(0, New PropertyChangedCallback(AddressOf OnMaximumChanged)))
 
     Public Shared ReadOnly ValueProperty As DependencyProperty =
         DependencyProperty.Register("Value", GetType(Integer), GetType(ProgressControl),
-            New PropertyMetadata(CType(0, Integer), New PropertyChangedCallback(AddressOf OnValueChanged)))
+            New PropertyMetadata(0, New PropertyChangedCallback(AddressOf OnValueChanged)))
 
     Public Shared ReadOnly ValueStyleProperty As DependencyProperty =
         DependencyProperty.Register("ValueStyle", GetType(ProgressValueStyle), GetType(ProgressControl),
-            New PropertyMetadata(CType(ProgressValueStyle.None, ProgressValueStyle), New PropertyChangedCallback(AddressOf OnValueStyleChanged)))
+            New PropertyMetadata(ProgressValueStyle.None, New PropertyChangedCallback(AddressOf OnValueStyleChanged)))
 
     Private _viewModel As ProgressControlModel
 
