@@ -836,7 +836,7 @@ Public Class OraDatabase
 
 		Try
 			con = OpenConnection()
-			Dim tc = New OraTableCreator With {.Connection = CType(con, OracleConnection),
+			Dim tc = New OraTableCreator With {.Connection = con,
 																				 .DestinationTableName = tableName,
 																				 .DestinationTableSchema = tableSchema}
 			' The return value reflects only the table creation. Row loading below reports
