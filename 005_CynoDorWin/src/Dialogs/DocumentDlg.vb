@@ -252,8 +252,7 @@ Public Class DocumentDLG
                 Dim strLen As Integer
                 Dim kk As Integer
                 If i = 1 Then
-                    Dim u As Integer = myFileCaptions.Length
-                    For r As Integer = 1 To u
+                    For r As Integer = 1 To myFileCaptions.Length
                         kk = CInt(_graphics.MeasureString(myFileCaptions(r - 1), lblFile.Font).Width)
                         If kk > strLen Then
                             strLen = kk
@@ -317,8 +316,7 @@ Public Class DocumentDLG
         Dim z As Integer = 2
         'initialize text box and label for other columns (caption)
 
-        Dim u2 As Integer = columnCount
-        For i = 2 To u2
+        For i = 2 To columnCount
             ' The GIS key column is never shown. Its name is compared without regard to case.
             If _docData.DTTableView.Table.Columns(i).ColumnName.ToLower() <> _gisKeyColName.ToLower() _
             AndAlso Not _protectedColumns.Contains(_docData.DTTableView.Table.Columns(i).ColumnName.ToString()) Then
@@ -664,8 +662,7 @@ Public Class DocumentDLG
     ''' and bypass the handler. Any other type does nothing.
     ''' </summary>
     Private Sub StartThread()
-        Dim n As FileTypeProps.Type = _doc.Typ
-        Select Case n
+        Select Case _doc.Typ
             Case FileTypeProps.Type.File
                 ExecuteNewThread()
             Case FileTypeProps.Type.Folder, FileTypeProps.Type.Hyperlink
