@@ -158,8 +158,7 @@ Public Class ReportDLG
                     Dim idx As String = row("IndexFeld").ToString
                     ' For table Tiere and field Nummer this gives CREATE INDEX [ix_Nummer] ON
                     ' [Tiere] ([Nummer]). Any exception ends the remaining rows without notice.
-                    Dim tmpSql As String = String.Format(sql, "ix_" & idx, tab, idx)
-                    db.ExecuteNonQuery(tmpSql)
+                    db.ExecuteNonQuery(String.Format(sql, "ix_" & idx, tab, idx))
                 Next
             End If
 
@@ -299,8 +298,7 @@ Public Class ReportDLG
         Dim ci As New ConnectionInfo
         ' Example: "dsn=Hof;uid=admin;dsq=Betrieb" gives ServerName "Hof", UserID "admin" and
         ' DatabaseName "Betrieb". Keys are case-insensitive, and unknown pairs are ignored.
-        Dim dbNameTmp As String() = dbName.Split(";"c)
-        For Each s As String In dbNameTmp
+        For Each s As String In dbName.Split(";"c)
             s = s.Trim
             If s.ToLower.StartsWith("dsn=") Then
                 ci.ServerName = s.Substring(4).Trim
