@@ -41,8 +41,7 @@ Partial Class Application
 
                     If e.Args.Length > (i + 1) Then
 
-                        Dim u As String = e.Args(i + 1)
-                        Dim loginUser As User = Globals.AppInfo.ProjektManagementDataStoreBL.GetUser(u)
+                        Dim loginUser As User = Globals.AppInfo.ProjektManagementDataStoreBL.GetUser(e.Args(i + 1))
 
                         If loginUser.IsNotNull AndAlso loginUser.Admin AndAlso Globals.AppInfo.ProjektManagementDataStoreBL.CanUpdate(loginUser.Name) Then ' Falls ein admin Aktualisierung aufruft ---> Nur wenn Sperre vorhanden ist
                             Globals.AppInfo.User = loginUser
