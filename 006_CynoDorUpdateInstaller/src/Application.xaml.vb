@@ -68,8 +68,7 @@ Partial Class Application
 
             Catch ex As Exception
 
-                Dim newEx As Exception = New Exception("Fehler beim Aufruf des Installers.", ex)
-                Globals.AppInfo.Message.Show(newEx)
+                Globals.AppInfo.Message.Show(New Exception("Fehler beim Aufruf des Installers.", ex))
 
                 Me.Shutdown()
 
