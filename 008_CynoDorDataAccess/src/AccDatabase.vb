@@ -643,8 +643,7 @@ Public Class AccDatabase
     Public Const UG_INDEX As String = "CONSTRAINT [Index1] PRIMARY KEY ([MAPINFO_ID])"
 
     Public Sub AlterColumn(tableName As String, columnInfo As IColumnInfo, Optional schema As String = "") Implements IDatabase.AlterColumn
-        Dim s As String = $"ALTER TABLE [{tableName}] ALTER COLUMN {GetColumnCommand(columnInfo)}"
-        ExecuteNonQuery(s)
+        ExecuteNonQuery($"ALTER TABLE [{tableName}] ALTER COLUMN {GetColumnCommand(columnInfo)}")
     End Sub
 
     Public Sub CreateDataBase(dataBaseName As String) Implements IDatabase.CreateDataBase
