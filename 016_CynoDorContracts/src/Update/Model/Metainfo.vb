@@ -14,8 +14,7 @@ Namespace Update.Model
       Dim stream As FileStream = Nothing
       Try
         stream = New FileStream(filename, FileMode.Open, FileAccess.Read)
-        Dim Serializer As XmlSerializer = _serializer.Value
-        Return CType(Serializer.Deserialize(stream), Metainfo)
+        Return CType(_serializer.Value.Deserialize(stream), Metainfo)
       Finally
         If Not IsNothing(stream) Then stream.Close()
       End Try
@@ -27,8 +26,7 @@ Namespace Update.Model
         ' FileMode.Create overwrites an existing file, so earlier content is lost even if
         ' serialization later fails.
         stream = New FileStream(filename, FileMode.Create, FileAccess.Write)
-        Dim Serializer As XmlSerializer = _serializer.Value
-        Serializer.Serialize(stream, info)
+        _serializer.Value.Serialize(stream, info)
         stream.Flush()
       Finally
         If Not IsNothing(stream) Then stream.Close()

@@ -16,8 +16,7 @@ Namespace Update.Model
       Try
         stream = New FileStream(filename, FileMode.Open, FileAccess.Read)
         ' The stream is closed in Finally even when deserialization throws.
-        Dim Serializer As XmlSerializer = _serializer.Value
-        Return CType(Serializer.Deserialize(stream), VersionInfo)
+        Return CType(_serializer.Value.Deserialize(stream), VersionInfo)
       Finally
         If Not IsNothing(stream) Then stream.Close()
       End Try
@@ -28,8 +27,7 @@ Namespace Update.Model
       Try
         ' FileMode.Create overwrites any existing file at this path.
         stream = New FileStream(filename, FileMode.Create, FileAccess.Write)
-        Dim Serializer As XmlSerializer = _serializer.Value
-        Serializer.Serialize(stream, info)
+        _serializer.Value.Serialize(stream, info)
         stream.Flush()
       Finally
         If Not IsNothing(stream) Then stream.Close()
