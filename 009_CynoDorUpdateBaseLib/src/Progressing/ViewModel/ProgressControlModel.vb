@@ -76,8 +76,7 @@ Public Class ProgressControlModel
     ElseIf ValueStyle = ProgressValueStyle.Percentage Then
       ' Example: Value 37, Maximum 80 gives 46.25, shown as "46 %". Flooring reaches 100 % only
       ' when Value reaches Maximum.
-      Dim store As Double = Value / Maximum * 100
-      Dim percentValue As Integer = CInt(Math.Floor(store))
+      Dim percentValue As Integer = CInt(Math.Floor(Value / Maximum * 100))
       ValueText = percentValue.ToString + " %"
     Else
       ValueText = String.Empty
