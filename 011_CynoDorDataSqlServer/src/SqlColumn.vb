@@ -72,8 +72,7 @@ Public Class SqlColumn
     ' TryCast leaves other as Nothing for any IColumn that is not a SqlColumn, so such objects
     ' never compare equal here.
     Dim other As IColumn = TryCast(obj, SqlColumn)
-    Dim res = other.IsNotNull()
-    Return res AndAlso Equals(other)
+    Return other.IsNotNull() AndAlso Equals(other)
   End Function
   Public Overrides Function GetHashCode() As Integer
     Return If(Name, "").GetHashCode
