@@ -631,8 +631,7 @@ Public Class AccDatabase
 
     Public Sub AddColumn(tableName As String, columnInfo As IColumnInfo, Optional schema As String = "") Implements IDatabase.AddColumn
         ' The schema argument is not used; the column definition comes from GetColumnCommand.
-        Dim s As String = $"ALTER TABLE [{tableName}] ADD COLUMN {GetColumnCommand(columnInfo)}"
-        ExecuteNonQuery(s)
+        ExecuteNonQuery($"ALTER TABLE [{tableName}] ADD COLUMN {GetColumnCommand(columnInfo)}")
     End Sub
 
     ''' <summary>
