@@ -438,18 +438,15 @@ namespace CynoDor.Data.SQLite
 								// below; every other code leaves both at 0.
 								switch (val)
 								{
-									//FdoDataType.dtDouble:
-									case 6:
+									case (int)Contracts.FdoDataType.dtDouble:
 										dataTypeLength = reader.GetInt32("fdo_data_precision");
 										dataTypeDecimalplaces = 0;
 										break;
-									//FdoDataType.dtDecimal:
-									case 3:
+									case (int)Contracts.FdoDataType.dtDecimal:
 										dataTypeLength = reader.GetInt32("fdo_data_precision");
 										dataTypeDecimalplaces = reader.GetInt32("fdo_data_scale");
 										break;
-									//FdoDataType.dtString:
-									case 9:
+									case (int)Contracts.FdoDataType.dtString:
 										dataTypeLength = reader.GetInt32("fdo_data_length");
 										break;
 								}
