@@ -50,7 +50,7 @@ Public Class GcfBL
         mainDlg.HasReport = False
         mainDlg.Sizable = True
         mainDlg.HelpID = 20025
-        mainDlg.MinZoom = CType(GetRecValueL(meDr, "MinZoom"), Long)
+        mainDlg.MinZoom = GetRecValueL(meDr, "MinZoom")
 
         Dim linkid As Integer = GetLinkId(CType(meDr("Bezug"), String), CStr(meDr("Ziel")), linktable)
         ' The Dictionary indexer throws KeyNotFoundException if there is no entry for this
