@@ -404,7 +404,7 @@ Public Class GcfBL
         ' Only AutoMenue gets a PICKERTABELLE function; for any other type, Funktion stays
         ' empty.
         If pickerType = MultiEditorGisPickerBL.GisPickerType.AutoMenue Then
-            sFunktion &= "; " & CType(ItemNameEnum.PICKERTABELLE, ItemNameEnum).ToString & "=" & dataTable
+            sFunktion &= "; " & ItemNameEnum.PICKERTABELLE.ToString & "=" & dataTable
         End If
 
         contrInfo.Funktion = sFunktion
