@@ -296,7 +296,7 @@ Public Class Gcf
             ' features satisfy it. With 5 rows, a filter keeping 5 adds its ID and one keeping 3
             ' does not. dt's DefaultView is left filtered by the last condition.
             If dt.DefaultView.Count = feturecount Then
-                Dim fistId As Long = CType(conditionRecord, DataRowView).Get("ID", CLng(-1))
+                Dim fistId As Long = conditionRecord.Get("ID", CLng(-1))
                 If fistId <> -1 Then
                     idList.Add(fistId)
                 End If
