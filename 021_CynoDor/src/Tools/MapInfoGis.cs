@@ -54,7 +54,7 @@ namespace CynoDor.Tools
       {
          // Number of polls that fit into Timeout, e.g. 120 * 1000 / 500 = 240; an interval of 0
          // would divide by zero.
-         return Convert.ToInt32(Convert.ToInt32(Math.Round(Timeout * 1000 / (double) intervallTime)));
+         return Convert.ToInt32(Math.Round(Timeout * 1000 / (double) intervallTime));
       }
       #endregion
       /*-------------------------------------------------------------------------------------*\
