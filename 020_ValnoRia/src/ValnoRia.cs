@@ -355,8 +355,7 @@ namespace ValnoRia
 				if (index >= 0)
 				{
 					// Bytes to gigabytes, for example 53687091200 / 1024^3 = 50.0.
-					double freespace = drivetotalfreespace[index] /  Math.Pow(1024, 3);
-					return freespace;
+					return drivetotalfreespace[index] /  Math.Pow(1024, 3);
 				}
 			}
 
@@ -370,8 +369,7 @@ namespace ValnoRia
 				Int32 index = GetIndex(name);
 				if (index >= 0)
 				{
-					double freespace = driveavailablespace[index] /  Math.Pow(1024, 3);
-					return freespace;
+					return driveavailablespace[index] /  Math.Pow(1024, 3);
 				}
 			}
 
@@ -385,8 +383,7 @@ namespace ValnoRia
 				Int32 index = GetIndex(name);
 				if (index >= 0)
 				{
-					double totalsize = drivetotalsize[index] /  Math.Pow(1024, 3);
-					return totalsize;
+					return drivetotalsize[index] /  Math.Pow(1024, 3);
 				}
 			}
 
