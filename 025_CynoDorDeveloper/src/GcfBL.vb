@@ -76,8 +76,7 @@ Public Class GcfBL
         Dim rowFilter As String = "Tab1 = " & ADO.Tools.HQ(maptable) & " and "
         rowFilter &= "Tab2 = " & ADO.Tools.HQ(datatable)
         dv.RowFilter = rowFilter
-        Dim linkid As Integer = GetRecValueI(dv.Item(0).Row, "ID")
-        Return linkid
+        Return GetRecValueI(dv.Item(0).Row, "ID")
     End Function
 
     ''' <summary>
