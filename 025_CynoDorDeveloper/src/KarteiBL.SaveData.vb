@@ -82,8 +82,7 @@ Partial Public Class KarteiBL
     'd.h. linkbox-wert im Detail Table)
     Public Function GetLinkBoxCurrentValue(controlInfo As Project.ManagementData.Config.GcfControlInfo) As Integer
         ' Val yields 0 for an empty or non-numeric cell, so no link gives 0.
-        Dim result As Integer = CInt(Val(GetCurrentValue(controlInfo.DbSpalte)))
-        Return result
+        Return CInt(Val(GetCurrentValue(controlInfo.DbSpalte)))
     End Function
 
     'setzt linkbox-wert im HauptTable 
