@@ -450,8 +450,7 @@ Partial Public Class KarteiBL
     ''' <returns></returns>
     Private Function GetSelectionValues(controlInfo As GcfControlInfo) As DataTable
         Dim selName As String = GetSelectionNameControl(controlInfo)
-        Dim docTab As DataTable = DataGis.Table(selName).GetDataTable
-        Return docTab
+        Return DataGis.Table(selName).GetDataTable
     End Function
 
     Public Function GetDocumentBoxFilePath(controlInfo As IGcfControlInfo) As String Implements IKarteiBl.GetDocumentBoxFilePath
