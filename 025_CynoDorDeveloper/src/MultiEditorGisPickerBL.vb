@@ -468,8 +468,7 @@ Public Class MultiEditorGisPickerBL
       ' Grouping by Tab1 gives one row per source table that has a link with a matching
       ' multieditor row.
       DataGis.CreateTempTable("gmLink", "tmpMELink2", "Id IN (SELECT Id from tmpMELink) group by Tab1")
-      Dim tmpT As DataTable = DataGis.Table("tmpMELink2").GetDataTable()
-      Return tmpT
+      Return DataGis.Table("tmpMELink2").GetDataTable()
     Finally
       DataGis.Table("tmpMELink").Close()
       DataGis.Table("tmpMELink2").Close()
