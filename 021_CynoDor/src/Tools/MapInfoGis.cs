@@ -466,8 +466,7 @@ namespace CynoDor.Tools
          var miExecutables = GetMapInfoExecutables();
          // Matches a name such as "Pro 17.5" case-insensitively; gives null if no installation has
          // that name.
-         var miExe = miExecutables.Where(m => m.Name.IsEqual(cmdargsversion, true)).FirstOrDefault();
-         return miExe;
+         return miExecutables.Where(m => m.Name.IsEqual(cmdargsversion, true)).FirstOrDefault();
       }
 
       private static string GetMapInfoDirectory(string mainKey)
