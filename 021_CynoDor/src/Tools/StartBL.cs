@@ -67,8 +67,7 @@ namespace CynoDor.Tools
                             // branch, where it matches nothing.
                             case "-miversion" when e.Args.Length > i + 1:
                                 
-                                var tmpVersion = e.Args[i + 1];
-                                miVersion = tmpVersion;
+                                miVersion = e.Args[i + 1];
                                 break;
                             
                             case "-runtime":
