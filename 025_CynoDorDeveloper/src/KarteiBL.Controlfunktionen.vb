@@ -356,8 +356,7 @@ Partial Public Class KarteiBL
 		Dim retval As String = ""
 
 		If Not GetMainDataTable().Rows(0).IsNull(columnName) Then
-			Dim value As Object = GetMainDataTable().Rows(0)(columnName)
-			retval = ObjectExtensions.ConvertToString(value, "")
+			retval = ObjectExtensions.ConvertToString(GetMainDataTable().Rows(0)(columnName), "")
 		End If
 
 		Return retval
@@ -373,8 +372,7 @@ Partial Public Class KarteiBL
 		Dim columnNames As String() = columnNameList.Split(","c)
 		For Each columnName As String In columnNames
 			If Not GetMainDataTable().Rows(0).IsNull(columnName) Then
-				Dim value As Object = GetMainDataTable().Rows(0)(columnName)
-				retval = retval & ObjectExtensions.ConvertToString(value, "")
+				retval = retval & ObjectExtensions.ConvertToString(GetMainDataTable().Rows(0)(columnName), "")
 			End If
 		Next
 
