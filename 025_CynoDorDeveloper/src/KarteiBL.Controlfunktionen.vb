@@ -481,8 +481,7 @@ Partial Public Class KarteiBL
 							If saveValue Then
 								For a As Integer = 0 To count - 1
 									columnName = columnNames(a)
-									Dim v3 As String = values(a)
-									kartei.Rows(0)(columnName) = v3
+									kartei.Rows(0)(columnName) = values(a)
 								Next
 							End If
 						Else
