@@ -298,8 +298,7 @@ Namespace Macro
         iPosEndBaseTable = remain.Length
       End If
 
-      Dim result = remain.Substring(0, iPosEndBaseTable)
-      Return result.StripBrackets
+      Return remain.Substring(0, iPosEndBaseTable).StripBrackets
     End Function
 
     Private Function GetSqlMode(sqlSelect As String) As SqlCmdMode
