@@ -51,7 +51,6 @@ Partial Friend Class BaseControl
                     ControlStyles.OptimizedDoubleBuffer Or _
                     ControlStyles.UserPaint, True)
         'ControlStyles.OptimizedDoubleBuffer muss für JEDES UserControl gesetzt werden
-        'Bug 0000101458
 
         'Transparenter Hintergrund für alle Userkontrollen
         Me.SetStyle(ControlStyles.SupportsTransparentBackColor, True)
