@@ -80,7 +80,7 @@ Friend Event ButtonClicked(ByVal sender As Object, ByVal e As EventArgs)
         Button.Width = CShort(SpaltenAbstand * Ctlinfo.Breite)
         Button.Height = KarteiBL.GetControlHeight(Ctlinfo)
 
-        'bugfix 118350 - ebenfalls die Höhe des UserControl korrigieren
+        'ebenfalls die Höhe des UserControl korrigieren
         Me.Width = Button.Width
         Me.Height = Button.Height
     End Sub
