@@ -139,7 +139,6 @@ Public Class KarteiContainer
         ' open.
         Dim result As Boolean
 
-        'Fix PS 0032372
         If Me.ActiveControl IsNot Nothing Then
             If TypeOf Me.ActiveControl Is Controls.KarteiControlContainer Then
                 ' Moving focus off the card container runs its Leave and Validating events before
@@ -183,7 +182,6 @@ Public Class KarteiContainer
                             .SenderFunction = IKarteiBl.SenderFunctionEnum.CanCloseControl
                         }
 
-                        'PS 0031975 
                         If _karteiBL.ObjectHasChanged Then _karteiBL.CommitMaintable()
                         _karteiBL.SaveData(_karteiBL.EntryDialogLevel = _karteiBL.DialogLevel, args)
 
