@@ -411,13 +411,13 @@ Public Class MultiEditorBoxBL
             Return GetMultiEditorBL(tableName)
         End If
 
-        Dim poskara = KarteiBL.DialogLevel + 1
+        Dim dlgLevel = KarteiBL.DialogLevel + 1
         Dim linkKarteiBL2 = New KarteiBL(readOnlyFlag)
-        Dim initResult = linkKarteiBL2.Init(linkGcf, MainGis, poskara, tableName)
+        Dim initResult = linkKarteiBL2.Init(linkGcf, MainGis, dlgLevel, tableName)
         ' Only a positive init result yields a card. Any other result returns Nothing.
         If initResult > 0 Then
             If initResult = 500 Then Throw New WarningException($"Für die Karteikarte der Tabelle {tableName.Highlight} ist die Objektgestaltung aktiviert und kann daher nicht vom MultiEditor aus gestartet werden.")
-            linkKarteiBL2.EntryDialogLevel = poskara
+            linkKarteiBL2.EntryDialogLevel = dlgLevel
             AddHandler linkKarteiBL2.RunMapBasicAutokartei, AddressOf KarteiBL.ShowMapBasicAutokartei
             If linkKarteiBL2.DlgInfo.IsNull Then Throw New WarningException($"Für die Tabelle {tableName.Highlight} ist keine Karteikarte konfiguriert.")
             linkKarteiBL2.DlgInfo.Docking = Contracts.Developer.IGcfDialogInfo.DockingType.Dockable
