@@ -78,10 +78,10 @@ Public Class MultiEditorBoxBL
             Dim zielTables = _ctlInfo.GetFunktionItemValue(IGcfControlInfo.ItemNameEnum.linktable)
             Dim whereClause = ""
             If Not String.IsNullOrEmpty(zielTables) Then
-                Dim accounts = zielTables.Split(","c)
+                Dim zielTableNames = zielTables.Split(","c)
                 zielTables = ""
-                For Each account As String In accounts
-                    zielTables &= "," & MiDataGIS.HandleQuotes(account)
+                For Each zielTable As String In zielTableNames
+                    zielTables &= "," & MiDataGIS.HandleQuotes(zielTable)
                 Next
                 ' The loop puts a comma before every entry, so the first character is always a
                 ' surplus comma.
