@@ -9,7 +9,7 @@ Imports CynoDor.Resources
 Namespace Controls
 Public Class SynchronControl
     ''' <summary>
-    ''' Stays Nothing until Initialize runs, so GetDefaultPath, Refresh, SaveChances and the grid
+    ''' Stays Nothing until Initialize runs, so GetDefaultPath, Refresh, SaveChanges and the grid
     ''' setup all need Initialize to be called first.
     ''' </summary>
     Dim _syncronVerwaltung As Syncronisationsverwaltung
@@ -289,7 +289,7 @@ Public Class SynchronControl
     ''' Grid edits, such as a new description or folder, are only passed on to the manager when this
     ''' is called.
     ''' </summary>
-    Friend Sub SaveChances()
+    Friend Sub SaveChanges()
         _syncronVerwaltung.SaveChanges()
     End Sub
 
