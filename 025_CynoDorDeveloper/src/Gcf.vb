@@ -296,9 +296,9 @@ Public Class Gcf
             ' features satisfy it. With 5 rows, a filter keeping 5 adds its ID and one keeping 3
             ' does not. dt's DefaultView is left filtered by the last condition.
             If dt.DefaultView.Count = feturecount Then
-                Dim fistId As Long = conditionRecord.Get("ID", CLng(-1))
-                If fistId <> -1 Then
-                    idList.Add(fistId)
+                Dim conditionId As Long = conditionRecord.Get("ID", CLng(-1))
+                If conditionId <> -1 Then
+                    idList.Add(conditionId)
                 End If
             End If
         Next
