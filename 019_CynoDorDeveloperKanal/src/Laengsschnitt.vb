@@ -26,8 +26,8 @@ Public Class Laengsschnitt
     ''' </summary>
     Public Sub Verfolgung(ByRef startknoten As String, ByRef endknoten As String)
 
-        Dim _shtytable As IGisData.ITable = CType(MixDataGis, BaseDataGis).TableManager.GetBaseTable("Schacht", True)
-        Dim _shaftdatabase As IDatabase = _shtytable.GetIDatabase
+        Dim _shafttable As IGisData.ITable = CType(MixDataGis, BaseDataGis).TableManager.GetBaseTable("Schacht", True)
+        Dim _shaftdatabase As IDatabase = _shafttable.GetIDatabase
         Dim params As New List(Of IDatabase.DataParameter)
         Dim Praefix As String = _shaftdatabase.DefaultSchema
         Dim session As String = MixDataGis.SessionId
@@ -39,7 +39,7 @@ Public Class Laengsschnitt
         Dim paramsessionID As String = "@SessionID"
         Dim commandname As String = "dbo.KantenStrangverfolgung"
 
-        Select Case _shtytable.TableType
+        Select Case _shafttable.TableType
             Case IGis.TableType.PostGis
                 paramstartkante = "p_startkante"
                 paramendkante = "p_endkante"
