@@ -223,8 +223,7 @@ Partial Public Class KarteiBL
 			If DataGis.Table(DlgInfo.Grafiktabelle).Mappable Then
 				Try
 					' *** Temporäre Tabelle erzeugen
-					Dim atts As LinkInfo() = Gcf.LinkBL.GetLinkInfos(DlgInfo.Tabelle, DlgInfo.Grafiktabelle)
-					DataGis.CreateTempTable(selName, "tmpShowInMap", atts)
+					DataGis.CreateTempTable(selName, "tmpShowInMap", Gcf.LinkBL.GetLinkInfos(DlgInfo.Tabelle, DlgInfo.Grafiktabelle))
 					' *** MainSelection erzeugen
 					DataGis.CreateSelectionMiFromTable("tmpShowInMap", DlgInfo.Grafiktabelle)
 				Finally
