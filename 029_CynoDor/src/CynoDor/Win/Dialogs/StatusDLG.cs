@@ -944,7 +944,7 @@ namespace CynoDor.Win.Dialogs
                 var item = lsvStatus.SelectedItems[0];
                 // The ImageIndex is compared with Red (3). That image slot is keyed "Error" in
                 // imlSmall, so only rows whose step failed respond.
-                if ((int)item.ImageIndex == (int)StatusIcons.Red) // Fehler
+                if (item.ImageIndex == (int)StatusIcons.Red) // Fehler
                 {
                     // A Red row always has a second subitem here, because failures go through
                     // SetProcessResult(false) on a row created by SetProcessStart, which adds
