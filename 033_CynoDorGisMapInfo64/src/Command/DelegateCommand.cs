@@ -66,7 +66,7 @@ namespace CynoDor.Gis.MapInfo64.Command
         public void Execute(object parameter)
         {
             if (parameter == null)
-                parameter = (string)CommandParamter;
+                parameter = CommandParamter;
 
             _execute(_controlInfo, parameter);
         }
