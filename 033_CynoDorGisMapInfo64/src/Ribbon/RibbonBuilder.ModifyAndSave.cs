@@ -293,9 +293,8 @@ namespace CynoDor.Gis.MapInfo64.Ribbon
 
 		private void ModifyGalleryControl(IRibbonGalleryControl miCtrl, Serializer.Control control)
 		{
-			var ctrl = miCtrl as IRibbonGalleryControl;
 			// Adds the filter "Alle" to the gallery.
-			ctrl?.AddFilter("Alle");
+			miCtrl?.AddFilter("Alle");
 			miCtrl.Inline = control.Inline ?? false;
 			miCtrl.IsMenuIconBarEnabled = true;
 			miCtrl.IsManipulationEnabled = true;
