@@ -13,7 +13,7 @@ Namespace Converter
         Function Convert(value As Object, targetType As Type, parameter As Object, culture As System.Globalization.CultureInfo) As Object Implements IValueConverter.Convert
 
 
-            Dim strvalue As String = TryCast(TryCast(value, String), String)
+            Dim strvalue As String = TryCast(value, String)
             Return If(strvalue.IsNotEmpty(), System.Windows.Visibility.Visible, System.Windows.Visibility.Collapsed)
 
         End Function
