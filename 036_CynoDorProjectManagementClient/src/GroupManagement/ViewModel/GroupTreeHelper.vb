@@ -494,7 +494,7 @@ Namespace GroupManagement.ViewModel
         ''' </summary>
         Private Function GetParentItemAndAddAsChild(childItem As BaseGroupTreeViewItem, parentId As Guid, allFolderItems As List(Of GroupFolderTreeViewItem), loadOtherChildren As Boolean) As GroupFolderTreeViewItem
 
-            Dim parent = DirectCast(allFolderItems.Where(Function(f) f.GroupFolder.GroupFolderID = parentId).Cast(Of GroupFolderTreeViewItem)().FirstOrDefault(), GroupFolderTreeViewItem)
+            Dim parent = allFolderItems.Where(Function(f) f.GroupFolder.GroupFolderID = parentId).Cast(Of GroupFolderTreeViewItem)().FirstOrDefault()
             ' Without loadOtherChildren the dummy child is cleared, so the folder shows only the
             ' items attached through this method.
             If (loadOtherChildren) Then
