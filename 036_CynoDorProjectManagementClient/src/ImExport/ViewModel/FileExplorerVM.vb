@@ -121,15 +121,15 @@ Public Class FileExplorerVM
 
         ' First() throws when there is no computer root, which happens only under a cloud path, so
         ' callers check CloudPath first.
-        Dim computerTvItem = CType(ExplorerItems.Where(
-        Function(d) TypeOf d Is ComputerTreeViewItemModel).Select(Function(d) CType(d, ComputerTreeViewItemModel)).First(), ComputerTreeViewItemModel)
+        Dim computerTvItem = ExplorerItems.Where(
+        Function(d) TypeOf d Is ComputerTreeViewItemModel).Select(Function(d) CType(d, ComputerTreeViewItemModel)).First()
         'select root
-        cnt = computerTvItem.Children.Where(Function(d) TypeOf d Is DriveTreeViewItemModel AndAlso CType(CType(d, DriveTreeViewItemModel).DriveInfo.Name, String) = rootDrive.Name).Count()
+        cnt = computerTvItem.Children.Where(Function(d) TypeOf d Is DriveTreeViewItemModel AndAlso CType(d, DriveTreeViewItemModel).DriveInfo.Name = rootDrive.Name).Count()
         ' Drives are matched by root name, e.g. "D:\Work" has root "D:\". Any path without a
         ' matching drive is treated as a network path.
         If cnt = 1 Then
             Dim driveTvItem = CType(computerTvItem.Children.Where(
-            Function(d) TypeOf d Is DriveTreeViewItemModel AndAlso CType(CType(d, DriveTreeViewItemModel).DriveInfo.Name, String) = rootDrive.Name).Select(
+            Function(d) TypeOf d Is DriveTreeViewItemModel AndAlso CType(d, DriveTreeViewItemModel).DriveInfo.Name = rootDrive.Name).Select(
                 Function(d) d).First(), FileExplorerTreeViewItemModelBase)
             driveTvItem.IsSelected = True
             driveTvItem.IsExpanded = True
@@ -142,8 +142,8 @@ Public Class FileExplorerVM
             Dim translais() As String = di.FullName.Substring(2).Split("\"c)
             Dim netComputerName = translais(0).ToLower()
 
-            Dim netRootTvItem = CType(ExplorerItems.Where(
-            Function(d) TypeOf d Is NetworkRootTreeViewItemModel).Select(Function(d) CType(d, NetworkRootTreeViewItemModel)).First(), NetworkRootTreeViewItemModel)
+            Dim netRootTvItem = ExplorerItems.Where(
+            Function(d) TypeOf d Is NetworkRootTreeViewItemModel).Select(Function(d) CType(d, NetworkRootTreeViewItemModel)).First()
 
             netRootTvItem.IsExpanded = True
             'expand network AG
