@@ -6,7 +6,7 @@ Public MustInherit Class BaseTreeViewItem
 	''' <summary>
 	''' 100 space characters.
 	''' </summary>
-	Public Shared ReadOnly EmptyItemName As String = New String(CType(" ", Char), CType(100, Integer))
+	Public Shared ReadOnly EmptyItemName As String = New String(CType(" ", Char), 100)
 	''' <summary>
 	''' These fields are shared across all instances, so the whole tree has one anchor and one
 	''' selection list.
