@@ -205,8 +205,7 @@ namespace CynoDor.Gis.MapInfo64.Error
             try
             {
                 // pass true to StackTrace to capture file and line information.
-                StackTrace t = new StackTrace(ex, true);
-                return t.GetFrame(0);
+                return new StackTrace(ex, true).GetFrame(0);
             }
             catch
             {
