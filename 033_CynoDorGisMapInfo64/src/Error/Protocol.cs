@@ -31,8 +31,7 @@ namespace CynoDor.Gis.MapInfo64.Error
             get {
                 if (string.IsNullOrEmpty(_appVersion))
                 {
-                    var t = new Tools();
-                    _appVersion = t.GetAssemblyVersion();
+                    _appVersion = new Tools().GetAssemblyVersion();
                 }
                 return _appVersion;
             }        }
