@@ -596,15 +596,13 @@ namespace CynoDor.Gis.MapInfo64.Ribbon
 
         public Tab GetRibbonTab(string tabname, string app)
         {
-            var list = MapinfoRibbon.Tabs;
             // Matches either the raw tab name or its add-in-qualified unique form, ignoring case.
-            return list?.FirstOrDefault(t => t.Name.IsEqual(tabname, true)||t.Name.IsEqual(GetUniqueName(tabname, app), true));
+            return MapinfoRibbon.Tabs?.FirstOrDefault(t => t.Name.IsEqual(tabname, true)||t.Name.IsEqual(GetUniqueName(tabname, app), true));
         }
 
         public Tab GetApplicationRibbonTab(string tabname, string app)
         {
-            var list = ApplicationRibbon.Tabs;
-            return list?.FirstOrDefault(t => t.Name.IsEqual(tabname, true) || t.Name.IsEqual(GetUniqueName(tabname, app), true));
+            return ApplicationRibbon.Tabs?.FirstOrDefault(t => t.Name.IsEqual(tabname, true) || t.Name.IsEqual(GetUniqueName(tabname, app), true));
         }
 
         /// <summary>
