@@ -112,8 +112,7 @@ namespace CynoDor.Gis.MapInfo64.Ribbon
 
                     // Uses the current thread culture, with creation and parent fallback allowed,
                     // so neutral resources are found when no culture-specific set exists.
-                    var x = ResourceManager.GetResourceSet(Thread.CurrentThread.CurrentCulture, true, true);
-                    _resourceKeys = x.Cast<DictionaryEntry>()
+                    _resourceKeys = ResourceManager.GetResourceSet(Thread.CurrentThread.CurrentCulture, true, true).Cast<DictionaryEntry>()
                         .Select(resource => resource.Key.ToString().ToLower())
                         .ToList();
                     _resourceKeys.Sort();
