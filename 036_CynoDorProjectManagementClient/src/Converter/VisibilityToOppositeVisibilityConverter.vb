@@ -24,8 +24,7 @@ Namespace Converter
       ' Only Visibility targets are allowed; the value itself must also be a Visibility, or
       ' DirectCast throws.
       If targetType Is GetType(Visibility) Then
-        Dim temp As Visibility = DirectCast(value, Visibility)
-        Select Case temp
+        Select Case DirectCast(value, Visibility)
           Case Visibility.Collapsed, Visibility.Hidden : Return Visibility.Visible
           Case Visibility.Visible : Return Visibility.Collapsed
         End Select
