@@ -284,8 +284,7 @@ Partial Public Class MacroManagerControl
                 ' PreviousSelectedMacro unchanged.
                 Dim row As DataGridRow = CType(macroGrid.ItemContainerGenerator.ContainerFromIndex(previewIndex), DataGridRow)
                 If row IsNot Nothing Then
-                    Dim obj As Object = row.Item
-                    ViewModel.PreviousSelectedMacro = CType(obj, MacroVM)
+                    ViewModel.PreviousSelectedMacro = CType(row.Item, MacroVM)
                 End If
             End If
 
@@ -307,8 +306,7 @@ Partial Public Class MacroManagerControl
             If previewIndex >= 0 AndAlso previewIndex < macroGrid.Items.Count Then
                 Dim row As DataGridRow = CType(macroGrid.ItemContainerGenerator.ContainerFromIndex(previewIndex), DataGridRow)
                 If row IsNot Nothing Then
-                    Dim obj As Object = row.Item
-                    ViewModel.PreviousSelectedMacro = CType(obj, MacroVM)
+                    ViewModel.PreviousSelectedMacro = CType(row.Item, MacroVM)
                 Else
                     ' Without a container, the item is read straight from Items.
                     Dim itema As Object = macroGrid.Items(previewIndex)
