@@ -762,17 +762,15 @@ Namespace MapInfo
             Public Overrides ReadOnly Property Width As Integer
                 Get
                     Dim kom As String = $"WindowInfo({Id}, {4})"
-                    Dim res = MiAppGis.MiEval(kom, False)
                     ' Val gives 0 for an empty or non-numeric result.
-                    Return Val(res)
+                    Return Val(MiAppGis.MiEval(kom, False))
                 End Get
             End Property
 
             Public Overrides ReadOnly Property Height As Integer
                 Get
                     Dim kom As String = $"WindowInfo({Id}, {5})"
-                    Dim res = MiAppGis.MiEval(kom, False)
-                    Return Val(res)
+                    Return Val(MiAppGis.MiEval(kom, False))
                 End Get
             End Property
 
