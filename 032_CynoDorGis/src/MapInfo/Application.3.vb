@@ -605,8 +605,7 @@ Namespace MapInfo
             Dim frontWindowId = MiEval("FrontWindow()")
             ' FrontWindow() gives "0" when no window is open.
             If frontWindowId <> "0" Then
-                Dim res = MiEval($"windowinfo(FrontWindow(), {3})")
-                If res = "1" Then
+                If MiEval($"windowinfo(FrontWindow(), {3})") = "1" Then
                     mapperId = frontWindowId
                     Return True
                 End If
