@@ -1522,8 +1522,7 @@ Namespace MapInfo
                             layerCount = 0
                             'letztes ; eliminieren
                             komAll = komAll.Substring(0, komAll.Length - 9)
-                            Dim res As String = _miAppGis.MiEval(komAll)
-                            Dim parts = res.Split(";"c)
+                            Dim parts = _miAppGis.MiEval(komAll).Split(";"c)
                             For Each item In parts
                                 _names.Add(item)
                             Next
@@ -1535,8 +1534,7 @@ Namespace MapInfo
                     If komAll <> "" Then
                         'letztes ; eliminieren
                         komAll = komAll.Substring(0, komAll.Length - 9)
-                        Dim res As String = _miAppGis.MiEval(komAll)
-                        Dim parts = res.Split(";"c)
+                        Dim parts = _miAppGis.MiEval(komAll).Split(";"c)
                         For Each item In parts
                             _names.Add(item)
                         Next
