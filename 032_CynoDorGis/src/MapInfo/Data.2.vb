@@ -2808,8 +2808,7 @@ Namespace MapInfo
             End Function
 
             Public Overrides Sub DeleteAllRows()
-                Dim ret As Integer = MiTableinfo(8).ConvertTo(0)
-                If ret > 0 Then
+                If MiTableinfo(8).ConvertTo(0) > 0 Then
                     ' Deletes only when the TableInfo value is above zero, and does not commit;
                     ' the deletion stays pending until the table is committed.
                     RunUpdateCommand(String.Format("DELETE FROM {0}", Name), False)
