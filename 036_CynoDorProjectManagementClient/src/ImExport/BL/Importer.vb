@@ -39,8 +39,7 @@ Public Class Importer
     If String.IsNullOrEmpty(Me.ImportZipPassword) AndAlso Me.ImportZipPasswordProtected Then
       Dim window As New ImportZipPwdWindow(Me.Filename)
       If window.IsNotNull Then window.Owner = Application.Current.MainWindow
-      Dim result = window.ShowDialog()
-      If result.GetValueOrDefault() Then
+      If window.ShowDialog().GetValueOrDefault() Then
         Me.ImportZipPassword = window.ImportZipPwdvalue
       Else
         Me.HasImportZipPassword = False
