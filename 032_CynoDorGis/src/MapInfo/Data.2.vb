@@ -1511,7 +1511,7 @@ Namespace MapInfo
                 Get
                     ' Null names and names longer than 30 characters count as not open without
                     ' asking MapInfo. Any COM error from GetTable also counts as not open.
-                    If Name Is Nothing OrElse Name.Length > 30 Then Return False
+                    If Name Is Nothing OrElse Name.Length > MaxTableNameLength Then Return False
 
                     Dim result As Object = Nothing
 
