@@ -155,7 +155,7 @@ Public Class Helper
     End Sub
 
     Public Shared Sub ShowNotImplementedException(ByVal functionName As String)
-        MessageBoxError(String.Format("Die Funktion {0} ist aktuell noch nicht implementiert.", CStr(functionName).Highlight))
+        MessageBoxError(String.Format("Die Funktion {0} ist aktuell noch nicht implementiert.", functionName.Highlight))
     End Sub
 
 #End Region
