@@ -210,7 +210,7 @@ Public Class ColumnInfoBL
 
             '-> Prüfung ob die existierende Spalte noch in der DB existiert
             Dim context = existingColInfo
-            Dim columnCount = existingTableColumns.Where(Function(c) CStr(c.Name).IsEqual(context.Name, True)).Count
+            Dim columnCount = existingTableColumns.Where(Function(c) c.Name.IsEqual(context.Name, True)).Count
             If columnCount = 0 Then
 
                 '-> Spalte löschen
