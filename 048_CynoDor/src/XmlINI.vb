@@ -300,8 +300,7 @@ Public Class XmlINI
         Dim Count As Integer = (From el As XElement In element.Elements Where (el.Name = key)).Count()
         If Count > 0 Then
             ' Value concatenates all descendant text of the key element.
-            Dim element2 As String = (From el As XElement In element.Elements Where (el.Name = key) Select el.Value).First()
-            Return element2
+            Return (From el As XElement In element.Elements Where (el.Name = key) Select el.Value).First()
         End If
         Return Nothing
     End Function
