@@ -34,8 +34,7 @@ Namespace CynoDor.Tools
         End Function
 
         Public Function GetTimeAsDouble() As Double
-            Dim sM As Integer = (Environment.TickCount - mStart)
-            Return sM
+            Return Environment.TickCount - mStart
         End Function
 
 #Region " MessageBuilder "
