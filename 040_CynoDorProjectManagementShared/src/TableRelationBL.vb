@@ -13,8 +13,7 @@ Public Class TableRelationBL
 #End Region
 
   Public Shared Function CreateTableRelation() As TableRelation
-    Dim result As TableRelation = TableRelation.CreateTableRelation(Guid.NewGuid, "")
-    Return result
+    Return TableRelation.CreateTableRelation(Guid.NewGuid, "")
   End Function
 
   Public Function GetTableRelations() As List(Of TableRelation)
