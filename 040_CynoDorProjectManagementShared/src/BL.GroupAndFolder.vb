@@ -432,8 +432,7 @@ Public Class GroupAndFolderBL
 
     Public Function GetGroupUsergroups(ByVal usergrp As UserGroup) As IEnumerable(Of GroupUserGroup)
         Dim groupUserUsergroup = Me.GetGroupUsergroups.Where(Function(gug) gug.UserGroup.UserGroupID = usergrp.UserGroupID).Select(Function(gug) gug)
-        Dim lst = groupUserUsergroup.Distinct
-        Return lst
+        Return groupUserUsergroup.Distinct
     End Function
 
     ''' <summary>
