@@ -25,8 +25,7 @@ Partial Public Class ProjektManagementDataStoreBL
     Private Function GetStaticLabel(ByVal id As Guid) As StaticLabel
         ' Returns Nothing when no entry has this id.
         If (From s As StaticLabel In DataStore.StaticLabel Where s.StaticLabelID = id).Count > 0 Then
-            Dim staticLabels As StaticLabel = (From s As StaticLabel In DataStore.StaticLabel Where s.StaticLabelID = id Select s).First()
-            Return staticLabels
+            Return (From s As StaticLabel In DataStore.StaticLabel Where s.StaticLabelID = id Select s).First()
         Else
             Return Nothing
         End If
