@@ -752,8 +752,7 @@ Namespace Extensions
         Public Function GetColumnInfo(ByVal tbl As Table, ByVal colName As String) As ColumnInfo
             tbl.ColumnInfo.LazyLoad()
 
-            Dim colInfo As ColumnInfo = (From colInfo_ In tbl.ColumnInfo Where colInfo_.Name.ToUpper = colName.ToUpper).FirstOrDefault
-            Return colInfo
+            Return (From colInfo_ In tbl.ColumnInfo Where colInfo_.Name.ToUpper = colName.ToUpper).FirstOrDefault
         End Function
         <System.Runtime.CompilerServices.Extension()>
         Public Iterator Function GetColumnsFromTabOrDb(table As Table) As IEnumerable(Of Column)
