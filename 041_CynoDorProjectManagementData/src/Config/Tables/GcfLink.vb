@@ -119,8 +119,7 @@ Namespace Config.Tables
 			Dim dv As New DataView(LinkDataTable)
 			' With several rows between the two tables, the ID of the first row in view order is
 			' returned. 0 stands for no link and cannot be told apart from a row whose ID is 0.
-			Dim str As String = String.Format("({0} = {1} AND {2} = {3}) OR ({4} = {5} AND {6} = {7})", ColTab1, CynoDor.Data.ADO.Tools.HQ(vonTab), ColTab2, CynoDor.Data.ADO.Tools.HQ(nachTab), ColTab1, CynoDor.Data.ADO.Tools.HQ(nachTab), ColTab2, CynoDor.Data.ADO.Tools.HQ(vonTab))
-			dv.RowFilter = str
+			dv.RowFilter = String.Format("({0} = {1} AND {2} = {3}) OR ({4} = {5} AND {6} = {7})", ColTab1, CynoDor.Data.ADO.Tools.HQ(vonTab), ColTab2, CynoDor.Data.ADO.Tools.HQ(nachTab), ColTab1, CynoDor.Data.ADO.Tools.HQ(nachTab), ColTab2, CynoDor.Data.ADO.Tools.HQ(vonTab))
 
 			' Keinen Link gefunden
 			If dv.Count < 1 Then
