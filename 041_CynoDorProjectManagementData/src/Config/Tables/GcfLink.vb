@@ -559,8 +559,7 @@ Namespace Config.Tables
 			' Vorwärtsbehandlung der Interlink-Listee
 			For i = strt To ende Step inkr
 				Dim dv As DataView = New DataView(LinkDataTable)
-				Dim rf As String = "ID = " & lIntLIdx(i)
-				dv.RowFilter = rf
+				dv.RowFilter = "ID = " & lIntLIdx(i)
 				Dim interlinkListeNeu As String = ""
 				' Every ID in the interlink list must be a row of this table, since dv(0) is read
 				' without a count check.
