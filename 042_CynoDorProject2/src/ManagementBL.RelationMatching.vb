@@ -75,8 +75,7 @@ Partial Public Class ManagementBL
                 Dim groupLayer = group.groupLayer
                 ' Relations under a blocked group layer keep their current GroupName.
                 If Not mtNoModifyGroup.ContainsKey(groupLayer) Then
-                    Dim t = newRel2.Where(Function(r) r.groupLayer = groupLayer)
-                    For Each item In t : item.tableinf.GroupName = group.groupLayer : Next
+                    For Each item In newRel2.Where(Function(r) r.groupLayer = groupLayer) : item.tableinf.GroupName = group.groupLayer : Next
                     ' A group layer not yet listed is added as a target with an empty folder name.
                     If mtGroup.FirstOrDefault(Function(r) r.Name = groupLayer).IsNull Then mtGroup.Add(New LinqGroupListItem With {.Name = groupLayer, .GroupFolderName = ""})
                 End If
