@@ -523,8 +523,7 @@ Public Class ConfigTablesBL
         End If
         ' A string of exactly limit characters passes unchanged and is not reported.
         If columStr.Length > limit Then
-            Dim l As Integer = columStr.Length
-            If l > limit Then
+            If columStr.Length > limit Then
                 err.Add(column)
             End If
             columStr = StringExtensions.TrimToMaxLength(columStr, limit)
