@@ -478,8 +478,7 @@ Partial Public Class ManagementBL
                     toLoadGroup = XElement.Parse(groupMeta.Value)
                 End If
 
-                Dim mycollection As XElement = toLoadGroup
-                Dim allgroups = mycollection.Elements()
+                Dim allgroups = toLoadGroup.Elements()
                 Dim thisGroup As XElement = allgroups.Where(Function(ll) ll.Attribute("UserID").Value.ToGuid =
                                                                     Globals.AppInfo.User.UserID).FirstOrDefault()
                 If Not thisGroup Is Nothing Then
