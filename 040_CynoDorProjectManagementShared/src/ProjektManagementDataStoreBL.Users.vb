@@ -97,8 +97,7 @@ Partial Public Class ProjektManagementDataStoreBL
         Else
             Try
                 Dim datex = GetGroupOveridesSettings(groupId)
-                Dim test = (From ll In datex.Elements Select ll.Attribute(XName.Get("UserID"))).ToList
-                If test.Count > 0 Then
+                If (From ll In datex.Elements Select ll.Attribute(XName.Get("UserID"))).ToList.Count > 0 Then
                     ' Distinct drops repeated user IDs. Nothing, not an empty list, is returned
                     ' when the meta value is empty, there are no entries, or reading fails; a
                     ' failure is only logged.
