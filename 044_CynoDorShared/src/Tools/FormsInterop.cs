@@ -62,8 +62,8 @@ namespace CynoDor.Shared.Tools
         /// </summary>
         public void SetOwner(Form form, System.Windows.Window owner)
         {
-            var noownerv4 = new WindowInteropHelper(owner);
-            SetWindowLong(new HandleRef(form, form.Handle), -8, noownerv4.Handle.ToInt32());
+            var ownerInterop = new WindowInteropHelper(owner);
+            SetWindowLong(new HandleRef(form, form.Handle), -8, ownerInterop.Handle.ToInt32());
         }
 
         public System.Windows.Forms.IWin32Window GetIWin32WindowFromHandle(IntPtr handle)
