@@ -103,7 +103,7 @@ Namespace ViewModel
         Public Overridable ReadOnly Property FirstChildOrder As Integer
             Get
                 If Children.IsNotNull AndAlso Children.Count = 0 Then Return -1
-                Return CType(CType(Children.First, BaseTreeViewItem), BaseTreeViewItem).Order
+                Return CType(Children.First, BaseTreeViewItem).Order
             End Get
         End Property
         Public Overridable Sub MoveChildUp(ByVal item As BaseTreeViewItem)
