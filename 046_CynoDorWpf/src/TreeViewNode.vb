@@ -61,7 +61,7 @@ Public Class TreeViewNode
         Get
             ' Every read creates new wrapper objects, so the results of two reads are not the
             ' same instances.
-            Return Node.Items.Cast(Of Object).Select(Function(i) New TreeViewNode() With {.Node = i}).Select(Function(i) CType(i, CynoDor.Wpf.ViewModel.ITreeViewNode)).Select(Function(i) CType(i, CynoDor.Wpf.ViewModel.ITreeViewNode)).ToList()
+            Return Node.Items.Cast(Of Object).Select(Function(i) New TreeViewNode() With {.Node = i}).Select(Function(i) CType(i, CynoDor.Wpf.ViewModel.ITreeViewNode)).ToList()
         End Get
     End Property
 End Class
