@@ -157,7 +157,7 @@ Public Class VerketterKnoten(Of T As IVerketterKnoten)
         ' indexes of every node after it.
         Dim tmpAfterElement As VerketterKnoten(Of T) = Item(newPos)
         Remove()
-        DirectCast(tmpAfterElement, VerketterKnoten(Of T)).Insert(Me, newPos)
+        tmpAfterElement.Insert(Me, newPos)
     End Sub
 
     Public Overloads Sub Remove() Implements IVerketterKnoten.Remove
