@@ -205,7 +205,7 @@ Public Class DatabasePath
         Get
             ' The default comes from the MetaDataAttribute on the enum member and is passed to
             ' GetValue as the fallback.
-            Const baseDefault = DirectCast(DatabasePathMetaDataKey.OdbcClientVersion, DatabasePathMetaDataKey)
+            Const baseDefault = DatabasePathMetaDataKey.OdbcClientVersion
             Dim defaultValue = EnumExtensions.GetEnumAttribute(Of MetaDataAttribute)(baseDefault).DefaultValue
             ' A stored or default value that is not an integer reads as -1.
             Return AdditionalSettings.GetValue(baseDefault.ToString, defaultValue).ConvertToInt(-1)
@@ -238,7 +238,7 @@ Public Class DatabasePath
 
     Public Property Port As Integer
         Get
-            Const baseDefault = DirectCast(DatabasePathMetaDataKey.Port, DatabasePathMetaDataKey)
+            Const baseDefault = DatabasePathMetaDataKey.Port
             Dim defaultValue = EnumExtensions.GetEnumAttribute(Of MetaDataAttribute)(baseDefault).DefaultValue
             ' A stored or default value that is not an integer reads as -1.
             Return AdditionalSettings.GetValue(baseDefault.ToString, defaultValue).ConvertToInt(-1)
