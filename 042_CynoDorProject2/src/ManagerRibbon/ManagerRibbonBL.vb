@@ -381,7 +381,7 @@ Public Class ManagerRibbonBl
                     .Calling = "AddMacro"
                     ' "D" writes the enum's numeric value. With a null group the string ends in a
                     ' comma and no ID.
-                    .CallingParameters = $"{CType(macroType, MacroTypeEnum).ToString("D")},{group?.GroupID.ToString}"
+                    .CallingParameters = $"{macroType.ToString("D")},{group?.GroupID.ToString}"
                     .IsLarge = False
                     .SmallIconName = GetMacroIcon(macroType, True, IconTypeEnum.Add)
                     .LargeIconName = GetMacroIcon(macroType, False, IconTypeEnum.Add)
@@ -405,7 +405,7 @@ Public Class ManagerRibbonBl
             .Name = $"{GetMacroContainerName(group, macroType)}Modify"
             .Caption = "Assistent"
             .Calling = "ModifyMacros"
-            .CallingParameters = $"{CType(macroType, MacroTypeEnum).ToString("D")},{group?.GroupID.ToString}"
+            .CallingParameters = $"{macroType.ToString("D")},{group?.GroupID.ToString}"
             .IsLarge = False
             ' The Modify button always uses the assistant (mass) icon, whatever the macro type.
             .SmallIconName = GetMacroIcon(MacroTypeEnum.mass, True, IconTypeEnum.Default)
