@@ -141,7 +141,7 @@ Public Class GroupCollectionChooserWindowVM
             ' day 3 and B on day 5 selects B. With no candidates, nothing is selected.
             Dim standardId = (From gc In gcItems Where Not gc.Name.IsEqual("standard", True) Order By gc.GroupCollection.LastOpened Descending Select gc.Id).FirstOrDefault()
             Dim su = From c In gcItems Where c.Id = standardId AndAlso Not c.Name.IsEqual("standard", True) AndAlso TypeOf c Is GroupCollectionTreeViewItem
-            Dim standardCol = (From c In su Select (TryCast(c, GroupCollectionTreeViewItem))).FirstOrDefault
+            Dim standardCol = (From c In su Select c).FirstOrDefault
             If ObjectExtensions.IsNotNull(standardCol) Then
                 Me.SelectedTreeViewItem = standardCol
                 If ObjectExtensions.IsNotNull(standardCol.Parent) Then
