@@ -32,7 +32,7 @@ namespace CynoDor.SharedUI.Tools
             TaskDialogResult res = TaskDialog.Show(new TaskDialogOptions() { Title = title, Content = msg, VerificationByDefault = checkboxresult, VerificationText = checkboxtext, Owner = owner, OwnerHwnd = ownerHwnd});
             // A missing verification state is read as false.
             checkboxresult = Convert.ToBoolean(res.VerificationChecked);
-            return (MessageBoxResult)res.Result;
+            return res.Result;
         }
 
         public static void MessageBoxOk(string msg,
