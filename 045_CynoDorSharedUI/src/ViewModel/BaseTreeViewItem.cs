@@ -199,7 +199,7 @@ namespace CynoDor.SharedUI.ViewModel
                             if (Keyboard.IsKeyDown(Key.LeftShift) || Keyboard.IsKeyDown(Key.RightShift)) {
                                 if (_lastSelectedItem != null) {
                                     //Select multiple items
-                                    int swVal1 = GetItemIndex((TreeViewItemViewModel)_lastSelectedItem, itemsList);
+                                    int swVal1 = GetItemIndex(_lastSelectedItem, itemsList);
                                     int swVal2 = GetItemIndex(tvi, itemsList);
                                     if (swVal2 < swVal1) {
                                         // XOR swap so that swVal1 <= swVal2. For example, 7 and 3
@@ -226,7 +226,7 @@ namespace CynoDor.SharedUI.ViewModel
                             } else {
                                 //Select single items
                                 if (tvi.IsChecked) {
-                                    _lastSelectedItem = (TreeViewItemViewModel)tvi;
+                                    _lastSelectedItem = tvi;
                                     SelectedItems.Add(tvi);
                                 } else {
                                     SelectedItems.Remove(tvi);
