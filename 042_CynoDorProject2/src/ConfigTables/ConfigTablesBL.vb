@@ -52,16 +52,16 @@ Public Class ConfigTablesBL
             If _macrosWithTableRelations.Count = 0 Then
                 Dim macros As IEnumerable(Of Macro)
                 Using projektManagementdataStoreBL = Globals.Info.ProjektManagementDataStoreBL
-                    macros = (From m In projektManagementdataStoreBL.GetUserMacrosWithTableRelations(User.UserID, Groups) Where (m.Type = 6 OrElse m.Type = 4 OrElse m.Type = 7) AndAlso m.TableRelation IsNot Nothing Select m)
+                    macros = (From m In projektManagementdataStoreBL.GetUserMacrosWithTableRelations(User.UserID, Groups) Where (m.Type = MacroTypeEnum.MultiEditor OrElse m.Type = MacroTypeEnum.MultiSQL OrElse m.Type = MacroTypeEnum.Search) AndAlso m.TableRelation IsNot Nothing Select m)
                 End Using
                 For Each macroTableRelation In macros
-                    If macroTableRelation.Type = 6 Then
+                    If macroTableRelation.Type = MacroTypeEnum.MultiEditor Then
 
                         ' Among type 6 macros only one per TableRelationID is kept. When both
                         ' carry a MultiEditor, the one with the higher FileCard value wins, and on
                         ' equal values the later macro replaces the earlier one. When either
                         ' MultiEditor is null, both macros are added.
-                        Dim macroTableRelationOld = _macrosWithTableRelations.FirstOrDefault(Function(m) m.Type = 6 AndAlso m.TableRelation.TableRelationID = macroTableRelation.TableRelation.TableRelationID)
+                        Dim macroTableRelationOld = _macrosWithTableRelations.FirstOrDefault(Function(m) m.Type = MacroTypeEnum.MultiEditor AndAlso m.TableRelation.TableRelationID = macroTableRelation.TableRelation.TableRelationID)
                         If macroTableRelationOld.IsNotNull() Then
                             Dim MultiEditorData1 = macroTableRelation.MultiEditor
                             Dim MultiEditorDat2 = macroTableRelationOld.MultiEditor
@@ -542,7 +542,7 @@ Public Class ConfigTablesBL
     Public Sub RefreshMacroMultiEditorData()
         GmMultiEditor.Clear()
 
-        For Each macroTableRelation1 As Macro In From macrotblRelation1 In MacrosWithTableRelations Where (macrotblRelation1.Type.Value = 6 AndAlso macrotblRelation1.TableRelation.IsNotNull())
+        For Each macroTableRelation1 As Macro In From macrotblRelation1 In MacrosWithTableRelations Where (macrotblRelation1.Type.Value = MacroTypeEnum.MultiEditor AndAlso macrotblRelation1.TableRelation.IsNotNull())
             Try
 
                 Dim row As DataRow = GmMultiEditor.NewRow()
