@@ -189,7 +189,7 @@ Namespace Dialogs
                         ModifyTool(Manager, "Page Layout", "Seiten&layout", "Seitenlayout")
                         ModifyTool(Manager, "Go To", "Gehe Zu", "Gehe Zu")
                         ModifyTool(Manager, "First Page", "Erste Seite", "Erste Seite")
-                        ModifyTool(Manager, "Previous Page", "Letze Seite", "Letze Seite")
+                        ModifyTool(Manager, "Previous Page", "Vorherige Seite", "Vorherige Seite")
                         ModifyTool(Manager, "Current Page", "Aktuelle Seite", "Aktuelle Seite")
                         ModifyTool(Manager, "Next Page", "Nächste Seite", "Nächste Seite")
                         ModifyTool(Manager, "Last Page", "Letzte Seite", "Letzte Seite")
