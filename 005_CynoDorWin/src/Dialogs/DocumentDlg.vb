@@ -424,6 +424,9 @@ Public Class DocumentDLG
         With _docData.DTTableView(_docData.Index)
             If .Item(i) Is DBNull.Value Then
                 dtp.Text = ""
+                ' The picker shows today's date here; the empty box keeps the field empty on OK.
+                dtp.ShowCheckBox = True
+                dtp.Checked = False
             Else
                 dtp.Text = .Item(i).ToString()
             End If
@@ -528,7 +531,7 @@ Public Class DocumentDLG
 
     Private Sub SetDialogIcon()
         Dim icon As Drawing.Icon = Nothing
-        If Not txtFile.Text.IsNotEmpty() Then
+        If txtFile.Text.IsNotEmpty() Then
             If _doc.Typ = FileTypeProps.Type.File Then
                 If System.IO.File.Exists(_doc.FullName) Then
                     icon = ImageHelper.GetFileIcon(_doc.FullName)
@@ -672,8 +675,10 @@ Public Class DocumentDLG
 
     Private Sub TextBoxValidating(sender As Object, e As CancelEventArgs)
         Try
-            Dim tb As TextBox = DirectCast(sender, TextBox)
-            RaiseEvent ValidateTextBox(tb, e, _docData.DTTableView, tb.Tag.ToString())
+            Dim tb As TextBox = TryCast(sender, TextBox)
+            If tb IsNot Nothing Then
+                RaiseEvent ValidateTextBox(tb, e, _docData.DTTableView, tb.Tag.ToString())
+            End If
         Catch ex As Exception
             Message.Show(ex)
         End Try
@@ -810,7 +815,6 @@ Public Class DocumentDLG
             EditRow()
         Catch ex As Exception
             Message.Show(ex)
-            Message.Show(ex)
             DialogResult = DialogResult.None
         End Try
     End Sub
@@ -888,13 +892,14 @@ Public Class DocumentDLG
     End Function
 
     ''' <summary>
-    ''' If strIn starts with Path (compared without regard to case), that prefix and any leading
+    ''' If strIn starts with Path (compared without regard to case) at a folder boundary, that prefix and any leading
     ''' backslashes are removed. For example, "d:\docs\a\b.pdf" with Path "D:\Docs" becomes
     ''' "a\b.pdf".
     ''' </summary>
     Private Function GetRelativePath(strIn As [String]) As [String]
         Dim result As [String]
-        If LCase(Strings.Left(strIn, Len(_docData.Path))) = LCase(_docData.Path) Then
+        If LCase(Strings.Left(strIn, Len(_docData.Path))) = LCase(_docData.Path) _
+            AndAlso (Len(strIn) = Len(_docData.Path) OrElse Strings.Right(_docData.Path, 1) Like "[\/]" OrElse Mid(strIn, Len(_docData.Path) + 1, 1) Like "[\/]") Then
             result = Mid(strIn, Len(_docData.Path) + 1).TrimStart(New [Char]() {"\"c})
         Else
             result = strIn
@@ -1080,8 +1085,8 @@ Public Class DocumentDLG
                 ElseIf TypeOf c Is DateTimePicker Then
                     Dim d As DateTimePicker = DirectCast(c, DateTimePicker)
                     Try
-                        ' Date.MinValue counts as an empty date.
-                        If d.Value = Date.MinValue Then
+                        ' Date.MinValue or an unticked box counts as an empty date.
+                        If d.Value = Date.MinValue OrElse Not d.Checked Then
                             Select Case _docData.DTTableView.Table.Columns(z).DataType.FullName
                                 Case GetType(DateTime).FullName
                                     _docData.DTTableView(_docData.Index).Item(z) = DBNull.Value
@@ -1149,12 +1154,12 @@ Public Class DocumentDLG
     End Sub
 
     ''' <summary>
-    ''' Collects the controls EditRow will save: any TextBox or CheckBox added to pnlMain, and
+    ''' Collects the controls EditRow will save: any TextBox, CheckBox or DateTimePicker added to pnlMain, and
     ''' controls whose Name starts with "CustomControl". Name and Tag must already be set when the
     ''' control is added, because EditRow later matches on Tag.
     ''' </summary>
     Private Sub PnlMainControlAdded(sender As Object, e As System.Windows.Forms.ControlEventArgs) Handles pnlMain.ControlAdded
-        If TypeOf e.Control Is TextBox OrElse TypeOf e.Control Is CheckBox OrElse e.Control.Name.StartsWith("CustomControl") Then
+        If TypeOf e.Control Is TextBox OrElse TypeOf e.Control Is CheckBox OrElse TypeOf e.Control Is DateTimePicker OrElse e.Control.Name.StartsWith("CustomControl") Then
             If EditableControls Is Nothing Then
                 _editableControls = New List(Of Control)()
             End If
