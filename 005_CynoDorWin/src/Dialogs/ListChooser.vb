@@ -21,9 +21,9 @@ Namespace Dialogs
       InitListBoxes(listItemsGes, listSelectedElements)
 
       Me.DialogResult = Windows.Forms.DialogResult.Abort
-      Me.Text = title
-      lblAllElements.Text = titleAllElements
-      lblSelectetElements.Text = titleSelectedElements
+      If title IsNot Nothing Then Me.Text = title
+      If titleAllElements IsNot Nothing Then lblAllElements.Text = titleAllElements
+      If titleSelectedElements IsNot Nothing Then lblSelectetElements.Text = titleSelectedElements
     End Sub
 
     ''' <summary>
@@ -109,7 +109,7 @@ Namespace Dialogs
       ' leaves 3 rows, and rows 1 and 2 are selected again.
       For Each newSelectIndex As Integer In indexList
         If newSelectIndex <= lastIndex Then
-          sourceListe.SelectedItems.Add(sourceListe.Items(newSelectIndex).ToString)
+          sourceListe.SetSelected(newSelectIndex, True)
         End If
 
       Next
