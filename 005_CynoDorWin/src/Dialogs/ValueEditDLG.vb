@@ -34,6 +34,7 @@ Namespace Dialogs
 
             ' Fügen Sie Initialisierungen nach dem InitializeComponent()-Aufruf hinzu.
             mOldValue = oldValue
+            Me.Value = oldValue
 
             ' Onlinehilfe aktivieren/deaktivieren
             Me.btnHelp.TopicID = helpID
@@ -184,7 +185,7 @@ Namespace Dialogs
                 End If
 
             Catch ex As Exception
-
+                MessageBox.ShowInfo(ex.Message)
             End Try
 
         End Sub
