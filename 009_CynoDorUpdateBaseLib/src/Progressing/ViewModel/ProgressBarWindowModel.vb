@@ -111,9 +111,10 @@ Namespace Progressing.ViewModel
                     _currentLevel = Me.Levels(Me.Levels.Count - 1)
                 End If
 
-                If _currentLevelIndex >= 0 Then
-                    _currentLevelIndex -= 1
-                End If
+            End If
+
+            If _currentLevelIndex >= 0 Then
+                _currentLevelIndex -= 1
             End If
         End Sub
 
