@@ -102,6 +102,7 @@ Namespace Progressing.ViewModel
         Private Sub StartingFixedStep(ByVal descriptions As Generic.List(Of String))
 
             ' New steps are appended and wait for execution.
+            Dim firstNewIndex As Integer = Me.Steps.Count
             For Each desc As String In descriptions
 
                 'Nüppl einstellen              
@@ -110,12 +111,12 @@ Namespace Progressing.ViewModel
             Next
 
             'Set current step to the first.
-            If Me.Steps.Count > 0 Then
-                ' The current step becomes Steps(0). That is the first new step only when the list
-                ' was empty before. With no descriptions and no earlier steps, there is no current
-                ' step.
-                _currentIndex = 0
-                _currentStep = Me.Steps(0)
+            If Me.Steps.Count > firstNewIndex Then
+                ' The running step, if any, ends and the current step becomes the first new step.
+                ' With no descriptions, the current step is kept.
+                FinishCurrentStepSuccessfully(True)
+                _currentIndex = firstNewIndex
+                _currentStep = Me.Steps(firstNewIndex)
                 _currentStep.IsWorking = True
             End If
 
