@@ -92,6 +92,10 @@ Namespace ViewModel
                     File.Delete(dlFile)
 
                 End If
+
+                ' Fehler melden und den Vorgang beenden, damit niemand weiter wartet.
+                Globals.GetInfo.Debug.Write(String.Format("Download ist wegen eines Fehlers abgebrochen: {0}", e.Error.Message), Nothing)
+                RaiseProgressComplete()
             Else
                 ' Wenn der Download beendet ist, wird er als Complete markiert.
                 RaiseProgressComplete()
