@@ -255,6 +255,9 @@ Namespace ViewModel
         RaisePropertyChanged("IsDoCommandVisible")
         RaisePropertyChanged("DoCommandDescription")
         RaisePropertyChanged("IsDoHistoricizeVisible")
+        RaisePropertyChanged("IsHistoricizingDateVisible")
+        RaisePropertyChanged("IsLinkBoxVisible")
+        RaisePropertyChanged("HasUpdateMessage")
       End Set
     End Property
 
