@@ -57,10 +57,11 @@ Namespace ViewModel
         ''' <returns>true if <paramref name="uim"/> was successfully removed; otherwise, false. This method returns false if <paramref name="uim"/> is not found in the original collection.</returns>
         Public Overloads Function Remove(uim As UpdateInfoModel) As Boolean
             ' Mirrors Add: only a non-historic entry moves the counter back.
-            If uim.FileState <> UpdateFileStates.IsHistoricItem Then
+            Dim removed As Boolean = MyBase.Remove(uim)
+            If removed AndAlso uim.FileState <> UpdateFileStates.IsHistoricItem Then
                 Me.IndexOfFirstHistoricItem -= 1
             End If
-            Return MyBase.Remove(uim)
+            Return removed
         End Function
 
         ''' <summary>
@@ -135,6 +136,7 @@ Namespace ViewModel
         Public Function RemoveFirst(version As UpdateService.VersionNumber2, componentName As String) As Boolean
             ' The first entry is the earliest added one still in its group.
             Dim uim As UpdateInfoModel = _versions.GetFirstItem(version, componentName)
+            If IsNothing(uim) Then Return False
             Return Remove(uim)
         End Function
 
