@@ -38,7 +38,7 @@ Public Class OraTableCreator
     ' reuse it without another query.
     If DestinationTableSchema.IsEmpty Then DestinationTableSchema = DefaultSchema()
     Dim sql As String = GetCreateSql(DestinationTableName, DestinationTableSchema, dt, primaryKeys)
-    Dim cmd As New OracleCommand(sql, Connection)
+    Using cmd As New OracleCommand(sql, Connection)
     ' A transaction whose Connection is Nothing is not attached, and the command then runs
     ' without one.
     If Transaction IsNot Nothing AndAlso Transaction.Connection IsNot Nothing Then
@@ -46,25 +46,28 @@ Public Class OraTableCreator
     End If
 
     Return cmd.ExecuteNonQuery
+    End Using
   End Function
   Public Function CreateFromDataTable(table As DataTable) As Integer
     If DestinationTableSchema.IsEmpty Then DestinationTableSchema = DefaultSchema()
     Dim sql As String = GetCreateFromDataTableSql(DestinationTableName, DestinationTableSchema, table)
-    Dim cmd As New OracleCommand(sql, Connection)
+    Using cmd As New OracleCommand(sql, Connection)
     If Transaction.IsNotNull() AndAlso Transaction.Connection.IsNotNull Then
       cmd.Transaction = Transaction
     End If
     Return cmd.ExecuteNonQuery
+    End Using
   End Function
 
   Public Function DefaultSchema() As String
     ' CURRENT_SCHEMA follows ALTER SESSION SET CURRENT_SCHEMA, so it can differ from the login
     ' user.
-    Dim cmd As New OracleCommand("SELECT SYS_CONTEXT('USERENV', 'CURRENT_SCHEMA') FROM DUAL", Connection)
+    Using cmd As New OracleCommand("SELECT SYS_CONTEXT('USERENV', 'CURRENT_SCHEMA') FROM DUAL", Connection)
     If Transaction.IsNotNull() AndAlso Transaction.Connection.IsNotNull Then
       cmd.Transaction = Transaction
     End If
     Return cmd.ExecuteScalar.ConvertToString("")
+    End Using
   End Function
 
   ''' <summary>
@@ -189,7 +192,7 @@ Public Class OraTableCreator
     Return SqlGetType(schemaRow("DataType").ToString, Integer.Parse(schemaRow("ColumnSize").ToString), If(schemaRow.IsNull("NumericPrecision"), 0, Integer.Parse(schemaRow("NumericPrecision").ToString)), If(schemaRow.IsNull("NumericScale"), 0, Integer.Parse(schemaRow("NumericScale").ToString)), False, "")
   End Function
   Public Shared Function SqlGetType(column As DataColumn) As String
-    Dim meta As String = If(column.ExtendedProperties.Count > 0, column.ExtendedProperties("DataType").ToString, "")
+    Dim meta As String = If(column.ExtendedProperties.ContainsKey("DataType"), column.ExtendedProperties("DataType").ToString, "")
     ' The fixed 10 and 2 make every Decimal column NUMBER(10, 2).
     Return SqlGetType(column.DataType.ToString, column.MaxLength, 10, 2, False, meta)
   End Function
