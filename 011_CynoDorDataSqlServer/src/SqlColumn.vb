@@ -104,13 +104,21 @@ Public Class SqlColumn
         Type = GetType(Double)
         SqlType = SqlDbType.Float
         Searchable = True
-      Case "int", "smallint", "integer", "bigint"
+      Case "int", "smallint", "integer"
         Type = GetType(Integer)
         SqlType = SqlDbType.Int
         Searchable = True
-      Case "char", "varchar", "nchar", "nvarchar"
+      Case "bigint"
+        Type = GetType(Long)
+        SqlType = SqlDbType.BigInt
+        Searchable = True
+      Case "char", "varchar"
         Type = GetType(String)
         SqlType = SqlDbType.VarChar
+        Searchable = True
+      Case "nchar", "nvarchar"
+        Type = GetType(String)
+        SqlType = SqlDbType.NVarChar
         Searchable = True
       Case "geometry", "geography"
         Type = GetType(String)
@@ -126,9 +134,8 @@ Public Class SqlColumn
 
   Public ReadOnly Property IsGeom As Boolean
     Get
-      ' This compares exactly, without the lowercasing GetFormat applies. A DataType of "Geometry"
-      ' therefore gets SqlType Udt while IsGeom is False.
-      Return New String() {"geometry", "geography"}.Contains(DataType)
+      ' This compares case-insensitively, matching the lowercasing GetFormat applies.
+      Return New String() {"geometry", "geography"}.Contains(DataType, StringComparer.OrdinalIgnoreCase)
     End Get
   End Property
 End Class
