@@ -114,10 +114,11 @@ Public Class ImageHelper
     ''' 根据文件名获取图片，返回图片对象
     ''' </summary>
     Public Shared Function GetImageFromFile(ByVal filename As String) As Image
-        Dim stream As New FileStream(filename, FileMode.Open, FileAccess.Read)
-        Dim newimage As Image = Image.FromStream(stream)
-        stream.Close()
-        Return newimage
+        Using stream As New FileStream(filename, FileMode.Open, FileAccess.Read)
+            Using newimage As Image = Image.FromStream(stream)
+                Return New Bitmap(newimage)
+            End Using
+        End Using
     End Function
 
     ''' <summary>
