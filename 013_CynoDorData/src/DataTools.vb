@@ -259,7 +259,7 @@ Public Class DataTools
                         errMsg = columnName & " muss größer oder gleich " & Int32.MinValue & " sein."
                         Return Int32.MinValue
                     Else
-                        Return Int32.Parse(result.ToString)
+                        Return CInt(result)
                     End If
                 End If
             Case GetType(Int16).FullName
@@ -277,7 +277,7 @@ Public Class DataTools
                         errMsg = columnName & " muss größer oder gleich " & Int16.MinValue & " sein."
                         Return Int16.MinValue
                     Else
-                        Return Int16.Parse(result.ToString)
+                        Return CShort(result)
                     End If
                 End If
             Case GetType(Double).FullName
