@@ -10,6 +10,7 @@ Namespace Global.CynoDor.Fehler
 
     Public Sub New(ctlInfo As GcfControlInfo, innerException As Exception)
       MyBase.New($"(Control Type: {ctlInfo.Typ} Control_ID: {ctlInfo.Id}) --> {innerException.Message}", innerException)
+      Me.ControlInfo = ctlInfo
     End Sub
 
     Public Sub New(ctlId As Long, innerException As Exception)
