@@ -137,7 +137,7 @@ Namespace Global.CynoDor.Objektgestaltung
                         Dim dtStyle As DataTable = dtResult.GetDataTable
                         ApplyAutoStyle(selTableName, mainTableName, dtStyle, dtSelection)
                         'aktualisiert weitere Sach- und gleichnamige Tabellen
-                        If dataTableIsDefault Then _miDataGis.Table(mainTableName).SaveDataTable(dt)
+                        If dataTableIsDefault Then _miDataGis.Table(mainTableName).SaveDataTable(dtSelection)
                     End If
 
                 Finally
