@@ -205,6 +205,9 @@ Public Class GcfBL
                             Dim sampleData As String = dataGis.Table(tableName).Column(ColName).GetDataWithLength(mulTbxBreite)
 
                             bearbeitungsreihen = CInt(Math.Ceiling(CInt((gcfGraphics.MeasureString(sampleData, gcfFont, CInt((((spaltenbreitePoint - 1) * 10) * (gcfGraphics.DpiX / 96))))).Height) / (zeilenabstand * (gcfGraphics.DpiX / 96))))
+                            gcfGraphics.Dispose()
+                            gcfBitmap.Dispose()
+                            gcfFont.Dispose()
                         End If
                     End If
                 End If
@@ -237,7 +240,7 @@ Public Class GcfBL
 
         ' This is the target height of one column, for example 30 rows over 2 columns gives
         ' 15.
-        Dim maxHeightByCols As Integer = CInt(veranschlagteHoehe / spalten)
+        Dim maxHeightByCols As Integer = CInt(Math.Ceiling(veranschlagteHoehe / spalten))
         If maxHeightByCols > 255 Then
             maxHeightByCols = 255
         End If
@@ -270,7 +273,7 @@ Public Class GcfBL
         '---------------------------------------------------------------------------------------------------------
         For idx As Integer = 0 To currentDatarowIndex - 1
             Dim info As GcfControlInfo = aGcf.AddControlInfo(dialogId)
-            info.Text1 = aliasNames(idx)
+            info.Text1 = If(idx < aliasNames.Count, aliasNames(idx), sNamen(idx))
             info.DbSpalte = sNamen(idx)
             ' The field named by the link key column gets Zugriff.
             If sNamen(idx).Trim().IsEqual(schluessel.Trim, True) Then
