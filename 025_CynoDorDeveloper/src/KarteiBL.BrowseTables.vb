@@ -199,7 +199,7 @@ Partial Public Class KarteiBL
                                                value = value & "; " & p
                                            End If
                                        Next
-                                       value = value.Remove(0, 2) 'enfernt das erste "; "
+                                       If value <> "" Then value = value.Remove(0, 2) 'enfernt das erste "; "
                                    End If
 
                                    ' A non-string column cannot hold the text, so it goes into a
