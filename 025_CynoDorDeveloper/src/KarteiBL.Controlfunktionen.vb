@@ -451,6 +451,7 @@ Partial Public Class KarteiBL
 						If IsDBNull(kartei.Rows(0)(columnName)) Then
 							If newValue IsNot Nothing AndAlso newValue.ToString <> "" Then
 								changed = True
+								valueChanged = True
 							ElseIf newValue Is Nothing Then
 								saveValue = False
 							End If
@@ -458,7 +459,7 @@ Partial Public Class KarteiBL
 							If newValue IsNot Nothing AndAlso newValue Is DBNull.Value Then
 								changed = True
 							Else
-								If kartei.Rows(0)(columnName) IsNot newValue Then
+								If Not Object.Equals(kartei.Rows(0)(columnName), newValue) Then
 									changed = True
 									valueChanged = True
 								End If
@@ -511,12 +512,12 @@ Partial Public Class KarteiBL
 				End If
 				' Reassembles the memo text from all its columns, so the returned text reflects
 				' any truncation or conversion.
-				For Each col As String In columnNames
+				For Each col As String In columnNameList.Split(","c)
 					columnName = col
 					feldValue = feldValue & GetCurrentValue(columnName)
 				Next
 			Else
-				feldValue = GetCurrentValue(columnName)
+				feldValue = GetCurrentValue(columnNameList)
 			End If
 		End Try
 
