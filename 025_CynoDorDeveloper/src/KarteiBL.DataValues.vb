@@ -142,7 +142,7 @@ Partial Public Class KarteiBL
                 Throw New NotSupportedException(controlInfo.DebugInfo() & String.Format(ERR_0026, "SetDropTableDataValue"))
         End Select
 
-        Return Nothing
+        Return resultValue
 
     End Function
 
