@@ -75,6 +75,7 @@ Partial Public Class KarteiBL
 
         '  Neues Objekt starten
         Dim subKarteiBL As KarteiBL = DialogBoxHandler(controlInfo, 0, DialogBoxHandlerType.GetSubKarteiBL, Nothing)
+        If subKarteiBL.IsNull Then Exit Sub
         RaiseEvent NewSubObjectExecute()
 
         ' neuen Datensatz nicht leer bleiben lassen -> AllowEdit -> Satz hängt im Dialog
@@ -156,6 +157,7 @@ Partial Public Class KarteiBL
         ' Ansonsten Fehler, wenn vorhanden
         DataGis.Table(TmpSubdlgSelection).Close()
         Dim subKarteiBL As KarteiBL = DialogBoxHandler(controlInfo, index, DialogBoxHandlerType.GetSubKarteiBL, currentRow)
+        If subKarteiBL.IsNull Then Exit Sub
         '  evtl Liste neu laden
         subKarteiBL.DeleteClicked(isCancel)
         ' A cancelled delete leaves the list and the lock untouched.
@@ -470,7 +472,7 @@ Partial Public Class KarteiBL
 
         If Not String.IsNullOrEmpty(docuPath) Then
             'wenn RootPfad gesetzt und Docu-Pfad relativ, wird er relativ zum Rootpfad ausgewertet
-            If Not docuPath.StartsWithIC("\\") AndAlso docuPath.Substring(1, 2) <> ":\" Then
+            If Not docuPath.StartsWithIC("\\") AndAlso docuPath.IndexOf(":\") <> 1 Then
                 docuPath = IO.Path.Combine(rootPath, docuPath)
             End If
         Else
@@ -491,7 +493,7 @@ Partial Public Class KarteiBL
     End Function
 
     Public Function FileName(controlInfo As GcfControlInfo, docCol As String, row As DataRowView) As String
-        If row Is Nothing Then
+        If row Is Nothing OrElse IsDBNull(row(docCol)) Then
             Return Nothing
         End If
 
@@ -609,7 +611,7 @@ Partial Public Class KarteiBL
         End If
 
         ' Rows are ordered by row id, so the index is a position in that order.
-        Dim dv = New DataView(KarteiDataSet.Tables(tableName), "", DataGis.RowId, DataViewRowState.CurrentRows)
+        Dim dv As DataView = If(KarteiDataSet.Tables(tableName) Is Nothing, Nothing, New DataView(KarteiDataSet.Tables(tableName), "", DataGis.RowId, DataViewRowState.CurrentRows))
         Dim imgPath As String
         ' An index beyond the loaded rows is read directly from the GIS table.
         If Not dv Is Nothing AndAlso (index <= dv.Count - 1) Then
@@ -689,7 +691,7 @@ Partial Public Class KarteiBL
             If Not String.IsNullOrEmpty(docuPath) Then
                 'wenn Docu-Pfad gesetzt und Teil-Pfad im ImageColumn relativ, wird er relativ zum Docu-Pfad ausgewertet
                 'Falls rootPath nicht gesetzt, richtet sich der Imageordner nach rootPath = 'GcfPfad
-                If Not docuPath.StartsWithIC("\\") AndAlso docuPath.Substring(1, 2) <> ":\" Then
+                If Not docuPath.StartsWithIC("\\") AndAlso docuPath.IndexOf(":\") <> 1 Then
                     docuFullPath = IO.Path.Combine(docuFullPath, docuPath, imgPath)
                 Else
                     docuFullPath = IO.Path.Combine(docuPath, imgPath)
@@ -878,10 +880,10 @@ Partial Public Class KarteiBL
         If linkInfos IsNot Nothing Then
             Dim vonName As String = GetSelectionNameCurrent()
             Dim selName As String = GetSelectionNameControl(_dialogButtonControlInfo)
-            ' Rebuilds the link selection, then the temporary sub-dialog table over the first
-            ' link's source table.
+            ' Rebuilds the link selection, then the temporary sub-dialog table over the last
+            ' link's successor table.
             DataGis.CreateTempTable(vonName, selName, linkInfos)
-            DataGis.CreateTempTableFromTable(selName, TmpSubdlgSelection, linkInfos(0).VonTab)
+            DataGis.CreateTempTableFromTable(selName, TmpSubdlgSelection, GetNachTabByCondition(selName, linkInfos(linkInfos.Length - 1).NachTab, 0, _dialogButtonControlInfo))
         End If
     End Sub
 
