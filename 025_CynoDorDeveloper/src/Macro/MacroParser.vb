@@ -113,7 +113,7 @@ Namespace Macro
         ' Matches "@" up to a space, ")", ",", or the end of the command. The first three letters
         ' after "@" give the type, e.g. "@strName" is quoted, "@logFlag" becomes 1 or 0.
         Dim varValue As String = GetVariableFromMI(mix, variable, sqlCommand)
-        Select Case variable.Trim("@"c).Substring(0, 3).ToLower
+        Select Case variable.Trim("@"c).PadRight(3).Substring(0, 3).ToLower
           Case "int", "dec"
 
           Case "dat", "str"
@@ -125,7 +125,7 @@ Namespace Macro
 
         End Select
         ' Replaces the trimmed name because the regex match can include surrounding whitespace.
-        cmdString = cmdString.Replace(variable.trim, varValue)
+        cmdString = Regex.Replace(cmdString, Regex.Escape(variable.Trim) & "(?= |$|\)|,)", Function(m) varValue)
 
       Next
 
@@ -224,7 +224,7 @@ Namespace Macro
       Dim bSelAutoCol As Boolean = sqlSelect.StartsWithIC("Select autocol ")
 
       If bSelAutoCol Then
-        sqlSelect = sqlSelect.Replace("autocol", "*")
+        sqlSelect = New Regex("autocol", RegexOptions.IgnoreCase).Replace(sqlSelect, "*", 1)
       End If
 
       Try
@@ -280,7 +280,7 @@ Namespace Macro
         Case SqlCmdMode.Insert
           s = " into "
           ' An INSERT without INTO takes the table directly after the INSERT keyword.
-          If Not sqlSelect.ContainsIC(s) Then s = "insert "
+          If Not Regex.IsMatch(sqlSelect, "\sinto\s", RegexOptions.IgnoreCase) Then s = "insert "
         Case SqlCmdMode.Update
           s = "update "
         Case SqlCmdMode.Merge
@@ -289,7 +289,11 @@ Namespace Macro
           Throw New WarningException($"DoSQL: Unbekannter SQL-Modus!  {Environment.NewLine}{sqlSelect.Highlight}")
       End Select
 
-      Dim iPosStartBaseTable As Integer = sqlSelect.IndexOf(s, StringComparison.CurrentCultureIgnoreCase)
+      Dim mKeyword As Match = Regex.Match(sqlSelect, s.Replace(" ", "\s"), RegexOptions.IgnoreCase)
+      If Not mKeyword.Success Then
+        Throw New WarningException($"DoSQL: Basistabelle konnte nicht ermittelt werden! {Environment.NewLine}{sqlSelect.Highlight}")
+      End If
+      Dim iPosStartBaseTable As Integer = mKeyword.Index
       Dim remain As String = sqlSelect.Substring(iPosStartBaseTable + s.Length).Trim
 
       ' The table name ends at the first space or comma, or at the end of the text.
