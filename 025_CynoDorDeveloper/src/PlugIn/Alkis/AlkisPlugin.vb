@@ -186,14 +186,14 @@ Public Class AlkisPlugin
 
     ''' <summary>
     ''' Closes the temp tables for the dialog that was open. Grundbuch is closed only for MapInfo,
-    ''' because only that branch creates it by SELECT INTO.
+    ''' because only that branch creates it by SELECT INTO; the other types close their GrundbuchAuszug temp table.
     ''' </summary>
     Protected Overrides Sub AfterDialogClosed()
         Try
             If CurrentDialogInfo.IsNull Then Exit Sub
             Select Case CurrentDialogInfo.ID
                 Case 1 'Grundbuch-Einsicht
-                    If AlkisType = IGis.TableType.MiTable Then DataGis.Table(TblNameGrundbuch).Close()
+                    If AlkisType = IGis.TableType.MiTable Then DataGis.Table(TblNameGrundbuch).Close() Else DataGis.Table(TblNameGrundbuchAuszug).Close()
                     DataGis.Table(TempTableFlurstueck).Close()
                 Case 4
                     DataGis.Table(TempTableTatsaechlicheNutzungArea).Close()
