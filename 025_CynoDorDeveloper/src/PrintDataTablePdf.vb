@@ -37,6 +37,7 @@ Public Class PrintDataTablePdf
     Private _documentName As String = ""
     Private _table As PdfPTable
     Private _emptyRowCell As PdfPCell
+    Private _pdfStream As FileStream
 #End Region
 
 #End Region
@@ -143,7 +144,8 @@ Public Class PrintDataTablePdf
             Loop
         End If
 
-        Dim writer As PdfWriter = PdfWriter.GetInstance(PdfDoc, New FileStream(PdfPath, FileMode.Create))
+        _pdfStream = New FileStream(PdfPath, FileMode.Create)
+        Dim writer As PdfWriter = PdfWriter.GetInstance(PdfDoc, _pdfStream)
         ' Adds the date and page-number footer to every page.
         writer.PageEvent = New KarteiPrintPageEvents
         PdfDoc.Open()
@@ -154,6 +156,7 @@ Public Class PrintDataTablePdf
 
 #Region "Public Methods"
     Public Sub Print()
+      Try
         Dim filter As String = ""
         Dim hideTables As List(Of String) = New List(Of String)
         Dim i As Integer
@@ -205,6 +208,11 @@ Public Class PrintDataTablePdf
             PdfDoc.Close()
             System.Diagnostics.Process.Start(PdfPath)
         End If
+      Catch
+        ' Only the top level owns the output stream; it is released before the error is passed on.
+        If _pdfStream IsNot Nothing Then _pdfStream.Close()
+        Throw
+      End Try
     End Sub
 
     Private Sub AddValue(ByVal colinfo As ColumInfo, ByVal row As DataRow)
