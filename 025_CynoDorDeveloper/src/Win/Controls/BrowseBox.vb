@@ -246,7 +246,7 @@ Partial Friend Class BrowseBox
             ' painted here and the selected row uses the highlight text colour.
             If e.Index <> -1 Then
                 e.DrawBackground()
-                Dim brush As New SolidBrush(Me._foreColor)
+                Using brush As New SolidBrush(Me._foreColor)
                 If e.Index = Me.LstBox.SelectedIndex Then
                     brush.Color = SystemColors.HighlightText
                 Else
@@ -254,6 +254,7 @@ Partial Friend Class BrowseBox
                 End If
                 e.Graphics.DrawString(CStr(Me.LstBox.Items(e.Index)), e.Font, brush,
                                       New RectangleF(e.Bounds.X, e.Bounds.Y, e.Bounds.Width, e.Bounds.Height))
+                End Using
             End If
         Catch ex As Exception
             Info.Message.Show(ex)
@@ -339,7 +340,7 @@ Partial Friend Class BrowseBox
     '''   Ansonsten wird leer zurückgegeben.
     ''' </returns>
     Private Function GetListBoxToolTip(ByVal lst As ListBox, ByVal x As Integer, ByVal y As Integer) As String
-        Dim grafx As Graphics = Me.CreateGraphics()
+        Using grafx As Graphics = Me.CreateGraphics()
         If lst.Items.Count = 0 Then
             Return ""
         End If
@@ -352,6 +353,7 @@ Partial Friend Class BrowseBox
             Return str
         End If
         Return ""
+        End Using
     End Function
 
     ''' <summary>
@@ -366,7 +368,7 @@ Partial Friend Class BrowseBox
             If siRect.X > listBoxRect.Left AndAlso siRect.X < listBoxRect.Right AndAlso
                siRect.Y > listBoxRect.Top AndAlso siRect.Y < listBoxRect.Bottom Then
                 Dim coordinateYWithinControl As Integer = siRect.Y - listBoxRect.Top - lst.Margin.Top - lst.Margin.Bottom
-                index = CInt(coordinateYWithinControl / lst.ItemHeight) + lst.TopIndex
+                index = (coordinateYWithinControl \ lst.ItemHeight) + lst.TopIndex
 
                 If index >= 0 AndAlso index <= lst.Items.Count - 1 Then
                     Return index
