@@ -28,9 +28,9 @@ Partial Friend Class DialogBox
 
             InitializeComponent()
 
-            InitGrid()
-
             _selectOnRowChange = ctlInfo.GetFunktionItemValue(CynoDor.Contracts.Developer.IGcfControlInfo.ItemNameEnum.xExternDockSelInMap).ConvertTo(Of Boolean)(False)
+
+            InitGrid()
 
         Catch ex As Exception
             Throw New Fehler.DeveloperException(Me.CtlInfo, ex)
