@@ -31,9 +31,9 @@ Partial Friend Class DialogButton
     Private Sub ButtonClick(ByVal sender As Object, ByVal e As EventArgs) Handles MyBase.ButtonClicked
         Dim disKarteiBL As KarteiBL = Nothing
         Dim subDlg As Dialogs.KarteiDlg = Nothing
+        Dim selectionName As String = ""
 
         Try
-            Dim selectionName As String = ""
             ' A Nothing result shows an info message and opens no dialog.
             disKarteiBL = Me.BL.DialogButtonHandler(Me.CtlInfo, selectionName)
             If (disKarteiBL Is Nothing) Then
@@ -47,9 +47,7 @@ Partial Friend Class DialogButton
             subDlg.InitDlg()
             ' Unlike the row dialog, this one is shown without an owner form.
             subDlg.ShowDialog()
-            ' The selection is cleaned only after the dialog closes normally; an exception skips
-            ' it.
-            BL.CleanSelection(selectionName)
+            ' The selection is cleaned in the Finally block, also when an exception occurs.
 
         Catch ex As InfoException
             ' Info and warning exceptions are shown as they are, and all others are wrapped with
@@ -60,6 +58,9 @@ Partial Friend Class DialogButton
         Catch ex As Exception
             Globals.Info.Message.Show(New Fehler.DeveloperException(CtlInfo, ex))
         Finally
+            If disKarteiBL IsNot Nothing Then
+                BL.CleanSelection(selectionName)
+            End If
             disKarteiBL = Nothing
             If Not subDlg Is Nothing Then
                 subDlg.Dispose()
