@@ -14,12 +14,12 @@ Namespace Win.Controls
 
         Private _dataTable As DataTable
         ''' <summary>
-        ''' Shared by every DocumentBox instance. The first SetReadOnly call on any instance
-        ''' captures the grid permissions, and all instances restore those same values.
+        ''' Held per DocumentBox instance. The first SetReadOnly call on an instance
+        ''' captures its grid permissions, and that instance restores those values.
         ''' </summary>
-        Private Shared _allowDelete As Boolean?
-        Private Shared _allowEdit As Boolean?
-        Private Shared _allowNew As Boolean?
+        Private _allowDelete As Boolean?
+        Private _allowEdit As Boolean?
+        Private _allowNew As Boolean?
 
 #Region "Constructor"
         Sub New(ByVal gisKeyColName As String)
