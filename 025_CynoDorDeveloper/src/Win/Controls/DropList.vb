@@ -110,8 +110,10 @@ Namespace Win.Controls
                         End If
                         ' The first item is selected and saved right away, so the stored value
                         ' matches an entry in the list.
-                        ComboBox.SelectedIndex = 0
-                        SaveDropListData()
+                        If ComboBox.Items.Count > 0 Then
+                            ComboBox.SelectedIndex = 0
+                            SaveDropListData()
+                        End If
                     End If
                 End If
             Catch ex As Exception
