@@ -24,6 +24,7 @@ Namespace Win.Controls
         Private _oldIndex As Integer
 
         Private _initializingComboboxList As Boolean = False
+        Private _reloadingAfterError As Boolean = False
 #End Region
 
 #Region "Constructor/Initialize"
@@ -298,6 +299,7 @@ Namespace Win.Controls
                         ' that is bound as the data source, not in the underlying table.
                         Dim dataRow As DataRow = _dataView(index).Row
                         KarteiBL.SetTableDataValue(CtlInfo, dataRow, errMsg)
+                        _oldIndex = index
 
                         If errMsg IsNot Nothing AndAlso errMsg <> "" Then
                             CynoDor.Win.Dialogs.MessageBox.ShowInfo(errMsg)
@@ -314,7 +316,16 @@ Namespace Win.Controls
                 Info.Message.Show(ex)
                 ' After a failed write, the stored value is reloaded so the display matches the
                 ' record again.
-                InitializeData()
+                If Not _reloadingAfterError Then
+                    _reloadingAfterError = True
+                    Try
+                        InitializeData()
+                    Catch exReload As Exception
+                        Info.Message.Show(exReload)
+                    Finally
+                        _reloadingAfterError = False
+                    End Try
+                End If
             End Try
 
         End Sub
