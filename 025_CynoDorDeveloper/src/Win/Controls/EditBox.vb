@@ -196,7 +196,9 @@ Friend Class EditBox
             format = CtlInfo.Format.Split(".")
             ' "{double:-9.2}" gives "2}" and then 2, so Decimal; "...0}" gives Integer; a
             ' non-numeric part also gives Decimal.
-            If Not Integer.TryParse(format(1).Replace("}", ""), decPlaces) Then
+            If format.Length < 2 Then
+                _colDataType = Contracts.Gis.IGisData.ITable.IColumn.ColDataType.Integer
+            ElseIf Not Integer.TryParse(format(1).Replace("}", ""), decPlaces) Then
                 _colDataType = Contracts.Gis.IGisData.ITable.IColumn.ColDataType.Decimal
             Else
                 If decPlaces = 0 Then
