@@ -21,7 +21,12 @@ Partial Class KarteiControlContainer
 
         'Infos lesen und Controls erzeugen
         _optimalSize = New Size(10, 10)
+        Dim oldControls(Me.Controls.Count - 1) As Control
+        Me.Controls.CopyTo(oldControls, 0)
         Me.Controls.Clear()
+        For Each oldCtl As Control In oldControls
+            oldCtl.Dispose()
+        Next
         Me.InitializeControls(CType(Me, Control))
 
         'sicherstellen dass ButtonBoxen nach vorne gebracht werden
