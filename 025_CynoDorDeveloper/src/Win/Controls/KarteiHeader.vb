@@ -135,7 +135,7 @@ Partial Friend Class KarteiHeader
                 End If
             End If
         Catch ex As Exception
-            If (e.Cancelled) Then
+            If (Not e.Cancelled) Then
                 Globals.Info.Message.Show(ex)
             End If
         Finally
