@@ -65,6 +65,7 @@ Partial Friend Class Label
             ' field's input mask.
             Dim ddm = New Infragistics.Win.UltraWinMaskedEdit.UltraMaskedEdit With {.InputMask = InputMask.InputMask, .Value = sValue}
             Me.Lbl1.Text = CStr(ddm.Value)
+            ddm.Dispose()
         End If
 
         ' The width depends on the text, so it must be set after the text.
