@@ -73,7 +73,7 @@ Friend Class LinkBox
                 Dim labelName As String = "lblCaption" & gcfControlInfo.Text1
                 ' The caption label is removed and recreated on every reload, so refreshing never
                 ' adds a second caption with the same name.
-                If Me.GroupBox.Controls.ContainsKey(labelName) Then Me.GroupBox.Controls.RemoveByKey(labelName)
+                If Me.GroupBox.Controls.ContainsKey(labelName) Then Me.GroupBox.Controls(labelName).Dispose()
 
                 Dim lblCaption As New System.Windows.Forms.Label With {
                     .Name = labelName,
@@ -152,6 +152,7 @@ Friend Class LinkBox
     End Sub
 
     Private Sub InitButton()
+        If PicButton IsNot Nothing Then PicButton.Dispose()
         PicButton = New CynoDor.Win.Controls.PictureButton With {
             .StandardImage = CynoDor.Win.Controls.PictureButton.PicIndex.Link,
             .Height = 19,
@@ -200,12 +201,16 @@ Friend Class LinkBox
     Public Sub InitializeData() Implements IDeveloperDataControl.InitializeData
         ' ResetData and InitializeData clear only the group box rows. The button sits on the
         ' control itself and stays.
-        Me.GroupBox.Controls.Clear()
+        Do While Me.GroupBox.Controls.Count > 0
+            Me.GroupBox.Controls(0).Dispose()
+        Loop
         Call InitializeControl(True)
     End Sub
 
     Public Sub ResetData() Implements IDeveloperDataControl.ResetData
-        Me.GroupBox.Controls.Clear()
+        Do While Me.GroupBox.Controls.Count > 0
+            Me.GroupBox.Controls(0).Dispose()
+        Loop
     End Sub
 
     Private Sub RefreshData(ByVal ctlId As Long) Handles KarteiBL.RefreshData
