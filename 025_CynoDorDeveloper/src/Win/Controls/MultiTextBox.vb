@@ -44,6 +44,7 @@ Friend Class MultiTextBox
   ''' </summary>
   Private Sub Init()
 
+    If _karteiBl Is Nothing OrElse _ctlInfo Is Nothing Then Return
     Dim msg As String = ""
     Dim tab = _karteiBl.DlgInfo.Tabelle
     Dim ctlInf = _ctlInfo.GetFunktionItemValue(IGcfControlInfo.ItemNameEnum.KennungMemo)
