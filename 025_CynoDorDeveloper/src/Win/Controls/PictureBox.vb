@@ -67,6 +67,8 @@ Namespace Win.Controls
             g.DrawRectangle(p, New Rectangle(0, 0, bmp.Width, bmp.Height))
             g.DrawLine(p, 0, 0, bmp.Width, bmp.Height)
             g.DrawLine(p, 0, bmp.Height, bmp.Width, 0)
+            p.Dispose()
+            g.Dispose()
             Return bmp
         End Function
 
@@ -89,12 +91,17 @@ Namespace Win.Controls
                             img = GetBlankImage()
                         End If
                     End If
+                    Dim prevImg As Image = TryCast(Me.Pic1.Image, Image)
                     Me.Pic1.Image = ImageHelper.ImageRotateWithExifOrientation(img)
+                    If prevImg IsNot Nothing Then prevImg.Dispose()
                     Me.Pic1.Refresh()
                 Catch e As Exception
+                    Dim oldImg As Image = TryCast(Me.Pic1.Image, Image)
+                    Me.Pic1.Image = Nothing
+                    If oldImg IsNot Nothing Then oldImg.Dispose()
                 Finally
-                    ' Runs even when loading fails, which keeps the previous image. Afterwards
-                    ' FileName equals path, so an empty path leaves nothing to open on click.
+                    ' Runs even when loading fails, after the Catch has cleared the previous image.
+                    ' Afterwards FileName equals path, so an empty path leaves nothing to open on click.
                     InitDirectStart(path)
                 End Try
             End If
@@ -151,8 +158,7 @@ Namespace Win.Controls
                     Else
                         Dim strInfoMsg As String = String.Format(CynoDor.Resources.Resources.ERR_0003, _
                             Me.FileName)
-                        MessageBox.ShowInfo(String.Format(strInfoMsg, _
-                            Me.FileName))
+                        MessageBox.ShowInfo(strInfoMsg)
                     End If
                 End If
             Catch exp As Exception
