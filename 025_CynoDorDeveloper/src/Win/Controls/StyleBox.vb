@@ -128,10 +128,10 @@ Namespace Win.Controls
 
     Private ReadOnly Property DrStyle As DataRow
       Get
-        If IsNothing(_drStyle) Then
+        If IsNothing(_drStyle) OrElse _drStyle IsNot ActiveNode?.Tag Then
           ' Group and style nodes both carry their DataRow as Tag, so this row comes from
           ' whichever node is active.
-          _drStyle = TryCast(ActiveNode.Tag, DataRow)
+          _drStyle = TryCast(ActiveNode?.Tag, DataRow)
         End If
         Return _drStyle
       End Get
@@ -218,7 +218,7 @@ Namespace Win.Controls
       ' above. A missing column aborts construction.
       CheckColumn(ColnameGroup, StyleTablename)
       CheckColumn(ColnameKey, StyleTablename)
-      CheckColumn(ColnameKey, StyleTablename)
+      CheckColumn(ColnameKey2, StyleTablename)
       CheckColumn(ColnameKeycol, StyleTablename)
       CheckColumn(ColnameTargetTable, StyleTablename)
 
@@ -320,7 +320,7 @@ Namespace Win.Controls
           styleNode.Tag = dr
         Next
 
-        .ActiveNode.BringIntoView()
+        .ActiveNode?.BringIntoView()
         .CollapseAll()
 
       End With
@@ -377,6 +377,9 @@ Namespace Win.Controls
       Dim childKey = GetChildKey(dv(0).Row)
       ' The parent is activated first so the group is expanded and brought into view before its
       ' child.
+      If _dropTree.GetNodeByKey(parentKey) Is Nothing OrElse _dropTree.GetNodeByKey(childKey) Is Nothing Then
+        Exit Sub
+      End If
       ActiveNode = _dropTree.GetNodeByKey(parentKey)
       ActiveNode = _dropTree.GetNodeByKey(childKey)
     End Sub
@@ -486,7 +489,7 @@ Namespace Win.Controls
     Private Sub Combobox_KeyDown(sender As Object, e As KeyEventArgs) Handles Combobox.KeyDown
       Try
 
-        If e.KeyCode = Keys.Down Then
+        If e.KeyCode = Keys.Down AndAlso Not IsReadonly Then
 
           Dim btn = DirectCast(Combobox.ButtonsRight("DropTree"), Infragistics.Win.UltraWinEditors.DropDownEditorButton)
           If btn Is Nothing Then Exit Sub
