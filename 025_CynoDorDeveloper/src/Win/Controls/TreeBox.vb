@@ -357,12 +357,13 @@ Namespace Win.Controls
 				_dt = dt
 				' A negative expand level is treated as 0, which expands nothing.
 				If _expandLevel < 0 Then _expandLevel = 0
+				_isInitialized = False
 				Me.Initialize()
 			End Sub
 
 			Private Sub Initialize()
-				' Runs only once per tree. Later InitTree calls store the new settings but do not
-				' rebuild the nodes.
+				' Runs once per InitTree call. Each InitTree call stores the new settings and
+				' rebuilds the nodes.
 				If _isInitialized Then Return
 
 				' A cancel value of 0 counts as not set. If any row holds -1 in the cancel column,
@@ -377,7 +378,7 @@ Namespace Win.Controls
 				' Set before CreateNodes, so FindClosestNode does not call Initialize again.
 				_isInitialized = True
 
-				Me.Override.SelectionType = SelectType.None
+				Me.Override.SelectionType = SelectType.Single
 				Me.Override.AllowCopy = Infragistics.Win.DefaultableBoolean.False
 				Me.Override.AllowCut = Infragistics.Win.DefaultableBoolean.False
 				Me.Override.AllowDelete = Infragistics.Win.DefaultableBoolean.False
