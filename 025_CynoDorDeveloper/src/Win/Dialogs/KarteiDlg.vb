@@ -15,10 +15,10 @@ Public Class KarteiDlg
     Dim _startPosId As String
     Private ReadOnly _calculateOnly As Boolean
     ''' <summary>
-    ''' Shared by all instances, so a title suffix always follows the title most recently built by
-    ''' any KarteiDlg.
+    ''' Held per instance, so a title suffix always follows the title most recently built by
+    ''' this KarteiDlg.
     ''' </summary>
-    Private Shared _title As String
+    Private _title As String
     Private _appName As String
     
 #End Region ' Members
