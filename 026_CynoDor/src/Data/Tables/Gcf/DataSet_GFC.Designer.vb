@@ -180,7 +180,7 @@ Public Class Link
 
         ' Tabellenliste zusammenstellen
         For i As Integer = 0 To ltav.Count - 1
-            If ltav.Item(i).Row("Tab1").ToString() = tblName Then
+            If ltav.Item(i).Row("Tab1").ToString().IsEqual(tblName, True) Then
                 nachTbl = ltav.Item(i).Row("Tab2").ToString()
             Else
                 nachTbl = ltav.Item(i).Row("Tab1").ToString()
@@ -231,7 +231,7 @@ Public Class Link
             singleLinkInfo.VonTab = tblName
             singleLinkInfo.VonTabKey = keyCol
 
-            If ltav.Item(i).Row("Tab1").ToString() = tblName Then
+            If ltav.Item(i).Row("Tab1").ToString().IsEqual(tblName, True) Then
                 If ltav.Item(i).Row("Link1").ToString.Trim.IsEqual(keyCol.Trim, True) Then
                     Linktabelle = ltav.Item(i).Row("Tab2").ToString()
                     singleLinkInfo.NachTabKey = ltav.Item(i).Row("Link2").ToString()
