@@ -295,7 +295,7 @@ Namespace Global.CynoDor.Data.Tables.User
             ' before the server path, and the first row that matches ends the search.
             For i = 0 To _dv.Count - 1
                 fixPfad = DataTools.GetTrimmedRecValueS(_dv(i).Row, ColZugriffspfad)
-                If GetRelativPfad(fixPfad, pfad, relPfad) Then
+                If fixPfad <> "" AndAlso GetRelativPfad(fixPfad, pfad, relPfad) Then
                     groupPathID = CInt(_dv(i)(ColID))
                     Exit For
                 Else
@@ -396,7 +396,7 @@ Namespace Global.CynoDor.Data.Tables.User
                 ' A matching network path replaces the current choice, but the loop continues. A
                 ' later row can still override it through its own network path or, finally, its
                 ' server path.
-                If InStr(UCase(cynodorDir), UCase(zugriffspfad)) Then
+                If zugriffspfad <> "" AndAlso InStr(UCase(cynodorDir), UCase(zugriffspfad)) Then
                     groupPathID = CInt(_dv(i)(ColID))
                     masterpfadName = DataTools.GetTrimmedRecValueS(_dv(i).Row, ColBezeichnung)
                 End If
