@@ -143,7 +143,7 @@ Namespace Global.CynoDor.Data.Tables.User
             Try
                 'Überprüfen ob fremder Zugriff auf die Lock-Datei stattfindet
                 For i = 0 To 100 'versuche wiederholt die Lock-Datei anzulegen
-                    ' Up to 101 attempts are made back to back with no pause between them; a
+                    ' Up to 101 attempts are made with a short pause after each failed one; a
                     ' failed open is swallowed and retried.
                     Try
                         ' The writer keeps the lock file open until the Finally block. While it is
@@ -154,7 +154,7 @@ Namespace Global.CynoDor.Data.Tables.User
                         lockFileCreated = True
                         Exit For
                     Catch ex As Exception
-                        'do nothing
+                        System.Threading.Thread.Sleep(50)
                     End Try
                     If sw IsNot Nothing Then
                         sw.Close()
@@ -346,6 +346,9 @@ Namespace Global.CynoDor.Data.Tables.User
 
             Friend Property ImportDate As Date
                 Get
+                    If IsDBNull(_dataRow(ColImportDatum)) Then
+                        Return Nothing
+                    End If
                     Return _dataRow(ColImportDatum)
                 End Get
                 Set(ByVal value As Date)
