@@ -105,8 +105,11 @@ Friend Class UpgradeDeveloperMdb
                 sql = String.Format("UPDATE [{0}] SET [{1}]=[{2}]", ListValue.TableName, ListValue.ColValue, "Wert")
                 ConfigDB.ExecuteNonQuery(sql)
                 ConfigDB.CommitTransaction()
-                ConfigDB.DropColumn(ListValue.TableName, "Wert")
-                ConfigDB.BeginTransaction()
+                Try
+                    ConfigDB.DropColumn(ListValue.TableName, "Wert")
+                Finally
+                    ConfigDB.BeginTransaction()
+                End Try
             Catch ex As Exception
                 ApplicationInfoDev.GetInfo.Protocol.Write(ex)
             End Try
