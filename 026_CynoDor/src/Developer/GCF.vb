@@ -166,7 +166,8 @@ Namespace Developer
                 ' This is built once from the database. CaseSensitive = False makes string
                 ' comparisons in row filters ignore case, e.g. a Value of 'true' matches 'True'.
                 If _dataSet Is Nothing Then
-                    _dataSet = DataBase.GetDataSet()
+                    Dim db = DataBase
+                    If _dataSet Is Nothing Then _dataSet = db.GetDataSet()
                     _dataSet.CaseSensitive = False
                     DataTools.SetNumericDefaultValues(_dataSet)
                 End If
@@ -226,8 +227,8 @@ Namespace Developer
             Get
                 ' The extension is lower-cased so it compares equal to EXT_CFG and EXT_GCF.
                 ' Nothing is returned when the file is not found.
-                If File.Exists(FileName) Then
-                    Dim fileInfo As New FileInfo(FileName)
+                If File.Exists(Path) Then
+                    Dim fileInfo As New FileInfo(Path)
                     Return fileInfo.Extension.ToLower()
                 Else
                     Return Nothing
@@ -302,7 +303,7 @@ Namespace Developer
             ' first.
             GetTemporaryGcfTables()
             'Dialoge für Log auslesen
-            If _hasHistory Then
+            If HasHistory Then
                 Dim historyBL = New HistoryBaseBL(dataGis, Me)
                 historyBL.CheckHistory()
             End If
@@ -411,7 +412,7 @@ Namespace Developer
 
             'wenn Condition gesetzt sind dann muss Spalte mit dieser DoF den richtigen Dialog liefern
             Dim datagis = ApplicationInfoDev.GetInfoDev.DataGis
-            Dim data = If(datagis.Table(subSelectionName).Open AndAlso subSelectionName IsNot Nothing,
+            Dim data = If(subSelectionName IsNot Nothing AndAlso datagis.Table(subSelectionName).Open,
                           datagis.Table(subSelectionName).GetDataTable(), datagis.Selection.Data)
 
             Dim possibleDialogIDs As New List(Of Long)
@@ -821,7 +822,7 @@ Namespace Developer
             ' key column are skipped by AddMetaRelationenInfo.
             If relations.Count = 0 Then
                 'Neusortierung der Dialoge auf Basis von Schluesselspalte aus GcfDialoginfo. #7216
-                For Each dlgInfo In GetDialogInfos()
+                For Each dlgInfo In If(GetDialogInfos(), New GcfDialogInfo() {})
                     AddMetaRelationenInfo(dlgInfo.Tabelle, GcfMetaRelationenInfo.Keys.PrimaryKey.ToString, dlgInfo.Schluesselspalte)
                 Next
 
@@ -980,7 +981,7 @@ Namespace Developer
             ElseIf PathExtension = Gcf.EXT_GCF Then
                 ' A .gcf source is copied over the target, replacing an existing file, before the
                 ' DataSet is passed to it.
-                File.Copy(FileName, path, True)
+                File.Copy(Me.Path, path, True)
                 db.UpdateDataSet(DataSet)
             Else
                 ' Any other extension throws.
