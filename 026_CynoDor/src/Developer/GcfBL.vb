@@ -217,6 +217,8 @@ Public Class GcfBL
                                 dpiX = g.DpiX
                                 Dim colWidthText As String = dataGis.Table(tableName).Column(columnName).GetDataWithLength(colWidth)
                                 rowsRequiered = CInt(Math.Ceiling(CInt(g.MeasureString(colWidthText, fontRrowCalculate, CInt((heightRow - 1) * 10 * (dpiX / 96))).Height) / (zeilenabstand * (dpiX / 96))))
+                                g.Dispose()
+                                bmp.Dispose()
                             End If
                         End If
                     End If
@@ -271,7 +273,7 @@ Public Class GcfBL
         For i = 0 To rowCounter - 1
 
             Dim aGcfControlInfo = aGcf.AddControlInfo(dialogId)
-            aGcfControlInfo.Text1 = aliasList(i)
+            aGcfControlInfo.Text1 = If(i < aliasList.Count, aliasList(i), controlNames(i))
             aGcfControlInfo.DbSpalte = controlNames(i)
             If controlNames(i).Trim.IsEqual(schluessel.Trim, True) Then aGcfControlInfo.Zugriff = True
             aGcfControlInfo.Breite1 = CByte(widthCol)
