@@ -73,8 +73,11 @@ Public Class GcfStyleInfo : Inherits GcfInfo
         If GetBooleanValue("FontBold") Then fontStyle += 1
         If GetBooleanValue("FontItalic") Then fontStyle += 2
         If GetBooleanValue("FontUnderline") Then fontStyle += 4
-        font = New Font(fontFamily, fontSize, CType(fontStyle, FontStyle), GraphicsUnit.Point)
-        Return font
+        Try
+            Return New Font(fontFamily, fontSize, CType(fontStyle, FontStyle), GraphicsUnit.Point)
+        Finally
+            font.Dispose()
+        End Try
     End Function
 
     Private Function GetColor() As Color
