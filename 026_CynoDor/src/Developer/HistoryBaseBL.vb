@@ -217,7 +217,7 @@ Friend Class HistoryBaseBL
 
                 If linkInfo IsNot Nothing Then
                     For Each l As ILink.LinkInfo In linkInfo
-                        sqlCmd = $"SELECT * FROM {mTblName} where {COL_PRIMAERTABELLE}=""{l.NachTab}"" into tmp NOSELECT"
+                        sqlCmd = $"SELECT * FROM {mTblName} where {COL_PRIMAERTABELLE}=""{l.NachTab}"" and {COL_FREMDTABELLE}="""" into tmp NOSELECT"
                         ' Must come before PrimaerSchluessel is cleared on the next line, or the
                         ' key is lost.
                         sqlCmd += $" UPDATE tmp SET {COL_FREMDSCHLUESSEL}={COL_PRIMAERSCHLUESSEL}"
