@@ -388,8 +388,11 @@ Partial Public Class KarteiBL
             ' The table is registered before the update, so a failure inside UpdateWithValue is
             ' still rolled back by the caller.
             arrTablesToCommit.Add(updInfo.TabName)
-            dataTable.Column(updInfo.KeyCol).UpdateWithValue(updInfo.NewKeyValue)
-            dataTable.Close()
+            Try
+                dataTable.Column(updInfo.KeyCol).UpdateWithValue(updInfo.NewKeyValue)
+            Finally
+                dataTable.Close()
+            End Try
 
             Dim selName As String = SelectionNameManager.GetTempTableName(updInfo.TabName)
             ' Without a registered selection for this table there is no in-memory copy to patch,
