@@ -525,6 +525,7 @@ Partial Public Class KarteiBL
                             If dv.Count > 0 Then
                                 'Columns des LinkBox..., die noch erscheinen sollen, ermitteln
                                 Dim colGcf As GcfControlInfo() = Gcf.GetControlInfos(pDlgInfo.Id, GcfInfo.Id)
+                                value = ""
                                 'Columns des Linktable Werte auslesen  
 
                                 If Not colGcf Is Nothing Then
@@ -543,7 +544,7 @@ Partial Public Class KarteiBL
                                             dbCol = ""
                                             For i As Integer = 0 To dbCols.Length - 1
                                                 If dbCol <> "" Then dbCol += " "
-                                                dbCol += CStr(dv(0).Item(dbCols(i)))
+                                                dbCol += If(IsDBNull(dv(0).Item(dbCols(i))), "", CStr(dv(0).Item(dbCols(i))))
 
                                             Next
                                             value = value & "; " & dbCol
