@@ -218,21 +218,26 @@ Namespace Developer
 
     Public Sub RunMenu(menuId As Integer)
 
-      Dim filter = "ID=" & CStr(menuId)
+      Dim oldFilter = _devMenuInfo.RowFilter
+      Dim filter = "ID=" & CStr(menuId - _baseId)
       _devMenuInfo.RowFilter = filter
-      ' Exactly one row with this ID is required; no match or a duplicate raises a warning. Only
-      ' search and filecard entries raise an event.
-      If _devMenuInfo.Count = 1 Then
-        Dim menuInfo As New GcfDeveloperMenuInfo(_devMenuInfo(0).Row)
-        Select Case menuInfo.Typ.ToLower
-          Case "search"
-            RaiseEvent ShowSearch(menuInfo.TypID, _volllizenz)
-          Case "filecard"
-            RaiseEvent ShowKartei(_volllizenz)
-        End Select
-      Else
-        Throw New WarningException(String.Format(CynoDor.Resources.Resources.ERR_0097, menuId))
-      End If
+      Try
+        ' Exactly one row with this ID is required; no match or a duplicate raises a warning. Only
+        ' search and filecard entries raise an event.
+        If _devMenuInfo.Count = 1 Then
+          Dim menuInfo As New GcfDeveloperMenuInfo(_devMenuInfo(0).Row)
+          Select Case menuInfo.Typ.ToLower
+            Case "search"
+              RaiseEvent ShowSearch(menuInfo.TypID, _volllizenz)
+            Case "filecard"
+              RaiseEvent ShowKartei(_volllizenz)
+          End Select
+        Else
+          Throw New WarningException(String.Format(CynoDor.Resources.Resources.ERR_0097, menuId))
+        End If
+      Finally
+        _devMenuInfo.RowFilter = oldFilter
+      End Try
     End Sub
 
     Public Function GetToolStripList() As List(Of IGisApplication.ToolStripMenu)
