@@ -235,11 +235,9 @@ Implements IKarteiBl
     ''' <remarks></remarks>
     Public ReadOnly Property DataCount() As Integer Implements IKarteiBl.DataCount
         Get
-            ' Static locals in an instance property are kept per KarteiBL instance. The row count
-            ' of the main selection is cached after the first non-zero read and is not re-read, so
-            ' later row changes do not show here. A count of 0 equals Nothing and is queried again
-            ' on every call.
-            Static rowCount As Integer
+            ' The row count of the main selection is read again on every call, so later row
+            ' changes show here.
+            Dim rowCount As Integer
 
             If rowCount = Nothing Then
                 rowCount = DataGis.Table(GetSelectionNameMain()).Rows.Count
