@@ -292,7 +292,7 @@ Partial Public Class KarteiBL
     Public Function GetInputMask(inputString As String) As ControlInputMask
         Dim retVal As New ControlInputMask()
         ' The pattern is not anchored, so text before "{" is ignored.
-        Dim rgx As New Regex("{[0-9]{1,2}.[0-9]}")
+        Dim rgx As New Regex("{[0-9]{1,2}\.[0-9]}")
         If rgx.IsMatch(inputString) Then
             ' For example, "{10.2} m" gives fmt "10.2" and pre " m". Two decimals select Double,
             ' and the mask becomes "{double:-10.2} m".
@@ -426,10 +426,9 @@ Partial Public Class KarteiBL
                         If newValue IsNot Nothing AndAlso newValue Is System.DBNull.Value Then
                             isChanged = True
                         Else
-                            ' Is compares object references, not values. Any converted value that
-                            ' is a different object from the stored one therefore counts as a
-                            ' change.
-                            If (dt.Rows(0)(columnName) Is newValue) = False Then
+                            ' Object.Equals compares values. Any converted value that differs
+                            ' from the stored one therefore counts as a change.
+                            If Object.Equals(dt.Rows(0)(columnName), newValue) = False Then
                                 isChanged = True
                                 ' isValueUnchanged is set True here when a column differs. If no
                                 ' column reaches this line, modified is reset below and the
@@ -481,14 +480,14 @@ Partial Public Class KarteiBL
                     ' empty exeptionMessage means the update had no problems.
                     exeptionMessage = "Memofeld: " & msgExeption
                 End If
-                For Each Str As String In currentColumnNameArr
+                For Each Str As String In columnNameList.Split(","c)
                     columnName = Str
                     oldValue &= GetCurrentValue(columnName)
                 Next
 
             Else
 
-                oldValue = GetCurrentValue(columnName)
+                oldValue = GetCurrentValue(columnNameList)
             End If
         End Try
 
