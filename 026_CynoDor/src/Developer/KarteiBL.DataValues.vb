@@ -186,7 +186,7 @@ Partial Public Class KarteiBL
             'prüfen, ob selbe Kartei existiert ;
             Dim dt = GetMainDataTable()
             Dim origValue = GetOriginalValue(dt.Rows(0), ctlInfo.DbSpalte)
-            If origValue IsNot value Then
+            If origValue <> Convert.ToString(value) Then
                 'new value -> check
                 'necessary, when other than mapped id (ID_XY); then check later while saveing data; 
                 Return CheckPrimaryKey(DlgInfo.Tabelle, ctlInfo.DbSpalte, CStr(value))
