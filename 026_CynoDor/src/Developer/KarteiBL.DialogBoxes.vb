@@ -61,6 +61,10 @@ Partial Public Class KarteiBL
         DataGis.Table(Me.TmpSubdlgSelection).Close()
 
         Dim subKarteiBl As KarteiBL = DialogBoxHandler(controlInfo, index, DialogBoxHandlerType.GetSubKarteiBL, currentRow)
+        ' With no row or no sub dialog there is nothing to delete.
+        If subKarteiBl.IsNull Then
+            Exit Sub
+        End If
         subKarteiBl.DeleteClicked(tmpNoMoreDelete)
 
         ' Only a completed delete rebuilds the selection and reloads the record.
@@ -368,7 +372,7 @@ Partial Public Class KarteiBL
 
             ' Example: root "D:\Data" with Dokumentenpfad "Docs" gives "D:\Data\Docs". "E:\Docs"
             ' or "\\srv\Docs" is kept as it is.
-            If Not docuPath.StartsWithIC("\\") AndAlso Not docuPath.Substring(1, 2) = ":\" Then
+            If Not docuPath.StartsWithIC("\\") AndAlso docuPath.IndexOf(":\") <> 1 Then
                 docuPath = Path.Combine(rootPath, docuPath)
             End If
         Else
@@ -618,7 +622,7 @@ Partial Public Class KarteiBL
                 ' Example: table file "D:\Map\roads.TAB", Dokumentenpfad "Bilder" and picture
                 ' "a.jpg" give "D:\Map\Bilder\a.jpg". An absolute Dokumentenpfad replaces the
                 ' table folder.
-                If Not bilderPfad.StartsWithIC("\\") AndAlso Not bilderPfad.Substring(1, 2) = ":\" Then
+                If Not bilderPfad.StartsWithIC("\\") AndAlso bilderPfad.IndexOf(":\") <> 1 Then
                     GetPictureBoxFilePath = Path.Combine(picPath, bilderPfad, picFile)
                 Else
                     GetPictureBoxFilePath = Path.Combine(bilderPfad, picFile)
@@ -820,7 +824,7 @@ Partial Public Class KarteiBL
             ' First rebuilds the button's selection from the current record, then copies it again
             ' into the temporary sub-dialog table.
             DataGis.CreateTempTable(currSelectionName, selName, linkInfos)
-            DataGis.CreateTempTableFromTable(selName, TmpSubdlgSelection, linkInfos(0).VonTab)
+            DataGis.CreateTempTableFromTable(selName, TmpSubdlgSelection, GetNachTabByCondition(selName, linkInfos(linkInfos.Length - 1).NachTab, 0, _dialogButtonControlInfo))
         End If
     End Sub
 #End Region
