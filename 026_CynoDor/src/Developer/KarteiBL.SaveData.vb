@@ -573,13 +573,15 @@ Partial Public Class KarteiBL
 
 		Dim result As Integer
 		If ControlHeight = NOVALUE Then
-			Dim bmp As New Bitmap(1, 1, Imaging.PixelFormat.Format32bppArgb)
-			Dim g = Graphics.FromImage(bmp)
+			Using bmp As New Bitmap(1, 1, Imaging.PixelFormat.Format32bppArgb)
+			Using g = Graphics.FromImage(bmp)
 			Dim fontStyleEdit = GetFontStyle(ctlInfo, GcfStyleInfo.DeveloperFontStyleType.Editor)
 			Dim szText As SizeF = g.MeasureString("ABCDEFGHIJKLMNOPQRSTUVWXYZabcdefghijklmnopqrstuvwxyz1234567890", fontStyleEdit.Font)
 
 			RowDistance = CInt(DlgInfo.ZeilenAbstand * (g.DpiX / 96))
 			ControlHeight = CInt(szText.Height) + 6
+			End Using
+			End Using
 			' The adder keeps a multi-row control from overshooting its last row. When the text
 			' row is already taller than the row distance, nothing is subtracted.
 			If RowDistance > ControlHeight Then
