@@ -317,7 +317,7 @@ Partial Public Class KarteiBL
             Return 0
         Finally
             'Falls InitBL() von Ini-Base aufgerufen wird, nicht abbauen, falls kein Fehler vorliegt ...
-            If Not _AppLockBase Then
+            If Not _AppLockBase OrElse Not ex.IsNull Then
                 If ex.IsNull Then
                     SetApplicationLock(False, AppLockSender.InitBL)
                 Else
