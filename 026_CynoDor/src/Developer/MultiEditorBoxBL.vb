@@ -346,7 +346,7 @@ Namespace Developer
                     ' Document boxes read all columns. The column list is kept separately for
                     ' GetDocumentBoxColumns.
                     Dim dokuinfo As New DocumentboxInfo With {.Collist = collist.ToArray}
-                    DocumentBoxInfoList.Add(selTableName, dokuinfo)
+                    DocumentBoxInfoList(selTableName) = dokuinfo
                 Case Else
                     ' Lese die selektierten Datensätze
                     If collist IsNot Nothing Then
