@@ -375,12 +375,13 @@ Public Class MultiEditorGisPickerBL
 		Try
 			Dim metaRelationTable = MiDataGIS.CreateTempTable("CFG_METARELATIONEN", "tmpMetaRelation", "Table =" & MiDataGIS.HandleQuotes(_gisTab))
 			Dim data As DataTable = metaRelationTable.GetDataTable()
-			' The temp table is closed on success. On failure it is closed by name and Nothing is
-			' returned.
+			' The temp table is closed on success. On failure it is closed by name and the error is
+			' passed on.
 			metaRelationTable.Close()
 			Return data
 		Catch ex As Exception
 			MiDataGIS.Table("tmpMetaRelation").Close()
+			Throw
 		End Try
 		Return Nothing
 	End Function
@@ -401,9 +402,8 @@ Public Class MultiEditorGisPickerBL
 				Dim spalten As List(Of String) = HeaderTitleColumnnames.Split(CChar(";")).ToList()
 				Using projektManagementDataStoreBL = ApplicationInfoDev.GetInfo().ProjektManagementDataStoreBL
 					Dim t = projektManagementDataStoreBL.GetTable(tableUid)
-            ' ReSharper disable once PossibleNullReferenceException
-            t.ColumnInfo.LazyLoad
             If t.IsNotNull Then
+              t.ColumnInfo.LazyLoad
               For Each s As String In spalten
                 Dim colIni As New GcfDialogInfo.Column
                 colIni.Name = s
