@@ -120,23 +120,23 @@ Public Class AlkisPlugin
                         Case IGis.TableType.LOCAL_MIX 'MIX SQL Server
                             Dim miTmp As IGisData.ITable = Me.DataGis.Table(TempTableFlurstueck)
                             Dim mbl As IGisData.ITable = Me.DataGis.Table(KarteiBl.GetSelectionNameCurrent)
-                            ' Cross join without SUM. Each row holds the intersection area of one
-                            ' pair, unlike the single total in the MapInfo branch.
-                            Dim strSql As String = $"SELECT a.{ColNameSpGeometry}.STIntersection(b.{ColNameSpGeometry}).STArea() as col1 FROM {miTmp.NameSql} a , {mbl.NameSql} b"
+                            ' Cross join summed over all pairs. The single row holds the total
+                            ' intersection area, like the MapInfo branch.
+                            Dim strSql As String = $"SELECT SUM(a.{ColNameSpGeometry}.STIntersection(b.{ColNameSpGeometry}).STArea()) as col1 FROM {miTmp.NameSql} a , {mbl.NameSql} b"
                             Me.MixDataGis.CreateTempTable(TempTableFlurstueck, TempTableTatsaechlicheNutzungArea, strSql)
 
                         Case IGis.TableType.LOCAL_MIX_ORACLE 'MIX Oracle
                             Dim miTmp As IGisData.ITable = Me.DataGis.Table(TempTableFlurstueck)
                             Dim mbl As IGisData.ITable = Me.DataGis.Table(KarteiBl.GetSelectionNameCurrent)
                             ' The 0.005 is the tolerance argument that SDO_GEOM requires.
-                            Dim strSql = $"SELECT SDO_GEOM.SDO_AREA(SDO_GEOM.SDO_INTERSECTION(a.{ColNameGeoloc}, b.{ColNameGeoloc}, 0.005), 0.005) as col1 FROM {miTmp.NameSql} a , {mbl.NameSql} b"
+                            Dim strSql = $"SELECT SUM(SDO_GEOM.SDO_AREA(SDO_GEOM.SDO_INTERSECTION(a.{ColNameGeoloc}, b.{ColNameGeoloc}, 0.005), 0.005)) as col1 FROM {miTmp.NameSql} a , {mbl.NameSql} b"
                             Me.MixDataGis.CreateTempTable(TempTableFlurstueck, TempTableTatsaechlicheNutzungArea, strSql)
 
                         Case IGis.TableType.LOCAL_MIX_POSTGRES 'Mix Postgres
                             Dim miTmp As IGisData.ITable = Me.DataGis.Table(TempTableFlurstueck)
                             Dim mbl As IGisData.ITable = Me.DataGis.Table(KarteiBl.GetSelectionNameCurrent)
                             ' Quote puts the column name in double quotes for PostgreSQL.
-                            Dim strSql = $"SELECT ST_Area(ST_Intersection(a.{ColNameSpGeometry.Quote("""", """")}, b.{ColNameSpGeometry.Quote("""", """")})) as col1 FROM {miTmp.NameSql} a , {mbl.NameSql} b"
+                            Dim strSql = $"SELECT SUM(ST_Area(ST_Intersection(a.{ColNameSpGeometry.Quote("""", """")}, b.{ColNameSpGeometry.Quote("""", """")}))) as col1 FROM {miTmp.NameSql} a , {mbl.NameSql} b"
                             Me.MixDataGis.CreateTempTable(TempTableFlurstueck, TempTableTatsaechlicheNutzungArea, strSql)
                     End Select
 
@@ -159,9 +159,11 @@ Public Class AlkisPlugin
             Select Case Me.CurrentDialogInfo.Id
                 Case 1
                     ' Grundbuch was created by a query only in the MapInfo case. For the other
-                    ' types it stays open.
+                    ' types it stays open and the temporary GrundbuchAuszug is closed.
                     If AlkisType = IGis.TableType.LOCAL_MAPINFO Then
                         DataGis.Table(TblNameGrundbuch).Close()
+                    Else
+                        DataGis.Table(TblNameGrundbuchAuszug).Close()
                     End If
                     Me.DataGis.Table(TempTableFlurstueck).Close()
 
