@@ -546,7 +546,7 @@ Namespace Global.CynoDor.Developer
                 msg = e.Message
                 Return False
             Finally
-                tempTable.Close()
+                If tempTable IsNot Nothing Then tempTable.Close()
             End Try
         End Function
 
@@ -755,7 +755,7 @@ Namespace Global.CynoDor.Developer
                     Return False
                 End If
 
-                If CheckPrimaryKey(tableList, msg, auftragsId, True, "", statusSetter) = False Then
+                If CheckPrimaryKey(tableList, msg, auftragsId, True, impFolder, statusSetter) = False Then
                     msg &= $"{WRN_0063}{System.Environment.NewLine}"
                     Dim anzeigeText As String = $"{msg}{WRN_0065}{importProtokollPath}"
                     RaiseEvent ShowMessage(anzeigeText)
@@ -835,6 +835,7 @@ Namespace Global.CynoDor.Developer
                 ' zipping already removed the file.
                 If _protokollHatWichtigeEintagungen = False Then File.Delete(importProtokollPath)
                 If File.Exists(exportProtokollPath) Then File.Delete(exportProtokollPath)
+                File.Delete(Path.Combine(impFolder, "tmp_" & ExportProtokollFilename))
             End Try
         End Function
 
@@ -1562,7 +1563,7 @@ Namespace Global.CynoDor.Developer
                 msg = e.Message
                 Return False
             Finally
-                tempTable.Close()
+                If tempTable IsNot Nothing Then tempTable.Close()
             End Try
         End Function
 #Enable Warning BC42105 ' Die Funktion erzeugt nicht an allen Steuerelementspfaden einen Wert
@@ -1610,10 +1611,10 @@ Namespace Global.CynoDor.Developer
                 For Each linkinfo In linkInfos
                     col.Table = linkinfo.NachTab
                     col.Column = linkinfo.NachTabKey
-                    ' A link is followed only when both its table and its column differ from the
-                    ' parent's. Matching either one ends the branch, which keeps the walk from
-                    ' going straight back to the parent.
-                    If col.Table <> parrentTable AndAlso col.Column <> parrentColumn Then
+                    ' A link is followed unless both its table and its column match the parent's.
+                    ' That pair is the parent itself, so skipping it keeps the walk from going
+                    ' straight back to the parent.
+                    If col.Table <> parrentTable OrElse col.Column <> parrentColumn Then
                         Dim colupdate As New ColumnUpdate(col.Table, col.Column, baseTable, baseKeyColumn)
                         _updateCol.Add(colupdate)
                     End If
