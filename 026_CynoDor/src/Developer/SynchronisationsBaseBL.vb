@@ -75,6 +75,7 @@ Namespace Global.CynoDor.Developer
 			Private Shared _importOnlyTabList As List(Of String)
 			Private Shared _noSyncTabList As List(Of String)
 			Private Shared _dataGis As Contracts.Gis.IGisData
+			Private Shared ReadOnly _pathTables As New List(Of String)
 
 			Private Structure LinkInfoResultTable
 				Public LinkInfo As Contracts.Data.Tables.ILink.LinkInfo
@@ -99,6 +100,7 @@ Namespace Global.CynoDor.Developer
 				_lookupTables = lookupTables
 				_noSyncTabList = noSyncTabListe
 				_importOnlyTabList = importOnlyTabList
+				_pathTables.Clear()
 
 
 				For Each t As String In importOnlyTabList
@@ -224,9 +226,9 @@ Namespace Global.CynoDor.Developer
 						If _importOnlyTabList.Contains(linkedTable) = True Then exportOnly = True
 					End If
 
-					' The link back to the table this level came from is skipped, so the walk does
-					' not return to its parent.
-					If StringExtensions.IsEqual(parentTable, linkedTable.Trim, True) OrElse exportOnly = True Then
+					' The link back to the table this level came from, or to any table above it, is
+					' skipped, so the walk does not return to an ancestor.
+					If StringExtensions.IsEqual(parentTable, linkedTable.Trim, True) OrElse exportOnly = True OrElse _pathTables.Exists(Function(t) StringExtensions.IsEqual(t.Trim, linkedTable.Trim, True)) Then
 						Continue For
 					End If
 
@@ -265,7 +267,9 @@ Namespace Global.CynoDor.Developer
 						_linkInfos.Add(linkInfoReslt)
 
 						' The child reads its rows from the temp table built for this link.
+						_pathTables.Add(currTableName)
 						Dim nextTable As New LinkedTables(linkedTable, linkbl, currTableName, _hierarchie, tmpFromTabName)
+						_pathTables.RemoveAt(_pathTables.Count - 1)
 						_linkedTableList.Add(nextTable)
 
 					Next
@@ -330,7 +334,7 @@ Namespace Global.CynoDor.Developer
 					' Children run after this level, because their source temp tables are created
 					' in the loop above.
 					For Each child As LinkedTables In _linkedTableList
-						If child.PrivateMarkiereExportSelection(auftragsid, msg) = False Then CloseExportQueryTabs() : isnOK = False
+						If child.PrivateMarkiereExportSelection(auftragsid, msg) = False Then CloseExportQueryTabs() : isnOK = False : Exit For
 					Next
 				Finally
 					' On any failure every temp table of this subtree is closed.
@@ -453,6 +457,8 @@ Namespace Global.CynoDor.Developer
 						miDataGis.Mido(String.Format("Select {0} From {1} where rowid into {2} Noselect ", linkInfo.NachTabKey, tableNameList(linkInfo.NachTab).AliasTablename, "tmpChild"))
 						Dim tmpChild As Contracts.Gis.IGisData.ITable = miDataGis.Table("tmpChild")
 						Dim childItemIds As List(Of String) = tmpChild.GetDataTable.Rows.Cast(Of DataRow)().Select(Function(r) r.Item(linkInfo.NachTabKey).ToString).ToList
+						tmpChild.Close()
+						tmpParent.Close()
 
 						Dim diff As List(Of String) = childItemIds.Except(parentItemIds).ToList
 
