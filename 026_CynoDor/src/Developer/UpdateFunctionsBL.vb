@@ -403,9 +403,11 @@ Namespace Global.CynoDor.Developer
                 ' find it in row 0.
                 value = DataGis.GetColumnFunctionTempValue(fi.VonTabSel, fi.VonTabBase,
                                                             fi.ColumnName, fi.Funktion)
-                If funcCol Is Nothing Then funcCol = New DataColumn(fi.ColumnName)
-                dt.Columns.Add(funcCol)
-                dt.Rows(0)(funcCol) = value
+                If dt IsNot Nothing AndAlso dt.Rows.Count > 0 AndAlso dt.Columns(fi.ColumnName) Is Nothing Then
+                    If funcCol Is Nothing Then funcCol = New DataColumn(fi.ColumnName)
+                    dt.Columns.Add(funcCol)
+                    dt.Rows(0)(funcCol) = value
+                End If
             End Try
 
             Return value
@@ -437,7 +439,8 @@ Namespace Global.CynoDor.Developer
                                                                      fi.ColumnName, fi.Funktion, fi.LinkInfos)
             End Try
 
-            Dim noChanges As Boolean = DirectCast(selTable.GetChanges(), Object).IsNull()
+            If selTable Is Nothing Then Return value
+            Dim noChanges As Boolean = selTable.GetChanges() Is Nothing
             Dim col As New DataColumn(fi.ColumnName)
             ' The column takes the type of the computed value; DBNull gives Integer.
             If Not value Is DBNull.Value Then
@@ -445,9 +448,9 @@ Namespace Global.CynoDor.Developer
             Else
                 col.DataType = GetType(Integer)
             End If
-            selTable.Columns.Add(col)
+            If selTable.Columns(fi.ColumnName) Is Nothing Then selTable.Columns.Add(col)
 
-            selTable.Rows(0)(fi.ColumnName) = value
+            If selTable.Rows.Count > 0 Then selTable.Rows(0)(fi.ColumnName) = value
             ' As above, changes are accepted only if nothing was pending before the helper column
             ' was added.
             If noChanges Then selTable.AcceptChanges()
@@ -522,7 +525,7 @@ Namespace Global.CynoDor.Developer
                 Else
                     ' On other tables, only rows whose column holds 0 (numbers) or an empty quoted
                     ' string (text) are gathered in a tmp table and get the default. Label columns
-                    ' are skipped.
+                    ' and columns of other types (date, logical) are skipped.
                     Dim colType = table.Column(fi.ColumnName).DataTyp
                     If colType <> IGisData.ITable.IColumn.ColDataType.Label Then
                         Select Case colType
@@ -534,20 +537,25 @@ Namespace Global.CynoDor.Developer
                             Case IGisData.ITable.IColumn.ColDataType.Memo,
                                  IGisData.ITable.IColumn.ColDataType.Text
                                 value = table.HandleQuotes("")
+                            Case Else
+                                value = Nothing
                         End Select
+                        If value Is Nothing Then Continue For
                         Dim tableName = $"tmp{fi.VonTabSel}"
                         Dim whereStr = $"{table.Column(fi.ColumnName).NameSql} = {value}"
                         ' Feststellen ob in Selectiontable Datensaetze vorhanden sind oder nicht
                         DataGis.CreateTempTable(fi.VonTabSel, tableName, whereStr)
 
-                        If DataGis.Table(tableName).Rows.Count > 0 Then
-                            tablesToCommit.AddUnique(fi.VonTabBase, False)
-                            PrepareHistory(fi)
-                            DataGis.Table(tableName).Column(fi.ColumnName).UpdateWithFunction(fi.Funktion)
-                            UpdateHistory(fi)
-                        End If
-
-                        DataGis.Table(tableName).Close()
+                        Try
+                            If DataGis.Table(tableName).Rows.Count > 0 Then
+                                tablesToCommit.AddUnique(fi.VonTabBase, False)
+                                PrepareHistory(fi)
+                                DataGis.Table(tableName).Column(fi.ColumnName).UpdateWithFunction(fi.Funktion)
+                                UpdateHistory(fi)
+                            End If
+                        Finally
+                            DataGis.Table(tableName).Close()
+                        End Try
                     End If
                 End If
             Next
@@ -627,6 +635,7 @@ Namespace Global.CynoDor.Developer
                             fi.Funktion, "tmpGrafik", fi.LinkInfos)
                         functionUpdated = NeedToUpdate(tmpTable, fi)
                         DataGis.Table(tmpTable).Drop()
+                        tmpTable = Nothing
 
                         If functionUpdated Then
                             DataGis.Table(fi.VonTabSel).Column(fi.ColumnName).UpdateWithFunction(
@@ -655,6 +664,7 @@ Namespace Global.CynoDor.Developer
                         tmpTable = DataGis.Table(fi.VonTabSel).Column(fi.ColumnName).PrepareFunctionValue(fi.Funktion)
                         functionUpdated = NeedToUpdate(tmpTable, fi)
                         DataGis.Table(tmpTable).Drop()
+                        tmpTable = Nothing
                         If functionUpdated Then
                             DataGis.Table(fi.VonTabSel).Column(fi.ColumnName).UpdateWithFunction(fi.Funktion)
                         End If
@@ -793,8 +803,11 @@ Namespace Global.CynoDor.Developer
                         fi.VonTabSel = SelectionNameManager.GetTempTableName(fi.VonTabBase)
                     End If
 
-                    If Not fi.VonTabSel Is Nothing AndAlso fi.VonTabSel <> "" Then _
+                    If Not fi.VonTabSel Is Nothing AndAlso fi.VonTabSel <> "" Then
                         functionValue = fi.VonTabSel
+                    Else
+                        functionValue = Nothing
+                    End If
                 End If
                 'Ist ein FunctionValue vorhanden, wird er anstelle des Platzhalters eingetragen
                 If str <> "" AndAlso functionValue <> "" Then _
