@@ -24,6 +24,7 @@ Namespace Fehler
             MyBase.New(String.Format("(Control Type: {0} Control_ID: {1}) --> {2}",
                                      ctlInfo.Typ, ctlInfo.Id, innerException.Message),
                        innerException)
+            ControlInfo = ctlInfo
         End Sub
 
         Public Sub New(ByVal ctlId As Long, ByVal innerException As Exception)
