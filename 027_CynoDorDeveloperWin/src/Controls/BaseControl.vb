@@ -70,12 +70,13 @@ Partial Friend Class BaseControl
         Get
             'https://msdn.microsoft.com/en-us/library/system.windows.forms.control.aspx
             'virtual feature
-            Dim gr As Graphics = CreateGraphics()
+            Using gr As Graphics = CreateGraphics()
             'Ratio of the current DPI setting compared to the default DPI on your system, on which the application set.
             'You can compare DeviceDpi with Graphics.DpiX.
             'As DeviceDpi is a read-only value, it will change only if you change DPI setting and log off and log on
             'or restart the computer. 96 DPI is default DPI setting.
             Return gr.DpiX / 96
+            End Using
         End Get
     End Property
 
