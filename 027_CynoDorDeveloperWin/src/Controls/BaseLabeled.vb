@@ -140,7 +140,7 @@ Partial Friend Class BaseLabeled
     'Lable oben?
     If CtlInfo.Oben1 Then
 
-      Me.Width = Math.Max(Lbl1.Width, newCtrl.Width) + Lbl2.Width
+      addWidth = Math.Max(Lbl1.Width, newCtrl.Width) + Lbl2.Width
       Lbl2.Top = ZeilenAbstand
       newCtrl.Top = ZeilenAbstand
       newCtrl.Left = 0
