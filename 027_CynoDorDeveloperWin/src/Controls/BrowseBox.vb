@@ -241,13 +241,14 @@ Namespace Controls
         ' Index is -1 when there is no item to draw.
         If e.Index = -1 Then Exit Sub
         e.DrawBackground()
-        Dim textBrush As New SolidBrush(_foreColor)
+        Using textBrush As New SolidBrush(_foreColor)
         If e.Index = LstBox.SelectedIndex Then
           textBrush.Color = SystemColors.HighlightText
         Else
           textBrush.Color = _foreColor
         End If
         e.Graphics.DrawString(CStr(LstBox.Items(e.Index)), e.Font, textBrush, New RectangleF(e.Bounds.X, e.Bounds.Y, e.Bounds.Width, e.Bounds.Height))
+        End Using
       Catch ex As Exception
         ApplicationInfoDev.GetInfo.Message.Show(ex)
       End Try
@@ -319,6 +320,7 @@ Namespace Controls
       Dim txt As String, fnt As Font, g As Graphics, count As Integer
       Dim txtSize As SizeF
       g = CreateGraphics()
+      Try
       count = lst.Items.Count
       If count = 0 Then
         Return ""
@@ -332,6 +334,9 @@ Namespace Controls
         Return txt
       End If
       Return ""
+      Finally
+        g.Dispose()
+      End Try
 
     End Function
     Private Function ListBoxIndexMousePosition(ByVal lst As ListBox, ByVal x As Integer, ByVal y As Integer) As Integer
@@ -344,7 +349,7 @@ Namespace Controls
         If pt.X > rec.Left AndAlso pt.X < rec.Right AndAlso _
            pt.Y > rec.Top AndAlso pt.Y < rec.Bottom Then
           Dim i As Integer = pt.Y - rec.Top - lst.Margin.Top - lst.Margin.Bottom
-          idx = CInt(i / lst.ItemHeight) + lst.TopIndex
+          idx = (i \ lst.ItemHeight) + lst.TopIndex
           If idx >= 0 AndAlso idx <= lst.Items.Count - 1 Then
             Return idx
           End If
