@@ -169,6 +169,7 @@ Friend Class CheckBox
             ' A message from the data layer is shown whether or not the write succeeded.
             If fehler IsNot Nothing AndAlso fehler <> "" Then MessageBox.ShowInfo(fehler)
         Catch ex As System.Exception
+            e.NewCheckState = Chk1.CheckState
             Message.Show(ex)
         End Try
 
