@@ -130,8 +130,10 @@ Partial Class DropList
           End If
           ' This selects the first entry and saves it at once, so loading alone can change the
           ' record.
-          ComboBox.SelectedIndex = 0
-          SaveDropListData()
+          If ComboBox.Items.Count > 0 Then
+            ComboBox.SelectedIndex = 0
+            SaveDropListData()
+          End If
         Else
           ' _isLoading is still True here, so TextChanged does not save this text.
           ComboBox.Text = value ' Angezeigten Wert in der Combobox (new value would be nice but not necessary)
