@@ -126,8 +126,8 @@ Partial Class EditBox
             .Appearance.BackColor = bgColor
             .DisplayMode = MaskMode.IncludeLiterals
             .AutoSize = False
-            ' Save on leave is wired only if the control is editable when created. SetIsReadOnly
-            ' does not add these handlers later.
+            ' Save on leave is wired only while the control is editable. SetIsReadOnly adds or
+            ' removes these handlers later.
             If Not .ReadOnly Then
                 AddHandler .Enter, AddressOf MaskEditorEnter
                 AddHandler .Leave, AddressOf MaskEditorLeave
@@ -217,7 +217,7 @@ Partial Class EditBox
             _colDataType = KarteiBL.DataGIS.Table(KarteiBL.DlgInfo.Tabelle).Column(CtlInfo.DbSpalte).DataTyp
         ElseIf CtlInfo.Format <> "" Then
             formtSplit = CtlInfo.Format.Split("."c)
-            If Not Integer.TryParse(formtSplit(1).Replace("}", ""), decPlcas) Then
+            If formtSplit.Length > 1 AndAlso Not Integer.TryParse(formtSplit(1).Replace("}", ""), decPlcas) Then
                 _colDataType = IColumn.ColDataType.Dez_Zahl
             Else
                 If decPlcas = 0 Then
@@ -388,14 +388,28 @@ Partial Class EditBox
         If _maskEditor.IsNotNull Then
             _maskEditor.ReadOnly = value
             _maskEditor.Appearance.BackColor = bgColor
+            RemoveHandler _maskEditor.Enter, AddressOf MaskEditorEnter
+            RemoveHandler _maskEditor.Leave, AddressOf MaskEditorLeave
+            If Not value Then
+                AddHandler _maskEditor.Enter, AddressOf MaskEditorEnter
+                AddHandler _maskEditor.Leave, AddressOf MaskEditorLeave
+            End If
         End If
         If _dateEditor.IsNotNull Then
             _dateEditor.ReadOnly = value
             _dateEditor.BackColor = bgColor
+            RemoveHandler _dateEditor.Leave, AddressOf ControlLeave
+            If Not value Then
+                AddHandler _dateEditor.Leave, AddressOf ControlLeave
+            End If
         End If
         If _textEditor.IsNotNull Then
             _textEditor.ReadOnly = value
             _textEditor.BackColor = bgColor
+            RemoveHandler _textEditor.Leave, AddressOf ControlLeave
+            If Not value Then
+                AddHandler _textEditor.Leave, AddressOf ControlLeave
+            End If
         End If
     End Sub
 End Class
