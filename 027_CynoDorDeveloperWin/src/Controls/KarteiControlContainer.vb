@@ -27,7 +27,12 @@ Friend Class KarteiControlContainer
         _optimalSize = New Size(10, 10)
         ' Clearing before the build keeps controls from an earlier Initialize out of the size and
         ' the collection.
+        Dim oldControls(Me.Controls.Count - 1) As Control
+        Me.Controls.CopyTo(oldControls, 0)
         Me.Controls.Clear()
+        For Each oldCtl As Control In oldControls
+            oldCtl.Dispose()
+        Next oldCtl
         InitializeControls(CType(Me, Control), 0)
         InitializeControlsZorder(Me.Controls)
         ' New controls are reset first so InitData starts from blank values.
