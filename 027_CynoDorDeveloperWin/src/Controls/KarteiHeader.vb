@@ -159,10 +159,10 @@ Friend Class KarteiHeader
                 InitHeaderData(ldr)
 
                 ' ActiveRow wieder auf aktuellen Wert setzen
-                cmbHeader.ActiveRow = cmbHeader.Rows(pos)
+                cmbHeader.ActiveRow = cmbHeader.Rows.GetRowWithListIndex(pos)
             End If
         Catch ex As Exception
-            If e.Cancelled Then
+            If Not e.Cancelled Then
                 GetInfo.Message.Show(ex)
             End If
         Finally
