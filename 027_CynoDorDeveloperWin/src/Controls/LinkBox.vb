@@ -93,7 +93,7 @@ Namespace Controls
                     ' Caption labels are rebuilt on every call, so an old one with the same key is
                     ' removed first; RefreshData does not clear the group box.
                     If GroupBox.Controls.ContainsKey(sCtrlName) Then
-                        GroupBox.Controls.RemoveByKey(sCtrlName)
+                        GroupBox.Controls(sCtrlName).Dispose()
                     End If
                     lbl = New Label()
                     lbl.Name = sCtrlName
@@ -178,6 +178,9 @@ Namespace Controls
         End Sub
 
         Private Sub InitButton()
+            If PicButton IsNot Nothing Then
+                PicButton.Dispose()
+            End If
             PicButton = New PictureButton
             PicButton.StandardImage = PictureButton.PicIndex.AuswahlTabellen
             PicButton.Height = 19
@@ -219,12 +222,20 @@ Namespace Controls
 #Region "Funktionen"
         Public Sub InitializeData() _
             Implements CynoDor.IDeveloperDataControl.InitializeData
+            DisposeGroupBoxControls()
             GroupBox.Controls.Clear()
             InitializeControl(True)
         End Sub
 
+        Private Sub DisposeGroupBoxControls()
+            For i As Integer = GroupBox.Controls.Count - 1 To 0 Step -1
+                GroupBox.Controls(i).Dispose()
+            Next
+        End Sub
+
         Public Sub ResetData() _
             Implements CynoDor.IDeveloperDataControl.ResetData
+            DisposeGroupBoxControls()
             GroupBox.Controls.Clear()
         End Sub
 
