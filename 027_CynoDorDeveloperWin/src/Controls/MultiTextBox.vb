@@ -12,7 +12,7 @@ Namespace Controls
         Sub New()
             Try
                 InitializeComponent()
-                Init()
+                If _karteiBl IsNot Nothing AndAlso _ctlInfo IsNot Nothing Then Init()
             Catch ex As Exception
                 Throw New Fehler.DeveloperException(CtlInfo, ex)
             End Try
