@@ -86,6 +86,8 @@ Namespace Controls
             G.DrawRectangle(Pen, New Rectangle(0I, 0I, CInt(Bmp.Width), CInt(Bmp.Height)))
             G.DrawLine(Pen, 0I, 0I, CInt(Bmp.Width), CInt(Bmp.Height))
             G.DrawLine(Pen, 0I, CInt(Bmp.Height), Bmp.Width, 0I)
+            Pen.Dispose()
+            G.Dispose()
 
             Return Bmp
         End Function
@@ -104,11 +106,11 @@ Namespace Controls
                     FileName = path
 
                     ' Bild direkt laden
-                    Img = Image.FromFile(path)
+                    Img = Image.FromStream(New System.IO.MemoryStream(System.IO.File.ReadAllBytes(path)))
                 Else
                     'Bild wurde bereits einmal geladen
                     If (FileName <> "") Then
-                        Img = Image.FromFile(Me.FileName)
+                        Img = Image.FromStream(New System.IO.MemoryStream(System.IO.File.ReadAllBytes(Me.FileName)))
                     Else
                         ' PlatzhalterBild anzeigen
                         Img = GetBlankImage()
@@ -116,16 +118,25 @@ Namespace Controls
                 End If
 
                 'Das Bild mit Exif-Daten drehen
-                Me.Pic1.Image = ImageHelper.ImageRotateWithExifOrientation(Img)
+                Me.SetPicture(ImageHelper.ImageRotateWithExifOrientation(Img))
 
                 Me.Pic1.Refresh()
 
             Catch ex As Exception
+                Me.SetPicture(Nothing)
             Finally
                 ' This runs even when loading fails, so tooltip and cursor always follow the path
                 ' passed in, and an empty path leaves no file to open.
                 InitDirectStart(path)
             End Try
+        End Sub
+
+        Private Sub SetPicture(ByVal newImg As Image)
+            Dim OldImg As Image = TryCast(Me.Pic1.Image, Image)
+            Me.Pic1.Image = newImg
+            If OldImg IsNot Nothing AndAlso OldImg IsNot newImg Then
+                OldImg.Dispose()
+            End If
         End Sub
 
         Private Sub InitDirectStart(ByVal path As String)
@@ -189,7 +200,7 @@ Namespace Controls
                         Process.Start(Me.FileName)
                     Else
                         Dim ErrMessage As String = String.Format(Resources.Resources.ERR_0003, Me.FileName)
-                        CynoDor.Win.Dialogs.MessageBox.ShowInfo(String.Format(ErrMessage, Me.FileName))
+                        CynoDor.Win.Dialogs.MessageBox.ShowInfo(ErrMessage)
                     End If
                 End If
             Catch ex As Exception
