@@ -244,7 +244,7 @@ Namespace Controls
 			' #################################################################
 			CheckColumn(ColnameGroup, StyleTablename)
 			CheckColumn(ColnameKey, StyleTablename)
-			CheckColumn(ColnameKey, StyleTablename)
+			CheckColumn(ColnameKey2, StyleTablename)
 			CheckColumn(ColnameKeycol, StyleTablename)
 			CheckColumn(ColnameTargetTable, StyleTablename)
 			Dim colName As String = String.Empty
@@ -355,7 +355,9 @@ Namespace Controls
 					curNode.Tag = dr
 				Next
 
-				.ActiveNode.BringIntoView()
+				If .ActiveNode IsNot Nothing Then
+					.ActiveNode.BringIntoView()
+				End If
 				.CollapseAll()
 			End With
 		End Sub
@@ -413,6 +415,7 @@ Namespace Controls
 			Dim dv = New DataView(dt, filter, _dropInfo.LinkTabKeyColName, DataViewRowState.CurrentRows)
 
 			If dv.Count = 0 Then
+				_drStyle = Nothing
 				Exit Sub
 			End If
 
@@ -482,7 +485,7 @@ Namespace Controls
 					Dim element = _dropTree.UIElement.ElementFromPoint(New Point(e.X, e.Y))
 					' A click is ignored when the active node has no parent, so a group node never
 					' supplies a value by mouse.
-					If element Is Nothing OrElse _dropTree.ActiveNode.Parent.IsNull Then
+					If element Is Nothing OrElse (_dropTree.ActiveNode IsNot Nothing AndAlso _dropTree.ActiveNode.Parent.IsNull) Then
 						Exit Sub
 					End If
 
@@ -557,7 +560,7 @@ Namespace Controls
 			Try
 				If e.KeyCode = Keys.Down Then
 					Dim brighButton = CType(Combobox.ButtonsRight("DropTree"), Infragistics.Win.UltraWinEditors.DropDownEditorButton) 'Explorer-Style
-					If brighButton Is Nothing Then
+					If brighButton Is Nothing OrElse _dropTree Is Nothing Then
 						Exit Sub
 					End If
 
