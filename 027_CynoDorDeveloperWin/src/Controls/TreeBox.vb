@@ -408,11 +408,12 @@ Friend Class TreeBox
 
             ' Negative expand levels act as 0, so nothing is expanded.
             If _expandLevel < 0 Then _expandLevel = 0 'Default
+            _isInitialized = False
             Initialize()
         End Sub
 
         Private Sub Initialize()
-            ' Nodes are built only once per tree. After the first build, this returns at once.
+            ' Nodes are built once per call of InitTree. After that build, this returns at once.
             If _isInitialized Then Return
 
             ' A cancel value of 0 counts as not set. If any row has -1 in the cancel column, -1 is
