@@ -130,10 +130,10 @@ Class KanalPlugIn
         'Sohlhöhen
         Dim sohleX As Double
         Dim sohleY As Double
-        ' Double.Parse throws on an empty or non-numeric field. It also reads the value with the
+        ' Double.TryParse leaves 0 for an empty or non-numeric field. It also reads the value with the
         ' current culture's decimal separator.
-        sohleX = Double.Parse(KarteiBl.GetControlValueByDbSpalte("Sohlhöhe_von_Punkt_Nr").Trim())
-        sohleY = Double.Parse(KarteiBl.GetControlValueByDbSpalte("Sohlhöhe_Bis_Punkt_Nr").Trim())
+        Double.TryParse(KarteiBl.GetControlValueByDbSpalte("Sohlhöhe_von_Punkt_Nr").Trim(), sohleX)
+        Double.TryParse(KarteiBl.GetControlValueByDbSpalte("Sohlhöhe_Bis_Punkt_Nr").Trim(), sohleY)
         ' An invert height of exactly 0 is treated as not entered, so the length is not computed.
         If sohleX = 0 OrElse sohleY = 0 Then
             Dim formatString As String = WRN_0023
