@@ -53,10 +53,12 @@ Public Class DataGridViewer
         Public ReadOnly Property UltraGrid As UltraGrid
             Get
                 If _ultraGrid Is Nothing Then
-                    For Each c In TabControl.Controls
+                    For Each c In TabPage.Controls
                         Dim grid As UltraGrid = TryCast(c, UltraGrid)
-                        If grid IsNot Nothing Then _ultraGrid = grid
-                        Exit For
+                        If grid IsNot Nothing Then
+                            _ultraGrid = grid
+                            Exit For
+                        End If
                     Next
                 End If
                 Return _ultraGrid
@@ -164,10 +166,12 @@ Public Class DataGridViewer
 #Region "   Events  "
     Private Sub CmdCloseClick(ByVal sender As Object, ByVal e As EventArgs) Handles cmdClose.Click
         Try
-            For Each dt As DataTable In _dataSet.Tables
-                ' An exception stops the loop before MyBase.Close, so the dialog stays open.
-                _dataGis.Table(dt.TableName).Close()
-            Next
+            If _dataGis IsNot Nothing Then
+                For Each dt As DataTable In _dataSet.Tables
+                    ' An exception stops the loop before MyBase.Close, so the dialog stays open.
+                    _dataGis.Table(dt.TableName).Close()
+                Next
+            End If
 
             MyBase.Close()
         Catch ex As Exception
@@ -180,7 +184,7 @@ Public Class DataGridViewer
             For Each dt As DataTable In _dataSet.Tables
                 ' Only tables with pending changes are written back. If a save throws, the save
                 ' button stays enabled.
-                If DataTools.DataTableHasChanges(dt) Then
+                If _dataGis IsNot Nothing AndAlso DataTools.DataTableHasChanges(dt) Then
                     _dataGis.Table(dt.TableName).SaveDataTable(dt)
                 End If
             Next
