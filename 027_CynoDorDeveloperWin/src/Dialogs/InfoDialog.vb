@@ -37,7 +37,9 @@ Friend Class InfoDialog
 
     Text = "Info über " & appName
     ' Icon
-    picIcon.Image = New Icon(Resource.GetResourceStream("CynoDor.ico")).ToBitmap()
+    Using icoStream = Resource.GetResourceStream("CynoDor.ico"), ico As New Icon(icoStream)
+      picIcon.Image = ico.ToBitmap()
+    End Using
     ' Applikation
     lblApp.Text = "CynoDor ®   " & appName
     ' Version
