@@ -8,7 +8,7 @@ Public Class KarteiDlg : Inherits CynoDor.Win.Dialogs.BaseDLG
 #Region "members"
     Private _startPosId As String
     Private ReadOnly _calculateOnly As Boolean
-    Private Shared _title As String
+    Private _title As String
     Private _appName As String
     Private Property KarteiBL As KarteiBL
 
