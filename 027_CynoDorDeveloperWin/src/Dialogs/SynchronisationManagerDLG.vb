@@ -339,6 +339,8 @@ Public Class SynchronisationManagerDLG
             Call SetProgressbar(True)
 
             If importArt = ImportType.Import Then
+                Me.btnImport.Enabled = False
+                Me.btnVerwerfen.Enabled = False
                 If InfoWin.SynchronisationImport(ApplicationName, ConfigPath, SyncControl, FehlerMeldung, AddressOf SetStatusText) Then
                     importStatus = String.Format("{0}{1}", System.Environment.NewLine, CynoDor.Resources.Resources.DLG_0353)
                 Else
