@@ -214,7 +214,7 @@ Public Class EntryPoints
                 AddHandler bl.ShowMessage, AddressOf ShowMessageBox
                 AddHandler bl.ShowPrimKeyDlg, AddressOf ShowPrimaryKeyDialog
                 DebugLog("BEFORE new KarteiDlg ", "EntyPoints ShowDeveloperKartei")
-                Dim frmKartei As New Developer.Win.Dialogs.KarteiDlg(bl)
+                Using frmKartei As New Developer.Win.Dialogs.KarteiDlg(bl)
                 DebugLog("AFTER new KarteiDlg ", "EntyPoints ShowDeveloperKartei")
                 ' The previous DisableWindowHandler value is saved, and changedWindowHandler
                 ' is set, before the flag is changed. That way the Finally block restores the
@@ -246,6 +246,7 @@ Public Class EntryPoints
                 anymore = If(RunMapBasicAutokarteiAfterClosing, 600, 1)
                 bl.RefreshModifiedTables(Nothing)
                 gis.GisData.CloseMultiJoinTables()
+                End Using
             Catch ex As Exception
                 Dim abort As Exception = ex
                 ' InfoException and WarningException are shown unchanged. Any other exception
@@ -614,7 +615,7 @@ Public Class EntryPoints
         If tableId.IsEmpty Then
             Return False
         End If
-        ApplicationInfo.GetInfo.Debug.Write("CommitTable", $"tableid {tableId}")
+        ApplicationInfo.GetInfo.Debug.Write($"tableid {tableId}", "CommitTable")
         Dim commited = False
         Try
             With ApplicationInfo.GetInfo().ProjektManagementDataStoreBL
@@ -630,14 +631,14 @@ Public Class EntryPoints
                 ' database tables or groups are refreshed afterwards. commited becomes True
                 ' even when nothing had changed.
                 If group.IsNotNull AndAlso (group.AutoCommit).IsEqual("Group", True) Then
-                    ApplicationInfo.GetInfo.Debug.Write("CommitTable", $"Savegroup {group.Name}")
+                    ApplicationInfo.GetInfo.Debug.Write($"Savegroup {group.Name}", "CommitTable")
                     SaveGroup(group)
                     commited = True
                     If group.IsDatabase Then
                         RefreshGroup(group)
                     End If
                 Else
-                    ApplicationInfo.GetInfo.Debug.Write("CommitTable", $"Savetable {table.DisplayName}")
+                    ApplicationInfo.GetInfo.Debug.Write($"Savetable {table.DisplayName}", "CommitTable")
                     SaveTable(table)
                     commited = True
                     If table.IsDatabase Then
@@ -719,7 +720,7 @@ Public Class EntryPoints
                 ' name match) was refreshed. Only in that case is the selection closed as
                 ' well.
                 selectionBaseTableRefreshed = selectionBaseTableRefreshed OrElse table.DisplayName.IsEqual(selBaseTableName, True)
-                ApplicationInfo.GetInfo.Debug.Write("RefreshGroup", $"refresh {table.DisplayName}")
+                ApplicationInfo.GetInfo.Debug.Write($"refresh {table.DisplayName}", "RefreshGroup")
                 RefreshTable(table)
                 refreshed = True
             End If
