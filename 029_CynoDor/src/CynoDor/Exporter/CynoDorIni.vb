@@ -49,7 +49,7 @@ Namespace CynoDor.Exporter
             End Get
             Set(value As DebugTypeEnum)
                 ' Writes to the ini only when the value changes.
-                If _debugType <> value Then
+                If DebugType <> value Then
                     _debugType = value
                     Ini.WriteInteger("Allgemein", "DebugType", value)
                 End If
