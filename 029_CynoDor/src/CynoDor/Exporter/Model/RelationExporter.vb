@@ -40,10 +40,14 @@ Namespace CynoDor.Exporter.Model
                 Dim odbcConn = GetConnection(myODBCTable)
                 If (odbcConn IsNot Nothing) Then
                     Dim OdbcData = New OdbcDataAdapter(GetSelectionString(myODBCTable), odbcConn)
-                    ' Adding a table name twice throws DuplicateNameException.
-                    ds.Tables.Add(myODBCTable)
-                    OdbcData.Fill(ds, myODBCTable)
-                    odbcConn.Close()
+                    Try
+                        ' Adding a table name twice throws DuplicateNameException.
+                        ds.Tables.Add(myODBCTable)
+                        OdbcData.Fill(ds, myODBCTable)
+                    Finally
+                        OdbcData.Dispose()
+                        odbcConn.Close()
+                    End Try
                 Else
                     ' If no connection is available (cancelled or failed), the table is read
                     ' through GisProvider instead of being dropped.
@@ -68,7 +72,7 @@ Namespace CynoDor.Exporter.Model
             End If
             Dim odbcConn = New OdbcConnection(ConnectionString)
             ' The single-element array runs the body exactly once; the connection rebuilt with the
-            ' password is not opened here.
+            ' password is opened in the catch branch.
             For Each rr In {True}
 
                 Try
@@ -81,6 +85,12 @@ Namespace CynoDor.Exporter.Model
                         ConnectionString = CompleteConnectionString(connectionStringRead)
                         If String.IsNullOrEmpty(ConnectionString) Then Return Nothing
                         odbcConn = New OdbcConnection(ConnectionString)
+                        Try
+                            odbcConn.Open()
+                        Catch
+                            odbcConn.Dispose()
+                            Return Nothing
+                        End Try
                     Else
                         Return Nothing
                     End If
