@@ -169,7 +169,7 @@ Public Class MetaData
     Dim sw As IO.StreamWriter
     ' metaText mit Kartei-Beginn initialisieren
     metaText = "ReadOnly" & Environment.NewLine & "begin_metadata" & Environment.NewLine
-    For Each item In _items
+    For Each item In If(_items, New MetaDataItem() {})
       ' Doubling embedded quotes mirrors the un-doubling in InitFromMetaText.
       If item.Key IsNot Nothing Then metaText = metaText & """" & item.Key & """ = """ & item.Value.Replace("""", """""") & """" & Environment.NewLine
     Next
