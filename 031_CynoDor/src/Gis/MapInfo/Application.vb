@@ -212,6 +212,8 @@ Namespace Gis.MapInfo
             Dim selHasNoObjs As Boolean
             Dim zoom As String = "0"
             Dim tmpTabPath As String = IO.Path.Combine(Globals.TempPath, "tmpShowSelection.TAB")
+            ' With an empty mapId the commands carry no "Window n" part.
+            Dim mapCmd As String = If(IsNotEmpty(mapId), "Window " & mapId, "")
             Try
                 'Selection holen
                 Dim selName As String = MiEval(String.Format("SelectionInfo({0})", 1))
@@ -221,8 +223,6 @@ Namespace Gis.MapInfo
                 Dim cmd As String = String.Format("TableInfo({0}, {1})", selName, 5)
                 If Not ToBool(MiEval(cmd)) Then Throw New InfoException("Die Auswahl ist nicht kartierbar!")
 
-                ' With an empty mapId the commands carry no "Window n" part.
-                Dim mapCmd As String = If(IsNotEmpty(mapId), "Window " & mapId, "")
                 MiDo(String.Format("set map {0} redraw off", mapCmd))
                 ' A cosmetic selection is first saved to tmpShowSelection.TAB under TempPath. It
                 ' is reopened under that alias and selected again, and the layer below is built
@@ -233,7 +233,7 @@ Namespace Gis.MapInfo
                     selHasNoObjs = True
                     ' The Commit, Open and Select commands are joined into one string and run by a
                     ' single MiDo.
-                    cmd = String.Format("Commit Table {0} As {1} Type Native", "Selection", HandleQuotes(tmpTabPath))
+                    cmd = String.Format("Commit Table {0} As {1} Type Native ", "Selection", HandleQuotes(tmpTabPath))
                     cmd &= String.Format("Open Table {0} As {1} ", HandleQuotes(tmpTabPath), "tmpShowSelection")
                     cmd &= String.Format("Select * from {0} ", "tmpShowSelection")
                     MiDo(cmd)
@@ -245,7 +245,7 @@ Namespace Gis.MapInfo
                 If (selHasNoObjs) Then
                     MiDo(String.Format("Close Table {0}", "tmpShowSelection"))
                 Else
-                    MiDo("remove map layer 1")
+                    MiDo(String.Format("remove map {0} layer 1", mapCmd))
                 End If
                 If String.IsNullOrEmpty(mapId) Then mapId = GetMapperWindowId()
                 If Not String.IsNullOrEmpty(mapId) AndAlso mapId <> "0" Then
@@ -291,7 +291,7 @@ Namespace Gis.MapInfo
 
             Finally
                 ' Runs even after an exception, so the map is never left with redraw off.
-                MiDo("Set Map Redraw ON", False)
+                MiDo(String.Format("Set Map {0} Redraw ON", mapCmd), False)
                 CloseQueryTab()
             End Try
             Return True
