@@ -68,8 +68,8 @@ Namespace Gis.MapInfo
                     Set(ByVal Value As Integer)
                         ' Moves the layer from MapBasic position index1 to index2 by listing the
                         ' full order up to the larger position. Writing "max,min" at the target
-                        ' slot works in both directions. This object's Index still reports the old
-                        ' position afterwards.
+                        ' slot works in both directions. This object's Index then reports the new
+                        ' position.
                         If Index <> Value Then
                             Dim index1 As Integer = Me.MiIndex
                             Dim index2 As Integer = Value + 1
@@ -94,6 +94,7 @@ Namespace Gis.MapInfo
                             cmd = cmd.Trim
                             If cmd.EndsWith(",") Then cmd = cmd.Substring(0, cmd.Length - 1)
                             MiAppGis.MiDo(cmd)
+                            _index = Value
                         End If
                     End Set
                 End Property
@@ -217,8 +218,8 @@ Namespace Gis.MapInfo
                     End Get
                     Set(ByVal value As Boolean)
                         ' True always sends Graphic, so a layer shown as Global or Grid becomes
-                        ' Graphic after being toggled. These Set commands name the layer number
-                        ' but no window.
+                        ' Graphic after being toggled. These Set commands name the window and the
+                        ' layer number.
                         SetMapLayer("Display", If(value, "Graphic", "Off"))
                     End Set
                 End Property
@@ -347,7 +348,7 @@ Namespace Gis.MapInfo
                     Get
                         Select Case Typ
                             Case IGisApplication.IMapper.ILayer.LayerTyp.ReadOnly
-                                Return False
+                                Return True
                             Case IGisApplication.IMapper.ILayer.LayerTyp.Normal
                                 ' Normal layers ask their table. Image, cosmetic and grid layers
                                 ' always count as read-only.
@@ -492,13 +493,13 @@ Namespace Gis.MapInfo
 
                 Private ReadOnly Property LableZoomMin As Double
                     Get
-                        Return Double.Parse(GetLayerInfoEval(26))
+                        Return Double.Parse(GetLayerInfoEval(26), CultureInfoEn)
                     End Get
                 End Property
 
                 Private ReadOnly Property LableZoomMax As Double
                     Get
-                        Return Double.Parse(GetLayerInfoEval(27))
+                        Return Double.Parse(GetLayerInfoEval(27), CultureInfoEn)
                     End Get
                 End Property
 
@@ -666,7 +667,7 @@ Namespace Gis.MapInfo
                 End Sub
 
                 Private Sub SetMapLayer(param As String, val As String)
-                    MiAppGis.MiDo(String.Format("Set Map Layer {0} {1} {2}", MiIndex, param, val))
+                    MiAppGis.MiDo(String.Format("Set Map Window {0} Layer {1} {2} {3}", Map.Id, MiIndex, param, val))
                 End Sub
 
                 Private Class HotLinkInfo
