@@ -54,7 +54,7 @@ Public Class MIWorkspaceParser
         End Property
 
         Public Sub AppendLine(value As String)
-            Text.AppendLine(value.ReplaceWith("\\n|\\r", ""))
+            Text.AppendLine(value.ReplaceWith("\n|\r", ""))
         End Sub
     End Class
 #End Region
@@ -447,7 +447,8 @@ Public Class MIWorkspaceParser
                         s.ShadeDescription = s.ColumnExpression
                         i += 1
                         'Teste ob Style replace off 
-                        For j As Integer = 0 To lines.Count - 1
+                        For j As Integer = i To lines.Count - 1
+                            If lines(j).Trim.StartsWithIC("default") OrElse lines(j).Trim.StartsWithIC("#") Then Exit For
                             If InStr(lines(j), "style  replace  off") > 0 Then s.StyleReplace = "style replace off"
                         Next
                         Do While lines(i) IsNot Nothing AndAlso Not lines(i).Trim.StartsWithIC("default") AndAlso Not lines(i).Trim.StartsWithIC("#")
