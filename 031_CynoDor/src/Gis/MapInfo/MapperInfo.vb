@@ -274,7 +274,7 @@ Namespace Gis.MapInfo
 
                 Dim cmdAddLayer As String
                 'Werte versorgen
-                If Id = 0 Then
+                If _id = 0 Then
                     cmdAddLayer = "Add Map Layer "
                 Else
                     cmdAddLayer = "Add Map Window " & Id & " Layer "
@@ -293,7 +293,7 @@ Namespace Gis.MapInfo
 
                 Dim cmdAddLayer As String
                 'Werte versorgen
-                If Id = 0 Then
+                If _id = 0 Then
                     cmdAddLayer = "Add Map Layer "
                 Else
                     cmdAddLayer = "Add Map Window " & Id & " Layer "
@@ -310,7 +310,7 @@ Namespace Gis.MapInfo
                 Dim cmdAddLayer As String
                 Dim cmdSetLayer As String
                 'Werte versorgen
-                If Id = 0 Then
+                If _id = 0 Then
                     cmdAddLayer = "Add Map Layer "
                     cmdSetLayer = "Set Map Layer "
                 Else
@@ -334,7 +334,7 @@ Namespace Gis.MapInfo
 
                 'Werte versorgen
                 Dim cmdRemoveLayer As String
-                If Id = 0 Then
+                If _id = 0 Then
                     cmdRemoveLayer = "Remove Map Layer "
                 Else
                     cmdRemoveLayer = String.Format("Remove Map Window {0} Layer ", Id)
@@ -348,7 +348,7 @@ Namespace Gis.MapInfo
 
                 'Werte versorgen
                 Dim cmdRemoveLayer As String
-                If Id = 0 Then
+                If _id = 0 Then
                     cmdRemoveLayer = "Remove Map Layer "
                 Else
                     cmdRemoveLayer = String.Format("Remove Map Window {0} Layer ", Id)
@@ -365,7 +365,7 @@ Namespace Gis.MapInfo
 
                 'Werte versorgen
                 Dim cmdRemoveLayer As String
-                If Id = 0 Then
+                If _id = 0 Then
                     cmdRemoveLayer = "Remove Map Layer "
                 Else
                     cmdRemoveLayer = String.Format("Remove Map Window {0} Layer ", Id)
@@ -393,16 +393,15 @@ Namespace Gis.MapInfo
 
             'Werte überprüfen
             Public Overrides Function HasVisibleObjects() As Boolean
-                ' True when any corner of a layer's table bounds lies strictly inside the map
-                ' bounds. A layer that covers the whole map has no corner inside, and a corner
-                ' exactly on the edge does not count. Layers whose bounds cannot be read are
+                ' True when a layer's table bounds overlap the map bounds. Bounds that only
+                ' touch at an edge do not count. Layers whose bounds cannot be read are
                 ' skipped.
                 For ix As Integer = 0 To Layers.Count - 1
                     Dim lyr As IGisApplication.IMapper.ILayer = Layer(ix)
                     Try
                         'oben links
-                        If lyr.Bounds.X1 > Bounds.X1 AndAlso lyr.Bounds.X1 < Bounds.X2 AndAlso
-                           lyr.Bounds.Y1 > Bounds.Y1 AndAlso lyr.Bounds.Y1 < Bounds.Y2 Then
+                        If lyr.Bounds.X1 < Bounds.X2 AndAlso lyr.Bounds.X2 > Bounds.X1 AndAlso
+                           lyr.Bounds.Y1 < Bounds.Y2 AndAlso lyr.Bounds.Y2 > Bounds.Y1 Then
                             Return True
                             'unten links
                         ElseIf lyr.Bounds.X2 > Bounds.X1 AndAlso lyr.Bounds.X2 < Bounds.X2 AndAlso
