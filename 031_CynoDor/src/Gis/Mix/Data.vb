@@ -571,7 +571,7 @@ Public Class Data
         If tableType.IsMi Then
             res = MiDataGis.CreateTempTableFromSelection(resultTab)
         Else
-            Dim dataGis = GetBaseTableGis(MiDataGis.Selection.BaseTableName)
+            Dim dataGis = GetBaseTableGis(Selection.BaseTableName)
             If Selection.BaseTableType.IsDb Then
                 res = dataGis.CreateTempTableFromSelection(resultTab)
             Else
@@ -1635,10 +1635,12 @@ Public Class Data
                 Dim fromTabInf As ITable = GetTableInfo(fromSelTableName)
 
                 ' alle mit der Update-Funktion auf MI notwendigen Dbms-Tabellen öffnen oder aktualisieren
-                If fromTabInf.TableType.IsDb Then
-                    ' The update runs in MapInfo, so both DBMS tables must be open there and
-                    ' refreshed.
+                ' The update runs in MapInfo, so every DBMS table taking part must be open there
+                ' and refreshed.
+                If Table.TableType.IsDb Then
                     MixDataGis.OpenOrRefreshInMi(Table.Name, Table.TableType)
+                End If
+                If fromTabInf.TableType.IsDb Then
                     MixDataGis.OpenOrRefreshInMi(fromSelTableName, fromTabInf.TableType)
                 End If
 
