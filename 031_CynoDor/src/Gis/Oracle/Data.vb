@@ -217,7 +217,7 @@ Namespace Gis.Oracle
             Dim sqlStmt As String
 
             If valKeyColName.IsEqual(KeyColName, True) Then
-                If keyValue = "1" AndAlso Not srcTabO.UserTableName = resTabO.UserTableName Then
+                If keyValue = "1" AndAlso isEqual AndAlso Not srcTabO.UserTableName = resTabO.UserTableName Then
                     ' It is necessary to get the base table records
                     ' But this permits only the first record
                     sqlStmt = $"SELECT * FROM {srcTabO.NameSql} WHERE ROWNUM = 1"
@@ -360,13 +360,13 @@ Namespace Gis.Oracle
             Dim sqlStmt As String = Nothing
             Dim rownumWhere As String = ""
             Dim orderByStmt As String = ""
-            Dim linkInfoFirst = linkInfos(0)
 
             Dim baseTab As IGisData.ITable = TableManager.GetBaseTable(sourceTab, False)
 
             If linkInfos Is Nothing OrElse linkInfos.Length = 0 Then
                 Throw New NullReferenceException(ERR_0065)
             End If
+            Dim linkInfoFirst = linkInfos(0)
 
             If sourceTab Is Nothing OrElse sourceTab = "" Then
                 Throw New NullReferenceException(ERR_0066)
@@ -463,7 +463,7 @@ Namespace Gis.Oracle
                 ' Erweiterung des TableManagers
                 TableManager.Add(resultTab, linkInfos(linkInfos.GetUpperBound(0)).NachTab)
                 ' Temporären File als mappable im MapInfo einbinden
-                Table(resTabO.UserTableName).MakeMappable(baseTab)
+                Table(resTabO.UserTableName).MakeMappable(nachTabO)
 
                 Return resTabO
             End If
@@ -719,7 +719,7 @@ Namespace Gis.Oracle
             srcTabO.SaveDataTable(dt)
 
             Dim primaryColO As IGisData.ITable.IColumn = srcTabO.Column(srcTabO.PrimaryKeyColumn)
-            Dim sqlStmt As String = $"SELECT {primaryColO.NameSql} FROM {srcTabO.NameSql} a WHERE a.{srcTabO.Column(keyValues(0).Key).NameSql} = {HandleQuotes(keyValues(0).Value.ToString)} AND ROWNUM = 1 ORDER BY {primaryColO.NameSql} DESC"
+            Dim sqlStmt As String = $"SELECT * FROM (SELECT {primaryColO.NameSql} FROM {srcTabO.NameSql} a WHERE a.{srcTabO.Column(keyValues(0).Key).NameSql} = {HandleQuotes(keyValues(0).Value.ToString)} ORDER BY {primaryColO.NameSql} DESC) WHERE ROWNUM = 1"
 
             Dim keyValue As String = ObjectExtensions.ConvertToString(DbObject.ExecuteScalar(sqlStmt), "")
 
@@ -775,7 +775,7 @@ Namespace Gis.Oracle
                             }
 
                 DbObject.CreateView(viewInfo)
-                Selection.Set(IGis.TableType.Selection, baseTab)
+                Selection.Set(IGis.TableType.Selection, baseTab, TblNameSelectionDb)
                 Return True
             End If
 
@@ -1055,11 +1055,11 @@ Namespace Gis.Oracle
             End Function
 
             Public Overrides Function GetDataTable(ByVal startRowId As Integer, ByVal endRowId As Integer, ByVal colList As List(Of String)) As DataTable
-                Return GetDataTable(-2, -2, colList, "", True)
+                Return GetDataTable(startRowId, endRowId, colList, "", True)
             End Function
 
             Public Overrides Function GetDataTable(ByVal startRowId As Integer, ByVal endRowId As Integer, ByVal colList As List(Of String), ByVal sqlWhere As String) As DataTable
-                Return GetDataTable(-2, -2, colList, sqlWhere, True)
+                Return GetDataTable(startRowId, endRowId, colList, sqlWhere, True)
             End Function
 
             Public Overloads Function GetDataTable(ByVal startRowId As Integer, ByVal endRowId As Integer, ByVal colList As List(Of String), ByVal sqlWhere As String, ByRef addKeyCol As Boolean) As DataTable
@@ -1592,7 +1592,7 @@ Namespace Gis.Oracle
 
                 Public Overrides Function GetAutoValue() As String
                     Try
-                        Return (ObjectExtensions.ConvertToInt(DbDataGis.ExecuteScalar(GetAggregateSql(DbExpression.Max), True), -1) + 1).ToString()
+                        Return (ObjectExtensions.ConvertToInt(DbDataGis.ExecuteScalar(GetAggregateSql(DbExpression.Max), True), 0) + 1).ToString()
                     Catch ex As Exception
                         Select Case DataTyp
                             Case gidt.SmallInt, gidt.Integer, gidt.Float
