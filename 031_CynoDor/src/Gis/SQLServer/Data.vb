@@ -539,7 +539,7 @@ Namespace Gis.SQLServer
                 Me.DbObject.CreateView(viewDef)
 
                 Me.TableManager.Add(resultTab, linkInfos(linkInfos.GetUpperBound(0)).NachTab)
-                Me.Table(tmp.UserTableName).MakeMappable(ziel)
+                Me.Table(tmp.UserTableName).MakeMappable(Me.TableManager.GetBaseTable(linkInfos(linkInfos.GetUpperBound(0)).NachTab, True))
 
                 Return tmp
             End If
@@ -868,7 +868,7 @@ Namespace Gis.SQLServer
 
                 selTable = Me.Table(TblSelectionDb)
                 ' The old selection view is dropped before the new one is created under the same
-                ' name. The selection keeps its current name and only gets a new base table.
+                ' name. The selection is pointed at this view and gets the new base table.
                 selTable.Drop()
 
                 Me.DbObject.CreateView(New ViewInfo With {
@@ -877,7 +877,7 @@ Namespace Gis.SQLServer
                     .ViewSQL = sql
                 })
 
-                Me.Selection.Set(IGis.TableType.SqlExpress, baseTableName)
+                Me.Selection.Set(IGis.TableType.SqlExpress, baseTableName, TblSelectionDb)
 
                 Return True
             End If
@@ -1558,7 +1558,7 @@ Namespace Gis.SQLServer
             ''' </summary>
             ''' <returns>Gefüllter DataTable mit allen Spalten</returns>
             Public Overrides Function GetDataTable(startRowId As Integer, endRowId As Integer, colList As List(Of String)) As DataTable
-                Return GetDataTable(-2, -2, colList, "", True)
+                Return GetDataTable(startRowId, endRowId, colList, "", True)
             End Function
 
             ''' <summary>
@@ -1566,7 +1566,7 @@ Namespace Gis.SQLServer
             ''' </summary>
             ''' <returns>Gefüllter DataTable mit den ausgewählten Spalten</returns>
             Public Overrides Function GetDataTable(startRowId As Integer, endRowId As Integer, colList As List(Of String), sqlWhere As String) As DataTable
-                Return GetDataTable(-2, -2, colList, sqlWhere, True)
+                Return GetDataTable(startRowId, endRowId, colList, sqlWhere, True)
             End Function
 
             ''' <summary>
@@ -1678,6 +1678,8 @@ Namespace Gis.SQLServer
                 For i As Integer = 1 To oTable.Rows.Count
                     oTable.Rows(i - 1)(Me.DbDataGis.KeyColName) = i
                 Next
+
+                iAnz = oTable.Rows.Count
 
                 With oTable.Columns(Me.DbDataGis.KeyColName)
                     .DefaultValue = Nothing
@@ -1968,7 +1970,7 @@ Namespace Gis.SQLServer
                     sqlBuilder.Append($"UPDATE #TempTable SET TableName = {Me.HandleQuotes(Me.UserTableName)}, OwnerName = {Me.HandleQuotes(Me.Schema)};")
 
                     'Neue Referenz hinzufügen
-                    sqlBuilder.Append("INSERT INTO [MAPINFO].[MAPINFO_MAPCATALOG] SELECT * FROM #TempTable; END")
+                    sqlBuilder.Append("INSERT INTO [MAPINFO].[MAPINFO_MAPCATALOG] SELECT * FROM #TempTable; SELECT @@ROWCOUNT; END")
 
                     isMappable = ObjectExtensions.ConvertToInt(Me.DbDataGis.DbObject.ExecuteScalar(sqlBuilder.ToString()), -1) > 0
 
