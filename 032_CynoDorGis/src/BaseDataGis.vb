@@ -315,7 +315,7 @@ Public MustInherit Class BaseDataGis
       Else
         ' The end check looks at the id alone, so the name is returned unchanged only when it does
         ' not end with the id.
-        Return If(s.EndsWithIC(New String() {sessionId}), s.ReplaceWith(String.Format("_{0}", sessionId), "", RegexOptions.IgnoreCase), s)
+        Return If(s.EndsWithIC(New String() {sessionId}), Regex.Replace(s, String.Format("_{0}$", Regex.Escape(sessionId)), "", RegexOptions.IgnoreCase), s)
       End If
     End Function
 
