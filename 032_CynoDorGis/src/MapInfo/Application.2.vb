@@ -181,7 +181,10 @@ Partial Public Class Application
     Public Overrides Property CurrentMapAlias As String
         Get
             If _currentMapAlias Is Nothing Then
-                _currentMapAlias = CurrentMap().Id.ToString()
+                Dim curMap As IGisApplication.IMapper = CurrentMap()
+                If curMap IsNot Nothing Then
+                    _currentMapAlias = curMap.Id.ToString()
+                End If
             End If
 
             Return _currentMapAlias
@@ -279,7 +282,7 @@ Partial Public Class Application
             If addToSelectionstableSucces Then
                 MiDo($"Close Table tmpShowSelection")
             Else
-                MiDo("remove map layer 1")
+                MiDo($"remove map {frontWinName} layer 1")
             End If
 
             If String.IsNullOrEmpty(mapId) Then
@@ -328,7 +331,7 @@ Partial Public Class Application
             End If
             ShowSelection = True
         Finally
-            MiDo("Set Map Redraw ON", False)
+            MiDo($"Set Map {frontWinName} Redraw ON", False)
             CloseQueryTab()
         End Try
     End Function
