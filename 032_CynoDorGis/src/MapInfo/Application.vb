@@ -949,9 +949,9 @@ Partial Public Class Application
                 ' single command.
                 If Layer(i).Typ = ILayer.LayerTyp.Theme AndAlso Layer(i).Display = ILayer.DisplayTyp.Off Then
                     If kom = "" Then
-                        kom = Layer(i).Name
+                        kom = MiApplicationGis.HandleQuotes(Layer(i).Name)
                     Else
-                        kom &= "," & Layer(i).Name
+                        kom &= "," & MiApplicationGis.HandleQuotes(Layer(i).Name)
                     End If
                 End If
             Next
@@ -1071,11 +1071,11 @@ Partial Public Class Application
             For idx = 0 To Layers.Count - 1
                 lyr = Layer(idx)
                 Try
-                    ' A layer counts when one of its extent's four corners lies strictly inside
-                    ' the map bounds, so points on the border do not count. A layer whose bounds
+                    ' A layer counts when its extent overlaps the map bounds with a positive
+                    ' area, so touching only at the border does not count. A layer whose bounds
                     ' cannot be read is skipped.
-                    If lyr.Bounds.X1 > Bounds.X1 AndAlso lyr.Bounds.X1 < Bounds.X2 AndAlso
-                       lyr.Bounds.Y1 > Bounds.Y1 AndAlso lyr.Bounds.Y1 < Bounds.Y2 Then
+                    If lyr.Bounds.X1 < Bounds.X2 AndAlso lyr.Bounds.X2 > Bounds.X1 AndAlso
+                       lyr.Bounds.Y1 < Bounds.Y2 AndAlso lyr.Bounds.Y2 > Bounds.Y1 Then
                         Return True
                     End If
                     If lyr.Bounds.X2 > Bounds.X1 AndAlso lyr.Bounds.X2 < Bounds.X2 AndAlso
@@ -1643,7 +1643,7 @@ Partial Public Class Application
 
                 kom &= String.Format(" Auto {0}", Labeled.ToOnOff())
 
-                kom &= "Visibility "
+                kom &= " Visibility "
                 Select Case LableVisibility
                     Case LabelVisibility.VisibilityOff : kom &= " Off "
                     Case LabelVisibility.VisibilityOn : kom &= " On "
@@ -1744,7 +1744,7 @@ Partial Public Class Application
 
     Public Overrides Property CurrentMapAlias() As String
         Get
-            If _currentMapAlias Is Nothing Then
+            If _currentMapAlias Is Nothing AndAlso CurrentMap() IsNot Nothing Then
                 _currentMapAlias = CurrentMap.Id.ToString
             End If
             Return _currentMapAlias
@@ -1824,7 +1824,7 @@ Partial Public Class Application
                 MiDo(String.Format("Close Table {0}", tempTable))
                 returnSelection = True
 
-                kom = String.Format("Commit Table {0} As {1} Type Native", "Selection", HandleQuotes(tmpExportFile))
+                kom = String.Format("Commit Table {0} As {1} Type Native ", "Selection", HandleQuotes(tmpExportFile))
                 kom += String.Format("Open Table {0} As {1} ", HandleQuotes(tmpExportFile), tempTable)
                 kom += String.Format("Select * from {0} ", tempTable)
                 MiDo(kom)
