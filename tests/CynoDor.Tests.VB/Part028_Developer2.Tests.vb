@@ -101,7 +101,7 @@ Public Class Part028_Developer2_EntryPoints
                     Call New EntryPoints().ShowAutoKartei()
                     Return 0
                 End Function, shown)
-            Assert.Contains("Do: SELECT Gruppenname,CFG_Datei,Programm,UserStatus FROM Gruppen INTO tmpGruppen  WHERE Gruppen_id = (SELECT Gruppen_id FROM relationen WHERE relationen.Tabelle = ""Schacht"") NOSELECT", Global.MapInfo.Application.Log)
+            Assert.Contains("Do: SELECT Gruppenname,CFG_Datei,Programm,UserStatus FROM Gruppen  WHERE Gruppen_id = (SELECT Gruppen_id FROM relationen WHERE relationen.Tabelle = ""Schacht"") INTO tmpGruppen NOSELECT", Global.MapInfo.Application.Log)
             Assert.Equal("Kanal", CynoDor.ApplicationInfoWin.GetInfoWin.AppName)
             ' The group's card goes through the licence check, which asks the management database (not here): no card.
             Assert.Contains(shown, Function(s) s.Contains("LicenseBL.CheckLicense"))

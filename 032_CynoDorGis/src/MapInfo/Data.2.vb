@@ -294,7 +294,12 @@ Namespace MapInfo
             ' Rows are written while the table is still writable, because SaveDataTable refuses
             ' read-only tables. The table is then closed and reopened with Hide and ReadOnly as
             ' requested.
-            Table(tblName).SaveDataTable(dt)
+            Dim dtRows As DataTable = dt.Clone()
+            For Each dr As DataRow In dt.Rows
+                If dr.RowState <> DataRowState.Deleted Then dtRows.Rows.Add(dr.ItemArray)
+            Next
+            Table(tblName).SaveDataTable(dtRows)
+            dt.AcceptChanges()
             Table(tblName).Close()
 
             Dim sRdOnl As String = ""
@@ -433,7 +438,7 @@ Namespace MapInfo
 
             colsTrim = tmp.Trim(","c)
 
-            If Not MiDo(String.Format("SELECT {0} FROM {1} INTO {2} {3} NOSELECT", colsTrim, sourceTab, resultTab, sWhere)) Then
+            If Not MiDo(String.Format("SELECT {0} FROM {1} {3} INTO {2} NOSELECT", colsTrim, sourceTab, resultTab, sWhere)) Then
                 Return Nothing
             End If
 
@@ -1274,7 +1279,8 @@ Namespace MapInfo
                         ' if a step fails.
                         MiDataGis.CreateTempTableFromSelection("tmpSelection")
                         MiDataGis.CreateTempTable("tmpSelection", "tmpSelection1", "rowid = 1")
-                        str = MiDataGis.MiEval("str$(tmpSelection.obj)", False)
+                        MiDataGis.MiDo("Fetch First From tmpSelection1", False)
+                        str = MiDataGis.MiEval("str$(tmpSelection1.obj)", False)
                     Finally
                         MiDataGis.Table("tmpSelection1").Close()
                         MiDataGis.Table("tmpSelection").Close()
@@ -2133,16 +2139,16 @@ Namespace MapInfo
                 End If
                 MiDataGis.MiDo(returnStr)
 
-                If tableParams.UserEditOff Then MiDataGis.MiDo(String.Format("Set Table {0} UserEdit Off", Name))
-                If tableParams.FastEditOn Then MiDataGis.MiDo(String.Format("Set Table {0} FastEdit On", Name))
-                If tableParams.UndoOff Then MiDataGis.MiDo(String.Format("Set Table {0} Undo Off", Name))
+                If tableParams.UserEditOff Then MiDataGis.MiDo(String.Format("Set Table {0} UserEdit Off", sTableName))
+                If tableParams.FastEditOn Then MiDataGis.MiDo(String.Format("Set Table {0} FastEdit On", sTableName))
+                If tableParams.UndoOff Then MiDataGis.MiDo(String.Format("Set Table {0} Undo Off", sTableName))
 
                 ' zusätzliche OpenParameter:
-                If tableParams.UserMapOff Then MiDataGis.MiDo(String.Format("Set Table {0} UserMap Off", Name))
-                If tableParams.UserBrowseOff Then MiDataGis.MiDo(String.Format("Set Table {0} UserBrowse Off", Name))
-                If tableParams.UserCloseOff Then MiDataGis.MiDo(String.Format("Set Table {0} UserClose Off", Name))
-                If tableParams.UserRemoveMapOff Then MiDataGis.MiDo(String.Format("Set Table {0} UserRemoveMap Off", Name))
-                If tableParams.UserDisplayMapOff Then MiDataGis.MiDo(String.Format("Set Table {0} UserDisplayMap Off", Name))
+                If tableParams.UserMapOff Then MiDataGis.MiDo(String.Format("Set Table {0} UserMap Off", sTableName))
+                If tableParams.UserBrowseOff Then MiDataGis.MiDo(String.Format("Set Table {0} UserBrowse Off", sTableName))
+                If tableParams.UserCloseOff Then MiDataGis.MiDo(String.Format("Set Table {0} UserClose Off", sTableName))
+                If tableParams.UserRemoveMapOff Then MiDataGis.MiDo(String.Format("Set Table {0} UserRemoveMap Off", sTableName))
+                If tableParams.UserDisplayMapOff Then MiDataGis.MiDo(String.Format("Set Table {0} UserDisplayMap Off", sTableName))
 
                 ' add Table to temp-table-list
                 If tableParams.AddToTempTabListe Then MiDataGis.AddToTempTabListe(sTableName)
@@ -2608,16 +2614,21 @@ Namespace MapInfo
             ''' </summary>
             Public Overrides Function ToXml(columnNames As List(Of String)) As XElement
                 Dim tmpFile = IO.Path.GetTempFileName
+                Dim lines As String()
 
-                If columnNames.IsNull OrElse columnNames.Count = 0 Then
-                    ExportCsv(tmpFile)
-                Else
-                    MiDataGis.CreateTempTable(Name, "tmpXmlExport", columnNames)
-                    MiDataGis.Table("tmpXmlExport").ExportCsv(tmpFile)
-                    MiDataGis.Table("tmpXmlExport").Close()
-                End If
+                Try
+                    If columnNames.IsNull OrElse columnNames.Count = 0 Then
+                        ExportCsv(tmpFile)
+                    Else
+                        MiDataGis.CreateTempTable(Name, "tmpXmlExport", columnNames)
+                        MiDataGis.Table("tmpXmlExport").ExportCsv(tmpFile)
+                        MiDataGis.Table("tmpXmlExport").Close()
+                    End If
 
-                Dim lines = IO.File.ReadAllLines(tmpFile)
+                    lines = IO.File.ReadAllLines(tmpFile)
+                Finally
+                    DeleteFile(tmpFile)
+                End Try
                 ' Column names come from the first line only; lines with more fields than headers
                 ' fail on headers(index).
                 Dim headers = lines(0).Split(","c).Select(Function(x) x.Trim(""""c)).ToArray
@@ -2631,15 +2642,19 @@ Namespace MapInfo
             Public Overrides Function ToDataTable(columnNames As List(Of String)) As DataTable
                 Dim tmpFile = IO.Path.GetTempFileName
 
-                If columnNames.IsNull OrElse columnNames.Count = 0 Then
-                    ExportCsv(tmpFile)
-                Else
-                    MiDataGis.CreateTempTable(Name, "tmpCsvExport", columnNames)
-                    MiDataGis.Table("tmpCsvExport").ExportCsv(tmpFile)
-                    MiDataGis.Table("tmpCsvExport").Close()
-                End If
+                Try
+                    If columnNames.IsNull OrElse columnNames.Count = 0 Then
+                        ExportCsv(tmpFile)
+                    Else
+                        MiDataGis.CreateTempTable(Name, "tmpCsvExport", columnNames)
+                        MiDataGis.Table("tmpCsvExport").ExportCsv(tmpFile)
+                        MiDataGis.Table("tmpCsvExport").Close()
+                    End If
 
-                Return GetDataTableFromCsvFile(tmpFile)
+                    Return GetDataTableFromCsvFile(tmpFile)
+                Finally
+                    DeleteFile(tmpFile)
+                End Try
             End Function
 
             ''' <summary>
@@ -3062,7 +3077,7 @@ Namespace MapInfo
                 End Function
 
                 Public Overrides Function ExecuteScalarAggregateDouble(funktion As IColumn.AggregateFunction) As Double
-                    Return Double.Parse(ExecuteScalarAggregateString(funktion))
+                    Return Double.Parse(ExecuteScalarAggregateString(funktion), CultureInfoEn)
                 End Function
 
                 ''' <summary>
