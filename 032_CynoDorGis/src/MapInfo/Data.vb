@@ -1026,7 +1026,8 @@ Partial Public Class Data
                 Try
                     MiDataGis.CreateTempTableFromSelection("tmpSelection")
                     MiDataGis.CreateTempTable("tmpSelection", "tmpSelection1", "rowid = 1")
-                    objString = MiDataGis.MiEval("str$(tmpSelection.obj)", False)
+                    MiDataGis.MiDo("Fetch First From tmpSelection1", False)
+                    objString = MiDataGis.MiEval("str$(tmpSelection1.obj)", False)
                 Finally
                     MiDataGis.Table("tmpSelection1").Close()
                     MiDataGis.Table("tmpSelection").Close()
@@ -1746,14 +1747,14 @@ Partial Public Class Data
                 cmd &= " interactive"
             End If
             MiDataGis.MiDo(cmd)
-            If tableParams.UserEditOff Then MiDataGis.MiDo($"Set Table {Name} UserEdit Off")
-            If tableParams.FastEditOn Then MiDataGis.MiDo($"Set Table {Name} FastEdit On")
-            If tableParams.UndoOff Then MiDataGis.MiDo($"Set Table {Name} Undo Off")
-            If tableParams.UserMapOff Then MiDataGis.MiDo($"Set Table {Name} UserMap Off")
-            If tableParams.UserBrowseOff Then MiDataGis.MiDo($"Set Table {Name} UserBrowse Off")
-            If tableParams.UserCloseOff Then MiDataGis.MiDo($"Set Table {Name} UserClose Off")
-            If tableParams.UserRemoveMapOff Then MiDataGis.MiDo($"Set Table {Name} UserRemoveMap Off")
-            If tableParams.UserDisplayMapOff Then MiDataGis.MiDo($"Set Table {Name} UserDisplayMap Off")
+            If tableParams.UserEditOff Then MiDataGis.MiDo($"Set Table {tabName} UserEdit Off")
+            If tableParams.FastEditOn Then MiDataGis.MiDo($"Set Table {tabName} FastEdit On")
+            If tableParams.UndoOff Then MiDataGis.MiDo($"Set Table {tabName} Undo Off")
+            If tableParams.UserMapOff Then MiDataGis.MiDo($"Set Table {tabName} UserMap Off")
+            If tableParams.UserBrowseOff Then MiDataGis.MiDo($"Set Table {tabName} UserBrowse Off")
+            If tableParams.UserCloseOff Then MiDataGis.MiDo($"Set Table {tabName} UserClose Off")
+            If tableParams.UserRemoveMapOff Then MiDataGis.MiDo($"Set Table {tabName} UserRemoveMap Off")
+            If tableParams.UserDisplayMapOff Then MiDataGis.MiDo($"Set Table {tabName} UserDisplayMap Off")
             If tableParams.AddToTempTabListe Then
                 MiDataGis.AddToTempTabListe(tabName, tableParams.GroupName)
             End If
@@ -2061,33 +2062,41 @@ Partial Public Class Data
 
         Public Overrides Function ToXml(columnNames As List(Of String)) As XElement
             Dim tmpFile As String = Path.GetTempFileName()
-            If columnNames.IsNull() OrElse columnNames.Count = 0 Then
-                ExportCsv(tmpFile)
-            Else
-                Dim tmpTable As ITable = MiDataGis.CreateTempTable(Name, "tmpXmlExport", columnNames)
-                tmpTable.ExportCsv(tmpFile)
-                tmpTable.Close()
-            End If
-            ' The first CSV line supplies the element names. Each later line becomes one element
-            ' named after the table.
-            Dim lines As String() = File.ReadAllLines(tmpFile)
-            Dim headers As String() = lines(0).Split(","c).Select(Function(x) x.Trim(""""c)).ToArray()
-            Return New XElement("DocumentElement",
-                lines.Where(Function(line, index) index > 0).Select(
-                    Function(line) New XElement(Name,
-                        line.Split(","c).Select(Function(column, index) New XElement(headers(index), column)))))
+            Try
+                If columnNames.IsNull() OrElse columnNames.Count = 0 Then
+                    ExportCsv(tmpFile)
+                Else
+                    Dim tmpTable As ITable = MiDataGis.CreateTempTable(Name, "tmpXmlExport", columnNames)
+                    tmpTable.ExportCsv(tmpFile)
+                    tmpTable.Close()
+                End If
+                ' The first CSV line supplies the element names. Each later line becomes one element
+                ' named after the table.
+                Dim lines As String() = File.ReadAllLines(tmpFile)
+                Dim headers As String() = lines(0).Split(","c).Select(Function(x) x.Trim(""""c)).ToArray()
+                Return New XElement("DocumentElement",
+                    lines.Where(Function(line, index) index > 0).Select(
+                        Function(line) New XElement(Name,
+                            line.Split(","c).Select(Function(column, index) New XElement(headers(index), column)))))
+            Finally
+                DeleteFile(tmpFile)
+            End Try
         End Function
 
         Public Overrides Function ToDataTable(columnNames As List(Of String)) As DataTable
             Dim tmpFile As String = Path.GetTempFileName()
-            If columnNames.IsNull() OrElse columnNames.Count = 0 Then
-                ExportCsv(tmpFile)
-            Else
-                Dim tmpTable As ITable = MiDataGis.CreateTempTable(Name, "tmpCsvExport", columnNames)
-                tmpTable.ExportCsv(tmpFile)
-                tmpTable.Close()
-            End If
-            Return GetDataTableFromCsvFile(tmpFile)
+            Try
+                If columnNames.IsNull() OrElse columnNames.Count = 0 Then
+                    ExportCsv(tmpFile)
+                Else
+                    Dim tmpTable As ITable = MiDataGis.CreateTempTable(Name, "tmpCsvExport", columnNames)
+                    tmpTable.ExportCsv(tmpFile)
+                    tmpTable.Close()
+                End If
+                Return GetDataTableFromCsvFile(tmpFile)
+            Finally
+                DeleteFile(tmpFile)
+            End Try
         End Function
 
         Private Shared Function GetDataTableFromCsvFile(csvFilePath As String) As DataTable
@@ -2115,6 +2124,7 @@ Partial Public Class Data
                     End While
                 End Using
             Catch ex As Exception
+                Throw
             End Try
             Return csvData
         End Function
