@@ -248,9 +248,7 @@ Partial Public Class Application
         End Function
 
         Public Overrides Function Layer(ByVal index As Integer) As IMapper.ILayer
-            If _layer.IsNull OrElse _layer.Index <> index Then
-                _layer = New LayerInfo(MiApplicationGis, Me, index)
-            End If
+            _layer = New LayerInfo(MiApplicationGis, Me, index)
             Return _layer
         End Function
 
@@ -270,7 +268,7 @@ Partial Public Class Application
 
         ''' <summary>
         ''' Only theme layers that are switched off are removed, all in one command. The names are
-        ''' joined without quotes.
+        ''' quoted and comma-joined.
         ''' </summary>
         Public Overrides Sub RemoveHiddenLayers()
             Dim sLayers As String = ""
@@ -278,9 +276,9 @@ Partial Public Class Application
                 If Layer(i).Typ = IMapper.ILayer.LayerTyp.ThemeLayer Then
                     If Layer(i).Display = IMapper.ILayer.DisplayTyp.DisplayOff Then
                         If sLayers = "" Then
-                            sLayers = Layer(i).Name
+                            sLayers = MiApplicationGis.HandleQuotes(Layer(i).Name)
                         Else
-                            sLayers = sLayers & "," & Layer(i).Name
+                            sLayers = sLayers & "," & MiApplicationGis.HandleQuotes(Layer(i).Name)
                         End If
                     End If
                 End If
@@ -1093,7 +1091,7 @@ Partial Public Class Application
                                 'no commands needed
                         End Select
                         If Typ = IMapper.ILayer.LayerTyp.ImageLayer Then
-                            kom = " Alpha " & LayerAlpha
+                            kom = kom & " Alpha " & LayerAlpha
                         Else
                             AddParameterForNotImageLayer(kom)
                             If Typ = IMapper.ILayer.LayerTyp.NormalLayer Then
@@ -1188,13 +1186,13 @@ Partial Public Class Application
 
             Private ReadOnly Property LableZoomMin As Double
                 Get
-                    Return Double.Parse(GetLayerInfoEval(26))
+                    Return Double.Parse(GetLayerInfoEval(26), Globals.CultureInfoEn)
                 End Get
             End Property
 
             Private ReadOnly Property LableZoomMax As Double
                 Get
-                    Return Double.Parse(GetLayerInfoEval(27))
+                    Return Double.Parse(GetLayerInfoEval(27), Globals.CultureInfoEn)
                 End Get
             End Property
 
@@ -1355,11 +1353,10 @@ Partial Public Class Application
             End Sub
 
             ''' <summary>
-            ''' There is no window clause, so the setters built on this act on layer MiIndex of the
-            ''' front map window.
+            ''' The setters built on this act on layer MiIndex of map window Map.Id.
             ''' </summary>
             Private Sub SetMapLayer(ByVal param As String, ByVal val As String)
-                MiAppGis.MiDo($"Set Map Layer {MiIndex} {param} {val}")
+                MiAppGis.MiDo($"Set Map Window {Map.Id} Layer {MiIndex} {param} {val}")
             End Sub
 
             ''' <summary>
