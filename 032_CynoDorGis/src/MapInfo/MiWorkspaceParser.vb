@@ -209,7 +209,7 @@ Public Class MiWorkspaceParser
                                     mapSettings &= line & " "
                                     ws.AppendLine(line)
                                     line = sr.ReadLine
-                                    line = line.Trim
+                                    line = line?.Trim
                                 End While
                             End If
                             ' This also appends the WIDTH or SET MAP line that ended the branch
@@ -225,8 +225,8 @@ Public Class MiWorkspaceParser
                 End While
             End Using
 
-            ' Replace is ordinal and case-sensitive and applies to every ".wor" in the path.
-            Dim path = WorFileName.Replace(".wor", ".wox")
+            ' Only the extension of the file name is changed to ".wox".
+            Dim path = IO.Path.ChangeExtension(WorFileName, ".wox")
             If IO.File.Exists(path) Then
                 Using sr As New IO.StreamReader(path, System.Text.Encoding.UTF8)
                     ' DockingSettings stays Nothing when there is no such file.
@@ -326,9 +326,12 @@ Public Class MiWorkspaceParser
                     Case "ranges"
                         shadeinfo.ShadeDescription = shadeinfo.ColumnExpression
                         line += 1
-                        ' This scan covers every line of MapCommand, not only the lines of this
-                        ' shade.
-                        For lineInd = 0 To shadesasstring.Count - 1
+                        ' This scan covers only the lines of this shade, up to its default or #
+                        ' line.
+                        For lineInd = line To shadesasstring.Count - 1
+                            If shadesasstring(lineInd).Trim.StartsWithIC("default") OrElse shadesasstring(lineInd).Trim.StartsWithIC("#") Then
+                                Exit For
+                            End If
                             If shadesasstring(lineInd).Contains("style  replace  off") Then
                                 shadeinfo.StyleReplace = "style replace off"
                             End If
