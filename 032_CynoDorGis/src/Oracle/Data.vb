@@ -449,7 +449,7 @@ Partial Public Class Data : Inherits BaseDataGis
 				If _temporary Is Nothing Then
 					' Close() drops the object only when this is true. CloseTempTables finds
 					' session objects by the same "_" & SessionId suffix.
-					_temporary = UserTableName.EndsWithIC(DbDataGis.SessionId)
+					_temporary = UserTableName.EndsWithIC(String.Format("_{0}", DbDataGis.SessionId))
 				End If
 				Return _temporary.Value
 			End Get
@@ -519,11 +519,11 @@ Partial Public Class Data : Inherits BaseDataGis
 			Return GetDataTable(startRowId, endRowId, Nothing, "", True)
 		End Function
 		Public Overrides Function GetDataTable(ByVal startRowId As Integer, ByVal endRowId As Integer, ByVal colList As List(Of String)) As DataTable
-			Return GetDataTable(-2, -2, colList, "", True)
+			Return GetDataTable(startRowId, endRowId, colList, "", True)
 		End Function
 
 		Public Overrides Function GetDataTable(ByVal startRowId As Integer, ByVal endRowId As Integer, ByVal colList As List(Of String), ByVal sqlWhere As String) As DataTable
-			Return GetDataTable(-2, -2, colList, sqlWhere, True)
+			Return GetDataTable(startRowId, endRowId, colList, sqlWhere, True)
 		End Function
 
 		''' <summary>
@@ -1089,7 +1089,7 @@ Partial Public Class Data : Inherits BaseDataGis
 		If valKeyColName.IsEqual(KeyColName, True) Then
 			' The ROWNUM shortcut is used only when the result view is a different object from the
 			' source.
-			If keyValue = "1" AndAlso srcTab.UserTableName <> resTab.UserTableName Then
+			If keyValue = "1" AndAlso isEqual AndAlso srcTab.UserTableName <> resTab.UserTableName Then
 				sql = String.Format("SELECT * FROM {0} WHERE ROWNUM = 1", srcTab.NameSql)
 			Else
 				Dim pks As List(Of String) = DbObject.GetPrimaryKeyColumnNames(baseTab.UserTableName, baseTab.Schema)
@@ -1459,7 +1459,7 @@ Partial Public Class Data : Inherits BaseDataGis
 
 		Dim pk As IColumn = srcTab.Column(srcTab.PrimaryKeyColumn)
 		' The new row is found by the first key/value pair only.
-		Dim sqlVal As String = String.Format("SELECT {0} FROM {1} a WHERE a.{2} = {3} AND ROWNUM = 1 ORDER BY {4} DESC",
+		Dim sqlVal As String = String.Format("SELECT {0} FROM (SELECT a.{0} FROM {1} a WHERE a.{2} = {3} ORDER BY a.{4} DESC) WHERE ROWNUM = 1",
 											 pk.NameSql, srcTab.NameSql, srcTab.Column(keyValues(0).Key).NameSql, HandleQuotes(keyValues(0).Value.ToString()), pk.NameSql)
 		Dim pkVal As String = ObjectExtensions.ConvertToString(DbObject.ExecuteScalar(sqlVal), "")
 
