@@ -355,19 +355,19 @@ Public Class Data
                 Case ILink.LinkVerbindung.Überlappen
                     '...zwei geometrien überlappen sich
                     sqlSel =
-                        $"SELECT a.* FROM {nachTab.NameSql} a, {srcTable.NameSql} b WHERE ST_INTERSECTS(a.{nachTabSpalte.NameSql}, b.{vonTabSpalte.NameSql}) = 'TRUE' AND ST_Area(ST_Intersection(a.{nachTabSpalte.NameSql}, b.{vonTabSpalte.NameSql})) > 0.05 {sqlOrderBy}"
+                        $"SELECT a.* FROM {nachTab.NameSql} a, {srcTable.NameSql} b WHERE ST_INTERSECTS(a.{nachTabSpalte.NameSql}, b.{vonTabSpalte.NameSql}) = 'TRUE' AND ST_Area(ST_Intersection(a.{nachTabSpalte.NameSql}, b.{vonTabSpalte.NameSql})) > 0.05 {If(where.IsNotEmpty(True), $" AND {where}", "")} {sqlOrderBy}"
                 Case ILink.LinkVerbindung.Überlappen_oder_zu_Teil
                     '...zwei geometrien überlappen sich
                     sqlSel =
-                        $"SELECT a.* FROM {nachTab.NameSql} a, {srcTable.NameSql} b WHERE ST_INTERSECTS(a.{nachTabSpalte.NameSql}, b.{vonTabSpalte.NameSql}) = 'TRUE' {sqlOrderBy}"
+                        $"SELECT a.* FROM {nachTab.NameSql} a, {srcTable.NameSql} b WHERE ST_INTERSECTS(a.{nachTabSpalte.NameSql}, b.{vonTabSpalte.NameSql}) = 'TRUE' {If(where.IsNotEmpty(True), $" AND {where}", "")} {sqlOrderBy}"
                 Case ILink.LinkVerbindung.Teilobjekt_von
                     'Die Fläche von nachTabSpalte muss einen teil von vonTabSpalte überlappen
                     sqlSel =
-                        $"SELECT a.* FROM {nachTab.NameSql} a, {srcTable.NameSql} b WHERE ST_INTERSECTS(a.{nachTabSpalte.NameSql}, b.{vonTabSpalte.NameSql}) = 'TRUE' AND ST_Area(ST_Intersection(a.{nachTabSpalte.NameSql}, b.{vonTabSpalte.NameSql})) > (ST_Area(a.{nachTabSpalte.NameSql}) * 0.5) {sqlOrderBy}"
+                        $"SELECT a.* FROM {nachTab.NameSql} a, {srcTable.NameSql} b WHERE ST_INTERSECTS(a.{nachTabSpalte.NameSql}, b.{vonTabSpalte.NameSql}) = 'TRUE' AND ST_Area(ST_Intersection(a.{nachTabSpalte.NameSql}, b.{vonTabSpalte.NameSql})) > (ST_Area(a.{nachTabSpalte.NameSql}) * 0.5) {If(where.IsNotEmpty(True), $" AND {where}", "")} {sqlOrderBy}"
                 Case ILink.LinkVerbindung.Sammelt_Teilobjekt
                     'vonTabSpalte muss eine fläche haben, in der nachInfo eine fläche überlappt
                     sqlSel =
-                        $"SELECT a.* FROM {nachTab.NameSql} a, {srcTable.NameSql} b WHERE ST_INTERSECTS(a.{nachTabSpalte.NameSql}, b.{vonTabSpalte.NameSql}) = 'TRUE' AND ST_Area(ST_Intersection(a.{nachTabSpalte.NameSql}, b.{vonTabSpalte.NameSql})) > (ST_Area(b.{vonTabSpalte.NameSql}) * 0.5) {sqlOrderBy}"
+                        $"SELECT a.* FROM {nachTab.NameSql} a, {srcTable.NameSql} b WHERE ST_INTERSECTS(a.{nachTabSpalte.NameSql}, b.{vonTabSpalte.NameSql}) = 'TRUE' AND ST_Area(ST_Intersection(a.{nachTabSpalte.NameSql}, b.{vonTabSpalte.NameSql})) > (ST_Area(b.{vonTabSpalte.NameSql}) * 0.5) {If(where.IsNotEmpty(True), $" AND {where}", "")} {sqlOrderBy}"
                 Case ILink.LinkVerbindung.ObjectLink
                     sqlSel =
                         $"SELECT * FROM {srcTable.NameSql} {If(where.IsNotEmpty(True), $" WHERE {where}", "")} {sqlOrderBy}"
@@ -409,7 +409,7 @@ Public Class Data
             Dim view As New ViewInfo() With {.ViewName = dstTable.UserTableName, .ViewSchema = dstTable.Schema, .ViewSql = sqlSel}
             DbObject.CreateView(view)
             TableManager.Add(resultTab, linkInfos(linkInfos.GetUpperBound(0)).NachTab)
-            Table(dstTable.UserTableName).MakeMappable(tabGis)
+            Table(dstTable.UserTableName).MakeMappable(nachTab)
             resTable = dstTable
         End If
 
@@ -628,7 +628,7 @@ Public Class Data
         ds.Drop()
         Dim view As New ViewInfo() With {.ViewName = ds.UserTableName, .ViewSchema = ds.Schema, .ViewSql = sqlByIndex}
         DbObject.CreateView(view)
-        Selection.Set(IGis.TableType.BasisTable, baseTableName)
+        Selection.Set(IGis.TableType.BasisTable, baseTableName, DefaultSelectionTableName)
 
         Return True
     End Function
@@ -932,11 +932,11 @@ Public Class Data
         End Function
 
         Public Overrides Function GetDataTable(startRowId As Integer, endRowId As Integer, colList As List(Of String)) As DataTable
-            Return GetDataTable(-2, -2, colList, "", True)
+            Return GetDataTable(startRowId, endRowId, colList, "", True)
         End Function
 
         Public Overrides Function GetDataTable(startRowId As Integer, endRowId As Integer, colList As List(Of String), sqlWhere As String) As DataTable
-            Return GetDataTable(-2, -2, colList, sqlWhere, True)
+            Return GetDataTable(startRowId, endRowId, colList, sqlWhere, True)
         End Function
 
         Public Overloads Function GetDataTable(startRowId As Integer, endRowId As Integer, colList As List(Of String), sqlWhere As String, ByRef addKeyCol As Boolean) As DataTable
@@ -963,12 +963,13 @@ Public Class Data
 
             Dim columns = resultColList.Join(",")
             Dim sqlWhereList As New List(Of String)
+            Dim limit = ""
 
             If sqlWhere.IsNotEmpty(True) Then sqlWhereList.Add(sqlWhere)
             If startRowId = -1 Then
-                sqlWhereList.Add($"ROWNUM = 1")
+                limit = " LIMIT 1"
             ElseIf startRowId = 0 Then
-                sqlWhereList.Add($"ROWNUM <= {endRowId}")
+                limit = $" LIMIT {endRowId}"
             ElseIf startRowId <> -2 Then
                 Throw New NotSupportedException($"GetDataTable mit Startrowid = {startRowId}")
             End If
@@ -976,14 +977,14 @@ Public Class Data
                 sqlWhere = $" WHERE {sqlWhereList.ToArray().Join(" AND ")} "
             End If
 
-            Dim sql = $"SELECT {columns} FROM {NameSql}{sqlWhere}"
+            Dim sql = $"SELECT {columns} FROM {NameSql}{sqlWhere}{limit}"
 
             Dim dt As DataTable
             Dim isReadOnly As Boolean
 
             Try
                 dt = DbDataGis.DbObject.GetDataTable(Name, sql, True)
-                If PrimaryKeyName.IsNotEmpty Then
+                If PrimaryKeyColumns.Count > 0 AndAlso PrimaryKeyName.IsNotEmpty Then
                     For Each c In dt.Columns.Cast(Of DataColumn)()
                         c.ReadOnly = False
                     Next
@@ -1007,6 +1008,7 @@ Public Class Data
             For i = 1 To dt.Rows.Count
                 dt.Rows(i - 1)(DbDataGis.KeyColName) = i
             Next
+            seed = dt.Rows.Count
 
             With dt.Columns(DbDataGis.KeyColName)
                 .DefaultValue = Nothing
@@ -1165,7 +1167,8 @@ Public Class Data
             Else
                 Try
                     Dim col = Column(colName)
-                    Return DbDataGis.DbObject.ExecuteScalar($"SELECT {col.NameSql} FROM (SELECT tbl.{col.NameSql}, {GetRownum(col.NameSql)} as rnum FROM {NameSql} tbl) as sub  WHERE rnum = {index + 1}").ToString()
+                    sql = $"SELECT {col.NameSql} FROM (SELECT tbl.{col.NameSql}, {GetRownum(col.NameSql)} as rnum FROM {NameSql} tbl) as sub  WHERE rnum = {index + 1}"
+                    Return DbDataGis.DbObject.ExecuteScalar(sql).ToString()
                 Catch ex As Exception
                     CynoDor.Project.Contracts.Globals.Info.Protocol.Write(New Exception($"Fehler im SQL {sql.Highlight}", ex))
                 End Try
@@ -1614,7 +1617,7 @@ Public Class Data
                     'Clean column from all string characters to be sure to get a integer value
                     Return $"CAST('0' || nullIF(REPLACE(TRIM(TRANSLATE({NameSql},TRANSLATE({NameSql}, '1234567890 ', ' ' ), '')), '', '0'), '0') AS integer)"
                 Else
-                    Return Name
+                    Return NameSql
                 End If
             End Function
 
