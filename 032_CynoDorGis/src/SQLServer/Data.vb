@@ -395,7 +395,7 @@ Namespace SQLServer
 				Dim vi As New ViewInfo With {.ViewName = resultTable.UserTableName, .ViewSchema = resultTable.Schema, .ViewSql = sql}
 				DbObject.CreateView(vi)
 				TableManager.Add(resultTab, linkInfos(linkInfos.GetUpperBound(0)).NachTab)
-				Table(resultTable.UserTableName).MakeMappable(sourceBaseTable)
+				Table(resultTable.UserTableName).MakeMappable(baseTable)
 
 				Return resultTable
 			End If
@@ -1269,7 +1269,7 @@ Namespace SQLServer
 					If DataTyp = IGisData.ITable.IColumn.ColDataType.String Then
 						Return $"CONVERT(INT, LEFT({NameSql},PATINDEX('%[^0-9]%',{NameSql}+' ')-1))"
 					Else
-						Return Name
+						Return NameSql
 					End If
 				End Function
 
@@ -1394,11 +1394,11 @@ Namespace SQLServer
 			End Function
 
 			Public Overrides Function GetDataTable(startRowId As Integer, endRowId As Integer, colList As List(Of String)) As DataTable
-				Return GetDataTable(-2, -2, colList, "", True)
+				Return GetDataTable(startRowId, endRowId, colList, "", True)
 			End Function
 
 			Public Overrides Function GetDataTable(startRowId As Integer, endRowId As Integer, colList As List(Of String), sqlWhere As String) As DataTable
-				Return GetDataTable(-2, -2, colList, sqlWhere, True)
+				Return GetDataTable(startRowId, endRowId, colList, sqlWhere, True)
 			End Function
 
 			Public Overloads Function GetDataTable(startRowId As Integer, endRowId As Integer, colList As List(Of String), sqlWhere As String, ByRef addKeyCol As Boolean) As DataTable
@@ -1467,6 +1467,8 @@ Namespace SQLServer
 				For rowNo As Integer = 1 To dt.Rows.Count
 					dt.Rows(rowNo - 1)(DbDataGis.KeyColName) = rowNo
 				Next
+
+				maxRowId = dt.Rows.Count
 
 				Dim keyCol As DataColumn = dt.Columns(DbDataGis.KeyColName)
 				keyCol.DefaultValue = Nothing
@@ -1642,7 +1644,7 @@ Namespace SQLServer
 			End Sub
 
 			Public Overrides Sub DeleteAllRows()
-				If PrimaryKeyName.IsNotEmpty Then
+				If PrimaryKeyColumns.Count > 0 AndAlso PrimaryKeyName.IsNotEmpty Then
 					DbDataGis.DbObject.ExecuteNonQuery($"DELETE FROM {BaseTable.NameSql} WHERE {PrimaryKeyName} IN (SELECT {PrimaryKeyName} FROM {NameSql})")
 
 					Return
@@ -1671,7 +1673,7 @@ Namespace SQLServer
 					sb.Append("IF EXISTS(SELECT * FROM INFORMATION_SCHEMA.TABLES WHERE TABLE_NAME = 'MAPINFO_MAPCATALOG') BEGIN ")
 					sb.Append($"SELECT * INTO #TempTable FROM [MAPINFO].[MAPINFO_MAPCATALOG] WHERE UPPER([TABLENAME]) = UPPER('{baseTableName}') AND UPPER([OWNERNAME]) = UPPER('{baseTableSchema}');")
 					sb.Append($"UPDATE #TempTable SET TableName = '{UserTableName}', OwnerName = '{Schema}';")
-					sb.Append("INSERT INTO [MAPINFO].[MAPINFO_MAPCATALOG] SELECT * FROM #TempTable; END")
+					sb.Append("INSERT INTO [MAPINFO].[MAPINFO_MAPCATALOG] SELECT * FROM #TempTable; SELECT @@ROWCOUNT; END")
 
 					result = ObjectExtensions.ConvertToInt(DbDataGis.DbObject.ExecuteScalar(sb.ToString), -1) > 0
 					_mappable = Nothing
@@ -1682,7 +1684,7 @@ Namespace SQLServer
 			End Function
 
 			Public Overrides Function RemoveMappable() As Boolean
-				Dim result As Boolean = ObjectExtensions.ConvertToInt(DbDataGis.DbObject.ExecuteScalar($"IF EXISTS(SELECT * FROM INFORMATION_SCHEMA.TABLES WHERE TABLE_NAME = 'MAPINFO_MAPCATALOG') BEGIN DELETE FROM [MAPINFO].[MAPINFO_MAPCATALOG] WHERE UPPER([TABLENAME]) = UPPER('{UserTableName}') AND UPPER([OWNERNAME]) = UPPER('{Schema}') END"), -1) > 0
+				Dim result As Boolean = ObjectExtensions.ConvertToInt(DbDataGis.DbObject.ExecuteScalar($"IF EXISTS(SELECT * FROM INFORMATION_SCHEMA.TABLES WHERE TABLE_NAME = 'MAPINFO_MAPCATALOG') BEGIN DELETE FROM [MAPINFO].[MAPINFO_MAPCATALOG] WHERE UPPER([TABLENAME]) = UPPER('{UserTableName}') AND UPPER([OWNERNAME]) = UPPER('{Schema}'); SELECT @@ROWCOUNT; END"), -1) > 0
 
 				_mappable = Nothing
 				_mappableColumn = ""
