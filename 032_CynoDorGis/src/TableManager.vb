@@ -84,7 +84,7 @@ Public Class TableManager
 
         If _tempTableNames.ContainsKey(tempTableName) Then
             Dim baseTableName = GetBaseTableName(tempTableName)
-            If baseTableName.IsNotEmpty Then _baseTableNames.Remove(baseTableName)
+            If baseTableName.IsNotEmpty AndAlso String.Equals(_baseTableNames.GetValue(baseTableName), tempTableName, StringComparison.CurrentCultureIgnoreCase) Then _baseTableNames.Remove(baseTableName)
             If tempTableName.IsNotEmpty Then _tempTableNames.Remove(tempTableName)
         End If
         ' This also drops a base table registered under the same name.
