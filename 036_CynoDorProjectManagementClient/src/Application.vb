@@ -99,7 +99,13 @@ Public Class Application
         Dim allProzesses As Process() = Process.GetProcessesByName(myProcess.ProcessName)
         For Each aProcess As Process In allProzesses
             If aProcess.Id <> myProcess.Id Then
-                If aProcess.MainModule.FileName = myProcess.MainModule.FileName Then
+                Dim sameFile As Boolean = False
+                Try
+                    sameFile = aProcess.MainModule.FileName = myProcess.MainModule.FileName
+                Catch ex As Exception
+                    Fehler.Protocol.Write(ex)
+                End Try
+                If sameFile Then
                     Try
                         Application.SetForegroundWindow(aProcess.MainWindowHandle)
                     Catch ex As Exception
@@ -123,6 +129,7 @@ Public Class Application
             Dim main = New MainWindow() With {.ShowInTaskbar = True}
             main.ShowDialog()
         Catch ex As Exception
+            Fehler.Message.Show(ex)
         End Try
     End Sub
 
@@ -132,6 +139,7 @@ Public Class Application
             Dim groupWindow = New GroupInfoWindow(ids) With {.ShowInTaskbar = True}
             groupWindow.ShowDialog()
         Catch ex As Exception
+            Fehler.Message.Show(ex)
         End Try
     End Sub
 
