@@ -66,7 +66,7 @@ Public Class NewFolderDlg
     Private Sub TextBox_KeyUp(ByVal sender As Object, ByVal e As System.Windows.Input.KeyEventArgs)
         If e.Key = System.Windows.Input.Key.Enter Then 'Eingabe OK
             ' With an empty name, Enter does nothing and the dialog stays open.
-            If Not String.IsNullOrEmpty(Me.ViewModel.Name) Then Me.ViewModel.ExecuteOkCommand()
+            If Not String.IsNullOrEmpty(Me.ViewModel.Name) Then ButtonOk_Click(sender, e)
         ElseIf e.Key = System.Windows.Input.Key.Escape Then  'Eingabe abbrechen
             ' For a modal dialog, setting DialogResult also closes the window.
             Me.DialogResult = False
