@@ -159,10 +159,10 @@ Namespace Controls.FileExplorer.BL
                   NetServerEnum(Nothing, _level, _pDetails, -1, read, total, entryType, domain, i)
                 ' Any other status yields an empty list and shows no message.
                 If nStatus = NO_ERROR Then
-                    For j = 0 To total - 1
+                    For j = 0 To read - 1
                         ' Entries lie back to back. If structSize is 24, entry j = 2 starts 48
                         ' bytes after _pDetails.
-                        infoPtr = New IntPtr(CInt(_pDetails) + (j * structSize))
+                        infoPtr = New IntPtr(_pDetails.ToInt64() + (j * structSize))
                         Dim info = CType(Marshal.PtrToStructure(infoPtr,
                         GetType(_SERVER_INFO_101)),
                         _SERVER_INFO_101)
@@ -205,7 +205,7 @@ Namespace Controls.FileExplorer.BL
                     Dim retType As Type = If(level = 2, GetType(SHARE_INFO_2), GetType(SHARE_INFO_1))
                     Dim offset As Integer = Marshal.SizeOf(retType)
                     Dim i = 0
-                    Dim pitr As Integer = BufPtr.ToInt32
+                    Dim pitr As Long = BufPtr.ToInt64
                     While i < read
                         Dim pcurrent = New IntPtr(pitr)
                         Dim newItem As NetworkShareInfo = Nothing
