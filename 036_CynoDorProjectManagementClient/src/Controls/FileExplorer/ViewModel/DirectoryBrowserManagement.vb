@@ -96,10 +96,10 @@ Namespace Controls.FileExplorer.ViewModel
             ' share, just expands the network root.
             Dim diRoot As DirectoryInfo = di.Root
             Dim computerTreeViewItemModel As ComputerTreeViewItemModel = Me.DirectoryData.Where(Function(d) TypeOf d Is ComputerTreeViewItemModel).Select(Function(d) DirectCast(d, ComputerTreeViewItemModel)).First()
-            Dim num As Integer = computerTreeViewItemModel.Children.Where(Function(dt) TypeOf dt Is DriveTreeViewItemModel AndAlso DirectCast(dt, DriveTreeViewItemModel).DriveInfo.Name = diRoot.Name).Count()
+            Dim num As Integer = computerTreeViewItemModel.Children.Where(Function(dt) TypeOf dt Is DriveTreeViewItemModel AndAlso String.Equals(DirectCast(dt, DriveTreeViewItemModel).DriveInfo.Name, diRoot.Name, StringComparison.OrdinalIgnoreCase)).Count()
 
             If num = 1 Then
-                Dim tvItem As FileExplorerTreeViewItemModelBase = DirectCast(computerTreeViewItemModel.Children.Where(Function(dt) TypeOf dt Is DriveTreeViewItemModel AndAlso DirectCast(dt, DriveTreeViewItemModel).DriveInfo.Name = diRoot.Name).Select(Function(dt) dt).First(), FileExplorerTreeViewItemModelBase)
+                Dim tvItem As FileExplorerTreeViewItemModelBase = DirectCast(computerTreeViewItemModel.Children.Where(Function(dt) TypeOf dt Is DriveTreeViewItemModel AndAlso String.Equals(DirectCast(dt, DriveTreeViewItemModel).DriveInfo.Name, diRoot.Name, StringComparison.OrdinalIgnoreCase)).Select(Function(dt) dt).First(), FileExplorerTreeViewItemModelBase)
                 tvItem.IsSelected = True
                 tvItem.IsExpanded = True
                 Me.SelectDirectory(di, tvItem)
@@ -112,17 +112,17 @@ Namespace Controls.FileExplorer.ViewModel
         Private Sub SelectDirectory(di As DirectoryInfo, tvItem As FileExplorerTreeViewItemModelBase)
             ' Expand first so the on-demand children exist before they are searched.
             tvItem.IsExpanded = True
-            Dim num As Integer = tvItem.Children.Where(Function(dt) TypeOf dt Is DirectoryTreeViewItemModel AndAlso DirectCast(dt, DirectoryTreeViewItemModel).Directory.FullName = di.FullName).Count()
+            Dim num As Integer = tvItem.Children.Where(Function(dt) TypeOf dt Is DirectoryTreeViewItemModel AndAlso String.Equals(DirectCast(dt, DirectoryTreeViewItemModel).Directory.FullName, di.FullName, StringComparison.OrdinalIgnoreCase)).Count()
             If num = 1 Then
-                Dim tvItem2 As TreeViewItemViewModel = tvItem.Children.Where(Function(dt) TypeOf dt Is DirectoryTreeViewItemModel AndAlso DirectCast(dt, DirectoryTreeViewItemModel).Directory.FullName = di.FullName).Select(Function(dt) dt).First()
+                Dim tvItem2 As TreeViewItemViewModel = tvItem.Children.Where(Function(dt) TypeOf dt Is DirectoryTreeViewItemModel AndAlso String.Equals(DirectCast(dt, DirectoryTreeViewItemModel).Directory.FullName, di.FullName, StringComparison.OrdinalIgnoreCase)).Select(Function(dt) dt).First()
                 tvItem2.IsSelected = True
             Else
                 ' Otherwise descend into the child whose path is a prefix of the target, e.g.
                 ' C:\Data for C:\Data\Reports. The walk stops with nothing selected if no child
                 ' matches, or if more than one does.
-                num = tvItem.Children.Where(Function(dt) TypeOf dt Is DirectoryTreeViewItemModel AndAlso di.FullName.StartsWith(DirectCast(dt, DirectoryTreeViewItemModel).Directory.FullName)).Count()
+                num = tvItem.Children.Where(Function(dt) TypeOf dt Is DirectoryTreeViewItemModel AndAlso di.FullName.StartsWith(DirectCast(dt, DirectoryTreeViewItemModel).Directory.FullName & Path.DirectorySeparatorChar, StringComparison.OrdinalIgnoreCase)).Count()
                 If num = 1 Then
-                    Dim tvItem2 As FileExplorerTreeViewItemModelBase = DirectCast(tvItem.Children.Where(Function(dt) TypeOf dt Is DirectoryTreeViewItemModel AndAlso di.FullName.StartsWith(DirectCast(dt, DirectoryTreeViewItemModel).Directory.FullName)).Select(Function(dt) dt).First(), FileExplorerTreeViewItemModelBase)
+                    Dim tvItem2 As FileExplorerTreeViewItemModelBase = DirectCast(tvItem.Children.Where(Function(dt) TypeOf dt Is DirectoryTreeViewItemModel AndAlso di.FullName.StartsWith(DirectCast(dt, DirectoryTreeViewItemModel).Directory.FullName & Path.DirectorySeparatorChar, StringComparison.OrdinalIgnoreCase)).Select(Function(dt) dt).First(), FileExplorerTreeViewItemModelBase)
                     Me.SelectDirectory(di, tvItem2)
                 End If
             End If
