@@ -55,8 +55,14 @@ Public Class DriveTreeViewItemModel : inherits FileExplorerTreeViewItemModelBase
             If Me._name Is Nothing Then
 
                 ' Example: a drive D:\ labelled "Data" shows as "Data (D:\)".
-                If DriveInfo.VolumeLabel IsNot Nothing Then
-                    Me._name = String.Format("{0} ({1})", DriveInfo.VolumeLabel, DriveInfo.Name)
+                Dim label As String = Nothing
+                Try
+                    label = DriveInfo.VolumeLabel
+                Catch ex As IOException
+                    label = Nothing
+                End Try
+                If label IsNot Nothing Then
+                    Me._name = String.Format("{0} ({1})", label, DriveInfo.Name)
                 Else
                     Me._name = DriveInfo.Name
                 End If
