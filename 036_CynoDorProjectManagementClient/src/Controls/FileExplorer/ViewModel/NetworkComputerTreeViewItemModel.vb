@@ -69,7 +69,7 @@ Public Class NetworkComputerTreeViewItemModel : inherits ComputerTreeViewItemMod
 
                 Dim dirInfo As New DirectoryInfo(path)
                 ' Each share copies this node's filter and file-loading flag.
-                Children.Add(New DirectoryTreeViewItemModel(dirInfo, Me) With {.DoLoadFiles = DoLoadFiles, .IsEditable = True, .FileFilter = FileFilter})
+                Children.Add(New DirectoryTreeViewItemModel(dirInfo, Me) With {.DoLoadFiles = DoLoadFiles, .IsEditable = Me.IsEditable, .FileFilter = FileFilter})
             Next
 
         Catch ex As Exception
