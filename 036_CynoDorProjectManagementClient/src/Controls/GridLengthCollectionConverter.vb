@@ -54,14 +54,14 @@ Namespace Controls
             Dim converter As GridLengthConverter = New GridLengthConverter()
             ' Items are joined with "," and no spaces, so formatting and then parsing gives back
             ' the same lengths.
-            Return String.Join(",", value.Select(Function(v) converter.ConvertToString(v)).ToArray())
+            Return String.Join(",", value.Select(Function(v) converter.ConvertToInvariantString(v)).ToArray())
         End Function
 
         Private Function ParseString(ByVal s As String, ByVal culture As CultureInfo) As GridLengthCollection
             Dim converter As GridLengthConverter = New GridLengthConverter()
             ' Each piece is trimmed before parsing, so "Auto, 2*, 100" gives Auto, 2 star and 100
             ' pixels. One piece that GridLengthConverter rejects makes the whole conversion throw.
-            Dim collection As IEnumerable(Of GridLength) = s.Split(","c).Select(Function(p) CType(converter.ConvertFromString(p.Trim()), GridLength))
+            Dim collection As IEnumerable(Of GridLength) = s.Split(","c).Select(Function(p) CType(converter.ConvertFromInvariantString(p.Trim()), GridLength))
             Return New GridLengthCollection(collection.ToArray())
         End Function
     End Class
