@@ -60,7 +60,7 @@ Namespace DatabaseManagement.ViewModel
                 Try
                     ' An empty name raises a WarningException. The inner Catch shows it and no
                     ' server call is made.
-                    If DbPathModel.DatabaseName.IsEmpty() Then
+                    If Not DbPathModel.IsNull AndAlso DbPathModel.DatabaseName.IsEmpty() Then
                         Throw New WarningException("Der Datenbankname darf nicht leer sein!")
                     End If
 
