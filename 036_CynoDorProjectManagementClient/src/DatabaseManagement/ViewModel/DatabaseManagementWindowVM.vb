@@ -227,6 +227,7 @@ Namespace DatabaseManagement.ViewModel
                 ' The view belongs to the collection assigned just above, so this moves to the
                 ' first entry by name.
                 _configurationDataView.MoveCurrentToFirst()
+                Me.RaisePropertyChanged(Function() Me.ConfigurationsVisible)
             Catch ex As Exception
                 Fehler.Protocol.Write(ex)
             End Try
@@ -303,7 +304,7 @@ Namespace DatabaseManagement.ViewModel
 
             ' Blocks deleting the database behind the SQL Server entry, even when another entry
             ' with a different name points to the same server and database.
-            If AppInfo.Config.SqlServer.Server = SelectedConfiguration.ServerName AndAlso AppInfo.Config.SqlServer.Database = SelectedConfiguration.DatabaseName Then
+            If AppInfo.Config.SqlServer.IsNotNull AndAlso AppInfo.Config.SqlServer.Server = SelectedConfiguration.ServerName AndAlso AppInfo.Config.SqlServer.Database = SelectedConfiguration.DatabaseName Then
                 Fehler.Message.Show(New CynoDor.Shared.Error.WarningException("Die Default-Datenbank kann nicht gelöscht werden!"))
             Else
                 If Helper.MessageBoxYesNo($"Möchten Sie die Datenbank {SelectedConfiguration.DatabaseName.Highlight()} {Environment.NewLine}und den Konfigurationseintrag {SelectedConfiguration.Name.Highlight()} {Environment.NewLine}wirklich löschen?{Environment.NewLine}Die Datenbank wird endgültig gelöscht!") = MessageBoxResult.Yes Then
