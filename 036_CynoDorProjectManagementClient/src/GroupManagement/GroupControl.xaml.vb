@@ -1,5 +1,6 @@
 Imports System.Windows
 Imports System.Windows.Controls
+Imports System.Windows.Threading
 Imports CynoDor.Gis.Lib.Mongo
 Imports CynoDor.Project.Management.Client.UserManagement
 Imports CynoDor.Project.Management.Client.Controls
@@ -119,11 +120,20 @@ Public Class GroupControl
     End Sub
 
     ''' <summary>
-    ''' This event fires for both committed and cancelled edits, so a save runs either way.
+    ''' This event fires for both committed and cancelled edits; only committed edits are saved,
+    ''' after the new value has reached the bound row.
     ''' </summary>
     Private Sub DgUserCustomisationsCellEditEnding(sender As Object, e As DataGridCellEditEndingEventArgs) Handles dgUserCustomisations.CellEditEnding
         Try
-            ViewModel.SaveOverridesGroupApplicationSettings()
+            If e.EditAction = DataGridEditAction.Commit Then
+                Dispatcher.BeginInvoke(New Action(Sub()
+                                                      Try
+                                                          ViewModel.SaveOverridesGroupApplicationSettings()
+                                                      Catch innerEx As Exception
+                                                          Fehler.Message.Show(innerEx)
+                                                      End Try
+                                                  End Sub), DispatcherPriority.Background)
+            End If
         Catch ex As Exception
             Fehler.Message.Show(ex)
         End Try
