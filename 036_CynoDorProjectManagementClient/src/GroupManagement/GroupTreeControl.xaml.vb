@@ -160,6 +160,7 @@ Namespace GroupManagement
         Private Sub Filter_KeyDown(ByVal sender As System.Object, ByVal e As System.Windows.Input.KeyEventArgs) Handles txtFilter.KeyDown
 
             If e.Key = Key.Enter Or e.Key = Key.F3 Then ViewModel.FindNextCommand.Execute(Nothing)
+            If e.Key = Key.F3 Then e.Handled = True
         End Sub
         Private Sub Control_KeyDown(ByVal sender As System.Object, ByVal e As System.Windows.Input.KeyEventArgs) Handles Me.KeyDown
             ' F3 anywhere in the control searches, but only while the filter is visible.
