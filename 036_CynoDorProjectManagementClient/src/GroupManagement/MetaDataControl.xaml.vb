@@ -73,12 +73,14 @@ Namespace GroupManagement
     End Property
 
     ''' <summary>
-    ''' There is no change callback here. Only assignments through the property setter below update
-    ''' the view model; values set by binding or SetValue stay on the dependency property.
+    ''' Changes made through the property setter, a binding or SetValue are passed to the view model
+    ''' by the change callback.
     ''' </summary>
     Public Shared ReadOnly IsReadonlyControlProperty As DependencyProperty = DependencyProperty.Register("IsReadonlyControl",
                                                                GetType(Boolean),
-                                                               GetType(MetaDataControl))
+                                                               GetType(MetaDataControl),
+                                                               New PropertyMetadata(False,
+                                                                                    AddressOf IsReadonlyControlPropertyChanged))
 
     ''' <summary>
     ''' Setzt das Kontrol im "Readonly" Modus. Das heißt keine Daten kann bearbeitet oder gelöscht werden.
@@ -101,6 +103,12 @@ Namespace GroupManagement
     Private Shared Sub TypePropertyChanged(sender As Object, e As DependencyPropertyChangedEventArgs)
       Dim obj As MetaDataControl = sender
       obj.ViewModel.Type = CType(e.NewValue, MetaDataTable)
+
+    End Sub
+
+    Private Shared Sub IsReadonlyControlPropertyChanged(sender As Object, e As DependencyPropertyChangedEventArgs)
+      Dim obj As MetaDataControl = sender
+      obj.ViewModel.IsReadonlyControl = CBool(e.NewValue)
 
     End Sub
 
