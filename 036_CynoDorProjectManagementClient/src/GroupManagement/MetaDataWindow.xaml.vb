@@ -45,6 +45,7 @@ Public Class MetaDataWindow
             Me.DataContext = Me.ViewModel
             Me.ViewModel.Type = metatype
             Me.ViewModel.DataObjekt = dob
+            Me.Type = metatype
             Me.ViewModel.SelectedMetaDataItem = selmetadataitem
             Me.SelectedMetadataItem = selmetadataitem
             Me.IsEdit = True
