@@ -416,9 +416,10 @@ Namespace GroupManagement
 
                 SelectMode = False
 
-                ' This runs after the view model was created, so its ListMultipleSelect still
-                ' reflects the XAML selection mode.
+                ' This runs after the view model was created, so its ListMultipleSelect is
+                ' updated here to match the list.
                 lvTables.SelectionMode = SelectionMode.Single
+                ViewModel.ListMultipleSelect = False
             Catch ex As Exception
                 Fehler.Message.Show(ex)
             End Try
@@ -436,7 +437,7 @@ Namespace GroupManagement
 
                 DataContext = ViewModel
                 ViewModel.SelectedFilefilter = "Table"
-                SaveWinSize = True
+                SaveWinSize = winsizesave
 
                 Select Case TableType
                     Case TableTypeEnum.Database
@@ -835,14 +836,7 @@ Namespace GroupManagement
 
                     ViewModel.Count = lstBox.SelectedItems.Count
 
-                    ' ContainerFromIndex can return Nothing while containers are still being
-                    ' generated, so the item itself is used for scrolling in that case.
-                    Dim selectedContainer = CType(lstBox.ItemContainerGenerator.ContainerFromIndex(lstBox.SelectedIndex), ListBoxItem)
-                    If (lstBox.ItemContainerGenerator.Status = GeneratorStatus.ContainersGenerated) Then
-                        lstBox.ScrollIntoView(selectedContainer)
-                    Else
-                        lstBox.ScrollIntoView(lstBox.SelectedItem)
-                    End If
+                    lstBox.ScrollIntoView(lstBox.SelectedItem)
 
                 End If
             Catch ex As Exception
