@@ -304,9 +304,10 @@ Namespace GroupManagement.ViewModel
             _columnList = If(_selectedTable.IsNull(), New ObservableCollection(Of ColumnInfoVI), _
                              SelectedTable.ColumnData)
 
+            If _columnListView IsNot Nothing Then RemoveHandler _columnListView.CurrentChanged, AddressOf OnCurrentColumnChanged
             _columnListView = CollectionViewSource.GetDefaultView(_columnList)
-            _columnListView.SortDescriptions.Add(New _
-                                                 SortDescription("SequenceNumber", ListSortDirection.Ascending))
+            Dim sequenceSort As New SortDescription("SequenceNumber", ListSortDirection.Ascending)
+            If Not _columnListView.SortDescriptions.Contains(sequenceSort) Then _columnListView.SortDescriptions.Add(sequenceSort)
             AddHandler _columnListView.CurrentChanged, AddressOf OnCurrentColumnChanged
             ' Sets a current item so Up and Down have a position. On an empty list the position
             ' stays at -1 and both commands stay disabled.
@@ -473,7 +474,7 @@ Namespace GroupManagement.ViewModel
                 CheckProtocolList.Add(LineSeperator)
                 _CheckProtocolList = CheckProtocolList
                 WriteProtocol()
-                RaiseEvent UserInfo(messageString, "Information", TaskDialog.TaskDialogButtons.Yes, TaskDialog.TaskDialogIcon.Information)
+                RaiseEvent UserInfo(messageString, "Information", TaskDialog.TaskDialogButtons.Yes Or TaskDialog.TaskDialogButtons.No, TaskDialog.TaskDialogIcon.Information)
             End If
         End Sub
 
@@ -487,10 +488,10 @@ Namespace GroupManagement.ViewModel
                 ' A non-empty log selects the "order reset" message, an empty one the "already
                 ' original" message.
                 If Not String.IsNullOrEmpty(SelectedTable.LogMessages) Then
-                    RaiseEvent UserInfo("Reihenfolge der Spalten zurückgesetzt.", "Information", TaskDialog.TaskDialogButtons.Yes Or TaskDialog.TaskDialogButtons.No,
+                    Helper.MessageBoxOk("Reihenfolge der Spalten zurückgesetzt.",
                        TaskDialog.TaskDialogIcon.Information)
                 Else
-                    RaiseEvent UserInfo("Reihenfolge entspricht bereits der Ursprungsreihenfolge.", "Information", TaskDialog.TaskDialogButtons.Yes Or TaskDialog.TaskDialogButtons.No,
+                    Helper.MessageBoxOk("Reihenfolge entspricht bereits der Ursprungsreihenfolge.",
                        TaskDialog.TaskDialogIcon.Information)
                 End If
                 SetColumnHasModify()
