@@ -477,12 +477,14 @@ Namespace GroupManagement.ViewModel
 #End Region
 
 #Region "Authorization"
+        Private _authorizationWorker As BackgroundWorker
         Public Sub RefreshAuthorizationData()
 
             Dim worker = New BackgroundWorker
+            _authorizationWorker = worker
             AddHandler worker.DoWork, AddressOf WorkerRefreshAuthorizationData
             AddHandler worker.RunWorkerCompleted, AddressOf WorkerRefreshAuthorizationDataCompleted
-            worker.RunWorkerAsync()
+            worker.RunWorkerAsync(GroupVM?.Group)
 
         End Sub
         ''' <summary>
@@ -492,7 +494,7 @@ Namespace GroupManagement.ViewModel
         Private Sub WorkerRefreshAuthorizationData(sender As Object, e As System.ComponentModel.DoWorkEventArgs)
             Using projektManagementDataStoreBL = ApplicationInfo.GetInfo.ProjektManagementDataStoreBL
 
-                Dim group As Group = projektManagementDataStoreBL.GetGroup(GroupVM.Group.GroupID)
+                Dim group As Group = projektManagementDataStoreBL.GetGroup(DirectCast(e.Argument, Group).GroupID)
                 ' Both collections are loaded while the store is still open; after the Using block
                 ' ends they could no longer be loaded.
                 group.GroupUser.LazyLoad()
@@ -525,13 +527,16 @@ Namespace GroupManagement.ViewModel
             Return t.User.Name
         End Function
         Private Sub WorkerRefreshAuthorizationDataCompleted(sender As Object, e As RunWorkerCompletedEventArgs)
+            ' Only the most recently started worker may set the data.
+            If sender IsNot _authorizationWorker Then Exit Sub
             Try
                 ' RunWorkerCompleted is raised on the UI thread when the worker was started there.
-                ' If DoWork threw, reading e.Result rethrows; the error is only logged and the
-                ' previous AuthorizationData stays.
+                ' If DoWork threw, reading e.Result rethrows; the error is logged and the
+                ' AuthorizationData is cleared.
                 AuthorizationData = DirectCast(e.Result, List(Of TreeViewItemViewModel))
             Catch ex As Exception
                 Protocol.Write(ex)
+                AuthorizationData = New List(Of TreeViewItemViewModel)
             End Try
         End Sub
 #End Region
