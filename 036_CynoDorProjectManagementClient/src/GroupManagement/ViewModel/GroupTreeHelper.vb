@@ -322,7 +322,7 @@ Namespace GroupManagement.ViewModel
         End Function
 
         Public Function GetItemsByUsergroups(usrgrp As UserGroup) As IEnumerable(Of BaseGroupTreeViewItem)
-            Dim groupItems = GetGroupUsergroupItems(usrgrp).Cast(Of GroupTreeViewItem)()
+            Dim groupItems = GetGroupUsergroupItems(usrgrp).Cast(Of GroupTreeViewItem)().ToList()
 
             Return GetItemsInStructure(groupItems, True, False)
         End Function
@@ -452,6 +452,12 @@ Namespace GroupManagement.ViewModel
 
             Next
             For Each folderItem In neededFolderItems.OrderBy(Function(g) g.Order)
+                ' A folder already listed as an ancestor keeps its listed instance, so items hung
+                ' off it stay attached.
+                Dim listedFolder = tempNeeded.OfType(Of GroupFolderTreeViewItem).Where(Function(i) i.Id = folderItem.Id).FirstOrDefault()
+                If (listedFolder.IsNotNull()) Then
+                    folderItem = listedFolder
+                End If
                 If (folderItem.GroupFolder.Parent.IsNotNull()) Then
                     Dim fparent = GetParentItemAndAddAsChild(folderItem, folderItem.GroupFolder.Parent.GroupFolderID, allFolderItems, loadOtherChildren)
 
