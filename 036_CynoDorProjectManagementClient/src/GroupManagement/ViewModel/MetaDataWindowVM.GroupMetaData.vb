@@ -51,7 +51,7 @@ Namespace GroupManagement.ViewModel
               RefreshGroupFolderMetaData()
               SelectedMetaDataItem =
                 (From pm In MetaDataList
-                 Where CType(pm, GroupFolderMetaData).Key = LastSelectedMetaDataItemName).Select(Function(pm) pm).FirstOrDefault
+                 Where CType(pm, GroupFolderMetaData).Key = SelectedMetaDataItemName).Select(Function(pm) pm).FirstOrDefault
               LastSelectedMetaDataItemName = SelectedMetaDataItemName
               SelectedMetaDataItemName = Nothing
             End If
