@@ -61,7 +61,7 @@ Partial Public Class MetaDataWindowVM
         Dim listAll As List(Of MetaDataConfig) = (From gmd In pm.MetaDataConfig
                                                   Where gmd.Typ = "Group" Order By gmd.Category Select gmd).ToList
         ' Unlike the folder list, this one also hands pm on.
-        Return GroupTableCategoryList(pm, listAll.Except(listWOhide), typ)
+        Return GroupTableCategoryList(pm, listWOhide, typ)
     End Function
 
 #End Region
