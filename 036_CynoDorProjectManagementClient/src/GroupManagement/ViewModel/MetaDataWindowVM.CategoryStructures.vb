@@ -132,7 +132,7 @@ Namespace GroupManagement.ViewModel
 
             ' Contains matches anywhere in the name and is case-sensitive. The query runs when
             ' enumerated, so it uses the members present at that time.
-            Return From lc In MetadataCategoryMembers Where lc.Name.Contains(textPattern) Select lc.Name
+            Return From lc In MetadataCategoryMembers Where lc.Name.Contains(textPattern) Select lc.Name Take maxResults
 
         End Function
 
