@@ -51,9 +51,7 @@ Namespace GroupManagement.ViewModel
         End Sub
         Protected Overrides Sub LoadChildren()
             If (Cat2 Is Nothing) Then
-                For Each member In Cat2.MetadataCategoryMembers.Distinct.OrderBy(Function(m) m.Name).Select(Function(m) New MetaDataMemberViewModel(m, Me, LastMetadataName))
-                    Children.Add(member)
-                Next
+                Return
             Else
                 ' Members are de-duplicated using the member type's own equality, sorted by Name,
                 ' and given this category as parent.
