@@ -79,7 +79,7 @@ Namespace GroupManagement.ViewModel
                         MDC.AddToGroupFolderMetaData(gmd)
                         MDC.SaveChanges()
                         RefreshGroupFolderMetaData()
-                        SelectedMetaDataItem = (From pm In MetaDataList Where (TypeOf pm Is GroupFolderMetaData AndAlso CType(pm, GroupFolderMetaData).GroupFolderMetaDataID = oldId)).First()
+                        SelectedMetaDataItem = (From pm In MetaDataList Where (TypeOf pm Is GroupFolderMetaData AndAlso CType(pm, GroupFolderMetaData).GroupFolderMetaDataID = oldId)).FirstOrDefault()
                     Else
                         Throw New WarningException("Der Schlüssel darf nicht leer sein!")
                     End If
