@@ -33,6 +33,7 @@ Public Class TableControlVM
         Set(value As TableTreeViewItem)
             If ExtensionFunctions.IsNotNull(_selectedTable) Then
                 RemoveHandler _selectedTable.PropertyChanged, AddressOf Table_PropertyChanged
+                RemoveHandler _selectedTable.PropertyChanged, AddressOf SelectedTable_PropertyChanged
             End If
             _selectedTable = value
             AddHandler _selectedTable.PropertyChanged, AddressOf Table_PropertyChanged
