@@ -38,8 +38,8 @@ Public Class Exporter
         End Get
     End Property
     ''' <summary>
-    ''' Set only by AddGcfOrCfgConfigToZip. If config is not exported, it keeps the value from an
-    ''' earlier group or export, or stays Nothing, in which case Directory.Exists returns False and
+    ''' Set by AddGcfOrCfgConfigToZip and reset to Nothing for each group in GetExportFiles. If
+    ''' config is not exported, it stays Nothing, in which case Directory.Exists returns False and
     ''' the lib steps do nothing.
     ''' </summary>
     Private Property LibFullPath As String
@@ -378,7 +378,7 @@ Public Class Exporter
                 If fp.Count <> 0 Then
                     macroXml.Filepath = mcro.FilePath.FilePathID.ToString
                 End If
-                Dim gm = (From f In context.GroupMacro Join mfp In context.Macro On f.Macro.MacroID Equals mfp.MacroID Where f.Macro.MacroID = mfp.MacroID AndAlso mfp.MacroID = macroId Select f)
+                Dim gm = (From f In context.GroupMacro Join mfp In context.Macro On f.Macro.MacroID Equals mfp.MacroID Where f.Macro.MacroID = mfp.MacroID AndAlso mfp.MacroID = macroId AndAlso f.Group.GroupID = sourceGroup.GroupID Select f)
                 If gm.Count <> 0 Then
                     macroXml.GroupMacroId = gm.First().GroupMacroID
                 End If
@@ -528,6 +528,7 @@ Public Class Exporter
         Dim ret As Entry4ZipCollection = New Entry4ZipCollection()
 
         For Each gr In ExportingDataXmlTree.Groups.GroupList
+            LibFullPath = Nothing
             'Macros
             If Settings.DoExportFileMacros Then AddMacrosfilesToZip(gr, ret)
 
@@ -588,7 +589,7 @@ Public Class Exporter
                             Try
                                 filesToZip.AddFile(Path.Combine(fppath, macro.Text), finalpath)
                             Catch ex As Exception
-
+                                Messages.Add($"Die Datei {Path.Combine(fppath, macro.Text).Highlight} des Makros {macro.Name.Highlight} konnte nicht exportiert werden.")
                             End Try
                         End If
                     Else
