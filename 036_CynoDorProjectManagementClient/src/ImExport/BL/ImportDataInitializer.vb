@@ -123,7 +123,7 @@ Namespace ImExport.BL
                 End If
             End If
 
-            If DoImportData Then
+            If HasData Then
                 Dim networkpath As String = String.Empty
                 If FilePath.IsNotNull Then
                     networkpath = FilePath.NetworkPath
@@ -140,7 +140,7 @@ Namespace ImExport.BL
                         ExistingDatas.Add(dataInfo.Name)
                     End If
                 Next
-                ' Only updated when data is imported, so it keeps its previous value otherwise.
+                ' Only updated when the package carries data, so it keeps its previous value otherwise.
                 HasOverwritableData = ExistingDatas.Count > 0
             End If
         End Sub
