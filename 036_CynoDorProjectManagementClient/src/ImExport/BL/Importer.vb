@@ -369,10 +369,10 @@ Public Class Importer
       Dim targetDir = entry.TargetName.Replace("\", "/")
       Dim sourceFilename = IO.Path.GetFileName(entry.SourceName)
       If targetDir = "Data" Or targetDir.StartsWithIC("Data/") Then
-        Dim targetDataDirectory = entry.TargetName.Replace("Data", dataDirectory.FullName).Replace("\", "/")
+        Dim targetDataDirectory = (dataDirectory.FullName & entry.TargetName.Substring("Data".Length)).Replace("\", "/")
         ' A file that already lies in its target directory cannot be copied onto itself, so a
         ' numbered copy is made next to it instead.
-        If IO.Path.GetDirectoryName(entry.SourceName) = targetDataDirectory Then 'Die Datei muss nicht kopiert werden
+        If IO.Path.GetDirectoryName(entry.SourceName).Replace("\", "/") = targetDataDirectory Then 'Die Datei muss nicht kopiert werden
           hop = CopyInSameDirectory(entry)
         Else
           Dim directory = New IO.DirectoryInfo(targetDataDirectory)
@@ -388,7 +388,7 @@ Public Class Importer
             hop = Nothing
           Else
             'hier muss die entry.TargetName verwendet werden, gemäß der Reorder-Funktionalität
-            Dim relativeFilepath = IO.Path.Combine(entry.TargetName, sourceFilename).Replace("Data\", "")
+            Dim relativeFilepath = IO.Path.Combine(entry.TargetName, sourceFilename).Substring("Data\".Length)
             ' relativeFilepath drops the leading data folder. For example, TargetName "Data\roads"
             ' and "a.tab" give "roads\a.tab", which is the key the tables' FileName is looked up
             ' with.
@@ -504,9 +504,9 @@ Public Class Importer
 
 
   Private Sub AddUnzipDataFile(entry As String, filesToUnzip As Zip.Entry4ZipCollection, dataimportfilepath As String)
-    If Me.Settings.DoImExportData Then
+    If Me.Settings.DoImExportData AndAlso dataimportfilepath.IsNotNull Then
       ' Example: "Data/roads/a.tab" with a data path of "N:\gis" gives "N:/gis/roads/a.tab".
-      AddUnzipFile(entry, entry.Replace("Data", dataimportfilepath).Replace("\", "/"), filesToUnzip)
+      AddUnzipFile(entry, (dataimportfilepath & entry.Substring("Data".Length)).Replace("\", "/"), filesToUnzip)
     End If
   End Sub
 
@@ -590,6 +590,8 @@ Public Class Importer
       Dim xser = New System.Xml.Serialization.XmlSerializer(GetType(CynoDor.Project.Management.Client.ImExport.Xml.CynoDorData))
       Return DirectCast(xser.Deserialize(s), CynoDor.Project.Management.Client.ImExport.Xml.CynoDorData)
     Catch ex As Exception
+      Fehler.Protocol.Write(New Exception("GetXmlTree", ex))
+      Me.Messages.Add("Die Exportdatei konnte nicht gelesen werden.")
       Return New Xml.CynoDorData
     End Try
   End Function
@@ -1024,9 +1026,9 @@ Public Class Importer
   Private Sub CreateGroupModulConfigurations(context As CynoDor_ProjektManagementDataStore, groupToImport As Group, createCopy As Boolean)
     Try
       For Each configGroup In Me.GroupXmlTree.ModulConfigurations.ModulConfigurations
-        ' Unlike the other steps, the exported id is kept for copies too. An existing label with
-        ' that id is updated and assigned to this group.
-        Dim newId = configGroup.StaticlabelId
+        ' Copies get a new id. An existing label with that id is updated and assigned to this
+        ' group.
+        Dim newId = If(createCopy, Guid.NewGuid, configGroup.StaticlabelId)
         Dim existingentry = (From m In context.StaticLabel Where m.StaticLabelID = newId).FirstOrDefault
         If existingentry Is Nothing Then
           existingentry = StaticLabel.CreateStaticLabel(newId, configGroup.MapLayer)
@@ -1569,7 +1571,7 @@ Public Class Importer
           context.AddToMacro(macroToImport)
         End If
         macroToImport.Text = mcrXml.Text
-        If macroToImport.FilePath.IsNotNull And log.FilenamesChanged.ContainsKey(macroToImport.Text) Then
+        If Not mcrXml.Filepath.IsEmpty And log.FilenamesChanged.ContainsKey(macroToImport.Text) Then
           macroToImport.Text = log.FilenamesChanged(macroToImport.Text)
         End If
         Dim filepathyDB = (From tt In context.FilePath Where tt.FilePathID = Me.GroupXmlTree.ImportMacroFilePath).FirstOrDefault
