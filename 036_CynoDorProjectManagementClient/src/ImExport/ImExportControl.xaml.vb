@@ -51,8 +51,8 @@ Namespace ImExport
         Private _cloudPaths As ObservableCollection(Of CloudPathVI)
         Public ReadOnly Property CloudPaths As ObservableCollection(Of CloudPathVI)
             Get
-                ' Cloud paths are loaded once and kept for the lifetime of this control; tabs and
-                ' the unload loop both use this list.
+                ' Cloud paths are loaded once and kept for the lifetime of this control; the tabs
+                ' are built from this list.
                 If _cloudPaths.IsNull Then
                     _cloudPaths = CloudPathVI.GetCloudPaths
                 End If
@@ -134,7 +134,7 @@ Namespace ImExport
             ' Cleared first so entries from earlier visits do not pile up.
             ImExportControlVM.SelectedCloudExplorerEntries.Clear()
             '<- i -> must start at 1 to escape selected-but-not-initialized CloudTabItems
-            For i = 1 To CloudPaths.Count
+            For i = 1 To cntFolderTab.Items.Count - 1
                 Dim tabItem As CloudTabItem = TryCast(cntFolderTab.Items(i), CloudTabItem)
                 If (tabItem.IsNotNull) Then
                     ImExportControlVM.SelectedCloudExplorerEntries.Add(tabItem.Explorer.SelectedCloudEntry)
