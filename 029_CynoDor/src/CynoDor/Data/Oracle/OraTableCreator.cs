@@ -115,15 +115,17 @@ namespace CynoDor.Data.Oracle
                 this.DestinationTableSchema = this.DefaultSchema();
             }
             string cmdText = GetCreateSql(this.DestinationTableName, this.DestinationTableSchema, dt, primaryKeys);
-            OracleCommand oracleCommand = new OracleCommand(cmdText, this.Connection);
-            // The transaction is attached only while it still has a connection, because a
-            // committed or rolled-back transaction loses its connection and would fail the
-            // command.
-            if (this.Transaction != null && this.Transaction.Connection != null)
+            using (OracleCommand oracleCommand = new OracleCommand(cmdText, this.Connection))
             {
-                oracleCommand.Transaction = this.Transaction;
+                // The transaction is attached only while it still has a connection, because a
+                // committed or rolled-back transaction loses its connection and would fail the
+                // command.
+                if (this.Transaction != null && this.Transaction.Connection != null)
+                {
+                    oracleCommand.Transaction = this.Transaction;
+                }
+                return oracleCommand.ExecuteNonQuery();
             }
-            return oracleCommand.ExecuteNonQuery();
         }
 
         public int CreateFromDataTable(DataTable table)
@@ -133,24 +135,28 @@ namespace CynoDor.Data.Oracle
                 this.DestinationTableSchema = this.DefaultSchema();
             }
             string cmdText = GetCreateFromDataTableSql(this.DestinationTableName, this.DestinationTableSchema, table);
-            OracleCommand oracleCommand = new OracleCommand(cmdText, this.Connection);
-            if (this.Transaction != null && this.Transaction.Connection != null)
+            using (OracleCommand oracleCommand = new OracleCommand(cmdText, this.Connection))
             {
-                oracleCommand.Transaction = this.Transaction;
+                if (this.Transaction != null && this.Transaction.Connection != null)
+                {
+                    oracleCommand.Transaction = this.Transaction;
+                }
+                return oracleCommand.ExecuteNonQuery();
             }
-            return oracleCommand.ExecuteNonQuery();
         }
 
         public string DefaultSchema()
         {
-            OracleCommand oracleCommand = new OracleCommand("SELECT SYS_CONTEXT('USERENV', 'CURRENT_SCHEMA') FROM DUAL", this.Connection);
-            if (this.Transaction != null && this.Transaction.Connection != null)
+            using (OracleCommand oracleCommand = new OracleCommand("SELECT SYS_CONTEXT('USERENV', 'CURRENT_SCHEMA') FROM DUAL", this.Connection))
             {
-                oracleCommand.Transaction = this.Transaction;
+                if (this.Transaction != null && this.Transaction.Connection != null)
+                {
+                    oracleCommand.Transaction = this.Transaction;
+                }
+                // ExecuteScalar can return null or DBNull; ConvertToString with "" yields an empty
+                // schema name in that case.
+                return RuntimeHelpers.GetObjectValue(oracleCommand.ExecuteScalar()).ConvertToString("");
             }
-            // ExecuteScalar can return null or DBNull; ConvertToString with "" yields an empty
-            // schema name in that case.
-            return RuntimeHelpers.GetObjectValue(oracleCommand.ExecuteScalar()).ConvertToString("");
         }
 
         public static string GetCreateSql(string tableName, string tableSchema, DataTable table, int[] primaryKeys)
@@ -403,7 +409,7 @@ namespace CynoDor.Data.Oracle
         public static string SqlGetType(DataColumn column)
         {
             string meta = "";
-            if (column.ExtendedProperties.Count > 0)
+            if (column.ExtendedProperties.ContainsKey("DataType"))
             {
                 meta = column.ExtendedProperties["DataType"].ToString();
             }
