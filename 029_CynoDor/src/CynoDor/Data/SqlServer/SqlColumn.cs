@@ -237,7 +237,7 @@ namespace CynoDor.Data.SqlServer
 
         private void GetFormat()
         {
-            // Matching is case-insensitive here, unlike IsGeom below.
+            // Matching is case-insensitive here, as in IsGeom below.
             string ToLower = DataType.ToLower();
             string t = ToLower;
             if (Operators.CompareString(t, "datetime", false) == 0 || Operators.CompareString(t, "datetime2", false) == 0)
@@ -272,18 +272,28 @@ namespace CynoDor.Data.SqlServer
                 SqlType = SqlDbType.Float;
                 Searchable = true;
             }
-            else if (Operators.CompareString(t, "int", false) == 0 || Operators.CompareString(t, "smallint", false) == 0 || Operators.CompareString(t, "integer", false) == 0 || Operators.CompareString(t, "bigint", false) == 0)
+            else if (Operators.CompareString(t, "int", false) == 0 || Operators.CompareString(t, "smallint", false) == 0 || Operators.CompareString(t, "integer", false) == 0)
             {
-                // bigint also maps to int, so values beyond the 32-bit range will not fit the
-                // reported Type.
                 Type = typeof(int);
                 SqlType = SqlDbType.Int;
                 Searchable = true;
             }
-            else if (Operators.CompareString(t, "char", false) == 0 || Operators.CompareString(t, "varchar", false) == 0 || Operators.CompareString(t, "nchar", false) == 0 || Operators.CompareString(t, "nvarchar", false) == 0)
+            else if (Operators.CompareString(t, "bigint", false) == 0)
+            {
+                Type = typeof(long);
+                SqlType = SqlDbType.BigInt;
+                Searchable = true;
+            }
+            else if (Operators.CompareString(t, "char", false) == 0 || Operators.CompareString(t, "varchar", false) == 0)
             {
                 Type = typeof(string);
                 SqlType = SqlDbType.VarChar;
+                Searchable = true;
+            }
+            else if (Operators.CompareString(t, "nchar", false) == 0 || Operators.CompareString(t, "nvarchar", false) == 0)
+            {
+                Type = typeof(string);
+                SqlType = SqlDbType.NVarChar;
                 Searchable = true;
             }
             else if (Operators.CompareString(t, "geometry", false) == 0 || Operators.CompareString(t, "geography", false) == 0)
@@ -306,12 +316,11 @@ namespace CynoDor.Data.SqlServer
         {
             get
             {
-                // This check is case-sensitive, so "Geometry" counts as spatial in GetFormat but
-                // not here.
+                // This compares case-insensitively, matching the lowercasing GetFormat applies.
                 return new string[] {
 					"geometry",
 					"geography"
-				}.Contains(DataType);
+				}.Contains(DataType, StringComparer.OrdinalIgnoreCase);
             }
         }
     }
