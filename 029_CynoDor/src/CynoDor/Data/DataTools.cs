@@ -374,7 +374,7 @@ namespace CynoDor.Data
                     return int.MinValue;
                 }
 
-                return int.Parse(value2.ToString());
+                return Conversions.ToInteger(value2);
             }
 
             if (Operators.CompareString(fullName, typeof(short).FullName, false) == 0)
@@ -402,7 +402,7 @@ namespace CynoDor.Data
                     return short.MinValue;
                 }
 
-                return short.Parse(num.ToString());
+                return Conversions.ToShort(num);
             }
 
             if (Operators.CompareString(fullName, typeof(double).FullName, false) == 0)
