@@ -51,10 +51,12 @@ namespace CynoDor.Exporter.Models
                 var conn = GetConnection(relName);
                 if (conn != null)
                 {
-                    var da = new OdbcDataAdapter(GetSelectionString(relName), conn);
-                    ds.Tables.Add(relName);
-                    da.Fill(ds, relName);
-                    conn.Close();
+                    using (var da = new OdbcDataAdapter(GetSelectionString(relName), conn))
+                    using (conn)
+                    {
+                        ds.Tables.Add(relName);
+                        da.Fill(ds, relName);
+                    }
                 }
                 else
                 {
