@@ -1565,8 +1565,9 @@ namespace CynoDor.Win.Dialogs
         {
             string basePath = _docData.Path;
             // Case-insensitive prefix match. With base "C:\Docs", "c:\docs\sub\a.pdf" becomes
-            // "sub\a.pdf". Paths outside the base stay absolute.
-            if (strIn.Length >= basePath.Length && strIn.Substring(0, basePath.Length).ToLower() == basePath.ToLower())
+            // "sub\a.pdf". Paths outside the base, such as "C:\Docs2\a.pdf", stay absolute.
+            if (strIn.Length >= basePath.Length && strIn.Substring(0, basePath.Length).ToLower() == basePath.ToLower()
+                && (strIn.Length == basePath.Length || basePath.EndsWith("\\") || strIn[basePath.Length] == '\\'))
             {
                 return strIn.Substring(basePath.Length).TrimStart('\\');
             }
@@ -1853,7 +1854,7 @@ namespace CynoDor.Win.Dialogs
         {
             // Only these controls are written back by EditRow. Labels and other controls added to
             // the panel are ignored.
-            if (e.Control is TextBox || e.Control is CheckBox || e.Control.Name.StartsWith("CustomControl"))
+            if (e.Control is TextBox || e.Control is CheckBox || e.Control is DateTimePicker || e.Control.Name.StartsWith("CustomControl"))
             {
                 if (_editableControls == null)
                 {
