@@ -222,7 +222,7 @@ namespace CynoDor.Win.Dialogs
                             // Go To
                             ModifyTool(mgrToolbar, "Go To", "Gehe Zu", "Gehe Zu");
                             ModifyTool(mgrToolbar, "First Page", "Erste Seite", "Erste Seite");
-                            ModifyTool(mgrToolbar, "Previous Page", "Letze Seite", "Letze Seite");
+                            ModifyTool(mgrToolbar, "Previous Page", "Vorherige Seite", "Vorherige Seite");
                             ModifyTool(mgrToolbar, "Current Page", "Aktuelle Seite", "Aktuelle Seite");
                             ModifyTool(mgrToolbar, "Next Page", "Nächste Seite", "Nächste Seite");
                             ModifyTool(mgrToolbar, "Last Page", "Letzte Seite", "Letzte Seite");
