@@ -104,10 +104,11 @@ Public Class Part029_RelationExporterTests
                                                CType(login.Controls("cntOk"), Button).PerformClick()
                                            End Sub
                        tm.Start()
-                       ' No ODBC data source CynoDorKanal here: opening fails, the password is asked for, and reading
-                       ' with the completed connection string fails again.
-                       Dim ex = Assert.Throws(Of OdbcException)(Sub() exporter.GetDataSetToExport({New Relation("Kanal", "Kanal")}))
-                       Assert.Contains("IM002", ex.Message)
+                       ' No ODBC data source CynoDorKanal here: opening fails, the password is asked for, and opening
+                       ' with the completed connection string fails again: the table is read through MapInfo instead
+                       ' (where the stand-in, which holds no table info for Kanal, stops).
+                       Record.Exception(Sub() exporter.GetDataSetToExport({New Relation("Kanal", "Kanal")}))
+                       Assert.Contains("Do: SELECT * FROM Kanal INTO ExportTmp NOSELECT", StandInMapInfo.Log)
                    End Sub)
         Assert.Equal("Anmeldung an der Datenbank kanaldb", prompt)
         Assert.Equal("gis", user)
