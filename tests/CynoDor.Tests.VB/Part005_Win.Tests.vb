@@ -132,6 +132,8 @@ Public Class Part005_WinTests
         Dim checkedValues As New List(Of String), value As String = Nothing, result As DialogResult
         OnUiThread(Sub()
                        Using dlg As New ValueEditDLG("alt", 0)
+                           ' the start value stands in the field
+                           Assert.Equal("alt", dlg.txtValue.Text)
                            AddHandler dlg.CheckValue, Sub(newValue As String, oldValue As String, ByRef ok As Boolean, ByRef handled As Boolean, ByRef msg As String)
                                                           checkedValues.Add(newValue & "|" & oldValue)
                                                           ok = newValue <> "" : handled = True : msg = "Bitte einen Wert eingeben"
