@@ -66,6 +66,9 @@ Public Class Part013_DataTests
     Assert.Equal(Int32.MaxValue, DataTools.ConvertValue("3000000000", "Anzahl", dt, msg))
     Assert.NotNull(msg)
     Assert.Equal(CShort(12), DataTools.ConvertValue("12abc", "Klein", dt, msg))
+    ' A fractional number is rounded, not refused.
+    Assert.Equal(2, DataTools.ConvertValue((2.25).ToString(), "Anzahl", dt, msg))
+    Assert.Equal(CShort(8), DataTools.ConvertValue("7.6", "Klein", dt, msg))
     Assert.Equal(False, DataTools.ConvertValue("", "Aktiv", dt, msg))
   End Sub
 
