@@ -41,18 +41,20 @@ Public Class SqlTableCreator
     End Function
     Public Function Create(dt As DataTable, primaryKeys As Integer()) As Integer
         Dim sql = GetCreateSql(Me.DestinationTableName, Me.DestinationTableSchema, dt, primaryKeys)
-        Dim cmd As New SqlCommand(sql, Me.Connection)
-        ' A transaction whose Connection is Nothing has already been committed or rolled back, so
-        ' the command runs without it.
-        If Me.Transaction IsNot Nothing AndAlso Me.Transaction.Connection IsNot Nothing Then cmd.Transaction = Me.Transaction
-        Return cmd.ExecuteNonQuery
+        Using cmd As New SqlCommand(sql, Me.Connection)
+            ' A transaction whose Connection is Nothing has already been committed or rolled back, so
+            ' the command runs without it.
+            If Me.Transaction IsNot Nothing AndAlso Me.Transaction.Connection IsNot Nothing Then cmd.Transaction = Me.Transaction
+            Return cmd.ExecuteNonQuery
+        End Using
     End Function
 
     Public Function CreateFromDataTable(table As DataTable) As Integer
         Dim sql = GetCreateFromDataTableSql(DestinationTableName, DestinationTableSchema, table)
-        Dim cmd As New SqlCommand(sql, Me.Connection)
-        If Me.Transaction IsNot Nothing AndAlso Me.Transaction.Connection IsNot Nothing Then cmd.Transaction = Me.Transaction
-        Return cmd.ExecuteNonQuery
+        Using cmd As New SqlCommand(sql, Me.Connection)
+            If Me.Transaction IsNot Nothing AndAlso Me.Transaction.Connection IsNot Nothing Then cmd.Transaction = Me.Transaction
+            Return cmd.ExecuteNonQuery
+        End Using
     End Function
 
 #Region "Static Functions"
@@ -161,8 +163,7 @@ Public Class SqlTableCreator
     End Function
 
     Public Shared Function SqlGetType(column As DataColumn) As String
-        ' When a column has any extended property, one of them must be DataType.
-        Dim meta As String = If(column.ExtendedProperties.Count > 0, column.ExtendedProperties("DataType").ToString, "")
+        Dim meta As String = If(column.ExtendedProperties.ContainsKey("DataType"), column.ExtendedProperties("DataType").ToString, "")
         ' Decimal columns always become decimal(18, 2) on this path.
         Return SqlGetType(column.DataType.ToString, column.MaxLength, 18, 2, False, meta)
     End Function
