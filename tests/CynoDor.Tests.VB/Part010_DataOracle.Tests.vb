@@ -64,6 +64,8 @@ Public Class Part010_DataOracleTests
     dt.Columns.Add("AKTIV", GetType(Boolean))
     dt.Columns.Add("UID", GetType(Guid))
     dt.PrimaryKey = {dt.Columns("ID")}
+    ' An extended property other than DataType is no type hint.
+    dt.Columns("AKTIV").ExtendedProperties("Beschreibung") = "Aktiv"
     Dim sql = OraTableCreator.GetCreateFromDataTableSql("T", "GIS", dt)
     Assert.Equal("CREATE TABLE GIS.T (" & Environment.NewLine & "ID NUMBER(19)," & vbLf & "AKTIV Number (1)," & vbLf & "UID RAW(16)" & Environment.NewLine & ", CONSTRAINT T_PK PRIMARY KEY (ID) ENABLE)", sql)
   End Sub
