@@ -37,6 +37,8 @@ Public Class Part011_DataSqlServerTests
     dt.Columns.Add("Id", GetType(Integer))
     dt.Columns.Add("Na]me", GetType(String)).MaxLength = 40
     dt.PrimaryKey = {dt.Columns("Id")}
+    ' An extended property other than DataType is no type hint.
+    dt.Columns("Id").ExtendedProperties("Beschreibung") = "Nummer"
     Dim sql = SqlTableCreator.GetCreateFromDataTableSql("T]1", "", dt)
     Assert.StartsWith("CREATE TABLE  [dbo].[T]]1]", sql)
     Assert.Contains("[Na]]me] [varchar](40)", sql)
