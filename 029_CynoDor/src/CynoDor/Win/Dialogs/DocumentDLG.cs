@@ -979,6 +979,9 @@ namespace CynoDor.Win.Dialogs
             if (row[i] == DBNull.Value)
             {
                 picker.Text = "";
+                // The picker shows today's date here; the empty box keeps the field empty on OK.
+                picker.ShowCheckBox = true;
+                picker.Checked = false;
             }
             else
             {
@@ -1785,9 +1788,9 @@ namespace CynoDor.Win.Dialogs
                     else if (ctl is DateTimePicker)
                     {
                         DateTime value = ((DateTimePicker)ctl).Value;
-                        // DateTime.MinValue stands for "no date" and is stored as the column's
-                        // empty value.
-                        if (DateTime.Compare(value, DateTime.MinValue) == 0)
+                        // DateTime.MinValue or an unticked box stands for "no date" and is stored
+                        // as the column's empty value.
+                        if (DateTime.Compare(value, DateTime.MinValue) == 0 || !((DateTimePicker)ctl).Checked)
                         {
                             _docData.DTTableView[_docData.Index][i] = GetEmptyValue(column);
                         }
