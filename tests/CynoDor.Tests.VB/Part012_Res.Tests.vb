@@ -83,6 +83,11 @@ Public Class Part012_ResTests
                 img.Save(ms, ImageFormat.Png)
                 Assert.Equal(New Size(3, 2), copy.Size)
             End Using
+            ' A file that is no image is not left open.
+            IO.File.WriteAllText(file, "kein Bild")
+            Assert.ThrowsAny(Of ArgumentException)(Sub() ImageHelper.GetImageFromFile(file))
+            Using New FileStream(file, FileMode.Open, FileAccess.ReadWrite, FileShare.None)
+            End Using
         Finally
             IO.File.Delete(file)
         End Try
