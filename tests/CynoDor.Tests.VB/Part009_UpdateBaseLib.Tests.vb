@@ -138,6 +138,19 @@ Public Class Part009_UpdateBaseLibTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub Download_NoServer_FinishesTheBarAndFails()
+        Dim downloader As New FileDownloader(New Uri("http://127.0.0.1:1/UpdateProject.Project 64_8.0To8.1.zip"), "Project 64", 0)
+        Dim infos As New List(Of ProgressInfo)
+        AddHandler downloader.ProgressChanged, Sub(s, e)
+                                                   SyncLock infos
+                                                       infos.Add(CType(e.UserState, ProgressInfo))
+                                                   End SyncLock
+                                               End Sub
+        Assert.Throws(Of Exception)(Sub() downloader.RunWorkerSync())
+        Assert.Equal(ProgressMessageTypes.FinishProgressBar, infos.Last().MessageType)
+    End Sub
+
     <Theory>
     <InlineData("b1.2", UpdateStage.Beta, "1.2", "1.2 (Beta)", "B1.2")>
     <InlineData("R2.0.1", UpdateStage.ReleaseCandidate, "2.0.1", "2.0.1(RC)", "R2.0.1")>
