@@ -60,6 +60,8 @@ Partial Public Class KarteiBL
 			' A single-row control is the measured text height plus 6. For example, a text
 			' height of 15 gives 21.
 			_rowHeightSub = CInt(textSize.Height) + 6
+			gr.Dispose()
+			bmp.Dispose()
 			' The extra space is what one configured row adds beyond a single-row control. It
 			' is clamped to 0 so it never shrinks a control.
 			If _cfgRowHeight > _rowHeightSub Then
@@ -497,8 +499,11 @@ Partial Public Class KarteiBL
 			' The table is listed before the update, so a failing update is still rolled back.
 			arrTablesToCommit.Add(updInfo.TabName)
 
-			tmpTable.Column(updInfo.KeyCol).UpdateWithValue(updInfo.NewKeyValue)
-			tmpTable.Close()
+			Try
+				tmpTable.Column(updInfo.KeyCol).UpdateWithValue(updInfo.NewKeyValue)
+			Finally
+				tmpTable.Close()
+			End Try
 
 			' Update KEYCOL on temp table
 			Dim selName As String = SelectionNameManager.GetTempTableName(updInfo.TabName)
