@@ -180,8 +180,8 @@ Partial Public Class KarteiBL
 
                                If lDv.Count > 0 Then
                                    Dim l = Gcf.GetControlInfos(pDlgInfo.Id, ci.Id)
+                                   value = ""
                                    If l IsNot Nothing Then
-                                       value = ""
                                        For Each c As IGcfControlInfo In l
                                            If c.Typ = "LinkLabel" Then
                                                Dim p = c.DbSpalte
