@@ -298,7 +298,7 @@ Partial Public Class KarteiBL
 		Dim retval As New ControlInputMask
 
 		' *** Format in Inputmask und Itemformat trennen: {0.00} 0.00
-		Dim re As New RegularExpressions.Regex("{[0-9]{1,2}.[0-9]}")
+		Dim re As New RegularExpressions.Regex("{[0-9]{1,2}\.[0-9]}")
 		If re.IsMatch(inputString) Then
 
 			' *** Item-Format trennen
