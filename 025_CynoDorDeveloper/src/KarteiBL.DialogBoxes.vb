@@ -502,7 +502,7 @@ Partial Public Class KarteiBL
     End Function
 
     Public Function FileName(docCol As String, docuTable As String, row As DataRowView) As String
-        If row Is Nothing Then
+        If row Is Nothing OrElse IsDBNull(row(docCol)) Then
             Return Nothing
         End If
 
