@@ -419,6 +419,7 @@ Partial Public Class KarteiBL
                     If IsDBNull(dt.Rows(0)(columnName)) Then
                         If newValue IsNot Nothing AndAlso newValue.ToString <> "" Then
                             isChanged = True
+                            isValueUnchanged = True
                         ElseIf newValue Is Nothing Then
                             modified = False
                         End If
@@ -430,9 +431,9 @@ Partial Public Class KarteiBL
                             ' from the stored one therefore counts as a change.
                             If Object.Equals(dt.Rows(0)(columnName), newValue) = False Then
                                 isChanged = True
-                                ' isValueUnchanged is set True here when a column differs. If no
-                                ' column reaches this line, modified is reset below and the
-                                ' MultiTextBox columns are not written.
+                                ' isValueUnchanged is set True when a column differs, here or above
+                                ' for a filled NULL column. If none differs, modified is reset below
+                                ' and the MultiTextBox columns are not written.
                                 isValueUnchanged = True
                             End If
                         End If
