@@ -406,7 +406,7 @@ Partial Public Class KarteiBL
                              ByVal docCol As String,
                              ByVal row As DataRowView) As String
 
-        If row Is Nothing Then
+        If row Is Nothing OrElse IsDBNull(row(docCol)) Then
             Return Nothing
         Else
             Dim docName As String = CStr(row(docCol))
@@ -419,7 +419,7 @@ Partial Public Class KarteiBL
                              ByVal docuTable As String,
                              ByVal row As DataRowView) As String
 
-        If row Is Nothing Then
+        If row Is Nothing OrElse IsDBNull(row(docCol)) Then
             Return Nothing
         Else
             Dim docName As String = CStr(row(docCol))
