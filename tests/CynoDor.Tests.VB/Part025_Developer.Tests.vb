@@ -196,6 +196,10 @@ Public Class Part025_Developer
                 Assert.Contains("Do: SELECT * FROM Haltung WHERE Haltung.SchachtID IN (SELECT ID FROM tmpKarteiAkt_0_1 GROUP BY ID)   INTO tmpKarteiCtl_0_1_5 NOSELECT", Global.MapInfo.Application.Log)
                 Dim grid = Part025_DeveloperCard.AllControls(dlg).OfType(Of CynoDor.Win.Controls.BaseGrid)().Single(Function(g) g.DataSource IsNot Nothing)
                 Assert.Equal("H1", grid.DataSource.Rows.Cast(Of DataRow)().Single()("HID"))
+                ' Delete with no row selected (the grid gives index -1) does nothing.
+                Global.MapInfo.Application.Log.Clear()
+                bl.DeleteDialogBoxValue(bl.Gcf.GetControlInfosByTyp(1, "DialogBox").Single(), -1, Nothing)
+                Assert.DoesNotContain(Global.MapInfo.Application.Log, Function(l) l.StartsWith("Do: DELETE"))
                 dlg.Close()
             End Using
         Finally
