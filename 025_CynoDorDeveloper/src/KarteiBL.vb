@@ -287,9 +287,9 @@ Partial Public Class KarteiBL : Implements IKarteiBl
             initErrmsg = ex2
             Return 0
         Finally
-            ' The lock stays held when _AppLockBase is set. Otherwise it is released, and any
-            ' caught exception is passed along so the lock handler can report it.
-            If Not _AppLockBase Then  ' AppLock beenden; Ausnahme: für "Muss-Sperre" BZW. auch die GAnzen Pläne 
+            ' The lock stays held when _AppLockBase is set and no error occurred. Otherwise it is
+            ' released, and any caught exception is passed along so the lock handler can report it.
+            If Not _AppLockBase OrElse ObjectExtensions.IsNotNull(initErrmsg) Then  ' AppLock beenden; Ausnahme: für "Muss-Sperre" BZW. auch die GAnzen Pläne 
                 If ObjectExtensions.IsNull(initErrmsg) Then
                     SetApplicationLock(False, AppLockSender.InitBL)
                 Else
