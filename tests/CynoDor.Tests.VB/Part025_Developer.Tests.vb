@@ -48,7 +48,7 @@ Public Class Part025_Developer
     ''' A .gcx (the DataSet of 040's gcx.xsd) with one main dialog on table Schacht and its field controls; with
     ''' linkedRecordsBox a DialogBox lists the linked Haltung records (dialog 2, Schacht.ID = Haltung.SchachtID).
     ''' </summary>
-    Friend Shared Function MakeGcx(Optional autoStyleColumn As String = Nothing, Optional historyTable As String = Nothing, Optional linkedRecordsBox As Boolean = False) As String
+    Friend Shared Function MakeGcx(Optional autoStyleColumn As String = Nothing, Optional historyTable As String = Nothing, Optional linkedRecordsBox As Boolean = False, Optional bezeichnungFormat As String = Nothing) As String
         Dim ds As New DataSet
         ds.ReadXmlSchema(GetType(CynoDor.Project.Management.Shared.Globals).Assembly.GetManifestResourceStream("CynoDor.Project.Management.Shared.gcx.xsd"))
         ds.Tables("Application").Rows.Add(ds.Tables("Application").NewRow().ItemArray)
@@ -68,6 +68,7 @@ Public Class Part025_Developer
                   End Sub
         ctl(1, "EditBox", "ID", "")
         ctl(2, "EditBox", "Bezeichnung", "DEFAULTWERT=neu;READONLY=0")
+        If bezeichnungFormat IsNot Nothing Then ds.Tables("Control").Rows(1)("Format") = bezeichnungFormat
         ctl(3, "CheckBox", "Saniert", "")
         ctl(4, "DropList", "Material", "LISTID=1;WIDTH=100")
         If linkedRecordsBox Then
@@ -163,6 +164,24 @@ Public Class Part025_Developer
                 Assert.Contains(all, Function(c) c.Text = "S1")
                 Assert.True(all.OfType(Of Global.Infragistics.Win.UltraWinEditors.UltraCheckEditor)().Single().Checked)
                 Assert.Equal("Beton", all.OfType(Of Global.Infragistics.Win.UltraWinEditors.UltraComboEditor)().Single().Text)
+                dlg.Close()
+            End Using
+        Finally
+            File.Delete(path)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub Card_AFormatWithADecimalCommaOpensTheCard()
+        Dim path = MakeGcx(bezeichnungFormat:="{10,2} m")
+        Try
+            Dim bl As New KarteiBL(True)
+            Assert.Equal(1, bl.Init(New Gcf(path), MapInfoWithSelectedSchacht(), 0))
+            Using dlg As New CynoDor.Developer.Win.Dialogs.KarteiDlg(bl)
+                dlg.InitDlg()
+                dlg.Show()
+                Application.DoEvents()
+                Assert.Contains(Part025_DeveloperCard.AllControls(dlg), Function(c) c.Text = "S1")
                 dlg.Close()
             End Using
         Finally
