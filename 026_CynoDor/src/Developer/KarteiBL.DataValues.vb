@@ -661,6 +661,7 @@ Partial Public Class KarteiBL
 
         'Dialog Box evaluieren; holen von Sub-BL; um auch geoBL abzudecken;
         Dim subKarteiBL = DialogBoxHandler(controlInfo, 0, DialogBoxHandlerType.GetSubKarteiBL, Nothing)
+        If subKarteiBL.IsNull Then Return
 
         'newAddSubObject Action wird übergeben
         'Folgendes passiert: Dropup wird mit Standartdaten aufgefüllt: NList.Drop_Down=true(So kann neue Karteikarte erstellt werden;
