@@ -537,7 +537,7 @@ Partial Public Class KarteiBL
 
         ' The view is sorted by RowId so that index follows the row order of the GIS table. An
         ' index past the end of the view is read from the GIS table directly.
-        Dim dv = New DataView(KarteiDataSet.Tables(tableName), "", DataGis.RowId, DataViewRowState.CurrentRows)
+        Dim dv As DataView = If(KarteiDataSet.Tables(tableName) Is Nothing, Nothing, New DataView(KarteiDataSet.Tables(tableName), "", DataGis.RowId, DataViewRowState.CurrentRows))
 
         If dv IsNot Nothing AndAlso index <= dv.Count - 1 Then
             picFile = CynoDor.Data.DataTools.GetTrimmedRecValueS(dv(index), fileCol)
