@@ -150,9 +150,9 @@ Public Class AlkisPlugin
                             Dim srcTbl = DataGis.Table(TempTableFlurstueck)
                             Dim targetTbl = DataGis.Table(KarteiBl.GetSelectionNameCurrent)
 
-                            ' Cross join: one row per parcel/land-use pair, each giving its own
-                            ' intersection area in col1, not a single sum. Disjoint pairs give 0.
-                            Dim sqlInsert As String = String.Format("SELECT a.{0}.STIntersection(b.{1}).STArea() as col1 FROM {2} a , {3} b",
+                            ' Cross join summed over all parcel/land-use pairs: col1 holds the
+                            ' total intersection area, like the MapInfo branch.
+                            Dim sqlInsert As String = String.Format("SELECT SUM(a.{0}.STIntersection(b.{1}).STArea()) as col1 FROM {2} a , {3} b",
                                                ColNameSpGeometry, ColNameSpGeometry, srcTbl.NameSql, targetTbl.NameSql)
 
                             MixDataGis.CreateTempTable(TempTableFlurstueck, TempTableTatsaechlicheNutzungArea, sqlInsert)
@@ -162,7 +162,7 @@ Public Class AlkisPlugin
                             Dim targetTbl = DataGis.Table(KarteiBl.GetSelectionNameCurrent)
                             ' The same tolerance of 0.005 is used for the intersection and the
                             ' area.
-                            Dim sqlInsert As String = String.Format("SELECT SDO_GEOM.SDO_AREA(SDO_GEOM.SDO_INTERSECTION(a.{0}, b.{1}, 0.005), 0.005) as col1 FROM {2} a , {3} b",
+                            Dim sqlInsert As String = String.Format("SELECT SUM(SDO_GEOM.SDO_AREA(SDO_GEOM.SDO_INTERSECTION(a.{0}, b.{1}, 0.005), 0.005)) as col1 FROM {2} a , {3} b",
                                                ColNameGeoloc, ColNameGeoloc, srcTbl.NameSql, targetTbl.NameSql)
 
                             MixDataGis.CreateTempTable(TempTableFlurstueck, TempTableTatsaechlicheNutzungArea, sqlInsert)
@@ -172,7 +172,7 @@ Public Class AlkisPlugin
                             Dim targetTbl = DataGis.Table(KarteiBl.GetSelectionNameCurrent)
                             ' The column name is double-quoted because PostgreSQL folds unquoted
                             ' identifiers to lower case, and SP_GEOMETRY would not be found.
-                            Dim sqlInsert As String = String.Format("SELECT ST_Area(ST_Intersection(a.{0}, b.{1})) as col1 FROM {2} a , {3} b",
+                            Dim sqlInsert As String = String.Format("SELECT SUM(ST_Area(ST_Intersection(a.{0}, b.{1}))) as col1 FROM {2} a , {3} b",
                                                ColNameSpGeometry.Quote("""", """"), ColNameSpGeometry.Quote("""", """"), srcTbl.NameSql, targetTbl.NameSql)
 
                             MixDataGis.CreateTempTable(TempTableFlurstueck, TempTableTatsaechlicheNutzungArea, sqlInsert)
