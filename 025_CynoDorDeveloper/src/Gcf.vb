@@ -284,7 +284,7 @@ Public Class Gcf
         'Key sites should use Condition when the selection is used to display the correct dialog
         Dim gisData As IGisData = Globals.Info.DataGis
         ' Uses the named table when it is open, otherwise the current selection.
-        Dim dt As DataTable = If(gisData.Table(subSelectionName).Open AndAlso subSelectionName IsNot Nothing, gisData.Table(subSelectionName).GetDataTable, gisData.Selection.Data)
+        Dim dt As DataTable = If(subSelectionName IsNot Nothing AndAlso gisData.Table(subSelectionName).Open, gisData.Table(subSelectionName).GetDataTable, gisData.Selection.Data)
         Dim idList As New List(Of Long)
         Dim feturecount As Integer = dt.Rows.Count
         Dim conditionList As New List(Of String)
