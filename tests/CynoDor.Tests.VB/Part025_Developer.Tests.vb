@@ -352,6 +352,20 @@ Public Class Part025_Developer
         End Try
     End Sub
 
+    <Fact>
+    Public Sub PrintDataTablePdf_AFailedPrintLeavesThePdfFileFree()
+        CynoDor.ApplicationInfoDev.Init(New Global.MapInfo.Types.StandInMapInfoPro(), Nothing)
+        Dim pdfPath = IO.Path.Combine(CynoDor.ApplicationInfoDev.GetInfoDev.TempPath, "Print.pdf")
+        File.Delete(pdfPath)
+        ' A table without records leaves the document without pages: Print fails.
+        Dim print As New PrintDataTablePdf(New DataTable("Schacht"))
+        Assert.ThrowsAny(Of Exception)(Sub() print.Print())
+        ' The next print opens the file as the constructor does, not locked by the failed one.
+        Using fs As New FileStream(pdfPath, FileMode.Open, FileAccess.ReadWrite, FileShare.None)
+        End Using
+        File.Delete(pdfPath)
+    End Sub
+
     <Theory>
     <InlineData("[Schacht].{ID}", "Schacht.ID")>
     <InlineData("""Kanal""", "Kanal")>
