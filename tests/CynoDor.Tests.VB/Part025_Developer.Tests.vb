@@ -383,6 +383,25 @@ Public Class Part025_Developer
     End Sub
 
     <Fact>
+    Public Sub MacroParser_DoSql_PutsInEachVariableWhereOneNameStartsAnother()
+        MapInfoWithSelectedSchacht()
+        Dim env = Function(n As String, v As String) If(String.IsNullOrEmpty(Environment.GetEnvironmentVariable(n)), v, Environment.GetEnvironmentVariable(n))
+        Dim pg As New CynoDor.Gis.PostGis.Data(New CynoDor.Data.PostgreSQL.PgSettings(env("PGHOST", "127.0.0.1"), Integer.Parse(env("PGPORT", "5432")),
+            env("PGUSER", "cynodor"), env("PGPASSWORD", "cynodor"), env("PGDATABASE", "cynodor_test"), "public"), "s025")
+        Dim name = "t025m" & Guid.NewGuid().ToString("N").Substring(0, 6)
+        pg.Execute($"CREATE TABLE public.{name} (id integer PRIMARY KEY, name varchar(20))")
+        Try
+            pg.Execute($"INSERT INTO public.{name} VALUES (1, 'alt'), (2, 'alt'), (3, 'alt')")
+            CynoDor.ApplicationInfoWin.GetInfoWin.MixDataGis.TableManager.AddBaseTable(New CynoDor.Gis.TableManager.TableInfo With {.Name = name, .Schema = "public", .DataGis = pg})
+            Global.MapInfo.Application.EvalValues("intId") = "1" : Global.MapInfo.Application.EvalValues("intId2") = "2"
+            Assert.True(New MacroParser().DoSql($"Update {{{name}}} Set [name] = 'neu' Where [id] >= @intId And [id] <= @intId2", "", False, False, False))
+            Assert.Equal("1,2", pg.ExecuteScalar($"SELECT string_agg(id::text, ',' ORDER BY id) FROM public.{name} WHERE name = 'neu'"))
+        Finally
+            pg.Execute($"DROP TABLE IF EXISTS public.{name}")
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub MacroParser_FindRegExDistinct_ListsEachMatchOnce()
         ' The matches are trimmed: " @a" and "@a" are one variable.
         Assert.Equal({"@a", "@b"}, "select @a, @b where x = @a".FindRegExDistinct("\s?@\w+"))
