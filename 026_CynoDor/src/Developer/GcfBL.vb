@@ -249,7 +249,7 @@ Public Class GcfBL
         aliasList = GetAliasNames(tableName, dataGis, columnList, memoColNameList)
 
         ' Rows per layout column, e.g. 30 rows over 2 gives 15.
-        numDataRows = maxHeight / controlsPerColumn
+        numDataRows = CInt(Math.Ceiling(maxHeight / controlsPerColumn))
         If numDataRows > 255 Then numDataRows = 255
         ReDim cols(rowCounter - 1)
         ReDim rows(rowCounter - 1)
