@@ -18,6 +18,7 @@ Namespace Developer
         Dim _PrintDataTable As DataTable
         Private _PdfDoc As Document
         Private _PdfPath As String
+        Private _pdfStream As FileStream
         Private _Level As Integer
         Private _columns As List(Of ColumInfo)
         Private _documentName As String = ""
@@ -65,7 +66,8 @@ Namespace Developer
                 Loop
             End If
 
-            Dim Writer = PdfWriter.GetInstance(PdfDoc, New FileStream(PdfPath, FileMode.Create))
+            _pdfStream = New FileStream(PdfPath, FileMode.Create)
+            Dim Writer = PdfWriter.GetInstance(PdfDoc, _pdfStream)
             ' The footer is drawn each time a page ends, including the last one on Close.
             Writer.PageEvent = New KarteiPrintPageEvents
             PdfDoc.Open()
@@ -158,6 +160,7 @@ Namespace Developer
         ''' Calls GetSubDataSet for every row and prints the returned sub tables
         ''' </summary>
         Public Sub Print()
+          Try
             Dim sourcSelName As String = "" 'the calling sourcelayer
             Dim hideTables As New List(Of String)
             Dim rowIndex As Integer
@@ -209,7 +212,11 @@ Namespace Developer
                 PdfDoc.Close()
                 System.Diagnostics.Process.Start(PdfPath)
             End If
-
+          Catch
+            ' Only the top level owns the output stream; it is released before the error is passed on.
+            If _pdfStream IsNot Nothing Then _pdfStream.Close()
+            Throw
+          End Try
         End Sub
         Private Sub AddValue(colinfo As ColumInfo, row As DataRow)
             Dim colCapt As String
