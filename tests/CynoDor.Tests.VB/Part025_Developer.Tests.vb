@@ -656,6 +656,59 @@ Public Class Part025_DeveloperCard
         Assert.Contains("H5", cells)
     End Sub
 
+    <Fact>
+    Public Sub MultiEditorCard_EditingALinkedRecordOpensItsGeneratedCard()
+        Part025_Developer.MapInfoWithSelectedSchacht()
+        Dim meCols = {"Bezug", "Ziel", "KarteiTyp", "Spalte", "Info", "MinZoom", "Spalten", "AutoZeilenhöhe", "x", "y", "SpaltenVerbinden"}
+        For Each t In {"gmMultieditor", "tmpME"}
+            OpenTable(t, 1, meCols)
+        Next
+        For Each t In {"gmLink", "tmpLink", "tmpLinkME2"}
+            OpenTable(t, 1, "Id", "Tab1", "Tab2", "Link1", "Link2", "Verbindung", "LinkTyp", "KeineLoeschWeitergabe", "Sortsequence")
+        Next
+        For Each t In {"Haltung", "tmpKarteiCtl_0_1_1_1", "tmpNewDlgSelection"}
+            OpenTable(t, 1, "HID", "SchachtID", "Laenge")
+        Next
+        With Global.MapInfo.Application.EvalValues
+            ' KarteiTyp 1: the linked record opens in a card generated from its table (no metadata table gmMetaColumn open)
+            .Item(String.Join(" & ""@³"" & ", Enumerable.Range(1, meCols.Length).Select(Function(i) $"tmpGT.col{i}"))) = "Schacht@³Haltung@³1@³1,2@³@³0@³1@³False@³0@³0@³"
+            .Item(String.Join(" & ""@³"" & ", Enumerable.Range(1, 9).Select(Function(i) $"tmpGT.col{i}"))) = "7@³Schacht@³Haltung@³ID@³SchachtID@³Tabellen_Verbindung@³@³False@³1"
+            .Item("tmpGT.col1 & ""@³"" & tmpGT.col2 & ""@³"" & tmpGT.col3") = "H5@³1@³12.5"
+            .Item("TableInfo(Schacht, 4)") = "4" : .Item("TableInfo(tmpKartei_0_1, 6)") = "F"
+            For Each c In {"ID", "Bezeichnung", "Saniert", "Material"}.Select(Function(n, i) (n, i + 1))
+                .Item($"ColumnInfo(Schacht,COL{c.Item2},1)") = c.Item1 : .Item($"ColumnInfo(Schacht,{c.Item1},1)") = c.Item1 : .Item($"ColumnInfo(tmpKartei_0_1,{c.Item1},2)") = CStr(c.Item2)
+            Next
+            .Item("tmpGT.col1 & ""@³"" & tmpGT.col2") = "1@³S1"
+            .Item("TableInfo(Haltung, 19)") = ""
+            For Each c In {"HID", "SchachtID", "Laenge"}
+                .Item($"ColumnInfo(Haltung,{c},3)") = "1" : .Item($"ColumnInfo(Haltung,{c},4)") = "20"
+            Next
+        End With
+        Dim card As Form = Nothing, linkedCard As String() = Nothing, errors As New List(Of String)
+        RunCard028(Function(ep) ep.ShowMultiEditorKarteiPicker(CynoDor.Contracts.Gis.IGis.TableType.MapInfoTable, "Schacht"),
+                   Function(f)
+                       If TypeOf f IsNot CynoDor.Developer.Win.Dialogs.KarteiDlg Then errors.Add(f.GetType().Name) : Return True
+                       If f Is card Then Return False
+                       If card IsNot Nothing Then linkedCard = AllControls(f).Select(Function(c) c.Text).ToArray() : Return True
+                       card = f
+                       Dim grid = AllControls(f).OfType(Of CynoDor.Win.Controls.BaseGrid)().First(Function(g) g.DataSource IsNot Nothing)
+                       grid.Grid.Rows(0).Activate()
+                       ' the picked Haltung record is MapInfo's selection for the card it opens
+                       For Each t In {"Query2", "tmpKartei_1_1", "tmpKarteiAkt_1_1"}
+                           OpenTable(t, 1, "HID", "SchachtID", "Laenge")
+                       Next
+                       With Global.MapInfo.Application.EvalValues
+                           .Item("SelectionInfo(1)") = "Haltung" : .Item("SelectionInfo(2)") = "Query2" : .Item("SelectionInfo(3)") = "1"
+                           .Item("TableInfo(Query2, 3)") = "1" : .Item("TableInfo(Haltung, 6)") = "F"
+                       End With
+                       grid.TsmEdit.PerformClick()
+                       Return True
+                   End Function)
+        Assert.Empty(errors)
+        ' its fields are captioned with the column names
+        Assert.Contains("Laenge", linkedCard)
+    End Sub
+
     ''' <summary>A table open in the stand-in MapInfo with these columns (text) and this many rows.</summary>
     Private Shared Sub OpenTable(name As String, rows As Integer, ParamArray columns As String())
         Dim t As New Global.MapInfo.StandInTable()
