@@ -85,9 +85,9 @@ Public Class Gcf
                     'Neue Geffunden, also neuen Kopf zusammenstellen
                     InitNewGcf()
                 End If
-                ' Only .gcx files are read here. For a path with another extension _dataSet stays
-                ' Nothing.
-                If PathExtension = EXT_GCX Then   'Version 3
+                ' Only .gcx files are read here, not the one InitNewGcf just wrote (its default styles
+                ' stay). For a path with another extension _dataSet stays Nothing.
+                If _dataSet Is Nothing AndAlso PathExtension = EXT_GCX Then   'Version 3
                     _dataSet = New DataSet
                     Dim asm As Assembly = Assembly.GetAssembly(CynoDor.Project.Management.[Shared].Globals.AppInfo.GetType)
                     ' Loading the embedded schema before ReadXml gives the columns their schema
