@@ -185,7 +185,7 @@ Friend Class HistoryBaseBL
                 Dim linkInfos() As Contracts.Data.Tables.ILink.LinkInfo = mCFG.LinkBL.GetLinkInfos(mainDlgInfo.Tabelle, subTable)
                 If Not linkInfos Is Nothing Then
                     For Each linkInfo As Contracts.Data.Tables.ILink.LinkInfo In linkInfos
-                        Dim sql As String = String.Format("SELECT * FROM {0} where {1}=""{2}"" into tmp NOSELECT", mTblName, COL_PRIMAERTABELLE, linkInfo.NachTab)
+                        Dim sql As String = String.Format("SELECT * FROM {0} where {1}=""{2}"" and {3}="""" into tmp NOSELECT", mTblName, COL_PRIMAERTABELLE, linkInfo.NachTab, COL_FREMDTABELLE)
                         sql &= String.Format(" UPDATE tmp SET {0}={1}", COL_FREMDSCHLUESSEL, COL_PRIMAERSCHLUESSEL)
                         '--- PrimärSchlüssel löschen
                         sql &= String.Format(SQL_UPDATE_TMP, COL_PRIMAERSCHLUESSEL, "")
