@@ -254,7 +254,7 @@ Public Class MultiEditorBoxBL
             ' spliste2 is never Nothing here: it is set above when spliste has text, and in the
             ' default branch otherwise.
             Dim docInfo As New DocumentboxInfo With {.Collist = spliste2.ToArray()}
-            DocumentBoxInfoList.Add(selTableName, docInfo)
+            DocumentBoxInfoList(selTableName) = docInfo
         Else
             If spliste2 IsNot Nothing Then
                 dt1 = DataGis.Table(selTableName).GetDataTable(spliste2)
