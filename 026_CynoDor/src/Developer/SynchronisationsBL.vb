@@ -1589,11 +1589,13 @@ Namespace Global.CynoDor.Developer
             Private _columnTable As ColumnInfo
             Private ReadOnly _updateCol As List(Of ColumnUpdate) = New List(Of ColumnUpdate)
             Private Shared _tableList As Dictionary(Of String, ImportTableInfos)
+            Private Shared ReadOnly _pathColumns As New List(Of String)
 
             Friend Sub New(baseTable As String, ByRef column As String, ByRef linkbl As GcfLink, ByRef gis As IGisData, tableList As Dictionary(Of String, ImportTableInfos))
                 _linkBL = linkbl
                 _dataGis = gis
                 _tableList = tableList
+                _pathColumns.Clear()
                 Initialize(baseTable, column, "", "")
             End Sub
 
@@ -1608,17 +1610,18 @@ Namespace Global.CynoDor.Developer
                 _columnTable.Column = baseKeyColumn
                 linkInfos.Clear()
                 _linkBL.GetJoinLinkedTables(baseTable, baseKeyColumn, linkInfos)
+                _pathColumns.Add(baseTable & "." & baseKeyColumn)
                 For Each linkinfo In linkInfos
                     col.Table = linkinfo.NachTab
                     col.Column = linkinfo.NachTabKey
-                    ' A link is followed unless both its table and its column match the parent's.
-                    ' That pair is the parent itself, so skipping it keeps the walk from going
-                    ' straight back to the parent.
-                    If col.Table <> parrentTable OrElse col.Column <> parrentColumn Then
+                    ' A link is followed unless both its table and its column match the parent's
+                    ' or any column above it, so the walk never returns to a column of its path.
+                    If (col.Table <> parrentTable OrElse col.Column <> parrentColumn) AndAlso Not _pathColumns.Contains(col.Table & "." & col.Column) Then
                         Dim colupdate As New ColumnUpdate(col.Table, col.Column, baseTable, baseKeyColumn)
                         _updateCol.Add(colupdate)
                     End If
                 Next
+                _pathColumns.RemoveAt(_pathColumns.Count - 1)
             End Sub
 
 #Disable Warning BC42105 ' Die Funktion erzeugt nicht an allen Steuerelementspfaden einen Wert
