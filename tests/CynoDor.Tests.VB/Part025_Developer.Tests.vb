@@ -227,6 +227,30 @@ Public Class Part025_Developer
     End Sub
 
     <Fact>
+    Public Sub Card_TitleSuffixFollowsItsOwnCardWhileASecondCardIsOpen()
+        Dim path = MakeGcx()
+        Dim path2 = IO.Path.ChangeExtension(path, ".2.gcx")
+        File.WriteAllText(path2, File.ReadAllText(path).Replace("<Titel>Schacht</Titel>", "<Titel>Zweite</Titel>"))
+        Try
+            Dim gis = MapInfoWithSelectedSchacht()
+            Dim bl As New KarteiBL(True), bl2 As New KarteiBL(True)
+            Assert.Equal(1, bl.Init(New Gcf(path), gis, 0))
+            Using dlg As New CynoDor.Developer.Win.Dialogs.KarteiDlg(bl)
+                dlg.InitDlg()
+                Assert.Equal(1, bl2.Init(New Gcf(path2), gis, 0))
+                Using dlg2 As New CynoDor.Developer.Win.Dialogs.KarteiDlg(bl2)
+                    dlg2.InitDlg()
+                    ' a plug-in appends to the first card's title
+                    bl.SetDialogTitleByDialogId(1, "(S1)", False)
+                    Assert.Equal($" {CynoDor.Resources.Resources.DLG_0225} Schacht (S1)", dlg.Text)
+                End Using
+            End Using
+        Finally
+            File.Delete(path) : File.Delete(path2)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub Card_AKeyThatIsNotUniqueAsksThroughTheKeyDialogEvent()
         Dim path = MakeGcx()
         Try
