@@ -287,6 +287,45 @@ Public Class Part025_Developer
     End Sub
 
     <Fact>
+    Public Sub Card_ALabelWithTheSumOfTheLinkedRecords_ShowsItOnEveryRefresh()
+        Dim path = MakeGcx(linkedRecordsBox:=True)
+        Dim ds As New DataSet
+        ds.ReadXmlSchema(GetType(CynoDor.Project.Management.Shared.Globals).Assembly.GetManifestResourceStream("CynoDor.Project.Management.Shared.gcx.xsd"))
+        ds.ReadXml(path)
+        ' a Label without a column: the sum of Laenge over the Schacht's Haltung records
+        Dim r = ds.Tables("Control").NewRow()
+        r("Id") = 6 : r("DialogId") = 1 : r("ParentControlId") = 0 : r("Typ") = "Label" : r("Text1") = "Summe" : r("Zeile") = 6 : r("Spalte") = 1
+        r("Funktion") = "Funktion=Sum(Laenge);Tabelle2=Haltung;Tabelle_bearbeiten=Haltung" : r("Breite") = 30 : r("Breite1") = 10 : r("Hoehe") = 1
+        ds.Tables("Control").Rows.Add(r)
+        ds.WriteXml(path, XmlWriteMode.IgnoreSchema)
+        Try
+            Dim gis = MapInfoWithSelectedSchacht()
+            Dim haltung As New Global.MapInfo.StandInTable()
+            For Each c In {"HID", "SchachtID", "Laenge"}
+                haltung.FieldList.Add(New Global.MapInfo.StandInField With {.Name = c, .Type = 1S, .Width = 20})
+            Next
+            With Global.MapInfo.Application.EvalValues
+                For Each name In {"Haltung", "tmpKarteiCtl_0_1_5", "tmpKartei_0_1_F_Haltung"}
+                    Global.MapInfo.Application.Tables(name) = haltung
+                    .Item($"TableInfo({name}, 4)") = "3" : .Item($"TableInfo({name}, 6)") = "F"
+                Next
+                .Item("tmpGT.col1 & ""@³"" & tmpGT.col2 & ""@³"" & tmpGT.col3") = "H1@³1@³12.5"
+                ' MapInfo sums into a dynamic column of the record's selection
+                .Item("TableInfo(tmpKarteiAkt_0_1, 3)") = "2"
+                .Item("ColumnInfo(tmpKarteiAkt_0_1,tmpFktValue6,1)") = "tmpFktValue6" : .Item("ColumnInfo(tmpKarteiAkt_0_1,tmpFktValue6,3)") = "8"
+            End With
+            Global.MapInfo.Application.Tables("tmpKarteiAkt_0_1").RowList(0)("tmpFktValue6") = "12.5"
+            Dim bl As New KarteiBL(True)
+            Assert.Equal(1, bl.Init(New Gcf(path), gis, 0))
+            Dim label = bl.Gcf.GetControlInfo(6)
+            Assert.Equal(12.5, CDbl(bl.GetDataValue(label)))
+            Assert.Equal(12.5, CDbl(bl.GetDataValue(label)))
+        Finally
+            File.Delete(path)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub Card_WritesAnEditedValueToTheTableOnApply()
         Dim path = MakeGcx()
         Try
