@@ -157,6 +157,7 @@ Friend Class CheckBox
             If errMsg IsNot Nothing AndAlso errMsg <> "" Then MessageBox.ShowInfo(errMsg)
 
         Catch ex As Exception
+            e.NewCheckState = Chk1.CheckState
             Info.Message.Show(ex)
 
         Finally
