@@ -431,7 +431,7 @@ Namespace Win.Controls
           If element IsNot Nothing Then
             ' A press is ignored while the active node is a top-level group, so groups cannot be
             ' chosen as a style.
-            If Not _dropTree.ActiveNode.Parent.IsNull Then
+            If _dropTree.ActiveNode Is Nothing OrElse Not _dropTree.ActiveNode.Parent.IsNull Then
               If Not TypeOf element Is Infragistics.Win.UltraWinTree.ExpansionIndicatorUIElement AndAlso element.GetAncestor(GetType(Infragistics.Win.UltraWinTree.NodeClientAreaUIElement)) IsNot Nothing Then
                 _isMouseDownInNodeArea = True
               End If
