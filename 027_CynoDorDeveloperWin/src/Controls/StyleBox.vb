@@ -424,6 +424,10 @@ Namespace Controls
 
 			' The parent is activated first and the child last. The child stays active and
 			' selected, and the cached row is reset on each assignment.
+			If _dropTree.GetNodeByKey(parentkey) Is Nothing OrElse _dropTree.GetNodeByKey(childKey) Is Nothing Then
+				_drStyle = Nothing
+				Exit Sub
+			End If
 			ActiveNode = _dropTree.GetNodeByKey(parentkey)
 			ActiveNode = _dropTree.GetNodeByKey(childKey)
 		End Sub
