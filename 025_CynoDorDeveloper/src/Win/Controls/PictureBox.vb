@@ -83,10 +83,10 @@ Namespace Win.Controls
                     ' image.
                     If path <> "" Then
                         Me.FileName = path
-                        img = Image.FromFile(path)
+                        img = Image.FromStream(New IO.MemoryStream(IO.File.ReadAllBytes(path)))
                     Else
                         If Me.FileName <> "" Then
-                            img = Image.FromFile(Me.FileName)
+                            img = Image.FromStream(New IO.MemoryStream(IO.File.ReadAllBytes(Me.FileName)))
                         Else
                             img = GetBlankImage()
                         End If
