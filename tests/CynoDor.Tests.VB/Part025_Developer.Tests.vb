@@ -190,6 +190,34 @@ Public Class Part025_Developer
     End Sub
 
     <Fact>
+    Public Sub Card_ACaptionOnTopWiderThanItsFieldWidensTheControl()
+        Dim path = MakeGcx()
+        Try
+            ' Bezeichnung: caption on top, caption column 20, field 5 (SpaltenAbstand 10)
+            Dim ds As New DataSet
+            ds.ReadXmlSchema(GetType(CynoDor.Project.Management.Shared.Globals).Assembly.GetManifestResourceStream("CynoDor.Project.Management.Shared.gcx.xsd"))
+            ds.ReadXml(path)
+            With ds.Tables("Control").Select("DBSpalte = 'Bezeichnung'").Single()
+                .Item("Oben1") = True : .Item("Breite") = 5 : .Item("Breite1") = 20
+            End With
+            ds.WriteXml(path, XmlWriteMode.IgnoreSchema)
+            Dim bl As New KarteiBL(True)
+            Assert.Equal(1, bl.Init(New Gcf(path), MapInfoWithSelectedSchacht(), 0))
+            Using dlg As New CynoDor.Developer.Win.Dialogs.KarteiDlg(bl)
+                dlg.InitDlg()
+                dlg.Show()
+                Application.DoEvents()
+                Dim box = Part025_DeveloperCard.AllControls(dlg).OfType(Of CynoDor.Developer.Win.Controls.EditBox)().Single(Function(b) b.CtlInfo.DbSpalte = "Bezeichnung")
+                ' the caption's column, not only the field, sets the width: the caption is not cut off
+                Assert.True(box.Width >= 20 * box.SpaltenAbstand, $"{box.Width} < {20 * box.SpaltenAbstand}")
+                dlg.Close()
+            End Using
+        Finally
+            File.Delete(path)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub Card_WithALinkedRecordsBox_OpensAndListsTheLinkedRecord()
         Dim path = MakeGcx(linkedRecordsBox:=True)
         Try
