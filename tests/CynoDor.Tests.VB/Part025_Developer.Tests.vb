@@ -279,6 +279,44 @@ Public Class Part025_Developer
     End Sub
 
     <Fact>
+    Public Sub Card_APictureThatCannotBeReadOnReloadLeavesNoOldPictureShown()
+        Dim path = MakeGcx()
+        Dim pic = IO.Path.ChangeExtension(path, ".png")
+        Try
+            Using bmp As New Drawing.Bitmap(8, 8)
+                bmp.Save(pic, Drawing.Imaging.ImageFormat.Png)
+            End Using
+            ' a PictureBox showing the picture file beside the .gcx (ITM_33: a path relative to the .gcx)
+            Dim ds As New DataSet
+            ds.ReadXmlSchema(GetType(CynoDor.Project.Management.Shared.Globals).Assembly.GetManifestResourceStream("CynoDor.Project.Management.Shared.gcx.xsd"))
+            ds.ReadXml(path)
+            Dim r = ds.Tables("Control").NewRow()
+            r.ItemArray = ds.Tables("Control").Rows(0).ItemArray
+            r("Id") = 6 : r("Typ") = "PictureBox" : r("DBSpalte") = DBNull.Value : r("Zeile") = 6 : r("Hoehe") = 3 : r("Funktion") = "ITM_33=" & IO.Path.GetFileName(pic)
+            ds.Tables("Control").Rows.Add(r)
+            ds.WriteXml(path, XmlWriteMode.IgnoreSchema)
+            Dim bl As New KarteiBL(True)
+            Assert.Equal(1, bl.Init(New Gcf(path), MapInfoWithSelectedSchacht(), 0))
+            Using dlg As New CynoDor.Developer.Win.Dialogs.KarteiDlg(bl)
+                dlg.InitDlg()
+                dlg.Show()
+                Application.DoEvents()
+                Dim box = Part025_DeveloperCard.AllControls(dlg).OfType(Of CynoDor.Developer.Win.Controls.PictureBox)().Single()
+                Assert.NotNull(box.Pic1.Image)
+                ' the file is no picture any more when the card reloads its record
+                File.WriteAllText(pic, "no picture")
+                bl.DialogRefresh()
+                Application.DoEvents()
+                Assert.Null(box.Pic1.Image)
+                dlg.Close()
+            End Using
+        Finally
+            File.Delete(path)
+            File.Delete(pic)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub Card_AKeyThatIsNotUniqueAsksThroughTheKeyDialogEvent()
         Dim path = MakeGcx()
         Try
