@@ -838,6 +838,47 @@ Public Class Part025_DeveloperCard
         Assert.Contains("Laenge", linkedCard)
     End Sub
 
+    <Fact>
+    Public Sub TreeBox_SetToAlwaysNew_ShowsTheChangedRowOnTheNextDropDown()
+        Dim path = Part025_Developer.MakeGcx()
+        Try
+            ' Material as a TreeBox over table Baum, read again on every drop-down (ALWAYSNEW)
+            Dim ds As New DataSet
+            ds.ReadXmlSchema(GetType(CynoDor.Project.Management.Shared.Globals).Assembly.GetManifestResourceStream("CynoDor.Project.Management.Shared.gcx.xsd"))
+            ds.ReadXml(path)
+            With ds.Tables("Control").Select("DBSpalte = 'Material'").Single()
+                .Item("Typ") = "TreeBox" : .Item("Funktion") = "TREEBOXBASETABLE=Baum;TREEBOXCOLUMN=Wert;SPALTENNAME=Wert;ALWAYSNEW=True"
+            End With
+            ds.WriteXml(path, XmlWriteMode.IgnoreSchema)
+            Dim bl As New KarteiBL(True)
+            Assert.Equal(1, bl.Init(New Gcf(path), Part025_Developer.MapInfoWithSelectedSchacht(), 0))
+            OpenTable("Baum", 1, "ID", "X", "Typ", "Wert", "Info")
+            Dim row = "tmpGT.col1 & ""@³"" & tmpGT.col2 & ""@³"" & tmpGT.col3 & ""@³"" & tmpGT.col4 & ""@³"" & tmpGT.col5"
+            Global.MapInfo.Application.EvalValues(row) = "001@³0@³Beton@³Beton@³"
+            Using dlg As New CynoDor.Developer.Win.Dialogs.KarteiDlg(bl)
+                dlg.InitDlg()
+                dlg.Show()
+                Application.DoEvents()
+                Dim box = AllControls(dlg).OfType(Of CynoDor.Developer.Win.Controls.TreeBox)().Single()
+                Dim button = DirectCast(box.Cmb1.ButtonsRight("TreeView"), Global.Infragistics.Win.UltraWinEditors.DropDownEditorButton)
+                Dim dropDown = Function() As String
+                                   AllControls(box).OfType(Of Button)().Single().PerformClick()
+                                   Application.DoEvents()
+                                   Assert.True(button.IsDroppedDown)
+                                   Dim text = DirectCast(button.Control, Global.Infragistics.Win.UltraWinTree.UltraTree).Nodes(0).Text
+                                   button.CloseUp()
+                                   Return text
+                               End Function
+                Assert.Equal("Beton", dropDown())
+                Global.MapInfo.Application.EvalValues(row) = "001@³0@³PVC@³PVC@³"
+                Assert.Equal("PVC", dropDown())
+                dlg.Close()
+            End Using
+        Finally
+            File.Delete(path)
+        End Try
+    End Sub
+
     ''' <summary>A table open in the stand-in MapInfo with these columns (text) and this many rows.</summary>
     Private Shared Sub OpenTable(name As String, rows As Integer, ParamArray columns As String())
         Dim t As New Global.MapInfo.StandInTable()
