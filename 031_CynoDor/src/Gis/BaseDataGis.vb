@@ -245,7 +245,7 @@ Namespace Gis
           ' The test uses sessionId alone, but the removed text includes the leading underscore.
           ' Example: "parcels_ab12" with session "ab12" becomes "parcels". The comparison ignores
           ' case in both steps.
-          Return s.ReplaceWith(("_" & sessionId), "", System.Text.RegularExpressions.RegexOptions.IgnoreCase)
+          Return System.Text.RegularExpressions.Regex.Replace(s, "_" & System.Text.RegularExpressions.Regex.Escape(sessionId) & "$", "", System.Text.RegularExpressions.RegexOptions.IgnoreCase)
         End If
         Return s
       End Function
