@@ -58,7 +58,7 @@ Public Class TableManager
 
             Dim baseTableName As String = Me.GetBaseTableName(tempTableName)
 
-            If baseTableName.IsNotEmpty Then _baseTableNames.Remove(baseTableName)
+            If baseTableName.IsNotEmpty AndAlso String.Equals(_baseTableNames.GetValue(baseTableName), tempTableName, StringComparison.CurrentCultureIgnoreCase) Then _baseTableNames.Remove(baseTableName)
             If tempTableName.IsNotEmpty Then _tempTableNames.Remove(tempTableName)
         End If
 
