@@ -2658,8 +2658,8 @@ Namespace MapInfo
             End Function
 
             ''' <summary>
-            ''' Every column is a string column. Empty fields become DBNull. Any read error is
-            ''' swallowed and whatever was read so far is returned.
+            ''' Every column is a string column. Empty fields become DBNull. A read error is passed
+            ''' on to the caller.
             ''' </summary>
             Private Shared Function GetDataTableFromCsvFile(csvFilePath As String) As DataTable
                 Dim csvData As New DataTable()
@@ -2693,6 +2693,7 @@ Namespace MapInfo
                         End While
                     End Using
                 Catch
+                    Throw
                 End Try
 
                 Return csvData
