@@ -203,6 +203,9 @@ Public Class Part032_Gis
             Assert.Equal({"id", "tiefe"}, schacht.Columns.GetList()) ' the geometry column is hidden
             Assert.Equal("id", schacht.PrimaryKeyColumn)
             Assert.Equal(3, schacht.Rows.Count)
+            Assert.Equal(2, schacht.GetDataTable(0, 2, New List(Of String) From {"tiefe"}).Rows.Count)
+            Dim dt = schacht.GetDataTable(New List(Of String) From {"tiefe"})
+            Assert.Equal(4, dt.NewRow()(gis.KeyColName)) ' a new row follows the rows read
             Assert.Equal("2.25", gis.ExecuteScalar($"SELECT tiefe FROM public.{schachtName} WHERE id = 2"))
 
             ' Schächte in der Flur: a view over ST_INTERSECTS, made mappable like its base table.
@@ -215,6 +218,9 @@ Public Class Part032_Gis
             Assert.True(gis.Table("tmpSchacht").Mappable)
             gis.Table("tmpSchacht").Drop()
             Assert.False(gis.Table("tmpSchacht").Open)
+            result = gis.CreateTempTable(flurName, "tmpSchacht", {link}, "a.tiefe > 2", "id")
+            Assert.Equal({"3"}, result.GetDataTable("id").Rows.Cast(Of DataRow)().Select(Function(r) r("id").ToString()))
+            gis.Table("tmpSchacht").Drop()
         Finally
             gis.Execute($"DROP VIEW IF EXISTS public.""tmpSchacht_s032""", False)
             gis.Execute($"DROP TABLE IF EXISTS public.{flurName}, public.{schachtName}")
@@ -543,6 +549,9 @@ Set Legend
                       "Do: Close Table Punkte Interactive",
                       $"Do: Open Table ""{tabPath}"" As Punkte Hide "}, Sent().Where(Function(l) l.StartsWith("Do: ")))
         Assert.Equal(DataRowState.Unchanged, dt.Rows(0).RowState)
+        ' Rows already accepted, as GetDataTable gives them, are written too.
+        data.AddTable(dt, New IGisData.ITable.TableParams With {.Path = tabPath, .Hide = True})
+        Assert.Equal(2, Sent().Where(Function(l) l.StartsWith("Do: INSERT INTO Punkte")).Count)
     End Sub
 
 End Class
