@@ -840,7 +840,7 @@ Public Class Data
         Public Overrides ReadOnly Property Temporary() As Boolean
             Get
                 If Not _temporary.HasValue Then
-                    _temporary = UserTableName.EndsWithIC(DbDataGis.SessionId)
+                    _temporary = UserTableName.EndsWithIC($"_{DbDataGis.SessionId}")
                 End If
                 Return _temporary.Value
             End Get
