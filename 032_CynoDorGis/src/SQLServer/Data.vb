@@ -888,7 +888,7 @@ Namespace SQLServer
 			Public Overrides ReadOnly Property Temporary() As Boolean
 				Get
 					If Not _temporary.HasValue Then
-						_temporary = UserTableName.EndsWithIC(DbDataGis.SessionId)
+						_temporary = UserTableName.EndsWithIC($"_{DbDataGis.SessionId}")
 					End If
 
 					Return _temporary.Value
