@@ -988,7 +988,7 @@ Namespace Gis.Oracle
 
             Public Overrides ReadOnly Property Temporary As Boolean
                 Get
-                    If Not _temporary.HasValue Then _temporary = UserTableName.EndsWithIC(DbDataGis.SessionId)
+                    If Not _temporary.HasValue Then _temporary = UserTableName.EndsWithIC(String.Format("_{0}", DbDataGis.SessionId))
                     Return _temporary.Value
                 End Get
             End Property
