@@ -2023,9 +2023,9 @@ Namespace Gis.SQLServer
             Public Overrides ReadOnly Property Temporary() As Boolean
                 Get
                     If Not Me._temporary.HasValue Then
-                        ' A table is temporary when its user name ends with the session id,
+                        ' A table is temporary when its user name ends with "_" and the session id,
                         ' compared case-insensitively.
-                        Me._temporary = Me.UserTableName.EndsWithIC(Me.DbDataGis.SessionId)
+                        Me._temporary = Me.UserTableName.EndsWithIC("_" & Me.DbDataGis.SessionId)
                     End If
 
                     Return Me._temporary.Value
