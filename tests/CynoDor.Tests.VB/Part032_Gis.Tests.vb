@@ -244,6 +244,14 @@ Public Class Part032_Gis
 
         Assert.Equal("GIS.TMPSEL_S032", ora.Table("tmpSel", "gis").NameSql)
         Assert.Equal("SELECT length(name) FROM t", ora.FixSqlCommand("SELECT len(name) FROM t"))
+
+        ' A base table whose name ends with the digits of the session id is no temp table (Close would drop it).
+        Dim sql21 As New CynoDor.Gis.SQLServer.Data(New CynoDor.Data.SqlServer.SqlSettings("sqlhost", "kanal", "sa", "pw"), "21")
+        Dim ora21 As New CynoDor.Gis.Oracle.Data(New CynoDor.Data.Oracle.OraSettings("orahost/GIS", "scott", "tiger"), "21")
+        sql21.TableManager.AddBaseTable(New TableManager.TableInfo With {.Name = "Kanal2021", .Schema = "dbo", .DataGis = sql21})
+        ora21.TableManager.AddBaseTable(New TableManager.TableInfo With {.Name = "KANAL2021", .Schema = "GIS", .DataGis = ora21})
+        Assert.False(sql21.Table("Kanal2021", "dbo").Temporary)
+        Assert.False(ora21.Table("KANAL2021", "GIS").Temporary)
     End Sub
 
     <Fact>
