@@ -223,9 +223,8 @@ Namespace MapInfo
 
         Public Overrides Property CurrentMapAlias As String
             Get
-                ' Throws NullReferenceException when no map window exists, since CurrentMap then
-                ' returns Nothing.
-                If _currentMapAlias Is Nothing Then
+                ' Stays Nothing when no map window exists, since CurrentMap then returns Nothing.
+                If _currentMapAlias Is Nothing AndAlso CurrentMap() IsNot Nothing Then
                     _currentMapAlias = CurrentMap.Id.ToString
                 End If
 
@@ -280,6 +279,8 @@ Namespace MapInfo
             Const MIN_TAB_SCALE As Double = 1
             Dim scale As String = "0"
             Dim tempSelectionTabDataName As String = Path.Combine(Globals.Info.TempPath, "tmpShowSelection.TAB")
+            ' An empty mapId leaves out the Window clause.
+            Dim mId As String = If(mapId.IsNotEmpty, $"Window {mapId}", "")
             Try
                 Dim tabName = MiEval($"SelectionInfo({1})")
                 Dim numRecs As Integer = MiEval($"SelectionInfo({3})")
@@ -294,8 +295,6 @@ Namespace MapInfo
                     Throw New InfoException("Die Auswahl ist nicht kartierbar!")
                 End If
 
-                ' An empty mapId leaves out the Window clause.
-                Dim mId As String = If(mapId.IsNotEmpty, $"Window {mapId}", "")
                 MiDo($"set map {mId} redraw off")
                 Dim isTemporaryTable = False
                 'opjektauswahl zoom falsch berechnet
@@ -314,7 +313,7 @@ Namespace MapInfo
                 If isTemporaryTable Then
                     MiDo($"Close Table {"tmpShowSelection"}")
                 Else
-                    MiDo("remove map layer 1")
+                    MiDo($"remove map {mId} layer 1")
                 End If
 
                 ' A missing mapId is resolved only now, after the zoom. The scale below is read
@@ -323,7 +322,7 @@ Namespace MapInfo
                     mapId = GetMapperWindowId()
                 End If
                 If Not String.IsNullOrEmpty(mapId) AndAlso mapId <> "0" Then
-                    If Window(mapId).Typ = IWindow.WindowTyp.Kartenfenster Then
+                    If Window(GetWinNum(mapId)).Typ = IWindow.WindowTyp.Kartenfenster Then
                         ' Metres are set so that the scale read here and the zoom set below use
                         ' the same unit.
                         MiDo($"Set Distance Units {HandleQuotes("m")} ")
@@ -365,7 +364,7 @@ Namespace MapInfo
                 Return True
             Finally
                 ' Runs even after an exception above, so redraw does not stay off.
-                MiDo("Set Map Redraw ON", False)
+                MiDo($"Set Map {mId} Redraw ON", False)
 
                 CloseQueryTab()
             End Try
@@ -1265,9 +1264,7 @@ Namespace MapInfo
             End Function
 
             Public Overrides Function Layer(index As Integer) As ILayer
-                If _layer.IsNull OrElse _layer.Index <> index Then
-                    _layer = New LayerInfo(MiApplicationGis, Me, index)
-                End If
+                _layer = New LayerInfo(MiApplicationGis, Me, index)
                 Return _layer
             End Function
 
@@ -1291,16 +1288,16 @@ Namespace MapInfo
             ''' </summary>
             Public Overrides Sub RemoveHiddenLayers()
 
-                ' Collects only vector layers that are switched off. Their names go unquoted and
+                ' Collects only vector layers that are switched off. Their names go quoted and
                 ' comma-separated into one Remove command.
                 Dim lnames = ""
                 For i = 0 To Layers.Count - 1
                     If Layer(i).Typ = ILayer.LayerTyp.VektorLayer Then
                         If Layer(i).Display = ILayer.DisplayTyp.Aus Then
                             If lnames = "" Then
-                                lnames = Layer(i).Name
+                                lnames = MiApplicationGis.HandleQuotes(Layer(i).Name)
                             Else
-                                lnames &= "," & Layer(i).Name
+                                lnames &= "," & MiApplicationGis.HandleQuotes(Layer(i).Name)
                             End If
                         End If
                     End If
@@ -1439,31 +1436,15 @@ Namespace MapInfo
 
             Public Overrides Function HasVisibleObjects() As Boolean
 
-                ' Gives True when a corner of a layer's table bounds lies strictly inside the map
-                ' bounds. Layers whose bounds cannot be read are skipped.
+                ' Gives True when a layer's table bounds overlap the map bounds. Bounds that only
+                ' touch at an edge do not count. Layers whose bounds cannot be read are skipped.
                 For i = 0 To Layers.Count - 1
                     With Me.Layer(i)
 
                         Try
-                            If .Bounds.X1 > Me.Bounds.X1 AndAlso .Bounds.X1 < Me.Bounds.X2 Then
-                                If .Bounds.Y1 > Me.Bounds.Y1 AndAlso .Bounds.Y1 < Me.Bounds.Y2 Then
-                                    Return True
-                                End If
-                            End If
-                            If .Bounds.X2 > Me.Bounds.X1 AndAlso .Bounds.X2 < Me.Bounds.X2 Then
-                                If .Bounds.Y1 > Me.Bounds.Y1 AndAlso .Bounds.Y1 < Me.Bounds.Y2 Then
-                                    Return True
-                                End If
-                            End If
-                            If .Bounds.X2 > Me.Bounds.X1 AndAlso .Bounds.X2 < Me.Bounds.X2 Then
-                                If .Bounds.Y2 > Me.Bounds.Y1 AndAlso .Bounds.Y2 < Me.Bounds.Y2 Then
-                                    Return True
-                                End If
-                            End If
-                            If .Bounds.X1 > Me.Bounds.X1 AndAlso .Bounds.X1 < Me.Bounds.X2 Then
-                                If .Bounds.Y2 > Me.Bounds.Y1 AndAlso .Bounds.Y2 < Me.Bounds.Y2 Then
-                                    Return True
-                                End If
+                            If .Bounds.X1 < Me.Bounds.X2 AndAlso .Bounds.X2 > Me.Bounds.X1 AndAlso
+                               .Bounds.Y1 < Me.Bounds.Y2 AndAlso .Bounds.Y2 > Me.Bounds.Y1 Then
+                                Return True
                             End If
                         Catch ex As Exception
                         End Try
@@ -2199,13 +2180,13 @@ Namespace MapInfo
 
                 Private ReadOnly Property LableZoomMin As Double
                     Get
-                        Return Double.Parse(GetLayerInfoEval(26))
+                        Return Double.Parse(GetLayerInfoEval(26), Globals.CultureInfoEn)
                     End Get
                 End Property
 
                 Private ReadOnly Property LableZoomMax As Double
                     Get
-                        Return Double.Parse(GetLayerInfoEval(27))
+                        Return Double.Parse(GetLayerInfoEval(27), Globals.CultureInfoEn)
                     End Get
                 End Property
 
@@ -2358,7 +2339,7 @@ Namespace MapInfo
                 End Sub
 
                 Private Sub SetMapLayer(param As String, val As String)
-                    MiAppGis.MiDo($"Set Map Layer {MiIndex} {param} {val}")
+                    MiAppGis.MiDo($"Set Map Window {Map.Id} Layer {MiIndex} {param} {val}")
                 End Sub
 
                 ''' <summary>
