@@ -322,7 +322,7 @@ Namespace MapInfo
                     mapId = GetMapperWindowId()
                 End If
                 If Not String.IsNullOrEmpty(mapId) AndAlso mapId <> "0" Then
-                    If Window(GetWinNum(mapId)).Typ = IWindow.WindowTyp.Kartenfenster Then
+                    If Window(mapId).Typ = IWindow.WindowTyp.Kartenfenster Then
                         ' Metres are set so that the scale read here and the zoom set below use
                         ' the same unit.
                         MiDo($"Set Distance Units {HandleQuotes("m")} ")
