@@ -50,6 +50,24 @@ Public Class Part032_Gis
     End Sub
 
     <Fact>
+    Public Sub Application_ShowSelection_InAMapThatIsNotInFront_WorksOnThatMap()
+        Dim app = ComMapInfo()
+        With StandInMapInfo.EvalValues
+            .Add("SelectionInfo(1)", "Schacht")
+            .Add("SelectionInfo(2)", "Query1")
+            .Add("SelectionInfo(3)", "2")
+            .Add("TableInfo(Schacht, 5)", "T")
+            .Add("TableInfo(Query1, 3)", "2")
+            .Add("WindowInfo(1234, 3)", "1")
+            .Add("MapperInfo(1234, 1)", "500")
+        End With
+        Assert.True(app.ShowSelection("1234"))
+        Dim done = Sent().Where(Function(l) l.StartsWith("Do: ")).ToList()
+        Assert.Contains("Do: remove map Window 1234 layer 1", done)
+        Assert.Contains("Do: Set Map Window 1234 Redraw ON", done)
+    End Sub
+
+    <Fact>
     Public Sub Mapper_SelectableLayers_NamesTheLayersThatCanBeSelected()
         Dim app = ComMapInfo()
         With StandInMapInfo.EvalValues
