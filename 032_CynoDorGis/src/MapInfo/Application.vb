@@ -920,9 +920,7 @@ Partial Public Class Application
         End Function
 
         Public Overrides Function Layer(index As Integer) As ILayer
-            If _layer.IsNull OrElse _layer.Index <> index Then
-                _layer = New LayerInfo(MiApplicationGis, Me, index)
-            End If
+            _layer = New LayerInfo(MiApplicationGis, Me, index)
             Return _layer
         End Function
 
@@ -1691,10 +1689,10 @@ Partial Public Class Application
             End Sub
 
             ''' <summary>
-            ''' This command carries no Window clause, unlike SetDisplayRange and ZoomEntire.
+            ''' This command names the window, as SetDisplayRange and ZoomEntire do.
             ''' </summary>
             Private Sub SetMapLayer(param As String, val As String)
-                MiAppGis.MiDo(String.Format("Set Map Layer {0} {1} {2}", MiIndex, param, val), True)
+                MiAppGis.MiDo(String.Format("Set Map Window {0} Layer {1} {2} {3}", Map.Id, MiIndex, param, val), True)
             End Sub
 
         End Class
@@ -1802,6 +1800,7 @@ Partial Public Class Application
         Const tempTable As String = "tmpShowSelection"
         Dim returnSelection As Boolean
         Dim tmpExportFile As String = Path.Combine(Global.CynoDor.Project.Contracts.Globals.Info.TempPath, String.Format("{0}.TAB", tempTable))
+        Dim winCmd As String = If(mapId.IsNotEmpty(), String.Format("Window {0}", mapId), "")
         Try
             Dim selTbl As String = MiEval(String.Format("SelectionInfo({0})", 1))
             Dim elemente As Integer = CInt(MiEval(String.Format("SelectionInfo({0})", 3)))
@@ -1812,8 +1811,6 @@ Partial Public Class Application
             If Not MiEval(kom).ToBool() Then
                 Throw New InfoException("Die Auswahl ist nicht kartierbar!", 0)
             End If
-
-            Dim winCmd As String = If(mapId.IsNotEmpty(), String.Format("Window {0}", mapId), "")
 
             SetMapRedrawOnOff(False, winCmd)
 
@@ -1836,7 +1833,7 @@ Partial Public Class Application
             If returnSelection Then
                 MiDo(String.Format("Close Table {0}", tempTable))
             Else
-                MiDo("remove map layer 1")
+                MiDo(String.Format("remove map {0} layer 1", winCmd))
             End If
 
             If String.IsNullOrEmpty(mapId) Then mapId = GetMapperWindowId()
@@ -1882,7 +1879,7 @@ Partial Public Class Application
 
             Return True
         Finally
-            SetMapRedrawOnOff(True)
+            SetMapRedrawOnOff(True, winCmd)
             CloseQueryTab()
         End Try
     End Function
