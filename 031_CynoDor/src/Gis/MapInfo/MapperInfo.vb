@@ -235,8 +235,7 @@ Namespace Gis.MapInfo
             End Function
 
             Public Overrides Function Layer(index As Integer) As IGisApplication.IMapper.ILayer
-                ' On a layer built from a name, reading Index triggers the name search.
-                If _layer.IsNull OrElse _layer.Index <> index Then _layer = New LayerInfo(MiApplicationGis, Me, index)
+                _layer = New LayerInfo(MiApplicationGis, Me, index)
                 Return _layer
             End Function
 
@@ -252,7 +251,7 @@ Namespace Gis.MapInfo
 
             ''' <summary>
             ''' Removes only cosmetic layers that are switched off, all in one command. Names are
-            ''' joined unquoted.
+            ''' quoted and comma-joined.
             ''' </summary>
             Public Overrides Sub RemoveHiddenLayers()
                 Dim layerNames As String = ""
@@ -260,9 +259,9 @@ Namespace Gis.MapInfo
                     If Layer(ixLayer).Typ = IGisApplication.IMapper.ILayer.LayerTyp.Cosmetic Then
                         If Layer(ixLayer).Display = IGisApplication.IMapper.ILayer.DisplayTyp.Off Then
                             If layerNames = "" Then
-                                layerNames = Layer(ixLayer).Name
+                                layerNames = MiApplicationGis.HandleQuotes(Layer(ixLayer).Name)
                             Else
-                                layerNames = layerNames & "," & Layer(ixLayer).Name
+                                layerNames = layerNames & "," & MiApplicationGis.HandleQuotes(Layer(ixLayer).Name)
                             End If
                         End If
                     End If
