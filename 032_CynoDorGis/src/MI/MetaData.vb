@@ -173,7 +173,7 @@ Namespace MI
             ' doubled, matching how InitFromMetaText reads them.
             Dim metaText As String = "ReadOnly" & Environment.NewLine &
                                      "begin_metadata" & Environment.NewLine
-            For Each item As MetaDataItem In _items
+            For Each item As MetaDataItem In If(_items, New MetaDataItem() {})
                 If Not item.Key Is Nothing Then
                     metaText &= """" & item.Key & """ = """ & item.Value.Replace("""", """""") &
                            """" & Environment.NewLine
