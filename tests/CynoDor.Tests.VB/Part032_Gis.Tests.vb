@@ -482,6 +482,20 @@ Set Legend
     End Sub
 
     <Fact>
+    Public Sub MetaData_UpdateWritesAnEmptyMetadataBlockBack()
+        Dim nl = Environment.NewLine
+        Dim tab = $"!table{nl}!version 300{nl}{nl}Definition Table{nl}  Fields 1{nl}    Name Char (20) ;{nl}ReadOnly{nl}begin_metadata{nl}end_metadata{nl}"
+        Dim tabFile = Path.Combine(Path.GetTempPath(), $"t032_{Guid.NewGuid():N}.TAB")
+        File.WriteAllText(tabFile, tab, Text.Encoding.GetEncoding(1252))
+        Try
+            Assert.True(New CynoDor.Gis.MI.MetaData(tabFile).Update())
+            Assert.Equal(tab, File.ReadAllText(tabFile, Text.Encoding.GetEncoding(1252)))
+        Finally
+            File.Delete(tabFile)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub TableManager_ResolvesTempTablesOfTempTablesToTheirBaseTable()
         ComMapInfo()
         Dim mix As New CynoDor.Gis.Mix.Data(New CynoDor.Gis.MapInfo.Data(), "s032")
