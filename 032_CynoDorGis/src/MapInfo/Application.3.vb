@@ -1786,6 +1786,7 @@ Namespace MapInfo
                             kom = kom.Trim
                             If kom.EndsWith(",") Then kom = kom.Substring(0, kom.Length - 1)
                             MiAppGis.MiDo(kom)
+                            _index = value
                         End If
                     End Set
                 End Property
