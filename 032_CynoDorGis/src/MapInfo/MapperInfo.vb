@@ -783,6 +783,7 @@ Partial Public Class Application
                             set_order = set_order.Substring(0, set_order.Length - 1)
                         End If
                         MiAppGis.MiDo(set_order)
+                        _index = Value
                     End If
                 End Set
             End Property
