@@ -1182,6 +1182,7 @@ Partial Public Class Application
                         End If
 
                         MiAppGis.MiDo(kom, True)
+                        _index = Value
                     End If
                 End Set
             End Property
