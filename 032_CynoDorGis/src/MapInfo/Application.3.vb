@@ -1314,7 +1314,7 @@ Namespace MapInfo
             ''' <param name="layerNameList"></param>
             Public Overrides Sub AddLayers(layerNameList As List(Of String))
                 Dim kom As String
-                If Id = 0 Then
+                If _id = 0 Then
                     kom = "Add Map Layer "
                 Else
                     kom = "Add Map Window " & Id & " Layer "
@@ -1377,7 +1377,7 @@ Namespace MapInfo
 
             Public Overrides Sub RemoveLayers(layerName As String)
                 Dim kom As String
-                If Id = 0 Then
+                If _id = 0 Then
                     kom = "Remove Map Layer "
                 Else
                     kom = $"Remove Map Window {Id} Layer "
@@ -1390,7 +1390,7 @@ Namespace MapInfo
 
             Public Overrides Sub RemoveLayers(layerId As Integer)
                 Dim kom As String
-                If Id = 0 Then
+                If _id = 0 Then
                     kom = "Remove Map Layer "
                 Else
                     kom = $"Remove Map Window {Id} Layer "
@@ -1408,7 +1408,7 @@ Namespace MapInfo
                 End If
 
                 Dim kom As String
-                If Id = 0 Then
+                If _id = 0 Then
                     kom = "Remove Map Layer "
                 Else
                     kom = $"Remove Map Window {Id} Layer "
