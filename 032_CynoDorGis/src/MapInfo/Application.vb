@@ -960,7 +960,7 @@ Partial Public Class Application
 
         Public Overrides Sub AddLayers(layerNameList As List(Of String))
             Dim sb As String
-            If Id = 0 Then
+            If _id = 0 Then
                 sb = "Add Map Layer "
             Else
                 sb = String.Format("Add Map Window {0} Layer ", Id)
@@ -979,7 +979,7 @@ Partial Public Class Application
 
         Public Overrides Sub AddLayer(layerName As String, newIndex As Integer)
             Dim commad As String
-            If Id = 0 Then
+            If _id = 0 Then
                 commad = "Add Map Layer "
             Else
                 commad = String.Format("Add Map Window {0} Layer ", Id)
@@ -995,7 +995,7 @@ Partial Public Class Application
         Public Overrides Sub AddLayer(layerName As String, newIndex As Integer, mapBasicSstring As String)
             Dim commad As String
             Dim commad2 As String
-            If Id = 0 Then
+            If _id = 0 Then
                 commad = "Add Map Layer "
                 commad2 = "Set Map Layer "
             Else
@@ -1015,7 +1015,7 @@ Partial Public Class Application
 
         Public Overrides Sub RemoveLayers(layerName As String)
             Dim commad As String
-            If Id = 0 Then
+            If _id = 0 Then
                 commad = "Remove Map Layer "
             Else
                 commad = String.Format("Remove Map Window {0} Layer ", Id)
@@ -1026,7 +1026,7 @@ Partial Public Class Application
 
         Public Overrides Sub RemoveLayers(layerId As Integer)
             Dim commad As String
-            If Id = 0 Then
+            If _id = 0 Then
                 commad = "Remove Map Layer "
             Else
                 commad = String.Format("Remove Map Window {0} Layer ", Id)
@@ -1039,7 +1039,7 @@ Partial Public Class Application
         Public Overrides Sub RemoveLayers(layerNameList As List(Of String))
             If layerNameList Is Nothing OrElse layerNameList.Count = 0 Then Exit Sub
             Dim komm As String
-            If Id = 0 Then
+            If _id = 0 Then
                 komm = "Remove Map Layer "
             Else
                 komm = String.Format("Remove Map Window {0} Layer ", Id)
