@@ -294,7 +294,7 @@ Partial Public Class Application
         ''' </summary>
         Public Overrides Sub AddLayers(ByVal layerNameList As List(Of String))
             Dim sBuilder As String
-            If Id = 0 Then
+            If _id = 0 Then
                 sBuilder = "Add Map Layer "
             Else
                 sBuilder = "Add Map Window " & Id & " Layer "
@@ -315,7 +315,7 @@ Partial Public Class Application
         Public Overrides Sub AddLayer(ByVal layerName As String, ByVal newIndex As Integer)
             'Add <Lyr1>, <Lyr2>, ... Map From <Table Name> Alias <Layer Name> {Cosmetic | Before <Layer Name> | After <Layer Name> | First | Last }
             Dim sBuilder As String
-            If Id = 0 Then
+            If _id = 0 Then
                 sBuilder = "Add Map Layer "
             Else
                 sBuilder = "Add Map Window " & Id & " Layer "
@@ -334,7 +334,7 @@ Partial Public Class Application
             'Add <Lyr1>, <Lyr2>, ... Map From <Table Name> Alias <Layer Name> {Cosmetic | Before <Layer Name> | After <Layer Name> | First | Last }
             Dim sBuilder As String
             Dim mBuilder As String
-            If Id = 0 Then
+            If _id = 0 Then
                 sBuilder = "Add Map Layer "
                 mBuilder = "Set Map Layer "
             Else
@@ -352,7 +352,7 @@ Partial Public Class Application
 
         Public Overrides Sub RemoveLayers(ByVal layerName As String)
             Dim sBuilder As String
-            If Id = 0 Then
+            If _id = 0 Then
                 sBuilder = "Remove Map Layer "
             Else
                 sBuilder = $"Remove Map Window {Id} Layer "
@@ -363,7 +363,7 @@ Partial Public Class Application
 
         Public Overrides Sub RemoveLayers(ByVal layerId As Integer)
             Dim sBuilder As String
-            If Id = 0 Then
+            If _id = 0 Then
                 sBuilder = "Remove Map Layer "
             Else
                 sBuilder = $"Remove Map Window {Id} Layer "
@@ -377,7 +377,7 @@ Partial Public Class Application
             ' A null or empty list sends nothing.
             If Not layerNameList.IsNull AndAlso layerNameList.Count <> 0 Then
                 Dim sBuilder As String
-                If Id = 0 Then
+                If _id = 0 Then
                     sBuilder = "Remove Map Layer "
                 Else
                     sBuilder = $"Remove Map Window {Id} Layer "
