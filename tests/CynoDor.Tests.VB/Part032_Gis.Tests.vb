@@ -35,6 +35,7 @@ Public Class Part032_Gis
             .Add("TableInfo(Strassen, 7)", "F")
             .Add("TableInfo(Query1, 7)", "T")
             .Add("WindowInfo(8, 13)", "1234")
+            .Add("WindowInfo(5, 1)", "Kanalnetz")
         End With
 
         Assert.Equal(2, app.Windows.Count)
@@ -42,11 +43,12 @@ Public Class Part032_Gis
         Assert.Equal({"Strassen"}, app.Tables.GetList(False))
         app.Window(7).Close()
         app.Map(5).RemoveLayers("Kanal ""alt""")
+        app.Map("Karte").RemoveLayers("Kanal") ' a map asked for by name: the front map window
         app.RunMenuCommand(0)
         app.RunMenuCommand(304)
 
         Dim done = Sent().Where(Function(l) l.StartsWith("Do: ")).ToList()
-        Assert.Equal({"Do: Close Window 1234", "Do: Remove Map Window 5 Layer ""Kanal """"alt""""""", "Do: Run menu command id 304"}, done)
+        Assert.Equal({"Do: Close Window 1234", "Do: Remove Map Window 5 Layer ""Kanal """"alt""""""", "Do: Remove Map Layer ""Kanal""", "Do: Run menu command id 304"}, done)
     End Sub
 
     <Fact>
