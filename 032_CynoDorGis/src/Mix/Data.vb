@@ -546,7 +546,7 @@ Public Class Data
         If (tableType.IsMi) Then
             tempTab = MiDataGis.CreateTempTableFromSelection(resultTab)
         Else
-            Dim dataGisBase = GetBaseTableGis(MiDataGis.Selection.BaseTableName)
+            Dim dataGisBase = GetBaseTableGis(Selection.BaseTableName)
             If Selection.BaseTableType.IsDb Then
                 tempTab = dataGisBase.CreateTempTableFromSelection(resultTab)
             Else
@@ -1649,10 +1649,8 @@ Public Class Data
             ''' </summary>
             Public Overrides Sub UpdateWithTableColumn(ByVal fromSelTableName As String, ByVal linkInfos() As CynoDor.Contracts.Data.Tables.ILink.LinkInfo)
                 Dim tableType = GetTableInfo(fromSelTableName)
-                If tableType.TableType.IsDb Then
-                    MixDataGis.OpenOrRefreshInMi(Table.Name, Table.TableType)
-                    MixDataGis.OpenOrRefreshInMi(fromSelTableName, tableType.TableType)
-                End If
+                If Table.TableType.IsDb Then MixDataGis.OpenOrRefreshInMi(Table.Name, Table.TableType)
+                If tableType.TableType.IsDb Then MixDataGis.OpenOrRefreshInMi(fromSelTableName, tableType.TableType)
                 MixDataGis.MiDataGis.Table(Table.Name).Column(Name).UpdateWithTableColumn(fromSelTableName, linkInfos)
             End Sub
 
