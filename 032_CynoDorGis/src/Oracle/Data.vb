@@ -262,8 +262,8 @@ Partial Public Class Data : Inherits BaseDataGis
 			Public Overrides Function GetAutoValue() As String
 				Try
 					' The next value is the maximum plus one, e.g. 41 gives "42". If the maximum
-					' cannot be converted, the -1 fallback yields "0".
-					Return (DbDataGis.ExecuteScalar(GetAggregateSql(IGisData.DbExpression.Max)).ConvertToInt(-1) + 1).ToString()
+					' cannot be converted, the 0 fallback yields "1".
+					Return (DbDataGis.ExecuteScalar(GetAggregateSql(IGisData.DbExpression.Max)).ConvertToInt(0) + 1).ToString()
 				Catch
 					' Relies on all numeric types being ordered at or before Double in
 					' ColDataType; those get "1", all others "".
