@@ -1567,7 +1567,7 @@ Public Class Data
 
             Public Overrides Function GetAutoValue() As String
                 Try
-                    Return (DbDataGis.ExecuteScalar(GetAggregateSql(DbExpression.Max)).ConvertToInt(-1) + 1).ToString()
+                    Return (DbDataGis.ExecuteScalar(GetAggregateSql(DbExpression.Max)).ConvertToInt(0) + 1).ToString()
                 Catch
                     Select Case DataTyp
                         Case ColDataType.Double, ColDataType.Integer, ColDataType.Long
