@@ -1219,7 +1219,7 @@ Namespace SQLServer
 
 				Public Overrides Function GetAutoValue() As String
 					Try
-						Return (ObjectExtensions.ConvertToInt(DbDataGis.ExecuteScalar(GetAggregateSql(IGisData.DbExpression.max), True), -1) + 1).ToString
+						Return (ObjectExtensions.ConvertToInt(DbDataGis.ExecuteScalar(GetAggregateSql(IGisData.DbExpression.max), True), 0) + 1).ToString
 					Catch
 						Select Case DataTyp
 						Case IGisData.ITable.IColumn.ColDataType.Integer,
