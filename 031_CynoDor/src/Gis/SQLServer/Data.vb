@@ -1220,9 +1220,10 @@ Namespace Gis.SQLServer
                 Public Overrides Function GetAutoValue() As String
                     Try
                         ' The next value is the maximum plus one, for example 41 gives "42". If
-                        ' the result does not convert, the fallback -1 yields "0". Only an
-                        ' exception leads to "1" for numeric columns and "" for all others.
-                        Return (Me.DbDataGis.ExecuteScalar(Me.GetAggregateSql(DbExpression.Maximum), True).ConvertToInt(-1) + 1).ToString()
+                        ' the result does not convert, as on an empty table, the fallback 0
+                        ' yields "1". An exception leads to "1" for numeric columns and "" for
+                        ' all others.
+                        Return (Me.DbDataGis.ExecuteScalar(Me.GetAggregateSql(DbExpression.Maximum), True).ConvertToInt(0) + 1).ToString()
                     Catch
                         Select Case Me.DataTyp
                             Case ITable.IColumn.ColDataType.Integer, ITable.IColumn.ColDataType.Long, ITable.IColumn.ColDataType.Double
