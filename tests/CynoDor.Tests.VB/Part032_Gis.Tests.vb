@@ -241,6 +241,8 @@ Public Class Part032_Gis
             result = gis.CreateTempTable(flurName, "tmpSchacht", {link}, "a.tiefe > 2", "id")
             Assert.Equal({"3"}, result.GetDataTable("id").Rows.Cast(Of DataRow)().Select(Function(r) r("id").ToString()))
             gis.Table("tmpSchacht").Drop()
+            gis.Execute($"DELETE FROM public.{schachtName}")
+            Assert.Equal("1", schacht.Column("id").GetAutoValue()) ' the first id of an empty table
         Finally
             gis.Execute($"DROP VIEW IF EXISTS public.""tmpSchacht_s032""", False)
             gis.Execute($"DROP TABLE IF EXISTS public.{flurName}, public.{schachtName}")
