@@ -1275,7 +1275,7 @@ Namespace Gis.SQLServer
                         'muss zu Integer Datentypen gecastet werden, ansonsten größter/kleinster Wert ermst. falsch, wenn Ziffer mit 0 beginnt
                         Return ($"CONVERT(INT, LEFT({NameSql},PATINDEX('%[^0-9]%',{NameSql}+' ')-1))")
                     Else
-                        Return (Name)
+                        Return (NameSql)
                     End If
                 End Function
 
@@ -1925,10 +1925,10 @@ Namespace Gis.SQLServer
             End Sub
 
             Public Overrides Sub DeleteAllRows()
-                If Me.PrimaryKeyName.IsNotEmpty Then
+                If Me.PrimaryKeyColumns.Count > 0 AndAlso Me.PrimaryKeyName.IsNotEmpty Then
                     ' Rows of the base table are deleted when their key appears in this view, so
                     ' deleting through a filtered view removes only the filtered rows.
-                    ' PrimaryKeyName throws for tables with no key or a composite key.
+                    ' PrimaryKeyName throws for a composite key.
                     DbDataGis.DbObject.ExecuteNonQuery($"DELETE FROM {Me.BaseTable.NameSql} WHERE {Me.PrimaryKeyName} IN (SELECT {Me.PrimaryKeyName} FROM {Me.NameSql})")
                 Else
                     DbDataGis.DbObject.ExecuteNonQuery($"DELETE FROM {Me.NameSql}")
@@ -1986,7 +1986,7 @@ Namespace Gis.SQLServer
             End Function
 
             Public Overrides Function RemoveMappable() As Boolean
-                Dim removed As Boolean = ObjectExtensions.ConvertToInt(Me.DbDataGis.DbObject.ExecuteScalar($"IF EXISTS(SELECT * FROM INFORMATION_SCHEMA.TABLES WHERE TABLE_NAME = 'MAPINFO_MAPCATALOG') BEGIN DELETE FROM [MAPINFO].[MAPINFO_MAPCATALOG] WHERE UPPER([TABLENAME]) = UPPER({Me.HandleQuotes(Me.UserTableName)}) AND UPPER([OWNERNAME]) = UPPER({Me.HandleQuotes(Me.Schema)}) END"), -1) > 0
+                Dim removed As Boolean = ObjectExtensions.ConvertToInt(Me.DbDataGis.DbObject.ExecuteScalar($"IF EXISTS(SELECT * FROM INFORMATION_SCHEMA.TABLES WHERE TABLE_NAME = 'MAPINFO_MAPCATALOG') BEGIN DELETE FROM [MAPINFO].[MAPINFO_MAPCATALOG] WHERE UPPER([TABLENAME]) = UPPER({Me.HandleQuotes(Me.UserTableName)}) AND UPPER([OWNERNAME]) = UPPER({Me.HandleQuotes(Me.Schema)}); SELECT @@ROWCOUNT; END"), -1) > 0
 
                 _mappable = Nothing
 
