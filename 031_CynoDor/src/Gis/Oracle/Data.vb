@@ -1637,7 +1637,7 @@ Namespace Gis.Oracle
                     If DataTyp = gidt.Text Then
                         Return String.Format("CAST(TRIM(TRANSLATE({0},TRANSLATE({1}, '1234567890 ', ' ' ), ' ')) AS INT)", NameSql, NameSql)
                     Else
-                        Return Name
+                        Return NameSql
                     End If
                 End Function
 
