@@ -313,7 +313,7 @@ Partial Public Class Data : Inherits BaseDataGis
 					' makes the cast fail, which GetAutoValue catches.
 					columnName = String.Format("CAST(TRIM(TRANSLATE({0},TRANSLATE({1}, '1234567890 ', ' ' ), ' ')) AS INT)", NameSql, NameSql)
 				Else
-					columnName = Name
+					columnName = NameSql
 				End If
 				Return columnName
 			End Function
