@@ -1500,7 +1500,7 @@ Partial Public Class Data : Inherits BaseDataGis
 			selectionTab.Drop()
 			DbObject.CreateView(New ViewInfo With {.ViewName = selectionTab.UserTableName, .ViewSchema = selectionTab.Schema, .ViewSql = sql})
 
-			Selection.Set(IGis.TableType.DbTable, baseTableName)
+			Selection.Set(IGis.TableType.DbTable, baseTableName, DefaultSelectionTableName)
 			Return True
 		End If
 
