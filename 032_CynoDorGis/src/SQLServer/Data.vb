@@ -658,7 +658,7 @@ Namespace SQLServer
 			DbObject.CreateView(New ViewInfo With {.ViewName = selectionTable.UserTableName, .ViewSchema = selectionTable.Schema, .ViewSql = sql})
 
 
-			Selection.Set(IGis.TableType.Base, baseTableName)
+			Selection.Set(IGis.TableType.Base, baseTableName, DefaultSelectionTableName)
 
 			Return True
 		End Function
