@@ -1182,10 +1182,10 @@ Partial Public Class Data : Inherits BaseDataGis
 
 		If orderBy.IsNotEmpty(True) Then
 			orderByTxt = String.Format(" ORDER BY {0}", orderBy)
-			' The ROWNUM cap goes only into the EqualValue query. The where filter is used only by
-			' EqualValue and StrengGleich; the spatial cases ignore it.
+			' The ROWNUM cap goes only into the EqualValue query.
 			maxRows = " AND ROWNUM <= 1000000 "
 		End If
+		Dim andWhere As String = If(where.IsNotEmpty(True), String.Format(" AND {0}", where), "")
 
 		Dim selTab As ITable = Table(sourceTab)
 		Dim resTab As ITable = Table(resultTab)
@@ -1212,12 +1212,12 @@ Partial Public Class Data : Inherits BaseDataGis
 						"SELECT a.* FROM {0} a, {1} b WHERE ST_INTERSECTS(a.{2}, b.{3}) = 'TRUE' AND " &
 						"SDO_GEOM.SDO_AREA(SDO_GEOM.SDO_INTERSECTION(a.{4}, b.{5}, 0.005), 0.005) > 0.05 {6}",
 						toTab.NameSql, selTab.NameSql, toCol.NameSql, fromCol.NameSql,
-						toCol.NameSql, fromCol.NameSql, orderByTxt)
+						toCol.NameSql, fromCol.NameSql, andWhere & orderByTxt)
 
 				Case LinkVerbindung.EnthaltenIn
 					sql = String.Format(
 						"SELECT a.* FROM {0} a, {1} b WHERE ST_INTERSECTS(a.{2}, b.{3}) = 'TRUE' {4}",
-						toTab.NameSql, selTab.NameSql, toCol.NameSql, fromCol.NameSql, orderByTxt)
+						toTab.NameSql, selTab.NameSql, toCol.NameSql, fromCol.NameSql, andWhere & orderByTxt)
 
 				' Keeps target rows whose overlap with a source geometry is more than half the
 				' target geometry's own area.
@@ -1227,7 +1227,7 @@ Partial Public Class Data : Inherits BaseDataGis
 						"SDO_GEOM.SDO_AREA(SDO_GEOM.SDO_INTERSECTION(a.{4}, b.{5}, 0.005), 0.005) > " &
 						"(SDO_GEOM.SDO_AREA(a.{6}, 0.005) * 0.5) {7}",
 						toTab.NameSql, selTab.NameSql, toCol.NameSql, fromCol.NameSql,
-						toCol.NameSql, fromCol.NameSql, toCol.NameSql, orderByTxt)
+						toCol.NameSql, fromCol.NameSql, toCol.NameSql, andWhere & orderByTxt)
 
 				' Same test, but measured against half the area of the source geometry (b).
 				Case LinkVerbindung.UeberschneidetAnteilAnAll1    'ggf. ABS funtion
@@ -1236,7 +1236,7 @@ Partial Public Class Data : Inherits BaseDataGis
 						"SDO_GEOM.SDO_AREA(SDO_GEOM.SDO_INTERSECTION(a.{4}, b.{5}, 0.005), 0.005) > " &
 						"(SDO_GEOM.SDO_AREA(b.{6}, 0.005) * 0.5) {7}",
 						toTab.NameSql, selTab.NameSql, toCol.NameSql, fromCol.NameSql,
-						toCol.NameSql, fromCol.NameSql, fromCol.NameSql, orderByTxt)
+						toCol.NameSql, fromCol.NameSql, fromCol.NameSql, andWhere & orderByTxt)
 
 				' StrengGleich returns the source rows unchanged, yet the view is still registered
 				' and mapped against the NachTab table below.
@@ -1281,10 +1281,10 @@ Partial Public Class Data : Inherits BaseDataGis
 			Next
 
 			DbObject.CreateView(New ViewInfo With {.ViewName = resTab.UserTableName, .ViewSchema = resTab.Schema, .ViewSql = sql})
-			' The view is registered against the last link's NachTab, but its catalog entry is
-			' copied from the base table of sourceTab.
+			' The view is registered against the last link's NachTab and gets that table's catalog
+			' entry.
 			TableManager.Add(resultTab, linkInfos(linkInfos.GetUpperBound(0)).NachTab)
-			Table(resTab.UserTableName).MakeMappable(baseSelTab)
+			Table(resTab.UserTableName).MakeMappable(toTab)
 			Return resTab
 		End If
 	End Function
