@@ -341,16 +341,16 @@ Namespace SQLServer
 						$" GROUP BY {sourceCol.NameSql}){If(where.IsNotEmpty(True), $" AND {where}", "")} {orderByString}"
 
 				Case ILink.LinkVerbindung.KreuztNur
-					sql = $"SELECT{tableTopString} a.* FROM {baseTable.NameSql} a, {sourceTable.NameSql} b WHERE a.{baseCol.NameSql}.STIntersects(b.{sourceCol.NameSql})=1 AND a.{baseCol.NameSql}.STIntersection(b.{sourceCol.NameSql}).STArea() > 0.05 {orderByString}"
+					sql = $"SELECT{tableTopString} a.* FROM {baseTable.NameSql} a, {sourceTable.NameSql} b WHERE a.{baseCol.NameSql}.STIntersects(b.{sourceCol.NameSql})=1 AND a.{baseCol.NameSql}.STIntersection(b.{sourceCol.NameSql}).STArea() > 0.05{If(where.IsNotEmpty(True), $" AND {where}", "")} {orderByString}"
 
 				Case ILink.LinkVerbindung.SchnittX
-					sql = $"SELECT{tableTopString} a.* FROM {baseTable.NameSql} a, {sourceTable.NameSql} b WHERE a.{baseCol.NameSql}.STIntersects(b.{sourceCol.NameSql})=1 {orderByString}"
+					sql = $"SELECT{tableTopString} a.* FROM {baseTable.NameSql} a, {sourceTable.NameSql} b WHERE a.{baseCol.NameSql}.STIntersects(b.{sourceCol.NameSql})=1{If(where.IsNotEmpty(True), $" AND {where}", "")} {orderByString}"
 
 				Case ILink.LinkVerbindung.SchnittN
-					sql = $"SELECT{tableTopString} a.* FROM {baseTable.NameSql} a, {sourceTable.NameSql} b WHERE a.{baseCol.NameSql}.STIntersects(b.{sourceCol.NameSql})=1 AND a.{baseCol.NameSql}.STIntersection(b.{sourceCol.NameSql}).STArea() > (a.{baseCol.NameSql}.STArea() * 0.5) {orderByString}"
+					sql = $"SELECT{tableTopString} a.* FROM {baseTable.NameSql} a, {sourceTable.NameSql} b WHERE a.{baseCol.NameSql}.STIntersects(b.{sourceCol.NameSql})=1 AND a.{baseCol.NameSql}.STIntersection(b.{sourceCol.NameSql}).STArea() > (a.{baseCol.NameSql}.STArea() * 0.5){If(where.IsNotEmpty(True), $" AND {where}", "")} {orderByString}"
 
 				Case ILink.LinkVerbindung.SchnittS
-					sql = $"SELECT{tableTopString} a.* FROM {baseTable.NameSql} a, {sourceTable.NameSql} b WHERE a.{baseCol.NameSql}.STIntersects(b.{sourceCol.NameSql})=1 AND a.{baseCol.NameSql}.STIntersection(b.{sourceCol.NameSql}).STArea() > (b.{sourceCol.NameSql}.STArea() * 0.5) {orderByString}"
+					sql = $"SELECT{tableTopString} a.* FROM {baseTable.NameSql} a, {sourceTable.NameSql} b WHERE a.{baseCol.NameSql}.STIntersects(b.{sourceCol.NameSql})=1 AND a.{baseCol.NameSql}.STIntersection(b.{sourceCol.NameSql}).STArea() > (b.{sourceCol.NameSql}.STArea() * 0.5){If(where.IsNotEmpty(True), $" AND {where}", "")} {orderByString}"
 
 				Case ILink.LinkVerbindung.AlleDS
 					sql = $"SELECT{tableTopString} * FROM {sourceTable.NameSql}{If(where.IsNotEmpty(True), $" WHERE {where}", "")} {orderByString}"
