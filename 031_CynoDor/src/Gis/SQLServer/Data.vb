@@ -440,19 +440,19 @@ Namespace Gis.SQLServer
                     Case LinkVerbindung.IntersectsGt
 
                         ' In the spatial link types an a row appears once for each b row it
-                        ' matches, because there is no DISTINCT. The where argument is not applied
-                        ' here. The 0.05 threshold is in the squared unit of the geometry's
+                        ' matches, because there is no DISTINCT. The where argument is added with
+                        ' AND. The 0.05 threshold is in the squared unit of the geometry's
                         ' coordinate system.
                         sql = $"SELECT{sqlTop} a.* FROM {other.NameSql} a, {src.NameSql} b" &
                               $" WHERE a.{other1.NameSql}.STIntersects(b.{other2.NameSql})=1" &
                               $" AND a.{other1.NameSql}.STIntersection(b.{other2.NameSql}).STArea() > 0.05" &
-                              $" {orderbySql}"
+                              If(where.IsNotEmpty(True), $" AND {where}", "") & $" {orderbySql}"
 
                     Case LinkVerbindung.Intersects
 
                         sql = $"SELECT{sqlTop} a.* FROM {other.NameSql} a, {src.NameSql} b" &
                               $" WHERE a.{other1.NameSql}.STIntersects(b.{other2.NameSql})=1" &
-                              $" {orderbySql}"
+                              If(where.IsNotEmpty(True), $" AND {where}", "") & $" {orderbySql}"
 
                     Case LinkVerbindung.MinHalf_A
 
@@ -461,7 +461,7 @@ Namespace Gis.SQLServer
                         sql = $"SELECT{sqlTop} a.* FROM {other.NameSql} a, {src.NameSql} b" &
                               $" WHERE a.{other1.NameSql}.STIntersects(b.{other2.NameSql})=1" &
                               $" AND a.{other1.NameSql}.STIntersection(b.{other2.NameSql}).STArea() > (a.{other1.NameSql}.STArea() * 0.5)" &
-                              $" {orderbySql}"
+                              If(where.IsNotEmpty(True), $" AND {where}", "") & $" {orderbySql}"
 
                     Case LinkVerbindung.MinHalf_B
 
@@ -469,7 +469,7 @@ Namespace Gis.SQLServer
                         sql = $"SELECT{sqlTop} a.* FROM {other.NameSql} a, {src.NameSql} b" &
                               $" WHERE a.{other1.NameSql}.STIntersects(b.{other2.NameSql})=1" &
                               $" AND a.{other1.NameSql}.STIntersection(b.{other2.NameSql}).STArea() > (b.{other2.NameSql}.STArea() * 0.5)" &
-                              $" {orderbySql}"
+                              If(where.IsNotEmpty(True), $" AND {where}", "") & $" {orderbySql}"
 
                     Case LinkVerbindung.Ohne
                         ' No link: the source table is filtered by where alone.
