@@ -396,23 +396,23 @@ Namespace Gis.Oracle
                         sqlStmt = $"SELECT a.* FROM {nachTabO.NameSql} a, {srcTabO.NameSql} b " &
                                   $"WHERE ST_INTERSECTS(a.{nachTabKeyColO.NameSql}, b.{vonTabKeyColO.NameSql}) = 'TRUE' " &
                                   $"AND SDO_GEOM.SDO_AREA(SDO_GEOM.SDO_INTERSECTION(a.{nachTabKeyColO.NameSql}, b.{vonTabKeyColO.NameSql}, 0.005), 0.005) > 0.05 " &
-                                  $"{orderByStmt}"
+                                  If(where.IsNotEmpty(True), $" AND {where} ", "") & $"{orderByStmt}"
                     Case LinkVerbindung.ENTHALTENIN
                         sqlStmt = $"SELECT a.* FROM {nachTabO.NameSql} a, {srcTabO.NameSql} b " &
                                   $"WHERE ST_INTERSECTS(a.{nachTabKeyColO.NameSql}, b.{vonTabKeyColO.NameSql}) = 'TRUE' " &
-                                  $"{orderByStmt}"
+                                  If(where.IsNotEmpty(True), $" AND {where} ", "") & $"{orderByStmt}"
                     Case LinkVerbindung.ENTHALTENIN_PROZENTUALSETZTEN
                         sqlStmt = $"SELECT a.* FROM {nachTabO.NameSql} a, {srcTabO.NameSql} b " &
                                   $"WHERE ST_INTERSECTS(a.{nachTabKeyColO.NameSql}, b.{vonTabKeyColO.NameSql}) = 'TRUE' " &
                                   $"AND SDO_GEOM.SDO_AREA(SDO_GEOM.SDO_INTERSECTION(a.{nachTabKeyColO.NameSql}, b.{vonTabKeyColO.NameSql}, 0.005), 0.005) > " &
                                   $"(SDO_GEOM.SDO_AREA(a.{nachTabKeyColO.NameSql}, 0.005) * 0.5) " &
-                                  $"{orderByStmt}"
+                                  If(where.IsNotEmpty(True), $" AND {where} ", "") & $"{orderByStmt}"
                     Case LinkVerbindung.ENTHALTENIN_PROZENTUALENTHALTENSEIN
                         sqlStmt = $"SELECT a.* FROM {nachTabO.NameSql} a, {srcTabO.NameSql} b " &
                                    $"WHERE ST_INTERSECTS(a.{nachTabKeyColO.NameSql}, b.{vonTabKeyColO.NameSql}) = 'TRUE' " &
                                    $"AND SDO_GEOM.SDO_AREA(SDO_GEOM.SDO_INTERSECTION(a.{nachTabKeyColO.NameSql}, b.{vonTabKeyColO.NameSql}, 0.005), 0.005) > " &
                                    $"(SDO_GEOM.SDO_AREA(b.{vonTabKeyColO.NameSql}, 0.005) * 0.5) " &
-                                   $"{orderByStmt}"
+                                   If(where.IsNotEmpty(True), $" AND {where} ", "") & $"{orderByStmt}"
                     Case LinkVerbindung.Gleich
                         sqlStmt = $"SELECT * FROM {srcTabO.NameSql} {If(where.IsNotEmpty(True), $" WHERE {where}", "")} {orderByStmt}"
                     Case Else
