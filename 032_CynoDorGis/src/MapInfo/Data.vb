@@ -192,7 +192,12 @@ Partial Public Class Data
             ' it, then reopen it with the requested Hide and ReadOnly options.
             Table(tableName).Close()
             Execute($"Create Table {tableName} ({createCols.Join(", ")}) File {HandleQuotes(tabPath)}")
-            Table(tableName).SaveDataTable(dt)
+            Dim dtRows As DataTable = dt.Clone()
+            For Each dr As DataRow In dt.Rows
+                If dr.RowState <> DataRowState.Deleted Then dtRows.Rows.Add(dr.ItemArray)
+            Next
+            Table(tableName).SaveDataTable(dtRows)
+            dt.AcceptChanges()
             Table(tableName).Close()
 
             'Tabelle wieder öffnen
@@ -2436,7 +2441,7 @@ Partial Public Class Data
             End Function
 
             Public Overrides Function ExecuteScalarAggregateDouble(funktion As ITable.IColumn.AggregateFunction) As Double
-                Return Double.Parse(ExecuteScalarAggregateString(funktion))
+                Return Double.Parse(ExecuteScalarAggregateString(funktion), Globals.CultureInfoEn)
             End Function
 
             ''' <summary>
