@@ -606,6 +606,7 @@ Partial Public Class Data : Inherits BaseDataGis
 			For rwInd As Integer = 1 To dt.Rows.Count
 				dt.Rows(rwInd - 1).Item(DbDataGis.KeyColName) = rwInd
 			Next
+			startIndex = dt.Rows.Count
 
 			' ReadOnly and AutoIncrement are set only after the numbering loop, because a
 			' read-only column would reject those assignments.
