@@ -145,10 +145,10 @@ Public Class NetworkHelper
             ' Nothing as server name queries the local computer. -1 asks for all data in one
             ' buffer, so no resume loop is used. Any non-zero status leaves the list empty.
             If NetServerEnum(Nothing, 101, pBuf, -1, entriesread, totalentries, entryType, domain, resume_handle) = NO_ERROR Then
-                For i As Integer = 0 To totalentries - 1
+                For i As Integer = 0 To entriesread - 1
                     ' Entry i starts at pBuf + i * structSize; if SizeOf gives 24, entry 2
                     ' starts at byte 48.
-                    Dim item = CType(System.Runtime.InteropServices.Marshal.PtrToStructure(New IntPtr(CInt(pBuf) + i * structSize), GetType(_SERVER_INFO_101)), _SERVER_INFO_101)
+                    Dim item = CType(System.Runtime.InteropServices.Marshal.PtrToStructure(New IntPtr(pBuf.ToInt64() + i * structSize), GetType(_SERVER_INFO_101)), _SERVER_INFO_101)
                     entries.Add(New NetworkEntryInfo(item))
                 Next
             End If
@@ -194,7 +194,7 @@ Public Class NetworkHelper
                 Dim offset As Integer = System.Runtime.InteropServices.Marshal.SizeOf(t)
                 Dim i As Integer = 0
                 ' Entries are read by advancing this address by one structure size per entry.
-                Dim itemOffset As Integer = pBuf.ToInt32
+                Dim itemOffset As Long = pBuf.ToInt64
 
                 While i < entries_read
                     Dim item As New IntPtr(itemOffset)
