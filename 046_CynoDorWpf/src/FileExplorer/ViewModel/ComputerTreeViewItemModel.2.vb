@@ -68,8 +68,14 @@ Namespace FileExplorer.ViewModel
                 ' not change the displayed name. Example: label "Daten" on "D:\" gives "Daten
                 ' (D:\)".
                 If (_name Is Nothing) Then
-                    If (DriveInfo.VolumeLabel IsNot Nothing) Then
-                        _name = String.Format("{0} ({1})", DriveInfo.VolumeLabel, DriveInfo.Name)
+                    Dim label As String = Nothing
+                    Try
+                        label = DriveInfo.VolumeLabel
+                    Catch ex As IOException
+                        label = Nothing
+                    End Try
+                    If (label IsNot Nothing) Then
+                        _name = String.Format("{0} ({1})", label, DriveInfo.Name)
                     Else
                         _name = DriveInfo.Name
                     End If
@@ -194,11 +200,10 @@ Namespace FileExplorer.ViewModel
                 ' computer "SRV01" and share "Daten" give "\\SRV01\Daten".
                 For Each item In NetworkHelper.GetComputerSharesFromNetwork(Me._computername).Values.OrderBy(Function(d) d.Name)
                     Dim combine As String = Path.Combine("\\" + Me._computername, item.Name)
-                    ' Share nodes are always editable, whatever IsEditable is on this computer
-                    ' node.
+                    ' Share nodes take IsEditable from this computer node.
                     Dim parentTo As New DirectoryInfo(combine)
                     ' Menge an Subdirectorys nachladen.
-                    Children.Add(New DirectoryTreeViewItemModel(parentTo, Me) With {.DoLoadFiles = DoLoadFiles, .IsEditable = True, .FileFilter = FileFilter})
+                    Children.Add(New DirectoryTreeViewItemModel(parentTo, Me) With {.DoLoadFiles = DoLoadFiles, .IsEditable = IsEditable, .FileFilter = FileFilter})
                 Next
             Catch ex As Exception
                 ' A failed share lookup is shown as an error node instead of being rethrown.
