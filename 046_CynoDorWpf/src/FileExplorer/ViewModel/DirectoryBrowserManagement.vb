@@ -107,9 +107,9 @@ Namespace FileExplorer.ViewModel
             Dim computerTree As ComputerTreeViewItemModel = Me.DirectoryData.Where(Function(d) TypeOf d Is ComputerTreeViewItemModel).Select(Function(d) DirectCast(d, ComputerTreeViewItemModel)).First()
             ' Drives are matched by root name, e.g. "C:\" for both DirectoryInfo.Root and
             ' DriveInfo.Name. Exactly one match is required.
-            If (computerTree.Children.Where(Function(d) TypeOf d Is DriveTreeViewItemModel AndAlso DirectCast(d, DriveTreeViewItemModel).DriveInfo.Name = drive.Name).Count() = 1) Then
+            If (computerTree.Children.Where(Function(d) TypeOf d Is DriveTreeViewItemModel AndAlso String.Equals(DirectCast(d, DriveTreeViewItemModel).DriveInfo.Name, drive.Name, StringComparison.OrdinalIgnoreCase)).Count() = 1) Then
                 ' Laufwerk gefunden.
-                Dim driveTreeItem As FileExplorerTreeViewItemModelBase = DirectCast(computerTree.Children.Where(Function(d) TypeOf d Is DriveTreeViewItemModel AndAlso DirectCast(d, DriveTreeViewItemModel).DriveInfo.Name = drive.Name).Select(Function(d) d).First(), FileExplorerTreeViewItemModelBase)
+                Dim driveTreeItem As FileExplorerTreeViewItemModelBase = DirectCast(computerTree.Children.Where(Function(d) TypeOf d Is DriveTreeViewItemModel AndAlso String.Equals(DirectCast(d, DriveTreeViewItemModel).DriveInfo.Name, drive.Name, StringComparison.OrdinalIgnoreCase)).Select(Function(d) d).First(), FileExplorerTreeViewItemModelBase)
                 ' The descent below reads Children right after expanding, so it relies on
                 ' IsExpanded loading the children at once.
                 driveTreeItem.IsSelected = True
@@ -134,11 +134,11 @@ Namespace FileExplorer.ViewModel
         ''' </summary>
         Private Sub SelectDirectory(ByVal di As IO.DirectoryInfo, ByVal tvItem As FileExplorerTreeViewItemModelBase)
             tvItem.IsExpanded = True
-            If (tvItem.Children.Where(Function(d) TypeOf d Is DirectoryTreeViewItemModel AndAlso DirectCast(d, DirectoryTreeViewItemModel).Directory.FullName = di.FullName).Count() = 1) Then
+            If (tvItem.Children.Where(Function(d) TypeOf d Is DirectoryTreeViewItemModel AndAlso String.Equals(DirectCast(d, DirectoryTreeViewItemModel).Directory.FullName, di.FullName, StringComparison.OrdinalIgnoreCase)).Count() = 1) Then
                 ' Das richtige Verzeichnis gefunden => Selektieren.
-                tvItem.Children.Where(Function(d) TypeOf d Is DirectoryTreeViewItemModel AndAlso DirectCast(d, DirectoryTreeViewItemModel).Directory.FullName = di.FullName).Select(Function(d) d).First().IsSelected = True
-            ElseIf (tvItem.Children.Where(Function(d) TypeOf d Is DirectoryTreeViewItemModel AndAlso di.FullName.StartsWith(DirectCast(d, DirectoryTreeViewItemModel).Directory.FullName)).Count() = 1) Then
-                Dim subTreeItem As FileExplorerTreeViewItemModelBase = DirectCast(tvItem.Children.Where(Function(d) TypeOf d Is DirectoryTreeViewItemModel AndAlso di.FullName.StartsWith(DirectCast(d, DirectoryTreeViewItemModel).Directory.FullName)).Select(Function(d) d).First(), FileExplorerTreeViewItemModelBase)
+                tvItem.Children.Where(Function(d) TypeOf d Is DirectoryTreeViewItemModel AndAlso String.Equals(DirectCast(d, DirectoryTreeViewItemModel).Directory.FullName, di.FullName, StringComparison.OrdinalIgnoreCase)).Select(Function(d) d).First().IsSelected = True
+            ElseIf (tvItem.Children.Where(Function(d) TypeOf d Is DirectoryTreeViewItemModel AndAlso di.FullName.StartsWith(DirectCast(d, DirectoryTreeViewItemModel).Directory.FullName & IO.Path.DirectorySeparatorChar, StringComparison.OrdinalIgnoreCase)).Count() = 1) Then
+                Dim subTreeItem As FileExplorerTreeViewItemModelBase = DirectCast(tvItem.Children.Where(Function(d) TypeOf d Is DirectoryTreeViewItemModel AndAlso di.FullName.StartsWith(DirectCast(d, DirectoryTreeViewItemModel).Directory.FullName & IO.Path.DirectorySeparatorChar, StringComparison.OrdinalIgnoreCase)).Select(Function(d) d).First(), FileExplorerTreeViewItemModelBase)
 
                 SelectDirectory(di, subTreeItem)
             End If
