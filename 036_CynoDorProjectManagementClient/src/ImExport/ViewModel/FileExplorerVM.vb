@@ -124,12 +124,12 @@ Public Class FileExplorerVM
         Dim computerTvItem = ExplorerItems.Where(
         Function(d) TypeOf d Is ComputerTreeViewItemModel).Select(Function(d) CType(d, ComputerTreeViewItemModel)).First()
         'select root
-        cnt = computerTvItem.Children.Where(Function(d) TypeOf d Is DriveTreeViewItemModel AndAlso CType(d, DriveTreeViewItemModel).DriveInfo.Name = rootDrive.Name).Count()
+        cnt = computerTvItem.Children.Where(Function(d) TypeOf d Is DriveTreeViewItemModel AndAlso CType(d, DriveTreeViewItemModel).DriveInfo.Name.IsEqual(rootDrive.Name, True)).Count()
         ' Drives are matched by root name, e.g. "D:\Work" has root "D:\". Any path without a
         ' matching drive is treated as a network path.
         If cnt = 1 Then
             Dim driveTvItem = CType(computerTvItem.Children.Where(
-            Function(d) TypeOf d Is DriveTreeViewItemModel AndAlso CType(d, DriveTreeViewItemModel).DriveInfo.Name = rootDrive.Name).Select(
+            Function(d) TypeOf d Is DriveTreeViewItemModel AndAlso CType(d, DriveTreeViewItemModel).DriveInfo.Name.IsEqual(rootDrive.Name, True)).Select(
                 Function(d) d).First(), FileExplorerTreeViewItemModelBase)
             driveTvItem.IsSelected = True
             driveTvItem.IsExpanded = True
@@ -184,19 +184,19 @@ Public Class FileExplorerVM
         tvItem.IsExpanded = True
 
         'select Folder
-        cnt = tvItem.Children.Where(Function(d) TypeOf d Is DirectoryTreeViewItemModel AndAlso CType(d, DirectoryTreeViewItemModel).Directory.FullName = di.FullName).Count()
+        cnt = tvItem.Children.Where(Function(d) TypeOf d Is DirectoryTreeViewItemModel AndAlso CType(d, DirectoryTreeViewItemModel).Directory.FullName.IsEqual(di.FullName, True)).Count()
         If cnt = 1 Then
             Dim folderTvItem = tvItem.Children.Where(
-                                      Function(d) TypeOf d Is DirectoryTreeViewItemModel AndAlso CType(d, DirectoryTreeViewItemModel).Directory.FullName = di.FullName).Select(Function(d) d).First()
+                                      Function(d) TypeOf d Is DirectoryTreeViewItemModel AndAlso CType(d, DirectoryTreeViewItemModel).Directory.FullName.IsEqual(di.FullName, True)).Select(Function(d) d).First()
             folderTvItem.IsSelected = True
 
             Exit Sub
         End If
 
         'select highest level
-        cnt = tvItem.Children.Where(Function(d) TypeOf d Is DirectoryTreeViewItemModel AndAlso di.FullName.StartsWithIC(CType(d, DirectoryTreeViewItemModel).Directory.FullName)).Count()
+        cnt = tvItem.Children.Where(Function(d) TypeOf d Is DirectoryTreeViewItemModel AndAlso di.FullName.StartsWithIC(CType(d, DirectoryTreeViewItemModel).Directory.FullName & Path.DirectorySeparatorChar)).Count()
         If cnt = 1 Then
-            Dim lowerTvItem = CType(tvItem.Children.Where((Function(d) TypeOf d Is DirectoryTreeViewItemModel AndAlso di.FullName.StartsWithIC(CType(d, DirectoryTreeViewItemModel).Directory.FullName))).Select(Function(d) d).First(),
+            Dim lowerTvItem = CType(tvItem.Children.Where((Function(d) TypeOf d Is DirectoryTreeViewItemModel AndAlso di.FullName.StartsWithIC(CType(d, DirectoryTreeViewItemModel).Directory.FullName & Path.DirectorySeparatorChar))).Select(Function(d) d).First(),
                                     FileExplorerTreeViewItemModelBase)
 
             SelectDirectory(di, lowerTvItem)
