@@ -112,7 +112,7 @@ Namespace Controls
 		Private Function ToString(value As GridLengthCollection, culture As Globalization.CultureInfo) As String
 			Dim conv = New GridLengthConverter()
 
-			Return String.Join(",", value.Select(Function(v) conv.ConvertToString(v)).ToArray())
+			Return String.Join(",", value.Select(Function(v) conv.ConvertToInvariantString(v)).ToArray())
 		End Function
 
 		Private Function ParseString(s As String, culture As Globalization.CultureInfo) As GridLengthCollection
@@ -120,7 +120,7 @@ Namespace Controls
 
 			' Each part is trimmed before conversion, so "50, *" yields a 50-pixel length and a
 			' one-star length.
-			Dim lengths = s.Split(","c).[Select](Function(p) DirectCast(conv.ConvertFromString(p.Trim()), GridLength))
+			Dim lengths = s.Split(","c).[Select](Function(p) DirectCast(conv.ConvertFromInvariantString(p.Trim()), GridLength))
 
 			Return New GridLengthCollection(lengths.ToArray())
 		End Function
