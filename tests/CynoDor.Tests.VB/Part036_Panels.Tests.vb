@@ -105,4 +105,21 @@ Public Class Part036_PanelsTests
     Assert.Contains("Die zu importierende Gruppe konnt nicht ermittelt werden.", reader.Messages)
   End Sub
 
+  ''' <summary>
+  ''' A package whose root XML is no export tree: the importer says so instead of going on silently.
+  ''' </summary>
+  <Fact>
+  Public Sub GroupPackage_RootXmlNotAnExport_IsReported()
+    Dim xmlFile = Path.Combine(_dir, "Leitungen.xml")
+    File.WriteAllText(xmlFile, "<Fremd />")
+    Dim files As New Zip.Entry4ZipCollection
+    files.AddFile(xmlFile, "")
+    Dim zipFile = Path.Combine(_dir, "Leitungen.geozip")
+    Zip.Create(files, zipFile, Nothing, True)
+
+    Dim reader As New Importer(zipFile, Nothing)
+    Assert.Null(reader.PreliminaryGroupInfo.Name)
+    Assert.Contains("Die Exportdatei konnte nicht gelesen werden.", reader.Messages)
+  End Sub
+
 End Class
