@@ -131,7 +131,7 @@ Partial Friend Class KarteiHeader
                     cmbHeader.Tag = True
                     InitHeaderData(HeaderLoaderDaten)
 
-                    cmbHeader.ActiveRow = cmbHeader.Rows(activeRowIndex)
+                    cmbHeader.ActiveRow = cmbHeader.Rows.GetRowWithListIndex(activeRowIndex)
                 End If
             End If
         Catch ex As Exception
