@@ -112,8 +112,8 @@ Friend Class EditBox
         _maskEditor.Appearance.BackColor = bgColor
         _maskEditor.DisplayMode = Infragistics.Win.UltraWinMaskedEdit.MaskMode.IncludeLiterals
         _maskEditor.AutoSize = False
-        ' Enter/Leave handlers are attached only here at creation; SetIsReadOnly changes ReadOnly
-        ' but does not add or remove handlers.
+        ' Enter/Leave handlers are attached only while the field is editable; SetIsReadOnly adds or
+        ' removes them later.
         If Not _maskEditor.ReadOnly Then
             AddHandler _maskEditor.Enter, AddressOf MaskEditorEnter
             AddHandler _maskEditor.Leave, AddressOf MaskEditorLeave
@@ -369,14 +369,28 @@ Friend Class EditBox
         If _maskEditor.IsNotNull Then
             _maskEditor.ReadOnly = value
             _maskEditor.Appearance.BackColor = bgColor
+            RemoveHandler _maskEditor.Enter, AddressOf MaskEditorEnter
+            RemoveHandler _maskEditor.Leave, AddressOf MaskEditorLeave
+            If Not value Then
+                AddHandler _maskEditor.Enter, AddressOf MaskEditorEnter
+                AddHandler _maskEditor.Leave, AddressOf MaskEditorLeave
+            End If
         End If
         If _dateEditor.IsNotNull Then
             _dateEditor.ReadOnly = value
             _dateEditor.BackColor = bgColor
+            RemoveHandler _dateEditor.Leave, AddressOf ControlLeave
+            If Not value Then
+                AddHandler _dateEditor.Leave, AddressOf ControlLeave
+            End If
         End If
         If _textEditor.IsNotNull Then
             _textEditor.ReadOnly = value
             _textEditor.BackColor = bgColor
+            RemoveHandler _textEditor.Leave, AddressOf ControlLeave
+            If Not value Then
+                AddHandler _textEditor.Leave, AddressOf ControlLeave
+            End If
         End If
     End Sub
 
