@@ -218,6 +218,26 @@ Public Class Part025_Developer
     End Sub
 
     <Fact>
+    Public Sub Card_ADropListWhoseListIsEmptyOpensEmpty()
+        Dim path = MakeGcx()
+        Try
+            ' The DropList's list 9 has no entries, and the record holds no Material.
+            File.WriteAllText(path, File.ReadAllText(path).Replace("LISTID=1;", "LISTID=9;"))
+            Dim gis = MapInfoWithSelectedSchacht()
+            Global.MapInfo.Application.EvalValues("tmpGT.col1 & ""@³"" & tmpGT.col2 & ""@³"" & tmpGT.col3 & ""@³"" & tmpGT.col4") = "1@³S1@³T@³"
+            Dim bl As New KarteiBL(True)
+            Assert.Equal(1, bl.Init(New Gcf(path), gis, 0))
+            Using dlg As New CynoDor.Developer.Win.Dialogs.KarteiDlg(bl)
+                dlg.InitDlg()
+                Dim combo = Part025_DeveloperCard.AllControls(dlg).OfType(Of Global.Infragistics.Win.UltraWinEditors.UltraComboEditor)().Single()
+                Assert.Equal((0, -1), (combo.Items.Count, combo.SelectedIndex))
+            End Using
+        Finally
+            File.Delete(path)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub Card_WithALinkedRecordsBox_OpensAndListsTheLinkedRecord()
         Dim path = MakeGcx(linkedRecordsBox:=True)
         Try
