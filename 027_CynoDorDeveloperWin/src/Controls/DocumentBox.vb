@@ -13,12 +13,12 @@ Partial Class DocumentBox
 
   Private _dataTable As DataTable
   ''' <summary>
-  ''' These three are Shared, so the grid values seen by the first SetReadOnly call of any
-  ''' DocumentBox are the ones restored for every later instance in the process.
+  ''' These three are held per DocumentBox, so the grid values seen by its first SetReadOnly
+  ''' call are the ones this instance restores.
   ''' </summary>
-  Private Shared _allowDelete As Boolean?
-  Private Shared _allowEdit As Boolean?
-  Private Shared _allowNew As Boolean?
+  Private _allowDelete As Boolean?
+  Private _allowEdit As Boolean?
+  Private _allowNew As Boolean?
 
 #End Region
 
