@@ -15,6 +15,7 @@ Partial Friend Class DropTable
     Private _listComplete As Boolean = False ' --> OptimizeCharacter: ComboBox
                                              ' wird nicht im InitializeList aufgebaut, sondern erst beim Klick auf das Steuerelement (siehe DropTableEnter)
     Private _initializingComboboxList As Boolean = False
+    Private _reloadingAfterError As Boolean = False
 
     Private _oldIndex As Integer
 
@@ -240,6 +241,7 @@ Partial Friend Class DropTable
                     ' Failures reported through errMsg are shown as info and do not stop
                     ' auto-apply.
                     Me.KarteiBL.SetTableDataValue(CtlInfo, caveRow, errMsg)
+                    _oldIndex = activeIndex
                     If errMsg IsNot Nothing AndAlso errMsg <> "" Then CynoDor.Win.Dialogs.MessageBox.ShowInfo(errMsg)
                     If _autoApply Then Me.KarteiBL.ApplyData()
                 End If
@@ -247,8 +249,17 @@ Partial Friend Class DropTable
         Catch ex As Exception
             ApplicationInfoDev.GetInfo.Message.Show(ex)
             ' After an error the control reloads the stored value, so it shows what was persisted
-            ' rather than the rejected selection.
-            InitializeData()
+            ' rather than the rejected selection. A reload that fails again is shown, not repeated.
+            If Not _reloadingAfterError Then
+                _reloadingAfterError = True
+                Try
+                    InitializeData()
+                Catch exReload As Exception
+                    ApplicationInfoDev.GetInfo.Message.Show(exReload)
+                Finally
+                    _reloadingAfterError = False
+                End Try
+            End If
         End Try
     End Sub
 
