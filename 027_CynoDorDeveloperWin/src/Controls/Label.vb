@@ -84,6 +84,7 @@ Friend Class Label
             rme.InputMask = inputMask.InputMask
             rme.Value = value
             Lbl1.Text = CType(rme.Value, String)
+            rme.Dispose()
         End If
 
         ' This must run after the text is set, because the width depends on it.
