@@ -44,11 +44,11 @@ Partial Friend Class DialogBox
       ' Dieser Aufruf ist für den Windows Form-Designer erforderlich.
             InitializeComponent()
 
-            InitGrid()
-
-            ' False is the fallback passed to the conversion. InitGrid has already run at this
-            ' point.
+            ' False is the fallback passed to the conversion. It is read before InitGrid, which
+            ' passes it to the grid layout.
             _selectOnRowChange = ctlInfo.GetFunktionItemValue(IGcfControlInfo.ItemNameEnum.ListBoxSelectOnRowChange).ConvertTo(Of Boolean)(False)
+
+            InitGrid()
         Catch ex As Exception
             Throw New Fehler.DeveloperException(Me.CtlInfo, ex)
         End Try
