@@ -41,9 +41,9 @@ Friend Class DialogButton
     Private Sub ButtonClick(ByVal sender As Object, ByVal e As EventArgs) Handles Me.ButtonClicked
         Dim kaBL As KarteiBL = Nothing
         Dim dlg As Dialogs.KarteiDlg = Nothing
+        Dim error1 As String = ""
         Try
             ' Datenausweis aufrufen
-            Dim error1 As String = ""
             kaBL = BL.DialogButtonHandler(CtlInfo, error1)
             ' Nothing means no record form could be opened. A generic message is shown instead of
             ' error1.
@@ -54,11 +54,8 @@ Friend Class DialogButton
 
             dlg = New Dialogs.KarteiDlg(kaBL)
             dlg.InitDlg()
-            ' ShowDialog blocks, so CleanSelection runs only after the record form closes. An
-            ' exception skips it.
+            ' ShowDialog blocks; the selection is cleaned in the Finally, also after an exception.
             dlg.ShowDialog()
-            ' Pending selection aufr&auml;umen
-            BL.CleanSelection(error1)
         Catch ex As [Shared].[Error].InfoException
             ' Info and warning exceptions are shown as they are. Any other exception is wrapped
             ' with CtlInfo.
@@ -70,6 +67,10 @@ Friend Class DialogButton
         Finally
             ' The Finally disposes the dialog on every path, including the early return where dlg
             ' is still Nothing.
+            If kaBL IsNot Nothing Then
+                ' Pending selection aufr&auml;umen
+                BL.CleanSelection(error1)
+            End If
             kaBL = Nothing
             If dlg IsNot Nothing Then
                 dlg.Dispose()
