@@ -238,6 +238,32 @@ Public Class Part025_Developer
     End Sub
 
     <Fact>
+    Public Sub Card_AFieldMadeEditableLaterSavesWhatTheUserTypes()
+        Dim path = MakeGcx()
+        Try
+            Dim bl As New KarteiBL(True)
+            Assert.Equal(1, bl.Init(New Gcf(path), MapInfoWithSelectedSchacht(), 0))
+            Using dlg As New CynoDor.Developer.Win.Dialogs.KarteiDlg(bl)
+                dlg.InitDlg()
+                dlg.Show()
+                Application.DoEvents()
+                ' Bezeichnung is read-only by the .gcx (READONLY=0) until the card makes it editable.
+                Dim editors = Part025_DeveloperCard.AllControls(dlg).OfType(Of TextBoxBase)().ToList()
+                Dim field = editors.Single(Function(c) c.Text = "S1")
+                bl.SetControlReadOnlyByDbSpalte("Bezeichnung", False)
+                field.Focus()
+                Application.DoEvents()
+                field.Text = "S2"
+                editors.First(Function(c) c IsNot field).Focus()
+                Application.DoEvents()
+                Assert.Equal("S2", bl.GetControlValueByDBSpalte("Bezeichnung"))
+            End Using
+        Finally
+            File.Delete(path)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub Card_WithALinkedRecordsBox_OpensAndListsTheLinkedRecord()
         Dim path = MakeGcx(linkedRecordsBox:=True)
         Try
