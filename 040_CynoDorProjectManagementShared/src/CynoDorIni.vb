@@ -345,9 +345,8 @@ Public Class CynoDorIni
             Return _debugType
         End Get
         Set(value As DebugTypeEnum)
-            ' The setter leaves DebugTypeInit unchanged. If it runs before the first get, that get
-            ' reads back the value just written.
-            If _debugType <> value Then
+            ' Compares with the getter, so the ini value is read before the first set.
+            If DebugType <> value Then
                 _debugType = value
                 ' The enum is stored as its number, which matches the values the getter maps.
                 Ini.WriteInteger("Allgemein", "DebugType", value)
