@@ -108,9 +108,8 @@ namespace CynoDor.Project.Contracts.Config
             }
             set
             {
-                // The setter compares against the cache without initialising it, so before the
-                // first read, setting None does not write.
-                if (_debugType != value)
+                // Compares with the getter, so the ini value is read before the first set.
+                if (DebugType != value)
                 {
                     _debugType = value;
                     WriteInteger(UserSettingsSection.Allgemein, UserSettingsKey.DebugType, (int)value);
