@@ -56,7 +56,7 @@ namespace CynoDor.MapAndReport
       set
       {
         // The ini is written only when the value changes.
-        if (_debugType != value)
+        if (DebugType != value)
         {
           _debugType = value;
           Ini.WriteInteger("Allgemein", "DebugType", (int) value);
