@@ -103,8 +103,8 @@ Public Class ProgressBarWindowModel
             Levels.Remove(_currentLevel)
             ' The bar below becomes current again, so later increases go to it.
             If Levels.Count > 0 Then _currentLevel = Levels(Levels.Count - 1)
-            If _currentLevelIndex >= 0 Then _currentLevelIndex -= 1
         End If
+        If _currentLevelIndex >= 0 Then _currentLevelIndex -= 1
     End Sub
 
 #End Region
