@@ -68,14 +68,17 @@ Public Class StepWindowModel
     End Sub
 
     Private Sub StartingFixedStep(ByVal descriptions As List(Of String))
+        Dim firstNewIndex As Integer = Steps.Count
         For Each description As String In descriptions
             Dim stepModel As New ProgressStepModel(description)
             Steps.Add(stepModel)
         Next
-        ' If Steps is empty, no step is marked as working.
-        If Steps.Count > 0 Then
-            _currentIndex = 0
-            _currentStep = Steps(0)
+        ' The running step, if any, ends and the first new step starts. With no descriptions,
+        ' the current step is kept.
+        If Steps.Count > firstNewIndex Then
+            FinishCurrentStepSuccessfully(True)
+            _currentIndex = firstNewIndex
+            _currentStep = Steps(firstNewIndex)
             _currentStep.IsWorking = True
         End If
     End Sub
