@@ -105,7 +105,9 @@ Public Class UpdateInfoControlModel
 
     Private Sub Downloader_Completed(sender As Object, e As RunWorkerCompletedEventArgs)
         _runningDownloads -= 1
-        If e.Error IsNot Nothing Then Fehler.Message.Show(e.Error)
+        ' DoWorking catches a failed download into Result; e.Error stays Nothing.
+        Dim downloadError As Exception = TryCast(e.Result, Exception)
+        If downloadError IsNot Nothing Then Fehler.Message.Show(downloadError)
         If _runningDownloads = 0 Then
             RaiseEvent DoUnlockClosingForm()
             SetStatusText("Download abgeschlossen.", StatusTextTypeEnum.Success)
