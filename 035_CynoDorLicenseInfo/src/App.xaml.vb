@@ -16,7 +16,13 @@ Public Class Application
 
         For Each CheckProcess In runningProcesses
             If CheckProcess.Id <> currentProcess.Id Then
-                If CheckProcess.MainModule.FileName = currentProcess.MainModule.FileName Then
+                Dim sameFile As Boolean = False
+                Try
+                    sameFile = CheckProcess.MainModule.FileName = currentProcess.MainModule.FileName
+                Catch ex As Exception
+                    Fehler.Protocol.Write(ex)
+                End Try
+                If sameFile Then
                     SetForegroundWindow(CheckProcess.MainWindowHandle)
                     ' The earlier copy's window is brought forward, and this new instance then
                     ' closes.
