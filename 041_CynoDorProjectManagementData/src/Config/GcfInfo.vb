@@ -965,8 +965,11 @@ Public Class GcfStyleInfo
         If GetBooleanValue("FontUnderline") Then
             fontStyle += Drawing.FontStyle.Underline
         End If
-        font = New Drawing.Font(fontFamily, fontSize, CType(fontStyle, Drawing.FontStyle), Drawing.GraphicsUnit.Point)
-        Return font
+        Try
+            Return New Drawing.Font(fontFamily, fontSize, CType(fontStyle, Drawing.FontStyle), Drawing.GraphicsUnit.Point)
+        Finally
+            font.Dispose()
+        End Try
     End Function
 
     ''' <summary>
