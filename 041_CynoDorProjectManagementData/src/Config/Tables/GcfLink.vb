@@ -288,7 +288,7 @@ Namespace Config.Tables
 
 				' Rows whose key on the tblName side is not keyCol leave fromTab as Nothing and
 				' add nothing.
-				If (linkDV(i).Row(ColTab1).ToString() = tblName) Then
+				If StringExtensions.IsEqual(linkDV(i).Row(ColTab1).ToString(), tblName, True) Then
 					' dann muss Link2 als key auftauchen in tblName
 					If StringExtensions.IsEqual((linkDV(i).Row(ColLink1).ToString().Trim()), keyCol.Trim(), True) Then
 						fromTab = linkDV(i).Row(ColTab2).ToString()
