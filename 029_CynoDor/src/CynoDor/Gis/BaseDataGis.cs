@@ -677,11 +677,11 @@ namespace CynoDor.Gis
 				if (StringExtensions.IsEmpty(s)) {
 					result = "";
 				} else {
-					// The text "_" + sessionId is removed ignoring case, and only when the name
+					// The trailing "_" + sessionId is removed ignoring case, and only when the name
 					// ends with the session id. For example "road_A1" with session "A1" gives
 					// "road". A name ending with the id but with no underscore before it stays
 					// unchanged.
-					result = (s.EndsWithIC(sessionId) ? s.ReplaceWith("_" + sessionId, "", System.Text.RegularExpressions.RegexOptions.IgnoreCase) : s);
+					result = (s.EndsWithIC(sessionId) ? System.Text.RegularExpressions.Regex.Replace(s, "_" + System.Text.RegularExpressions.Regex.Escape(sessionId) + "$", "", System.Text.RegularExpressions.RegexOptions.IgnoreCase) : s);
 				}
 				return result;
 			}
