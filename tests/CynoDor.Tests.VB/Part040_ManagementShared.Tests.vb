@@ -76,9 +76,13 @@ Public Class Part040_ManagementSharedTests
         settings.ClipExportDestinationPath = "C:\Clip"
         settings.Sprache = "English"
         settings.AutoStart = True
+        settings.DebugType = CynoDorIni.DebugTypeEnum.File
         Dim reread As New CynoDorIni(New IniFile(settings.Ini.FileName))
         Assert.Equal({"C:\CynoDor", "C:\Reports", "C:\Clip", "English"}, {reread.CynoDorDir, reread.ReportPfad, reread.ClipExportDestinationPath, reread.Sprache})
         Assert.True(reread.AutoStart)
+        ' Set before its first read: None replaces the stored File.
+        reread.DebugType = CynoDorIni.DebugTypeEnum.None
+        Assert.Equal(CynoDorIni.DebugTypeEnum.None, New CynoDorIni(New IniFile(settings.Ini.FileName)).DebugType)
     End Sub
 
     <Fact>
