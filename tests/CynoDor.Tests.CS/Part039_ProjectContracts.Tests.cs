@@ -187,6 +187,9 @@ namespace CynoDor.Tests
             Assert.Equal(new Version(17, 1), again.GetMiVersion(1700));
             Assert.Equal(new Version(16, 0), again.GetMiVersion(1600));
             Assert.Contains("LastUser=meier", File.ReadAllLines(file));
+            // Set before its first read: None replaces the stored File.
+            new UserSettings(file).DebugType = DebugType.None;
+            Assert.Equal(DebugType.None, new UserSettings(file).DebugType);
         }
 
         [Fact]
