@@ -171,6 +171,8 @@ Public Class Part041_ManagementDataTests
     Dim forward = links.GetLinkInfos("Strasse", "Haus")(0)
     Assert.Equal(ILink.LinkVerbindung.Einzellink, forward.Verbindung)
     Assert.Equal("STR_ID", forward.NachTabKey)
+    ' The table name matches in any case, as the link filter does.
+    Assert.Equal("Haus", Assert.Single(links.GetLinkedTables("strasse", "ID")))
     ' read backwards, the sides swap and a single link becomes a list
     Dim back = links.GetLinkInfos("Haus", "Strasse")(0)
     Assert.Equal(ILink.LinkVerbindung.List, back.Verbindung)
