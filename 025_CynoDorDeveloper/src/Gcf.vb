@@ -85,9 +85,9 @@ Public Class Gcf
                     'Neue Geffunden, also neuen Kopf zusammenstellen
                     InitNewGcf()
                 End If
-                ' Only .gcx files are read here. For a path with another extension _dataSet stays
-                ' Nothing.
-                If PathExtension = EXT_GCX Then   'Version 3
+                ' Only .gcx files are read here, not the one InitNewGcf just wrote (its default styles
+                ' stay). For a path with another extension _dataSet stays Nothing.
+                If _dataSet Is Nothing AndAlso PathExtension = EXT_GCX Then   'Version 3
                     _dataSet = New DataSet
                     Dim asm As Assembly = Assembly.GetAssembly(CynoDor.Project.Management.[Shared].Globals.AppInfo.GetType)
                     ' Loading the embedded schema before ReadXml gives the columns their schema
@@ -284,7 +284,7 @@ Public Class Gcf
         'Key sites should use Condition when the selection is used to display the correct dialog
         Dim gisData As IGisData = Globals.Info.DataGis
         ' Uses the named table when it is open, otherwise the current selection.
-        Dim dt As DataTable = If(gisData.Table(subSelectionName).Open AndAlso subSelectionName IsNot Nothing, gisData.Table(subSelectionName).GetDataTable, gisData.Selection.Data)
+        Dim dt As DataTable = If(subSelectionName IsNot Nothing AndAlso gisData.Table(subSelectionName).Open, gisData.Table(subSelectionName).GetDataTable, gisData.Selection.Data)
         Dim idList As New List(Of Long)
         Dim feturecount As Integer = dt.Rows.Count
         Dim conditionList As New List(Of String)

@@ -180,8 +180,8 @@ Partial Public Class KarteiBL
 
                                If lDv.Count > 0 Then
                                    Dim l = Gcf.GetControlInfos(pDlgInfo.Id, ci.Id)
+                                   value = ""
                                    If l IsNot Nothing Then
-                                       value = ""
                                        For Each c As IGcfControlInfo In l
                                            If c.Typ = "LinkLabel" Then
                                                Dim p = c.DbSpalte
@@ -199,7 +199,7 @@ Partial Public Class KarteiBL
                                                value = value & "; " & p
                                            End If
                                        Next
-                                       value = value.Remove(0, 2) 'enfernt das erste "; "
+                                       If value <> "" Then value = value.Remove(0, 2) 'enfernt das erste "; "
                                    End If
 
                                    ' A non-string column cannot hold the text, so it goes into a

@@ -298,7 +298,7 @@ Partial Public Class KarteiBL
 		Dim retval As New ControlInputMask
 
 		' *** Format in Inputmask und Itemformat trennen: {0.00} 0.00
-		Dim re As New RegularExpressions.Regex("{[0-9]{1,2}.[0-9]}")
+		Dim re As New RegularExpressions.Regex("{[0-9]{1,2}\.[0-9]}")
 		If re.IsMatch(inputString) Then
 
 			' *** Item-Format trennen
@@ -451,6 +451,7 @@ Partial Public Class KarteiBL
 						If IsDBNull(kartei.Rows(0)(columnName)) Then
 							If newValue IsNot Nothing AndAlso newValue.ToString <> "" Then
 								changed = True
+								valueChanged = True
 							ElseIf newValue Is Nothing Then
 								saveValue = False
 							End If
@@ -458,7 +459,7 @@ Partial Public Class KarteiBL
 							If newValue IsNot Nothing AndAlso newValue Is DBNull.Value Then
 								changed = True
 							Else
-								If kartei.Rows(0)(columnName) IsNot newValue Then
+								If Not Object.Equals(kartei.Rows(0)(columnName), newValue) Then
 									changed = True
 									valueChanged = True
 								End If
@@ -511,12 +512,12 @@ Partial Public Class KarteiBL
 				End If
 				' Reassembles the memo text from all its columns, so the returned text reflects
 				' any truncation or conversion.
-				For Each col As String In columnNames
+				For Each col As String In columnNameList.Split(","c)
 					columnName = col
 					feldValue = feldValue & GetCurrentValue(columnName)
 				Next
 			Else
-				feldValue = GetCurrentValue(columnName)
+				feldValue = GetCurrentValue(columnNameList)
 			End If
 		End Try
 

@@ -48,7 +48,7 @@ Public Class Part025_Developer
     ''' A .gcx (the DataSet of 040's gcx.xsd) with one main dialog on table Schacht and its field controls; with
     ''' linkedRecordsBox a DialogBox lists the linked Haltung records (dialog 2, Schacht.ID = Haltung.SchachtID).
     ''' </summary>
-    Friend Shared Function MakeGcx(Optional autoStyleColumn As String = Nothing, Optional historyTable As String = Nothing, Optional linkedRecordsBox As Boolean = False) As String
+    Friend Shared Function MakeGcx(Optional autoStyleColumn As String = Nothing, Optional historyTable As String = Nothing, Optional linkedRecordsBox As Boolean = False, Optional bezeichnungFormat As String = Nothing) As String
         Dim ds As New DataSet
         ds.ReadXmlSchema(GetType(CynoDor.Project.Management.Shared.Globals).Assembly.GetManifestResourceStream("CynoDor.Project.Management.Shared.gcx.xsd"))
         ds.Tables("Application").Rows.Add(ds.Tables("Application").NewRow().ItemArray)
@@ -68,6 +68,7 @@ Public Class Part025_Developer
                   End Sub
         ctl(1, "EditBox", "ID", "")
         ctl(2, "EditBox", "Bezeichnung", "DEFAULTWERT=neu;READONLY=0")
+        If bezeichnungFormat IsNot Nothing Then ds.Tables("Control").Rows(1)("Format") = bezeichnungFormat
         ctl(3, "CheckBox", "Saniert", "")
         ctl(4, "DropList", "Material", "LISTID=1;WIDTH=100")
         If linkedRecordsBox Then
@@ -171,6 +172,98 @@ Public Class Part025_Developer
     End Sub
 
     <Fact>
+    Public Sub Card_AFormatWithADecimalCommaOpensTheCard()
+        Dim path = MakeGcx(bezeichnungFormat:="{10,2} m")
+        Try
+            Dim bl As New KarteiBL(True)
+            Assert.Equal(1, bl.Init(New Gcf(path), MapInfoWithSelectedSchacht(), 0))
+            Using dlg As New CynoDor.Developer.Win.Dialogs.KarteiDlg(bl)
+                dlg.InitDlg()
+                dlg.Show()
+                Application.DoEvents()
+                Assert.Contains(Part025_DeveloperCard.AllControls(dlg), Function(c) c.Text = "S1")
+                dlg.Close()
+            End Using
+        Finally
+            File.Delete(path)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub Card_ACaptionOnTopWiderThanItsFieldWidensTheControl()
+        Dim path = MakeGcx()
+        Try
+            ' Bezeichnung: caption on top, caption column 20, field 5 (SpaltenAbstand 10)
+            Dim ds As New DataSet
+            ds.ReadXmlSchema(GetType(CynoDor.Project.Management.Shared.Globals).Assembly.GetManifestResourceStream("CynoDor.Project.Management.Shared.gcx.xsd"))
+            ds.ReadXml(path)
+            With ds.Tables("Control").Select("DBSpalte = 'Bezeichnung'").Single()
+                .Item("Oben1") = True : .Item("Breite") = 5 : .Item("Breite1") = 20
+            End With
+            ds.WriteXml(path, XmlWriteMode.IgnoreSchema)
+            Dim bl As New KarteiBL(True)
+            Assert.Equal(1, bl.Init(New Gcf(path), MapInfoWithSelectedSchacht(), 0))
+            Using dlg As New CynoDor.Developer.Win.Dialogs.KarteiDlg(bl)
+                dlg.InitDlg()
+                dlg.Show()
+                Application.DoEvents()
+                Dim box = Part025_DeveloperCard.AllControls(dlg).OfType(Of CynoDor.Developer.Win.Controls.EditBox)().Single(Function(b) b.CtlInfo.DbSpalte = "Bezeichnung")
+                ' the caption's column, not only the field, sets the width: the caption is not cut off
+                Assert.True(box.Width >= 20 * box.SpaltenAbstand, $"{box.Width} < {20 * box.SpaltenAbstand}")
+                dlg.Close()
+            End Using
+        Finally
+            File.Delete(path)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub Card_ADropListWhoseListIsEmptyOpensEmpty()
+        Dim path = MakeGcx()
+        Try
+            ' The DropList's list 9 has no entries, and the record holds no Material.
+            File.WriteAllText(path, File.ReadAllText(path).Replace("LISTID=1;", "LISTID=9;"))
+            Dim gis = MapInfoWithSelectedSchacht()
+            Global.MapInfo.Application.EvalValues("tmpGT.col1 & ""@³"" & tmpGT.col2 & ""@³"" & tmpGT.col3 & ""@³"" & tmpGT.col4") = "1@³S1@³T@³"
+            Dim bl As New KarteiBL(True)
+            Assert.Equal(1, bl.Init(New Gcf(path), gis, 0))
+            Using dlg As New CynoDor.Developer.Win.Dialogs.KarteiDlg(bl)
+                dlg.InitDlg()
+                Dim combo = Part025_DeveloperCard.AllControls(dlg).OfType(Of Global.Infragistics.Win.UltraWinEditors.UltraComboEditor)().Single()
+                Assert.Equal((0, -1), (combo.Items.Count, combo.SelectedIndex))
+            End Using
+        Finally
+            File.Delete(path)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub Card_AFieldMadeEditableLaterSavesWhatTheUserTypes()
+        Dim path = MakeGcx()
+        Try
+            Dim bl As New KarteiBL(True)
+            Assert.Equal(1, bl.Init(New Gcf(path), MapInfoWithSelectedSchacht(), 0))
+            Using dlg As New CynoDor.Developer.Win.Dialogs.KarteiDlg(bl)
+                dlg.InitDlg()
+                dlg.Show()
+                Application.DoEvents()
+                ' Bezeichnung is read-only by the .gcx (READONLY=0) until the card makes it editable.
+                Dim editors = Part025_DeveloperCard.AllControls(dlg).OfType(Of TextBoxBase)().ToList()
+                Dim field = editors.Single(Function(c) c.Text = "S1")
+                bl.SetControlReadOnlyByDbSpalte("Bezeichnung", False)
+                field.Focus()
+                Application.DoEvents()
+                field.Text = "S2"
+                editors.First(Function(c) c IsNot field).Focus()
+                Application.DoEvents()
+                Assert.Equal("S2", bl.GetControlValueByDBSpalte("Bezeichnung"))
+            End Using
+        Finally
+            File.Delete(path)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub Card_WithALinkedRecordsBox_OpensAndListsTheLinkedRecord()
         Dim path = MakeGcx(linkedRecordsBox:=True)
         Try
@@ -196,10 +289,76 @@ Public Class Part025_Developer
                 Assert.Contains("Do: SELECT * FROM Haltung WHERE Haltung.SchachtID IN (SELECT ID FROM tmpKarteiAkt_0_1 GROUP BY ID)   INTO tmpKarteiCtl_0_1_5 NOSELECT", Global.MapInfo.Application.Log)
                 Dim grid = Part025_DeveloperCard.AllControls(dlg).OfType(Of CynoDor.Win.Controls.BaseGrid)().Single(Function(g) g.DataSource IsNot Nothing)
                 Assert.Equal("H1", grid.DataSource.Rows.Cast(Of DataRow)().Single()("HID"))
+                ' Delete with no row selected (the grid gives index -1) does nothing.
+                Global.MapInfo.Application.Log.Clear()
+                bl.DeleteDialogBoxValue(bl.Gcf.GetControlInfosByTyp(1, "DialogBox").Single(), -1, Nothing)
+                Assert.DoesNotContain(Global.MapInfo.Application.Log, Function(l) l.StartsWith("Do: DELETE"))
                 dlg.Close()
             End Using
         Finally
             File.Delete(path)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub Card_TitleSuffixFollowsItsOwnCardWhileASecondCardIsOpen()
+        Dim path = MakeGcx()
+        Dim path2 = IO.Path.ChangeExtension(path, ".2.gcx")
+        File.WriteAllText(path2, File.ReadAllText(path).Replace("<Titel>Schacht</Titel>", "<Titel>Zweite</Titel>"))
+        Try
+            Dim gis = MapInfoWithSelectedSchacht()
+            Dim bl As New KarteiBL(True), bl2 As New KarteiBL(True)
+            Assert.Equal(1, bl.Init(New Gcf(path), gis, 0))
+            Using dlg As New CynoDor.Developer.Win.Dialogs.KarteiDlg(bl)
+                dlg.InitDlg()
+                Assert.Equal(1, bl2.Init(New Gcf(path2), gis, 0))
+                Using dlg2 As New CynoDor.Developer.Win.Dialogs.KarteiDlg(bl2)
+                    dlg2.InitDlg()
+                    ' a plug-in appends to the first card's title
+                    bl.SetDialogTitleByDialogId(1, "(S1)", False)
+                    Assert.Equal($" {CynoDor.Resources.Resources.DLG_0225} Schacht (S1)", dlg.Text)
+                End Using
+            End Using
+        Finally
+            File.Delete(path) : File.Delete(path2)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub Card_APictureThatCannotBeReadOnReloadLeavesNoOldPictureShown()
+        Dim path = MakeGcx()
+        Dim pic = IO.Path.ChangeExtension(path, ".png")
+        Try
+            Using bmp As New Drawing.Bitmap(8, 8)
+                bmp.Save(pic, Drawing.Imaging.ImageFormat.Png)
+            End Using
+            ' a PictureBox showing the picture file beside the .gcx (ITM_33: a path relative to the .gcx)
+            Dim ds As New DataSet
+            ds.ReadXmlSchema(GetType(CynoDor.Project.Management.Shared.Globals).Assembly.GetManifestResourceStream("CynoDor.Project.Management.Shared.gcx.xsd"))
+            ds.ReadXml(path)
+            Dim r = ds.Tables("Control").NewRow()
+            r.ItemArray = ds.Tables("Control").Rows(0).ItemArray
+            r("Id") = 6 : r("Typ") = "PictureBox" : r("DBSpalte") = DBNull.Value : r("Zeile") = 6 : r("Hoehe") = 3 : r("Funktion") = "ITM_33=" & IO.Path.GetFileName(pic)
+            ds.Tables("Control").Rows.Add(r)
+            ds.WriteXml(path, XmlWriteMode.IgnoreSchema)
+            Dim bl As New KarteiBL(True)
+            Assert.Equal(1, bl.Init(New Gcf(path), MapInfoWithSelectedSchacht(), 0))
+            Using dlg As New CynoDor.Developer.Win.Dialogs.KarteiDlg(bl)
+                dlg.InitDlg()
+                dlg.Show()
+                Application.DoEvents()
+                Dim box = Part025_DeveloperCard.AllControls(dlg).OfType(Of CynoDor.Developer.Win.Controls.PictureBox)().Single()
+                Assert.NotNull(box.Pic1.Image)
+                ' the file is no picture any more when the card reloads its record
+                File.WriteAllText(pic, "no picture")
+                bl.DialogRefresh()
+                Application.DoEvents()
+                Assert.Null(box.Pic1.Image)
+                dlg.Close()
+            End Using
+        Finally
+            File.Delete(path)
+            File.Delete(pic)
         End Try
     End Sub
 
@@ -234,6 +393,45 @@ Public Class Part025_Developer
             Assert.True(bl.FetchRecord(1))
             Assert.Equal(1, bl.DataPosition)
             Assert.Contains("Do: SELECT * FROM tmpKartei_0_1 WHERE tmpKartei_0_1.rowid=2 INTO tmpKarteiAkt_0_1 NOSELECT", Global.MapInfo.Application.Log)
+        Finally
+            File.Delete(path)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub Card_ALabelWithTheSumOfTheLinkedRecords_ShowsItOnEveryRefresh()
+        Dim path = MakeGcx(linkedRecordsBox:=True)
+        Dim ds As New DataSet
+        ds.ReadXmlSchema(GetType(CynoDor.Project.Management.Shared.Globals).Assembly.GetManifestResourceStream("CynoDor.Project.Management.Shared.gcx.xsd"))
+        ds.ReadXml(path)
+        ' a Label without a column: the sum of Laenge over the Schacht's Haltung records
+        Dim r = ds.Tables("Control").NewRow()
+        r("Id") = 6 : r("DialogId") = 1 : r("ParentControlId") = 0 : r("Typ") = "Label" : r("Text1") = "Summe" : r("Zeile") = 6 : r("Spalte") = 1
+        r("Funktion") = "Funktion=Sum(Laenge);Tabelle2=Haltung;Tabelle_bearbeiten=Haltung" : r("Breite") = 30 : r("Breite1") = 10 : r("Hoehe") = 1
+        ds.Tables("Control").Rows.Add(r)
+        ds.WriteXml(path, XmlWriteMode.IgnoreSchema)
+        Try
+            Dim gis = MapInfoWithSelectedSchacht()
+            Dim haltung As New Global.MapInfo.StandInTable()
+            For Each c In {"HID", "SchachtID", "Laenge"}
+                haltung.FieldList.Add(New Global.MapInfo.StandInField With {.Name = c, .Type = 1S, .Width = 20})
+            Next
+            With Global.MapInfo.Application.EvalValues
+                For Each name In {"Haltung", "tmpKarteiCtl_0_1_5", "tmpKartei_0_1_F_Haltung"}
+                    Global.MapInfo.Application.Tables(name) = haltung
+                    .Item($"TableInfo({name}, 4)") = "3" : .Item($"TableInfo({name}, 6)") = "F"
+                Next
+                .Item("tmpGT.col1 & ""@³"" & tmpGT.col2 & ""@³"" & tmpGT.col3") = "H1@³1@³12.5"
+                ' MapInfo sums into a dynamic column of the record's selection
+                .Item("TableInfo(tmpKarteiAkt_0_1, 3)") = "2"
+                .Item("ColumnInfo(tmpKarteiAkt_0_1,tmpFktValue6,1)") = "tmpFktValue6" : .Item("ColumnInfo(tmpKarteiAkt_0_1,tmpFktValue6,3)") = "8"
+            End With
+            Global.MapInfo.Application.Tables("tmpKarteiAkt_0_1").RowList(0)("tmpFktValue6") = "12.5"
+            Dim bl As New KarteiBL(True)
+            Assert.Equal(1, bl.Init(New Gcf(path), gis, 0))
+            Dim label = bl.Gcf.GetControlInfo(6)
+            Assert.Equal(12.5, CDbl(bl.GetDataValue(label)))
+            Assert.Equal(12.5, CDbl(bl.GetDataValue(label)))
         Finally
             File.Delete(path)
         End Try
@@ -329,6 +527,20 @@ Public Class Part025_Developer
         End Try
     End Sub
 
+    <Fact>
+    Public Sub PrintDataTablePdf_AFailedPrintLeavesThePdfFileFree()
+        CynoDor.ApplicationInfoDev.Init(New Global.MapInfo.Types.StandInMapInfoPro(), Nothing)
+        Dim pdfPath = IO.Path.Combine(CynoDor.ApplicationInfoDev.GetInfoDev.TempPath, "Print.pdf")
+        File.Delete(pdfPath)
+        ' A table without records leaves the document without pages: Print fails.
+        Dim print As New PrintDataTablePdf(New DataTable("Schacht"))
+        Assert.ThrowsAny(Of Exception)(Sub() print.Print())
+        ' The next print opens the file as the constructor does, not locked by the failed one.
+        Using fs As New FileStream(pdfPath, FileMode.Open, FileAccess.ReadWrite, FileShare.None)
+        End Using
+        File.Delete(pdfPath)
+    End Sub
+
     <Theory>
     <InlineData("[Schacht].{ID}", "Schacht.ID")>
     <InlineData("""Kanal""", "Kanal")>
@@ -343,6 +555,25 @@ Public Class Part025_Developer
         CynoDor.ApplicationInfoDev.Init(New Global.MapInfo.Types.StandInMapInfoPro(), Nothing)
         Dim ex = Assert.Throws(Of CynoDor.Shared.Error.WarningException)(Function() New MacroParser().DoSql(sql, "Sel1", False, doLink, hide))
         Assert.Contains(expected, ex.Message)
+    End Sub
+
+    <Fact>
+    Public Sub MacroParser_DoSql_PutsInEachVariableWhereOneNameStartsAnother()
+        MapInfoWithSelectedSchacht()
+        Dim env = Function(n As String, v As String) If(String.IsNullOrEmpty(Environment.GetEnvironmentVariable(n)), v, Environment.GetEnvironmentVariable(n))
+        Dim pg As New CynoDor.Gis.PostGis.Data(New CynoDor.Data.PostgreSQL.PgSettings(env("PGHOST", "127.0.0.1"), Integer.Parse(env("PGPORT", "5432")),
+            env("PGUSER", "cynodor"), env("PGPASSWORD", "cynodor"), env("PGDATABASE", "cynodor_test"), "public"), "s025")
+        Dim name = "t025m" & Guid.NewGuid().ToString("N").Substring(0, 6)
+        pg.Execute($"CREATE TABLE public.{name} (id integer PRIMARY KEY, name varchar(20))")
+        Try
+            pg.Execute($"INSERT INTO public.{name} VALUES (1, 'alt'), (2, 'alt'), (3, 'alt')")
+            CynoDor.ApplicationInfoWin.GetInfoWin.MixDataGis.TableManager.AddBaseTable(New CynoDor.Gis.TableManager.TableInfo With {.Name = name, .Schema = "public", .DataGis = pg})
+            Global.MapInfo.Application.EvalValues("intId") = "1" : Global.MapInfo.Application.EvalValues("intId2") = "2"
+            Assert.True(New MacroParser().DoSql($"Update {{{name}}} Set [name] = 'neu' Where [id] >= @intId And [id] <= @intId2", "", False, False, False))
+            Assert.Equal("1,2", pg.ExecuteScalar($"SELECT string_agg(id::text, ',' ORDER BY id) FROM public.{name} WHERE name = 'neu'"))
+        Finally
+            pg.Execute($"DROP TABLE IF EXISTS public.{name}")
+        End Try
     End Sub
 
     <Fact>
@@ -598,6 +829,100 @@ Public Class Part025_DeveloperCard
         Assert.Contains("Do: SELECT * FROM Haltung WHERE Haltung.SchachtID IN (SELECT ID FROM tmpKarteiAkt_0_1 GROUP BY ID)   INTO tmpKarteiCtl_0_1_1_1 NOSELECT", Global.MapInfo.Application.Log)
         Assert.Equal({"Haltung (1)"}, tabs)
         Assert.Contains("H5", cells)
+    End Sub
+
+    <Fact>
+    Public Sub MultiEditorCard_EditingALinkedRecordOpensItsGeneratedCard()
+        Part025_Developer.MapInfoWithSelectedSchacht()
+        Dim meCols = {"Bezug", "Ziel", "KarteiTyp", "Spalte", "Info", "MinZoom", "Spalten", "AutoZeilenhöhe", "x", "y", "SpaltenVerbinden"}
+        For Each t In {"gmMultieditor", "tmpME"}
+            OpenTable(t, 1, meCols)
+        Next
+        For Each t In {"gmLink", "tmpLink", "tmpLinkME2"}
+            OpenTable(t, 1, "Id", "Tab1", "Tab2", "Link1", "Link2", "Verbindung", "LinkTyp", "KeineLoeschWeitergabe", "Sortsequence")
+        Next
+        For Each t In {"Haltung", "tmpKarteiCtl_0_1_1_1", "tmpNewDlgSelection"}
+            OpenTable(t, 1, "HID", "SchachtID", "Laenge")
+        Next
+        With Global.MapInfo.Application.EvalValues
+            ' KarteiTyp 1: the linked record opens in a card generated from its table (no metadata table gmMetaColumn open)
+            .Item(String.Join(" & ""@³"" & ", Enumerable.Range(1, meCols.Length).Select(Function(i) $"tmpGT.col{i}"))) = "Schacht@³Haltung@³1@³1,2@³@³0@³1@³False@³0@³0@³"
+            .Item(String.Join(" & ""@³"" & ", Enumerable.Range(1, 9).Select(Function(i) $"tmpGT.col{i}"))) = "7@³Schacht@³Haltung@³ID@³SchachtID@³Tabellen_Verbindung@³@³False@³1"
+            .Item("tmpGT.col1 & ""@³"" & tmpGT.col2 & ""@³"" & tmpGT.col3") = "H5@³1@³12.5"
+            .Item("TableInfo(Schacht, 4)") = "4" : .Item("TableInfo(tmpKartei_0_1, 6)") = "F"
+            For Each c In {"ID", "Bezeichnung", "Saniert", "Material"}.Select(Function(n, i) (n, i + 1))
+                .Item($"ColumnInfo(Schacht,COL{c.Item2},1)") = c.Item1 : .Item($"ColumnInfo(Schacht,{c.Item1},1)") = c.Item1 : .Item($"ColumnInfo(tmpKartei_0_1,{c.Item1},2)") = CStr(c.Item2)
+            Next
+            .Item("tmpGT.col1 & ""@³"" & tmpGT.col2") = "1@³S1"
+            .Item("TableInfo(Haltung, 19)") = ""
+            For Each c In {"HID", "SchachtID", "Laenge"}
+                .Item($"ColumnInfo(Haltung,{c},3)") = "1" : .Item($"ColumnInfo(Haltung,{c},4)") = "20"
+            Next
+        End With
+        Dim card As Form = Nothing, linkedCard As String() = Nothing, errors As New List(Of String)
+        RunCard028(Function(ep) ep.ShowMultiEditorKarteiPicker(CynoDor.Contracts.Gis.IGis.TableType.MapInfoTable, "Schacht"),
+                   Function(f)
+                       If TypeOf f IsNot CynoDor.Developer.Win.Dialogs.KarteiDlg Then errors.Add(f.GetType().Name) : Return True
+                       If f Is card Then Return False
+                       If card IsNot Nothing Then linkedCard = AllControls(f).Select(Function(c) c.Text).ToArray() : Return True
+                       card = f
+                       Dim grid = AllControls(f).OfType(Of CynoDor.Win.Controls.BaseGrid)().First(Function(g) g.DataSource IsNot Nothing)
+                       grid.Grid.Rows(0).Activate()
+                       ' the picked Haltung record is MapInfo's selection for the card it opens
+                       For Each t In {"Query2", "tmpKartei_1_1", "tmpKarteiAkt_1_1"}
+                           OpenTable(t, 1, "HID", "SchachtID", "Laenge")
+                       Next
+                       With Global.MapInfo.Application.EvalValues
+                           .Item("SelectionInfo(1)") = "Haltung" : .Item("SelectionInfo(2)") = "Query2" : .Item("SelectionInfo(3)") = "1"
+                           .Item("TableInfo(Query2, 3)") = "1" : .Item("TableInfo(Haltung, 6)") = "F"
+                       End With
+                       grid.TsmEdit.PerformClick()
+                       Return True
+                   End Function)
+        Assert.Empty(errors)
+        ' its fields are captioned with the column names
+        Assert.Contains("Laenge", linkedCard)
+    End Sub
+
+    <Fact>
+    Public Sub TreeBox_SetToAlwaysNew_ShowsTheChangedRowOnTheNextDropDown()
+        Dim path = Part025_Developer.MakeGcx()
+        Try
+            ' Material as a TreeBox over table Baum, read again on every drop-down (ALWAYSNEW)
+            Dim ds As New DataSet
+            ds.ReadXmlSchema(GetType(CynoDor.Project.Management.Shared.Globals).Assembly.GetManifestResourceStream("CynoDor.Project.Management.Shared.gcx.xsd"))
+            ds.ReadXml(path)
+            With ds.Tables("Control").Select("DBSpalte = 'Material'").Single()
+                .Item("Typ") = "TreeBox" : .Item("Funktion") = "TREEBOXBASETABLE=Baum;TREEBOXCOLUMN=Wert;SPALTENNAME=Wert;ALWAYSNEW=True"
+            End With
+            ds.WriteXml(path, XmlWriteMode.IgnoreSchema)
+            Dim bl As New KarteiBL(True)
+            Assert.Equal(1, bl.Init(New Gcf(path), Part025_Developer.MapInfoWithSelectedSchacht(), 0))
+            OpenTable("Baum", 1, "ID", "X", "Typ", "Wert", "Info")
+            Dim row = "tmpGT.col1 & ""@³"" & tmpGT.col2 & ""@³"" & tmpGT.col3 & ""@³"" & tmpGT.col4 & ""@³"" & tmpGT.col5"
+            Global.MapInfo.Application.EvalValues(row) = "001@³0@³Beton@³Beton@³"
+            Using dlg As New CynoDor.Developer.Win.Dialogs.KarteiDlg(bl)
+                dlg.InitDlg()
+                dlg.Show()
+                Application.DoEvents()
+                Dim box = AllControls(dlg).OfType(Of CynoDor.Developer.Win.Controls.TreeBox)().Single()
+                Dim button = DirectCast(box.Cmb1.ButtonsRight("TreeView"), Global.Infragistics.Win.UltraWinEditors.DropDownEditorButton)
+                Dim dropDown = Function() As String
+                                   AllControls(box).OfType(Of Button)().Single().PerformClick()
+                                   Application.DoEvents()
+                                   Assert.True(button.IsDroppedDown)
+                                   Dim text = DirectCast(button.Control, Global.Infragistics.Win.UltraWinTree.UltraTree).Nodes(0).Text
+                                   button.CloseUp()
+                                   Return text
+                               End Function
+                Assert.Equal("Beton", dropDown())
+                Global.MapInfo.Application.EvalValues(row) = "001@³0@³PVC@³PVC@³"
+                Assert.Equal("PVC", dropDown())
+                dlg.Close()
+            End Using
+        Finally
+            File.Delete(path)
+        End Try
     End Sub
 
     ''' <summary>A table open in the stand-in MapInfo with these columns (text) and this many rows.</summary>

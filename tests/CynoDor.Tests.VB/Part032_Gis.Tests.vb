@@ -35,6 +35,7 @@ Public Class Part032_Gis
             .Add("TableInfo(Strassen, 7)", "F")
             .Add("TableInfo(Query1, 7)", "T")
             .Add("WindowInfo(8, 13)", "1234")
+            .Add("WindowInfo(5, 1)", "Kanalnetz")
         End With
 
         Assert.Equal(2, app.Windows.Count)
@@ -42,11 +43,30 @@ Public Class Part032_Gis
         Assert.Equal({"Strassen"}, app.Tables.GetList(False))
         app.Window(7).Close()
         app.Map(5).RemoveLayers("Kanal ""alt""")
+        app.Map("Karte").RemoveLayers("Kanal") ' a map asked for by name: the front map window
         app.RunMenuCommand(0)
         app.RunMenuCommand(304)
 
         Dim done = Sent().Where(Function(l) l.StartsWith("Do: ")).ToList()
-        Assert.Equal({"Do: Close Window 1234", "Do: Remove Map Window 5 Layer ""Kanal """"alt""""""", "Do: Run menu command id 304"}, done)
+        Assert.Equal({"Do: Close Window 1234", "Do: Remove Map Window 5 Layer ""Kanal """"alt""""""", "Do: Remove Map Layer ""Kanal""", "Do: Run menu command id 304"}, done)
+    End Sub
+
+    <Fact>
+    Public Sub Application_ShowSelection_InAMapThatIsNotInFront_WorksOnThatMap()
+        Dim app = ComMapInfo()
+        With StandInMapInfo.EvalValues
+            .Add("SelectionInfo(1)", "Schacht")
+            .Add("SelectionInfo(2)", "Query1")
+            .Add("SelectionInfo(3)", "2")
+            .Add("TableInfo(Schacht, 5)", "T")
+            .Add("TableInfo(Query1, 3)", "2")
+            .Add("WindowInfo(1234, 3)", "1")
+            .Add("MapperInfo(1234, 1)", "500")
+        End With
+        Assert.True(app.ShowSelection("1234"))
+        Dim done = Sent().Where(Function(l) l.StartsWith("Do: ")).ToList()
+        Assert.Contains("Do: remove map Window 1234 layer 1", done)
+        Assert.Contains("Do: Set Map Window 1234 Redraw ON", done)
     End Sub
 
     <Fact>
@@ -203,6 +223,9 @@ Public Class Part032_Gis
             Assert.Equal({"id", "tiefe"}, schacht.Columns.GetList()) ' the geometry column is hidden
             Assert.Equal("id", schacht.PrimaryKeyColumn)
             Assert.Equal(3, schacht.Rows.Count)
+            Assert.Equal(2, schacht.GetDataTable(0, 2, New List(Of String) From {"tiefe"}).Rows.Count)
+            Dim dt = schacht.GetDataTable(New List(Of String) From {"tiefe"})
+            Assert.Equal(4, dt.NewRow()(gis.KeyColName)) ' a new row follows the rows read
             Assert.Equal("2.25", gis.ExecuteScalar($"SELECT tiefe FROM public.{schachtName} WHERE id = 2"))
 
             ' Schächte in der Flur: a view over ST_INTERSECTS, made mappable like its base table.
@@ -215,6 +238,11 @@ Public Class Part032_Gis
             Assert.True(gis.Table("tmpSchacht").Mappable)
             gis.Table("tmpSchacht").Drop()
             Assert.False(gis.Table("tmpSchacht").Open)
+            result = gis.CreateTempTable(flurName, "tmpSchacht", {link}, "a.tiefe > 2", "id")
+            Assert.Equal({"3"}, result.GetDataTable("id").Rows.Cast(Of DataRow)().Select(Function(r) r("id").ToString()))
+            gis.Table("tmpSchacht").Drop()
+            gis.Execute($"DELETE FROM public.{schachtName}")
+            Assert.Equal("1", schacht.Column("id").GetAutoValue()) ' the first id of an empty table
         Finally
             gis.Execute($"DROP VIEW IF EXISTS public.""tmpSchacht_s032""", False)
             gis.Execute($"DROP TABLE IF EXISTS public.{flurName}, public.{schachtName}")
@@ -238,6 +266,14 @@ Public Class Part032_Gis
 
         Assert.Equal("GIS.TMPSEL_S032", ora.Table("tmpSel", "gis").NameSql)
         Assert.Equal("SELECT length(name) FROM t", ora.FixSqlCommand("SELECT len(name) FROM t"))
+
+        ' A base table whose name ends with the digits of the session id is no temp table (Close would drop it).
+        Dim sql21 As New CynoDor.Gis.SQLServer.Data(New CynoDor.Data.SqlServer.SqlSettings("sqlhost", "kanal", "sa", "pw"), "21")
+        Dim ora21 As New CynoDor.Gis.Oracle.Data(New CynoDor.Data.Oracle.OraSettings("orahost/GIS", "scott", "tiger"), "21")
+        sql21.TableManager.AddBaseTable(New TableManager.TableInfo With {.Name = "Kanal2021", .Schema = "dbo", .DataGis = sql21})
+        ora21.TableManager.AddBaseTable(New TableManager.TableInfo With {.Name = "KANAL2021", .Schema = "GIS", .DataGis = ora21})
+        Assert.False(sql21.Table("Kanal2021", "dbo").Temporary)
+        Assert.False(ora21.Table("KANAL2021", "GIS").Temporary)
     End Sub
 
     <Fact>
@@ -450,6 +486,20 @@ Set Legend
     End Sub
 
     <Fact>
+    Public Sub MetaData_UpdateWritesAnEmptyMetadataBlockBack()
+        Dim nl = Environment.NewLine
+        Dim tab = $"!table{nl}!version 300{nl}{nl}Definition Table{nl}  Fields 1{nl}    Name Char (20) ;{nl}ReadOnly{nl}begin_metadata{nl}end_metadata{nl}"
+        Dim tabFile = Path.Combine(Path.GetTempPath(), $"t032_{Guid.NewGuid():N}.TAB")
+        File.WriteAllText(tabFile, tab, Text.Encoding.GetEncoding(1252))
+        Try
+            Assert.True(New CynoDor.Gis.MI.MetaData(tabFile).Update())
+            Assert.Equal(tab, File.ReadAllText(tabFile, Text.Encoding.GetEncoding(1252)))
+        Finally
+            File.Delete(tabFile)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub TableManager_ResolvesTempTablesOfTempTablesToTheirBaseTable()
         ComMapInfo()
         Dim mix As New CynoDor.Gis.Mix.Data(New CynoDor.Gis.MapInfo.Data(), "s032")
@@ -543,6 +593,9 @@ Set Legend
                       "Do: Close Table Punkte Interactive",
                       $"Do: Open Table ""{tabPath}"" As Punkte Hide "}, Sent().Where(Function(l) l.StartsWith("Do: ")))
         Assert.Equal(DataRowState.Unchanged, dt.Rows(0).RowState)
+        ' Rows already accepted, as GetDataTable gives them, are written too.
+        data.AddTable(dt, New IGisData.ITable.TableParams With {.Path = tabPath, .Hide = True})
+        Assert.Equal(2, Sent().Where(Function(l) l.StartsWith("Do: INSERT INTO Punkte")).Count)
     End Sub
 
 End Class

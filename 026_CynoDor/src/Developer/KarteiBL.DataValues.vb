@@ -186,7 +186,7 @@ Partial Public Class KarteiBL
             'prüfen, ob selbe Kartei existiert ;
             Dim dt = GetMainDataTable()
             Dim origValue = GetOriginalValue(dt.Rows(0), ctlInfo.DbSpalte)
-            If origValue IsNot value Then
+            If origValue <> Convert.ToString(value) Then
                 'new value -> check
                 'necessary, when other than mapped id (ID_XY); then check later while saveing data; 
                 Return CheckPrimaryKey(DlgInfo.Tabelle, ctlInfo.DbSpalte, CStr(value))
@@ -661,6 +661,7 @@ Partial Public Class KarteiBL
 
         'Dialog Box evaluieren; holen von Sub-BL; um auch geoBL abzudecken;
         Dim subKarteiBL = DialogBoxHandler(controlInfo, 0, DialogBoxHandlerType.GetSubKarteiBL, Nothing)
+        If subKarteiBL.IsNull Then Return
 
         'newAddSubObject Action wird übergeben
         'Folgendes passiert: Dropup wird mit Standartdaten aufgefüllt: NList.Drop_Down=true(So kann neue Karteikarte erstellt werden;

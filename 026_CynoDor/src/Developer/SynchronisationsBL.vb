@@ -546,7 +546,7 @@ Namespace Global.CynoDor.Developer
                 msg = e.Message
                 Return False
             Finally
-                tempTable.Close()
+                If tempTable IsNot Nothing Then tempTable.Close()
             End Try
         End Function
 
@@ -755,7 +755,7 @@ Namespace Global.CynoDor.Developer
                     Return False
                 End If
 
-                If CheckPrimaryKey(tableList, msg, auftragsId, True, "", statusSetter) = False Then
+                If CheckPrimaryKey(tableList, msg, auftragsId, True, impFolder, statusSetter) = False Then
                     msg &= $"{WRN_0063}{System.Environment.NewLine}"
                     Dim anzeigeText As String = $"{msg}{WRN_0065}{importProtokollPath}"
                     RaiseEvent ShowMessage(anzeigeText)
@@ -835,6 +835,7 @@ Namespace Global.CynoDor.Developer
                 ' zipping already removed the file.
                 If _protokollHatWichtigeEintagungen = False Then File.Delete(importProtokollPath)
                 If File.Exists(exportProtokollPath) Then File.Delete(exportProtokollPath)
+                File.Delete(Path.Combine(impFolder, "tmp_" & ExportProtokollFilename))
             End Try
         End Function
 
@@ -1562,7 +1563,7 @@ Namespace Global.CynoDor.Developer
                 msg = e.Message
                 Return False
             Finally
-                tempTable.Close()
+                If tempTable IsNot Nothing Then tempTable.Close()
             End Try
         End Function
 #Enable Warning BC42105 ' Die Funktion erzeugt nicht an allen Steuerelementspfaden einen Wert
@@ -1588,11 +1589,13 @@ Namespace Global.CynoDor.Developer
             Private _columnTable As ColumnInfo
             Private ReadOnly _updateCol As List(Of ColumnUpdate) = New List(Of ColumnUpdate)
             Private Shared _tableList As Dictionary(Of String, ImportTableInfos)
+            Private Shared ReadOnly _pathColumns As New List(Of String)
 
             Friend Sub New(baseTable As String, ByRef column As String, ByRef linkbl As GcfLink, ByRef gis As IGisData, tableList As Dictionary(Of String, ImportTableInfos))
                 _linkBL = linkbl
                 _dataGis = gis
                 _tableList = tableList
+                _pathColumns.Clear()
                 Initialize(baseTable, column, "", "")
             End Sub
 
@@ -1607,17 +1610,18 @@ Namespace Global.CynoDor.Developer
                 _columnTable.Column = baseKeyColumn
                 linkInfos.Clear()
                 _linkBL.GetJoinLinkedTables(baseTable, baseKeyColumn, linkInfos)
+                _pathColumns.Add(baseTable & "." & baseKeyColumn)
                 For Each linkinfo In linkInfos
                     col.Table = linkinfo.NachTab
                     col.Column = linkinfo.NachTabKey
-                    ' A link is followed only when both its table and its column differ from the
-                    ' parent's. Matching either one ends the branch, which keeps the walk from
-                    ' going straight back to the parent.
-                    If col.Table <> parrentTable AndAlso col.Column <> parrentColumn Then
+                    ' A link is followed unless both its table and its column match the parent's
+                    ' or any column above it, so the walk never returns to a column of its path.
+                    If (col.Table <> parrentTable OrElse col.Column <> parrentColumn) AndAlso Not _pathColumns.Contains(col.Table & "." & col.Column) Then
                         Dim colupdate As New ColumnUpdate(col.Table, col.Column, baseTable, baseKeyColumn)
                         _updateCol.Add(colupdate)
                     End If
                 Next
+                _pathColumns.RemoveAt(_pathColumns.Count - 1)
             End Sub
 
 #Disable Warning BC42105 ' Die Funktion erzeugt nicht an allen Steuerelementspfaden einen Wert

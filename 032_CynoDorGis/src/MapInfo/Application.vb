@@ -920,9 +920,7 @@ Partial Public Class Application
         End Function
 
         Public Overrides Function Layer(index As Integer) As ILayer
-            If _layer.IsNull OrElse _layer.Index <> index Then
-                _layer = New LayerInfo(MiApplicationGis, Me, index)
-            End If
+            _layer = New LayerInfo(MiApplicationGis, Me, index)
             Return _layer
         End Function
 
@@ -949,9 +947,9 @@ Partial Public Class Application
                 ' single command.
                 If Layer(i).Typ = ILayer.LayerTyp.Theme AndAlso Layer(i).Display = ILayer.DisplayTyp.Off Then
                     If kom = "" Then
-                        kom = Layer(i).Name
+                        kom = MiApplicationGis.HandleQuotes(Layer(i).Name)
                     Else
-                        kom &= "," & Layer(i).Name
+                        kom &= "," & MiApplicationGis.HandleQuotes(Layer(i).Name)
                     End If
                 End If
             Next
@@ -962,7 +960,7 @@ Partial Public Class Application
 
         Public Overrides Sub AddLayers(layerNameList As List(Of String))
             Dim sb As String
-            If Id = 0 Then
+            If _id = 0 Then
                 sb = "Add Map Layer "
             Else
                 sb = String.Format("Add Map Window {0} Layer ", Id)
@@ -981,7 +979,7 @@ Partial Public Class Application
 
         Public Overrides Sub AddLayer(layerName As String, newIndex As Integer)
             Dim commad As String
-            If Id = 0 Then
+            If _id = 0 Then
                 commad = "Add Map Layer "
             Else
                 commad = String.Format("Add Map Window {0} Layer ", Id)
@@ -997,7 +995,7 @@ Partial Public Class Application
         Public Overrides Sub AddLayer(layerName As String, newIndex As Integer, mapBasicSstring As String)
             Dim commad As String
             Dim commad2 As String
-            If Id = 0 Then
+            If _id = 0 Then
                 commad = "Add Map Layer "
                 commad2 = "Set Map Layer "
             Else
@@ -1017,7 +1015,7 @@ Partial Public Class Application
 
         Public Overrides Sub RemoveLayers(layerName As String)
             Dim commad As String
-            If Id = 0 Then
+            If _id = 0 Then
                 commad = "Remove Map Layer "
             Else
                 commad = String.Format("Remove Map Window {0} Layer ", Id)
@@ -1028,7 +1026,7 @@ Partial Public Class Application
 
         Public Overrides Sub RemoveLayers(layerId As Integer)
             Dim commad As String
-            If Id = 0 Then
+            If _id = 0 Then
                 commad = "Remove Map Layer "
             Else
                 commad = String.Format("Remove Map Window {0} Layer ", Id)
@@ -1041,7 +1039,7 @@ Partial Public Class Application
         Public Overrides Sub RemoveLayers(layerNameList As List(Of String))
             If layerNameList Is Nothing OrElse layerNameList.Count = 0 Then Exit Sub
             Dim komm As String
-            If Id = 0 Then
+            If _id = 0 Then
                 komm = "Remove Map Layer "
             Else
                 komm = String.Format("Remove Map Window {0} Layer ", Id)
@@ -1071,11 +1069,11 @@ Partial Public Class Application
             For idx = 0 To Layers.Count - 1
                 lyr = Layer(idx)
                 Try
-                    ' A layer counts when one of its extent's four corners lies strictly inside
-                    ' the map bounds, so points on the border do not count. A layer whose bounds
+                    ' A layer counts when its extent overlaps the map bounds with a positive
+                    ' area, so touching only at the border does not count. A layer whose bounds
                     ' cannot be read is skipped.
-                    If lyr.Bounds.X1 > Bounds.X1 AndAlso lyr.Bounds.X1 < Bounds.X2 AndAlso
-                       lyr.Bounds.Y1 > Bounds.Y1 AndAlso lyr.Bounds.Y1 < Bounds.Y2 Then
+                    If lyr.Bounds.X1 < Bounds.X2 AndAlso lyr.Bounds.X2 > Bounds.X1 AndAlso
+                       lyr.Bounds.Y1 < Bounds.Y2 AndAlso lyr.Bounds.Y2 > Bounds.Y1 Then
                         Return True
                     End If
                     If lyr.Bounds.X2 > Bounds.X1 AndAlso lyr.Bounds.X2 < Bounds.X2 AndAlso
@@ -1184,6 +1182,7 @@ Partial Public Class Application
                         End If
 
                         MiAppGis.MiDo(kom, True)
+                        _index = Value
                     End If
                 End Set
             End Property
@@ -1643,7 +1642,7 @@ Partial Public Class Application
 
                 kom &= String.Format(" Auto {0}", Labeled.ToOnOff())
 
-                kom &= "Visibility "
+                kom &= " Visibility "
                 Select Case LableVisibility
                     Case LabelVisibility.VisibilityOff : kom &= " Off "
                     Case LabelVisibility.VisibilityOn : kom &= " On "
@@ -1691,10 +1690,10 @@ Partial Public Class Application
             End Sub
 
             ''' <summary>
-            ''' This command carries no Window clause, unlike SetDisplayRange and ZoomEntire.
+            ''' This command names the window, as SetDisplayRange and ZoomEntire do.
             ''' </summary>
             Private Sub SetMapLayer(param As String, val As String)
-                MiAppGis.MiDo(String.Format("Set Map Layer {0} {1} {2}", MiIndex, param, val), True)
+                MiAppGis.MiDo(String.Format("Set Map Window {0} Layer {1} {2} {3}", Map.Id, MiIndex, param, val), True)
             End Sub
 
         End Class
@@ -1744,7 +1743,7 @@ Partial Public Class Application
 
     Public Overrides Property CurrentMapAlias() As String
         Get
-            If _currentMapAlias Is Nothing Then
+            If _currentMapAlias Is Nothing AndAlso CurrentMap() IsNot Nothing Then
                 _currentMapAlias = CurrentMap.Id.ToString
             End If
             Return _currentMapAlias
@@ -1802,6 +1801,7 @@ Partial Public Class Application
         Const tempTable As String = "tmpShowSelection"
         Dim returnSelection As Boolean
         Dim tmpExportFile As String = Path.Combine(Global.CynoDor.Project.Contracts.Globals.Info.TempPath, String.Format("{0}.TAB", tempTable))
+        Dim winCmd As String = If(mapId.IsNotEmpty(), String.Format("Window {0}", mapId), "")
         Try
             Dim selTbl As String = MiEval(String.Format("SelectionInfo({0})", 1))
             Dim elemente As Integer = CInt(MiEval(String.Format("SelectionInfo({0})", 3)))
@@ -1813,8 +1813,6 @@ Partial Public Class Application
                 Throw New InfoException("Die Auswahl ist nicht kartierbar!", 0)
             End If
 
-            Dim winCmd As String = If(mapId.IsNotEmpty(), String.Format("Window {0}", mapId), "")
-
             SetMapRedrawOnOff(False, winCmd)
 
             ' A cosmetic selection is first committed to a native table in the temp folder and
@@ -1824,7 +1822,7 @@ Partial Public Class Application
                 MiDo(String.Format("Close Table {0}", tempTable))
                 returnSelection = True
 
-                kom = String.Format("Commit Table {0} As {1} Type Native", "Selection", HandleQuotes(tmpExportFile))
+                kom = String.Format("Commit Table {0} As {1} Type Native ", "Selection", HandleQuotes(tmpExportFile))
                 kom += String.Format("Open Table {0} As {1} ", HandleQuotes(tmpExportFile), tempTable)
                 kom += String.Format("Select * from {0} ", tempTable)
                 MiDo(kom)
@@ -1836,7 +1834,7 @@ Partial Public Class Application
             If returnSelection Then
                 MiDo(String.Format("Close Table {0}", tempTable))
             Else
-                MiDo("remove map layer 1")
+                MiDo(String.Format("remove map {0} layer 1", winCmd))
             End If
 
             If String.IsNullOrEmpty(mapId) Then mapId = GetMapperWindowId()
@@ -1882,7 +1880,7 @@ Partial Public Class Application
 
             Return True
         Finally
-            SetMapRedrawOnOff(True)
+            SetMapRedrawOnOff(True, winCmd)
             CloseQueryTab()
         End Try
     End Function

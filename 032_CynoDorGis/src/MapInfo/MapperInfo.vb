@@ -248,9 +248,7 @@ Partial Public Class Application
         End Function
 
         Public Overrides Function Layer(ByVal index As Integer) As IMapper.ILayer
-            If _layer.IsNull OrElse _layer.Index <> index Then
-                _layer = New LayerInfo(MiApplicationGis, Me, index)
-            End If
+            _layer = New LayerInfo(MiApplicationGis, Me, index)
             Return _layer
         End Function
 
@@ -270,7 +268,7 @@ Partial Public Class Application
 
         ''' <summary>
         ''' Only theme layers that are switched off are removed, all in one command. The names are
-        ''' joined without quotes.
+        ''' quoted and comma-joined.
         ''' </summary>
         Public Overrides Sub RemoveHiddenLayers()
             Dim sLayers As String = ""
@@ -278,9 +276,9 @@ Partial Public Class Application
                 If Layer(i).Typ = IMapper.ILayer.LayerTyp.ThemeLayer Then
                     If Layer(i).Display = IMapper.ILayer.DisplayTyp.DisplayOff Then
                         If sLayers = "" Then
-                            sLayers = Layer(i).Name
+                            sLayers = MiApplicationGis.HandleQuotes(Layer(i).Name)
                         Else
-                            sLayers = sLayers & "," & Layer(i).Name
+                            sLayers = sLayers & "," & MiApplicationGis.HandleQuotes(Layer(i).Name)
                         End If
                     End If
                 End If
@@ -296,7 +294,7 @@ Partial Public Class Application
         ''' </summary>
         Public Overrides Sub AddLayers(ByVal layerNameList As List(Of String))
             Dim sBuilder As String
-            If Id = 0 Then
+            If _id = 0 Then
                 sBuilder = "Add Map Layer "
             Else
                 sBuilder = "Add Map Window " & Id & " Layer "
@@ -317,7 +315,7 @@ Partial Public Class Application
         Public Overrides Sub AddLayer(ByVal layerName As String, ByVal newIndex As Integer)
             'Add <Lyr1>, <Lyr2>, ... Map From <Table Name> Alias <Layer Name> {Cosmetic | Before <Layer Name> | After <Layer Name> | First | Last }
             Dim sBuilder As String
-            If Id = 0 Then
+            If _id = 0 Then
                 sBuilder = "Add Map Layer "
             Else
                 sBuilder = "Add Map Window " & Id & " Layer "
@@ -336,7 +334,7 @@ Partial Public Class Application
             'Add <Lyr1>, <Lyr2>, ... Map From <Table Name> Alias <Layer Name> {Cosmetic | Before <Layer Name> | After <Layer Name> | First | Last }
             Dim sBuilder As String
             Dim mBuilder As String
-            If Id = 0 Then
+            If _id = 0 Then
                 sBuilder = "Add Map Layer "
                 mBuilder = "Set Map Layer "
             Else
@@ -354,7 +352,7 @@ Partial Public Class Application
 
         Public Overrides Sub RemoveLayers(ByVal layerName As String)
             Dim sBuilder As String
-            If Id = 0 Then
+            If _id = 0 Then
                 sBuilder = "Remove Map Layer "
             Else
                 sBuilder = $"Remove Map Window {Id} Layer "
@@ -365,7 +363,7 @@ Partial Public Class Application
 
         Public Overrides Sub RemoveLayers(ByVal layerId As Integer)
             Dim sBuilder As String
-            If Id = 0 Then
+            If _id = 0 Then
                 sBuilder = "Remove Map Layer "
             Else
                 sBuilder = $"Remove Map Window {Id} Layer "
@@ -379,7 +377,7 @@ Partial Public Class Application
             ' A null or empty list sends nothing.
             If Not layerNameList.IsNull AndAlso layerNameList.Count <> 0 Then
                 Dim sBuilder As String
-                If Id = 0 Then
+                If _id = 0 Then
                     sBuilder = "Remove Map Layer "
                 Else
                     sBuilder = $"Remove Map Window {Id} Layer "
@@ -785,6 +783,7 @@ Partial Public Class Application
                             set_order = set_order.Substring(0, set_order.Length - 1)
                         End If
                         MiAppGis.MiDo(set_order)
+                        _index = Value
                     End If
                 End Set
             End Property
@@ -1093,7 +1092,7 @@ Partial Public Class Application
                                 'no commands needed
                         End Select
                         If Typ = IMapper.ILayer.LayerTyp.ImageLayer Then
-                            kom = " Alpha " & LayerAlpha
+                            kom = kom & " Alpha " & LayerAlpha
                         Else
                             AddParameterForNotImageLayer(kom)
                             If Typ = IMapper.ILayer.LayerTyp.NormalLayer Then
@@ -1188,13 +1187,13 @@ Partial Public Class Application
 
             Private ReadOnly Property LableZoomMin As Double
                 Get
-                    Return Double.Parse(GetLayerInfoEval(26))
+                    Return Double.Parse(GetLayerInfoEval(26), Globals.CultureInfoEn)
                 End Get
             End Property
 
             Private ReadOnly Property LableZoomMax As Double
                 Get
-                    Return Double.Parse(GetLayerInfoEval(27))
+                    Return Double.Parse(GetLayerInfoEval(27), Globals.CultureInfoEn)
                 End Get
             End Property
 
@@ -1355,11 +1354,10 @@ Partial Public Class Application
             End Sub
 
             ''' <summary>
-            ''' There is no window clause, so the setters built on this act on layer MiIndex of the
-            ''' front map window.
+            ''' The setters built on this act on layer MiIndex of map window Map.Id.
             ''' </summary>
             Private Sub SetMapLayer(ByVal param As String, ByVal val As String)
-                MiAppGis.MiDo($"Set Map Layer {MiIndex} {param} {val}")
+                MiAppGis.MiDo($"Set Map Window {Map.Id} Layer {MiIndex} {param} {val}")
             End Sub
 
             ''' <summary>

@@ -262,8 +262,8 @@ Partial Public Class Data : Inherits BaseDataGis
 			Public Overrides Function GetAutoValue() As String
 				Try
 					' The next value is the maximum plus one, e.g. 41 gives "42". If the maximum
-					' cannot be converted, the -1 fallback yields "0".
-					Return (DbDataGis.ExecuteScalar(GetAggregateSql(IGisData.DbExpression.Max)).ConvertToInt(-1) + 1).ToString()
+					' cannot be converted, the 0 fallback yields "1".
+					Return (DbDataGis.ExecuteScalar(GetAggregateSql(IGisData.DbExpression.Max)).ConvertToInt(0) + 1).ToString()
 				Catch
 					' Relies on all numeric types being ordered at or before Double in
 					' ColDataType; those get "1", all others "".
@@ -313,7 +313,7 @@ Partial Public Class Data : Inherits BaseDataGis
 					' makes the cast fail, which GetAutoValue catches.
 					columnName = String.Format("CAST(TRIM(TRANSLATE({0},TRANSLATE({1}, '1234567890 ', ' ' ), ' ')) AS INT)", NameSql, NameSql)
 				Else
-					columnName = Name
+					columnName = NameSql
 				End If
 				Return columnName
 			End Function
@@ -449,7 +449,7 @@ Partial Public Class Data : Inherits BaseDataGis
 				If _temporary Is Nothing Then
 					' Close() drops the object only when this is true. CloseTempTables finds
 					' session objects by the same "_" & SessionId suffix.
-					_temporary = UserTableName.EndsWithIC(DbDataGis.SessionId)
+					_temporary = UserTableName.EndsWithIC(String.Format("_{0}", DbDataGis.SessionId))
 				End If
 				Return _temporary.Value
 			End Get
@@ -519,11 +519,11 @@ Partial Public Class Data : Inherits BaseDataGis
 			Return GetDataTable(startRowId, endRowId, Nothing, "", True)
 		End Function
 		Public Overrides Function GetDataTable(ByVal startRowId As Integer, ByVal endRowId As Integer, ByVal colList As List(Of String)) As DataTable
-			Return GetDataTable(-2, -2, colList, "", True)
+			Return GetDataTable(startRowId, endRowId, colList, "", True)
 		End Function
 
 		Public Overrides Function GetDataTable(ByVal startRowId As Integer, ByVal endRowId As Integer, ByVal colList As List(Of String), ByVal sqlWhere As String) As DataTable
-			Return GetDataTable(-2, -2, colList, sqlWhere, True)
+			Return GetDataTable(startRowId, endRowId, colList, sqlWhere, True)
 		End Function
 
 		''' <summary>
@@ -606,6 +606,7 @@ Partial Public Class Data : Inherits BaseDataGis
 			For rwInd As Integer = 1 To dt.Rows.Count
 				dt.Rows(rwInd - 1).Item(DbDataGis.KeyColName) = rwInd
 			Next
+			startIndex = dt.Rows.Count
 
 			' ReadOnly and AutoIncrement are set only after the numbering loop, because a
 			' read-only column would reject those assignments.
@@ -1089,7 +1090,7 @@ Partial Public Class Data : Inherits BaseDataGis
 		If valKeyColName.IsEqual(KeyColName, True) Then
 			' The ROWNUM shortcut is used only when the result view is a different object from the
 			' source.
-			If keyValue = "1" AndAlso srcTab.UserTableName <> resTab.UserTableName Then
+			If keyValue = "1" AndAlso isEqual AndAlso srcTab.UserTableName <> resTab.UserTableName Then
 				sql = String.Format("SELECT * FROM {0} WHERE ROWNUM = 1", srcTab.NameSql)
 			Else
 				Dim pks As List(Of String) = DbObject.GetPrimaryKeyColumnNames(baseTab.UserTableName, baseTab.Schema)
@@ -1182,10 +1183,10 @@ Partial Public Class Data : Inherits BaseDataGis
 
 		If orderBy.IsNotEmpty(True) Then
 			orderByTxt = String.Format(" ORDER BY {0}", orderBy)
-			' The ROWNUM cap goes only into the EqualValue query. The where filter is used only by
-			' EqualValue and StrengGleich; the spatial cases ignore it.
+			' The ROWNUM cap goes only into the EqualValue query.
 			maxRows = " AND ROWNUM <= 1000000 "
 		End If
+		Dim andWhere As String = If(where.IsNotEmpty(True), String.Format(" AND {0}", where), "")
 
 		Dim selTab As ITable = Table(sourceTab)
 		Dim resTab As ITable = Table(resultTab)
@@ -1212,12 +1213,12 @@ Partial Public Class Data : Inherits BaseDataGis
 						"SELECT a.* FROM {0} a, {1} b WHERE ST_INTERSECTS(a.{2}, b.{3}) = 'TRUE' AND " &
 						"SDO_GEOM.SDO_AREA(SDO_GEOM.SDO_INTERSECTION(a.{4}, b.{5}, 0.005), 0.005) > 0.05 {6}",
 						toTab.NameSql, selTab.NameSql, toCol.NameSql, fromCol.NameSql,
-						toCol.NameSql, fromCol.NameSql, orderByTxt)
+						toCol.NameSql, fromCol.NameSql, andWhere & orderByTxt)
 
 				Case LinkVerbindung.EnthaltenIn
 					sql = String.Format(
 						"SELECT a.* FROM {0} a, {1} b WHERE ST_INTERSECTS(a.{2}, b.{3}) = 'TRUE' {4}",
-						toTab.NameSql, selTab.NameSql, toCol.NameSql, fromCol.NameSql, orderByTxt)
+						toTab.NameSql, selTab.NameSql, toCol.NameSql, fromCol.NameSql, andWhere & orderByTxt)
 
 				' Keeps target rows whose overlap with a source geometry is more than half the
 				' target geometry's own area.
@@ -1227,7 +1228,7 @@ Partial Public Class Data : Inherits BaseDataGis
 						"SDO_GEOM.SDO_AREA(SDO_GEOM.SDO_INTERSECTION(a.{4}, b.{5}, 0.005), 0.005) > " &
 						"(SDO_GEOM.SDO_AREA(a.{6}, 0.005) * 0.5) {7}",
 						toTab.NameSql, selTab.NameSql, toCol.NameSql, fromCol.NameSql,
-						toCol.NameSql, fromCol.NameSql, toCol.NameSql, orderByTxt)
+						toCol.NameSql, fromCol.NameSql, toCol.NameSql, andWhere & orderByTxt)
 
 				' Same test, but measured against half the area of the source geometry (b).
 				Case LinkVerbindung.UeberschneidetAnteilAnAll1    'ggf. ABS funtion
@@ -1236,7 +1237,7 @@ Partial Public Class Data : Inherits BaseDataGis
 						"SDO_GEOM.SDO_AREA(SDO_GEOM.SDO_INTERSECTION(a.{4}, b.{5}, 0.005), 0.005) > " &
 						"(SDO_GEOM.SDO_AREA(b.{6}, 0.005) * 0.5) {7}",
 						toTab.NameSql, selTab.NameSql, toCol.NameSql, fromCol.NameSql,
-						toCol.NameSql, fromCol.NameSql, fromCol.NameSql, orderByTxt)
+						toCol.NameSql, fromCol.NameSql, fromCol.NameSql, andWhere & orderByTxt)
 
 				' StrengGleich returns the source rows unchanged, yet the view is still registered
 				' and mapped against the NachTab table below.
@@ -1281,10 +1282,10 @@ Partial Public Class Data : Inherits BaseDataGis
 			Next
 
 			DbObject.CreateView(New ViewInfo With {.ViewName = resTab.UserTableName, .ViewSchema = resTab.Schema, .ViewSql = sql})
-			' The view is registered against the last link's NachTab, but its catalog entry is
-			' copied from the base table of sourceTab.
+			' The view is registered against the last link's NachTab and gets that table's catalog
+			' entry.
 			TableManager.Add(resultTab, linkInfos(linkInfos.GetUpperBound(0)).NachTab)
-			Table(resTab.UserTableName).MakeMappable(baseSelTab)
+			Table(resTab.UserTableName).MakeMappable(toTab)
 			Return resTab
 		End If
 	End Function
@@ -1459,7 +1460,7 @@ Partial Public Class Data : Inherits BaseDataGis
 
 		Dim pk As IColumn = srcTab.Column(srcTab.PrimaryKeyColumn)
 		' The new row is found by the first key/value pair only.
-		Dim sqlVal As String = String.Format("SELECT {0} FROM {1} a WHERE a.{2} = {3} AND ROWNUM = 1 ORDER BY {4} DESC",
+		Dim sqlVal As String = String.Format("SELECT {0} FROM (SELECT a.{0} FROM {1} a WHERE a.{2} = {3} ORDER BY a.{4} DESC) WHERE ROWNUM = 1",
 											 pk.NameSql, srcTab.NameSql, srcTab.Column(keyValues(0).Key).NameSql, HandleQuotes(keyValues(0).Value.ToString()), pk.NameSql)
 		Dim pkVal As String = ObjectExtensions.ConvertToString(DbObject.ExecuteScalar(sqlVal), "")
 
@@ -1500,7 +1501,7 @@ Partial Public Class Data : Inherits BaseDataGis
 			selectionTab.Drop()
 			DbObject.CreateView(New ViewInfo With {.ViewName = selectionTab.UserTableName, .ViewSchema = selectionTab.Schema, .ViewSql = sql})
 
-			Selection.Set(IGis.TableType.DbTable, baseTableName)
+			Selection.Set(IGis.TableType.DbTable, baseTableName, DefaultSelectionTableName)
 			Return True
 		End If
 

@@ -131,11 +131,11 @@ Partial Friend Class KarteiHeader
                     cmbHeader.Tag = True
                     InitHeaderData(HeaderLoaderDaten)
 
-                    cmbHeader.ActiveRow = cmbHeader.Rows(activeRowIndex)
+                    cmbHeader.ActiveRow = cmbHeader.Rows.GetRowWithListIndex(activeRowIndex)
                 End If
             End If
         Catch ex As Exception
-            If (e.Cancelled) Then
+            If (Not e.Cancelled) Then
                 Globals.Info.Message.Show(ex)
             End If
         Finally

@@ -235,8 +235,7 @@ Namespace Gis.MapInfo
             End Function
 
             Public Overrides Function Layer(index As Integer) As IGisApplication.IMapper.ILayer
-                ' On a layer built from a name, reading Index triggers the name search.
-                If _layer.IsNull OrElse _layer.Index <> index Then _layer = New LayerInfo(MiApplicationGis, Me, index)
+                _layer = New LayerInfo(MiApplicationGis, Me, index)
                 Return _layer
             End Function
 
@@ -252,7 +251,7 @@ Namespace Gis.MapInfo
 
             ''' <summary>
             ''' Removes only cosmetic layers that are switched off, all in one command. Names are
-            ''' joined unquoted.
+            ''' quoted and comma-joined.
             ''' </summary>
             Public Overrides Sub RemoveHiddenLayers()
                 Dim layerNames As String = ""
@@ -260,9 +259,9 @@ Namespace Gis.MapInfo
                     If Layer(ixLayer).Typ = IGisApplication.IMapper.ILayer.LayerTyp.Cosmetic Then
                         If Layer(ixLayer).Display = IGisApplication.IMapper.ILayer.DisplayTyp.Off Then
                             If layerNames = "" Then
-                                layerNames = Layer(ixLayer).Name
+                                layerNames = MiApplicationGis.HandleQuotes(Layer(ixLayer).Name)
                             Else
-                                layerNames = layerNames & "," & Layer(ixLayer).Name
+                                layerNames = layerNames & "," & MiApplicationGis.HandleQuotes(Layer(ixLayer).Name)
                             End If
                         End If
                     End If
@@ -274,7 +273,7 @@ Namespace Gis.MapInfo
 
                 Dim cmdAddLayer As String
                 'Werte versorgen
-                If Id = 0 Then
+                If _id = 0 Then
                     cmdAddLayer = "Add Map Layer "
                 Else
                     cmdAddLayer = "Add Map Window " & Id & " Layer "
@@ -293,7 +292,7 @@ Namespace Gis.MapInfo
 
                 Dim cmdAddLayer As String
                 'Werte versorgen
-                If Id = 0 Then
+                If _id = 0 Then
                     cmdAddLayer = "Add Map Layer "
                 Else
                     cmdAddLayer = "Add Map Window " & Id & " Layer "
@@ -310,7 +309,7 @@ Namespace Gis.MapInfo
                 Dim cmdAddLayer As String
                 Dim cmdSetLayer As String
                 'Werte versorgen
-                If Id = 0 Then
+                If _id = 0 Then
                     cmdAddLayer = "Add Map Layer "
                     cmdSetLayer = "Set Map Layer "
                 Else
@@ -334,7 +333,7 @@ Namespace Gis.MapInfo
 
                 'Werte versorgen
                 Dim cmdRemoveLayer As String
-                If Id = 0 Then
+                If _id = 0 Then
                     cmdRemoveLayer = "Remove Map Layer "
                 Else
                     cmdRemoveLayer = String.Format("Remove Map Window {0} Layer ", Id)
@@ -348,7 +347,7 @@ Namespace Gis.MapInfo
 
                 'Werte versorgen
                 Dim cmdRemoveLayer As String
-                If Id = 0 Then
+                If _id = 0 Then
                     cmdRemoveLayer = "Remove Map Layer "
                 Else
                     cmdRemoveLayer = String.Format("Remove Map Window {0} Layer ", Id)
@@ -365,7 +364,7 @@ Namespace Gis.MapInfo
 
                 'Werte versorgen
                 Dim cmdRemoveLayer As String
-                If Id = 0 Then
+                If _id = 0 Then
                     cmdRemoveLayer = "Remove Map Layer "
                 Else
                     cmdRemoveLayer = String.Format("Remove Map Window {0} Layer ", Id)
@@ -393,16 +392,15 @@ Namespace Gis.MapInfo
 
             'Werte überprüfen
             Public Overrides Function HasVisibleObjects() As Boolean
-                ' True when any corner of a layer's table bounds lies strictly inside the map
-                ' bounds. A layer that covers the whole map has no corner inside, and a corner
-                ' exactly on the edge does not count. Layers whose bounds cannot be read are
+                ' True when a layer's table bounds overlap the map bounds. Bounds that only
+                ' touch at an edge do not count. Layers whose bounds cannot be read are
                 ' skipped.
                 For ix As Integer = 0 To Layers.Count - 1
                     Dim lyr As IGisApplication.IMapper.ILayer = Layer(ix)
                     Try
                         'oben links
-                        If lyr.Bounds.X1 > Bounds.X1 AndAlso lyr.Bounds.X1 < Bounds.X2 AndAlso
-                           lyr.Bounds.Y1 > Bounds.Y1 AndAlso lyr.Bounds.Y1 < Bounds.Y2 Then
+                        If lyr.Bounds.X1 < Bounds.X2 AndAlso lyr.Bounds.X2 > Bounds.X1 AndAlso
+                           lyr.Bounds.Y1 < Bounds.Y2 AndAlso lyr.Bounds.Y2 > Bounds.Y1 Then
                             Return True
                             'unten links
                         ElseIf lyr.Bounds.X2 > Bounds.X1 AndAlso lyr.Bounds.X2 < Bounds.X2 AndAlso

@@ -440,19 +440,19 @@ Namespace Gis.SQLServer
                     Case LinkVerbindung.IntersectsGt
 
                         ' In the spatial link types an a row appears once for each b row it
-                        ' matches, because there is no DISTINCT. The where argument is not applied
-                        ' here. The 0.05 threshold is in the squared unit of the geometry's
+                        ' matches, because there is no DISTINCT. The where argument is added with
+                        ' AND. The 0.05 threshold is in the squared unit of the geometry's
                         ' coordinate system.
                         sql = $"SELECT{sqlTop} a.* FROM {other.NameSql} a, {src.NameSql} b" &
                               $" WHERE a.{other1.NameSql}.STIntersects(b.{other2.NameSql})=1" &
                               $" AND a.{other1.NameSql}.STIntersection(b.{other2.NameSql}).STArea() > 0.05" &
-                              $" {orderbySql}"
+                              If(where.IsNotEmpty(True), $" AND {where}", "") & $" {orderbySql}"
 
                     Case LinkVerbindung.Intersects
 
                         sql = $"SELECT{sqlTop} a.* FROM {other.NameSql} a, {src.NameSql} b" &
                               $" WHERE a.{other1.NameSql}.STIntersects(b.{other2.NameSql})=1" &
-                              $" {orderbySql}"
+                              If(where.IsNotEmpty(True), $" AND {where}", "") & $" {orderbySql}"
 
                     Case LinkVerbindung.MinHalf_A
 
@@ -461,7 +461,7 @@ Namespace Gis.SQLServer
                         sql = $"SELECT{sqlTop} a.* FROM {other.NameSql} a, {src.NameSql} b" &
                               $" WHERE a.{other1.NameSql}.STIntersects(b.{other2.NameSql})=1" &
                               $" AND a.{other1.NameSql}.STIntersection(b.{other2.NameSql}).STArea() > (a.{other1.NameSql}.STArea() * 0.5)" &
-                              $" {orderbySql}"
+                              If(where.IsNotEmpty(True), $" AND {where}", "") & $" {orderbySql}"
 
                     Case LinkVerbindung.MinHalf_B
 
@@ -469,7 +469,7 @@ Namespace Gis.SQLServer
                         sql = $"SELECT{sqlTop} a.* FROM {other.NameSql} a, {src.NameSql} b" &
                               $" WHERE a.{other1.NameSql}.STIntersects(b.{other2.NameSql})=1" &
                               $" AND a.{other1.NameSql}.STIntersection(b.{other2.NameSql}).STArea() > (b.{other2.NameSql}.STArea() * 0.5)" &
-                              $" {orderbySql}"
+                              If(where.IsNotEmpty(True), $" AND {where}", "") & $" {orderbySql}"
 
                     Case LinkVerbindung.Ohne
                         ' No link: the source table is filtered by where alone.
@@ -539,7 +539,7 @@ Namespace Gis.SQLServer
                 Me.DbObject.CreateView(viewDef)
 
                 Me.TableManager.Add(resultTab, linkInfos(linkInfos.GetUpperBound(0)).NachTab)
-                Me.Table(tmp.UserTableName).MakeMappable(ziel)
+                Me.Table(tmp.UserTableName).MakeMappable(Me.TableManager.GetBaseTable(linkInfos(linkInfos.GetUpperBound(0)).NachTab, True))
 
                 Return tmp
             End If
@@ -868,7 +868,7 @@ Namespace Gis.SQLServer
 
                 selTable = Me.Table(TblSelectionDb)
                 ' The old selection view is dropped before the new one is created under the same
-                ' name. The selection keeps its current name and only gets a new base table.
+                ' name. The selection is pointed at this view and gets the new base table.
                 selTable.Drop()
 
                 Me.DbObject.CreateView(New ViewInfo With {
@@ -877,7 +877,7 @@ Namespace Gis.SQLServer
                     .ViewSQL = sql
                 })
 
-                Me.Selection.Set(IGis.TableType.SqlExpress, baseTableName)
+                Me.Selection.Set(IGis.TableType.SqlExpress, baseTableName, TblSelectionDb)
 
                 Return True
             End If
@@ -1220,9 +1220,10 @@ Namespace Gis.SQLServer
                 Public Overrides Function GetAutoValue() As String
                     Try
                         ' The next value is the maximum plus one, for example 41 gives "42". If
-                        ' the result does not convert, the fallback -1 yields "0". Only an
-                        ' exception leads to "1" for numeric columns and "" for all others.
-                        Return (Me.DbDataGis.ExecuteScalar(Me.GetAggregateSql(DbExpression.Maximum), True).ConvertToInt(-1) + 1).ToString()
+                        ' the result does not convert, as on an empty table, the fallback 0
+                        ' yields "1". An exception leads to "1" for numeric columns and "" for
+                        ' all others.
+                        Return (Me.DbDataGis.ExecuteScalar(Me.GetAggregateSql(DbExpression.Maximum), True).ConvertToInt(0) + 1).ToString()
                     Catch
                         Select Case Me.DataTyp
                             Case ITable.IColumn.ColDataType.Integer, ITable.IColumn.ColDataType.Long, ITable.IColumn.ColDataType.Double
@@ -1274,7 +1275,7 @@ Namespace Gis.SQLServer
                         'muss zu Integer Datentypen gecastet werden, ansonsten größter/kleinster Wert ermst. falsch, wenn Ziffer mit 0 beginnt
                         Return ($"CONVERT(INT, LEFT({NameSql},PATINDEX('%[^0-9]%',{NameSql}+' ')-1))")
                     Else
-                        Return (Name)
+                        Return (NameSql)
                     End If
                 End Function
 
@@ -1558,7 +1559,7 @@ Namespace Gis.SQLServer
             ''' </summary>
             ''' <returns>Gefüllter DataTable mit allen Spalten</returns>
             Public Overrides Function GetDataTable(startRowId As Integer, endRowId As Integer, colList As List(Of String)) As DataTable
-                Return GetDataTable(-2, -2, colList, "", True)
+                Return GetDataTable(startRowId, endRowId, colList, "", True)
             End Function
 
             ''' <summary>
@@ -1566,7 +1567,7 @@ Namespace Gis.SQLServer
             ''' </summary>
             ''' <returns>Gefüllter DataTable mit den ausgewählten Spalten</returns>
             Public Overrides Function GetDataTable(startRowId As Integer, endRowId As Integer, colList As List(Of String), sqlWhere As String) As DataTable
-                Return GetDataTable(-2, -2, colList, sqlWhere, True)
+                Return GetDataTable(startRowId, endRowId, colList, sqlWhere, True)
             End Function
 
             ''' <summary>
@@ -1678,6 +1679,8 @@ Namespace Gis.SQLServer
                 For i As Integer = 1 To oTable.Rows.Count
                     oTable.Rows(i - 1)(Me.DbDataGis.KeyColName) = i
                 Next
+
+                iAnz = oTable.Rows.Count
 
                 With oTable.Columns(Me.DbDataGis.KeyColName)
                     .DefaultValue = Nothing
@@ -1922,10 +1925,10 @@ Namespace Gis.SQLServer
             End Sub
 
             Public Overrides Sub DeleteAllRows()
-                If Me.PrimaryKeyName.IsNotEmpty Then
+                If Me.PrimaryKeyColumns.Count > 0 AndAlso Me.PrimaryKeyName.IsNotEmpty Then
                     ' Rows of the base table are deleted when their key appears in this view, so
                     ' deleting through a filtered view removes only the filtered rows.
-                    ' PrimaryKeyName throws for tables with no key or a composite key.
+                    ' PrimaryKeyName throws for a composite key.
                     DbDataGis.DbObject.ExecuteNonQuery($"DELETE FROM {Me.BaseTable.NameSql} WHERE {Me.PrimaryKeyName} IN (SELECT {Me.PrimaryKeyName} FROM {Me.NameSql})")
                 Else
                     DbDataGis.DbObject.ExecuteNonQuery($"DELETE FROM {Me.NameSql}")
@@ -1968,7 +1971,7 @@ Namespace Gis.SQLServer
                     sqlBuilder.Append($"UPDATE #TempTable SET TableName = {Me.HandleQuotes(Me.UserTableName)}, OwnerName = {Me.HandleQuotes(Me.Schema)};")
 
                     'Neue Referenz hinzufügen
-                    sqlBuilder.Append("INSERT INTO [MAPINFO].[MAPINFO_MAPCATALOG] SELECT * FROM #TempTable; END")
+                    sqlBuilder.Append("INSERT INTO [MAPINFO].[MAPINFO_MAPCATALOG] SELECT * FROM #TempTable; SELECT @@ROWCOUNT; END")
 
                     isMappable = ObjectExtensions.ConvertToInt(Me.DbDataGis.DbObject.ExecuteScalar(sqlBuilder.ToString()), -1) > 0
 
@@ -1983,7 +1986,7 @@ Namespace Gis.SQLServer
             End Function
 
             Public Overrides Function RemoveMappable() As Boolean
-                Dim removed As Boolean = ObjectExtensions.ConvertToInt(Me.DbDataGis.DbObject.ExecuteScalar($"IF EXISTS(SELECT * FROM INFORMATION_SCHEMA.TABLES WHERE TABLE_NAME = 'MAPINFO_MAPCATALOG') BEGIN DELETE FROM [MAPINFO].[MAPINFO_MAPCATALOG] WHERE UPPER([TABLENAME]) = UPPER({Me.HandleQuotes(Me.UserTableName)}) AND UPPER([OWNERNAME]) = UPPER({Me.HandleQuotes(Me.Schema)}) END"), -1) > 0
+                Dim removed As Boolean = ObjectExtensions.ConvertToInt(Me.DbDataGis.DbObject.ExecuteScalar($"IF EXISTS(SELECT * FROM INFORMATION_SCHEMA.TABLES WHERE TABLE_NAME = 'MAPINFO_MAPCATALOG') BEGIN DELETE FROM [MAPINFO].[MAPINFO_MAPCATALOG] WHERE UPPER([TABLENAME]) = UPPER({Me.HandleQuotes(Me.UserTableName)}) AND UPPER([OWNERNAME]) = UPPER({Me.HandleQuotes(Me.Schema)}); SELECT @@ROWCOUNT; END"), -1) > 0
 
                 _mappable = Nothing
 
@@ -2021,9 +2024,9 @@ Namespace Gis.SQLServer
             Public Overrides ReadOnly Property Temporary() As Boolean
                 Get
                     If Not Me._temporary.HasValue Then
-                        ' A table is temporary when its user name ends with the session id,
+                        ' A table is temporary when its user name ends with "_" and the session id,
                         ' compared case-insensitively.
-                        Me._temporary = Me.UserTableName.EndsWithIC(Me.DbDataGis.SessionId)
+                        Me._temporary = Me.UserTableName.EndsWithIC("_" & Me.DbDataGis.SessionId)
                     End If
 
                     Return Me._temporary.Value

@@ -979,6 +979,9 @@ namespace CynoDor.Win.Dialogs
             if (row[i] == DBNull.Value)
             {
                 picker.Text = "";
+                // The picker shows today's date here; the empty box keeps the field empty on OK.
+                picker.ShowCheckBox = true;
+                picker.Checked = false;
             }
             else
             {
@@ -1565,8 +1568,9 @@ namespace CynoDor.Win.Dialogs
         {
             string basePath = _docData.Path;
             // Case-insensitive prefix match. With base "C:\Docs", "c:\docs\sub\a.pdf" becomes
-            // "sub\a.pdf". Paths outside the base stay absolute.
-            if (strIn.Length >= basePath.Length && strIn.Substring(0, basePath.Length).ToLower() == basePath.ToLower())
+            // "sub\a.pdf". Paths outside the base, such as "C:\Docs2\a.pdf", stay absolute.
+            if (strIn.Length >= basePath.Length && strIn.Substring(0, basePath.Length).ToLower() == basePath.ToLower()
+                && (strIn.Length == basePath.Length || basePath.EndsWith("\\") || strIn[basePath.Length] == '\\'))
             {
                 return strIn.Substring(basePath.Length).TrimStart('\\');
             }
@@ -1784,9 +1788,9 @@ namespace CynoDor.Win.Dialogs
                     else if (ctl is DateTimePicker)
                     {
                         DateTime value = ((DateTimePicker)ctl).Value;
-                        // DateTime.MinValue stands for "no date" and is stored as the column's
-                        // empty value.
-                        if (DateTime.Compare(value, DateTime.MinValue) == 0)
+                        // DateTime.MinValue or an unticked box stands for "no date" and is stored
+                        // as the column's empty value.
+                        if (DateTime.Compare(value, DateTime.MinValue) == 0 || !((DateTimePicker)ctl).Checked)
                         {
                             _docData.DTTableView[_docData.Index][i] = GetEmptyValue(column);
                         }
@@ -1853,7 +1857,7 @@ namespace CynoDor.Win.Dialogs
         {
             // Only these controls are written back by EditRow. Labels and other controls added to
             // the panel are ignored.
-            if (e.Control is TextBox || e.Control is CheckBox || e.Control.Name.StartsWith("CustomControl"))
+            if (e.Control is TextBox || e.Control is CheckBox || e.Control is DateTimePicker || e.Control.Name.StartsWith("CustomControl"))
             {
                 if (_editableControls == null)
                 {
