@@ -58,8 +58,6 @@ Partial Public Class MetaDataWindowVM
                                                      Join m In pm.MetaDataConfig On g.Key Equals m.Name
                                                      Where g.Group.GroupID = proj.GroupID AndAlso m.Typ = "Group" AndAlso m.Hide = False
                                                      Select m).ToList
-        Dim listAll As List(Of MetaDataConfig) = (From gmd In pm.MetaDataConfig
-                                                  Where gmd.Typ = "Group" Order By gmd.Category Select gmd).ToList
         ' Unlike the folder list, this one also hands pm on.
         Return GroupTableCategoryList(pm, listWOhide, typ)
     End Function
