@@ -220,7 +220,7 @@ Public MustInherit Class CloudTreeViewItemModelBase
                         ' drops the "." and ".." entries shown above.
                         If fileinDetail.StartsWithIC({"d"}) AndAlso Not fileinDetail.EndsWithIC(".") Then
                             'Directory
-                            Dim name As String = liste.FirstOrDefault(Function(l) fileinDetail.EndsWithIC(System.IO.Path.GetFileName(l)))
+                            Dim name As String = liste.Where(Function(l) fileinDetail.EndsWithIC(System.IO.Path.GetFileName(l))).OrderByDescending(Function(l) System.IO.Path.GetFileName(l).Length).FirstOrDefault()
                             'the Name vom ls -L ist erst vom 9 Eintrag an korrekt (das weil andere Parameter (-d6 ..dann fahren die namen)
                             If name.IsNotNull Then
                                 name = System.IO.Path.GetFileName(name)
@@ -233,9 +233,9 @@ Public MustInherit Class CloudTreeViewItemModelBase
 
                         If fileinDetail.StartsWithIC({"-"}) Then
                             'File
-                            Dim andere = liste.Where(Function(l) fileinDetail.EndsWithIC(IO.Path.GetFileName(l)))
-                            ' A line can end with several NLST names. Only the first one that
-                            ' passes the filter is added, because of the Exit For below.
+                            Dim andere = liste.Where(Function(l) fileinDetail.EndsWithIC(IO.Path.GetFileName(l))).OrderByDescending(Function(l) IO.Path.GetFileName(l).Length).Take(1)
+                            ' A line can end with several NLST names. Only the longest one is
+                            ' taken, and it is added if it passes the filter.
                             For Each file As String In andere 'sollte eigentlich nur einmal vorkommen
 
 
