@@ -350,6 +350,8 @@ Namespace ImExport.ViewModel
             Return Nothing
         End Function
 
+        Private _ftpCheckVersion As Integer
+
         Private Sub DoesFtpFileExist()
             ' Cleared in Checker_Finshed, including when the check fails.
             IsLoading = True
@@ -364,9 +366,13 @@ Namespace ImExport.ViewModel
             End If
 
             Dim ftpHelper = New FtpHelper("", ftpPath, ExportPathFtp.CloudPath.Username, ExportPathFtp.CloudPath.PasswordDecrypt, ExportPathFtp.CloudPath.UseSSL, ExportPathFtp.CloudPath.UsePassive)
-            ' Each check creates its own helper and handler, and each finished check sets
-            ' IsExportNameExisting.
-            AddHandler ftpHelper.Finished, AddressOf Checker_Finshed
+            ' Each check creates its own helper and handler. Only the most recently started
+            ' check sets IsExportNameExisting.
+            _ftpCheckVersion += 1
+            Dim checkVersion = _ftpCheckVersion
+            AddHandler ftpHelper.Finished, Sub(args)
+                                               If checkVersion = _ftpCheckVersion Then Checker_Finshed(args)
+                                           End Sub
             ftpHelper.IsFileExistingAsync()
         End Sub
 
