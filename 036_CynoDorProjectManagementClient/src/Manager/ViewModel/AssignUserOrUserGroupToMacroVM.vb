@@ -72,7 +72,7 @@ Public Class AssignUserOrUserGroupToMacroVM
             'Benutzergruppen
             Dim dbUserGroups = (From ug In dbContext.MacroUserGroup
                                 Where ug.Macro.MacroID = Macro.MacroID
-                                Order By ug.Macro.Name).ToList.Select(Function(lug) ProtectedLoadMacroUserGroupUserUserGroup(lug).UserGroup).ToList
+                                Order By ug.UserGroup.Name).ToList.Select(Function(lug) ProtectedLoadMacroUserGroupUserUserGroup(lug).UserGroup).ToList
             Dim userGroupVMs = New List(Of Client.ViewModel.UserGroupTreeViewItem)
             For Each dbUserGroup In dbUserGroups
                 Dim dbUsers = (From ug In dbUserGroup.UserUserGroup Select ug.User).ToList
