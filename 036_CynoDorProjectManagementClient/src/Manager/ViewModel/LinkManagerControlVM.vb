@@ -155,8 +155,11 @@ Namespace Manager.ViewModel
 #Region "Public Functions"
         Private Sub RefreshLinkData()
             IsLoading = True
-            TableRelationData = GetLinkData()
-            IsLoading = False
+            Try
+                TableRelationData = GetLinkData()
+            Finally
+                IsLoading = False
+            End Try
             SelectTableRelation()
 
         End Sub
@@ -178,13 +181,15 @@ Namespace Manager.ViewModel
         ''' <summary>
         ''' This runs on the thread that started the worker. IsLoading must be False before
         ''' SelectTableRelation, which does nothing while loading. If GetLinkData threw, reading
-        ''' e.Result rethrows, and Finally still clears IsLoading.
+        ''' e.Result rethrows, the error is shown, and Finally still clears IsLoading.
         ''' </summary>
         Private Sub WorkerRefreshLinkDataCompleted(sender As Object, e As System.ComponentModel.RunWorkerCompletedEventArgs)
             Try
                 TableRelationData = TryCast(e.Result, ObservableCollection(Of TableRelationVM))
                 IsLoading = False
                 SelectTableRelation()
+            Catch ex As Exception
+                Fehler.Message.Show(ex)
             Finally
                 IsLoading = False
             End Try
@@ -367,6 +372,8 @@ Namespace Manager.ViewModel
 
                 ' Von Liste entfernen
                 TableRelationData.Remove(selTableRelation)
+                Count = TableRelationData.Count
+                If SelectedTableRelation Is selTableRelation Then SelectedTableRelation = Nothing
                 RaisePropertyChanged("TableRelationData")
                 projectManagementDataStoreBl = Nothing
 
@@ -404,6 +411,7 @@ Namespace Manager.ViewModel
                 EndEdit()
                 RefreshLinkData()
             Catch ex As Exception
+                Fehler.Message.Show(ex)
             End Try
         End Sub
         Public Overrides Sub RefreshAsync()
