@@ -85,7 +85,7 @@ Public Class LinkTypeVM
         End If
     End Function
     Public Function CompareTo(lnk As LinkTypeVM) As Integer Implements IComparable(Of LinkTypeVM).CompareTo
-        Return Me.Description.CompareTo(lnk.Description)
+        Return String.Compare(Me.Description, lnk.Description)
     End Function
 
     ''' <summary>
@@ -93,7 +93,7 @@ Public Class LinkTypeVM
     ''' Nothing argument throws.
     ''' </summary>
     Public Function CompareTo(obj As Object) As Integer Implements IComparable.CompareTo
-        Return Me.Description.CompareTo(obj.ToString)
+        Return String.Compare(Me.Description, obj.ToString)
     End Function
 End Class
 End Namespace
