@@ -53,6 +53,9 @@ Namespace Manager.ViewModel
 				Return _macro
 			End Get
 			Set
+				If _macro.IsNotNull Then
+					RemoveHandler _macro.PropertyChanged, AddressOf MacroPropertyChanged
+				End If
 				_macro = Value
 				If _macro.IsNull Then
 					IsReadonly = True
@@ -175,7 +178,7 @@ Namespace Manager.ViewModel
 				Else
 					Dim fileInfo As New FileInfo(FullFileName)
 
-					If ValidExtensions.Contains(fileInfo.Extension.ToLower) Then
+					If ValidExtensions.Split(","c).Contains(fileInfo.Extension.ToLower) Then
 						Try
 							' Reading and writing both use code page 1252, so content survives a
 							' round trip without a change of encoding.
@@ -200,7 +203,7 @@ Namespace Manager.ViewModel
 
 					' Writes go to the file only for listed extensions. For other linked files the
 					' value is dropped, but the change is still announced.
-					If ValidExtensions.Contains(fileInfo.Extension.ToLower) Then
+					If ValidExtensions.Split(","c).Contains(fileInfo.Extension.ToLower) Then
 						File.WriteAllText(FullFileName, Value, System.Text.Encoding.GetEncoding(1252))
 					End If
 				End If
@@ -228,7 +231,7 @@ Namespace Manager.ViewModel
 		''' <returns></returns>
 		Public ReadOnly Property IsTextFile As Boolean
 			Get
-				Return Not IsTextMacro AndAlso ValidExtensions.Contains(Path.GetExtension(FileName).ToLower)
+				Return Macro.IsNotNull AndAlso Not IsTextMacro AndAlso ValidExtensions.Split(","c).Contains(Path.GetExtension(FileName).ToLower)
 			End Get
 		End Property
 
@@ -353,6 +356,9 @@ Namespace Manager.ViewModel
 
 				If GroupItem.IsNotNull Then
 					bl.UpdateMacroGroupMacro(Macro, GroupItem.Id)
+					_oldGroupID = GroupItem.Id
+				Else
+					_oldGroupID = Guid.Empty
 				End If
 
 
