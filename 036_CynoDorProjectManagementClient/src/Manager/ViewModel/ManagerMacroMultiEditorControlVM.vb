@@ -387,13 +387,12 @@ Namespace Manager.ViewModel
 
 
             If view.ShowDialog.GetValueOrDefault Then
+                ' Only a confirmed dialog rebuilds MemoField from the chooser's
+                ' destination list. The list becomes comma-separated 1-based column
+                ' numbers, e.g. SequenceNumber 0 and 3 give "1,4". An empty list gives "", and
+                ' HasMemoField then turns False.
+                MemoField = view.ViewModel.DestinationColumns.Aggregate("", Function(current, c) current & CStr(c.SequenceNumber + 1) & ",").TrimEnd(","c)
             End If
-
-            ' The dialog result is not checked; MemoField is rebuilt from the chooser's
-            ' destination list either way. The list becomes comma-separated 1-based column
-            ' numbers, e.g. SequenceNumber 0 and 3 give "1,4". An empty list gives "", and
-            ' HasMemoField then turns False.
-            MemoField = view.ViewModel.DestinationColumns.Aggregate("", Function(current, c) current & CStr(c.SequenceNumber + 1) & ",").TrimEnd(","c)
         End Sub
 
 #End Region
@@ -589,6 +588,7 @@ Namespace Manager.ViewModel
                 ' A macro text that cannot be read as settings falls back to the defaults.
                 If jsonwurzel.IsNull Then
                     SetStandardValues()
+                    Refreshing = False
                     SaveMultieditorSettings()
                 Else
                     With jsonwurzel
