@@ -123,6 +123,8 @@ Namespace Manager.ViewModel
         Protected Overrides Function GetContent() As String
 
             Try
+                ' Resolve the front map window anew for each view.
+                _windowID = Nothing
                 Dim winMapper = 0
 
                 ' Only a positive window ID counts as a map window found; otherwise the result
