@@ -183,9 +183,9 @@ Namespace Manager.ViewModel
                     Dim sort As Integer = 1
                     For Each item In Liste
                         ' Example for the first item named "A": <Table Name="A" Sort="1">, then
-                        ' the CDATA block on its own line, then </Table>. Name and Window are
-                        ' inserted as they are.
-                        macroText.AppendFormat("{3}<Table Name=""{0}"" Sort=""{1}"">{3}<![CDATA[{2}]]>{3}</Table>", item.Name, sort, item.Window, Environment.NewLine)
+                        ' the CDATA block on its own line, then </Table>. Name is XML-escaped,
+                        ' Window is inserted as it is.
+                        macroText.AppendFormat("{3}<Table Name=""{0}"" Sort=""{1}"">{3}<![CDATA[{2}]]>{3}</Table>", System.Security.SecurityElement.Escape(item.Name), sort, item.Window, Environment.NewLine)
                         sort += 1
                     Next
                     ' An empty list still produces "<MapWindow>" followed by a line break and
@@ -322,13 +322,15 @@ Namespace Manager.ViewModel
         Private Sub RefreshAuthorizationData()
             ' DoWork runs on a pool thread. RunWorkerCompleted is raised on the calling thread's
             ' synchronization context, so AuthorizationData is assigned on the UI thread. Each
-            ' call starts its own worker, and the last one to finish sets the data.
+            ' call starts its own worker, and only the most recently started one sets the data.
             Dim bw = New System.ComponentModel.BackgroundWorker()
+            _refreshWorker = bw
             AddHandler bw.DoWork, AddressOf WorkerRefreshAuthorizationData
             AddHandler bw.RunWorkerCompleted, AddressOf WorkerRefreshAuthorizationDataFertig
 
             bw.RunWorkerAsync()
         End Sub
+        Private _refreshWorker As System.ComponentModel.BackgroundWorker
 
         ''' <summary>
         ''' Aktualisiert die Daten der Autorisierung
@@ -369,8 +371,8 @@ Namespace Manager.ViewModel
         Private Function MacroUserName(ByVal t As MacroUserGroup) As String
             ' Loads the reference before the navigation property is read, because the sort key is
             ' read per element.
-            t.MacroReference.LazyLoad
-            Return t.Macro.Name
+            t.UserGroupReference.LazyLoad
+            Return t.UserGroup.Name
         End Function
 
         Private Function UserName(ByVal t As MacroUser) As String
@@ -382,6 +384,7 @@ Namespace Manager.ViewModel
         ''' Aktualisiert die Daten für Autorisierungen fürs Makro fertig. 
         ''' </summary>
         Private Sub WorkerRefreshAuthorizationDataFertig(sender As Object, e As System.ComponentModel.RunWorkerCompletedEventArgs)
+            If sender IsNot _refreshWorker Then Return
             Try
                 ' Reading e.Result rethrows any exception raised in the worker, wrapped in a
                 ' TargetInvocationException, so load errors reach the Catch below and are shown
