@@ -12,10 +12,11 @@ Namespace Manager.ViewModel
             End Get
             Set(value As Integer?)
                 _sort = value
-                ' Setting a non-null value leaves Index unchanged; only the constructor copies a
-                ' value into Index.
+                ' Setting a non-null value copies it into Index; null gives Integer.MaxValue.
                 If Me._sort.IsNull Then
                     Me.Index = Integer.MaxValue
+                Else
+                    Me.Index = Me._sort.Value
                 End If
                 Me.RaisePropertyChanged("Sort")
             End Set
