@@ -1,5 +1,6 @@
 Imports System.Collections.ObjectModel
 Imports System.Globalization
+Imports System.Security
 Imports System.Text
 Imports System.Windows.Data
 Imports System.Xml.Linq
@@ -48,7 +49,7 @@ Namespace Manager.ViewModel
           ' Sort numbers the entries from 1 in list order; Convert does not read it back.
           Dim idx As Integer = 1
           For Each si As ManagerMacroStyleControlVM.MacroStyleItem In ms
-            sb.AppendFormat("{3}<Table Name=""{0}"" Sort=""{1}"">{3}<![CDATA[{2}]]>{3}</Table>", si.Name, idx, si.Style, Environment.NewLine)
+            sb.AppendFormat("{3}<Table Name=""{0}"" Sort=""{1}"">{3}<![CDATA[{2}]]>{3}</Table>", SecurityElement.Escape(si.Name), idx, If(si.Style, String.Empty).Replace("]]>", "]]]]><![CDATA[>"), Environment.NewLine)
             idx += 1
           Next
 
