@@ -473,6 +473,7 @@ Public NotInheritable Class TableRelationVM
                     _sort.Sort = value.ConvertTo(Of Int32)(0)
                 End If
                 RaisePropertyChanged("Sort")
+                RaisePropertyChanged("SortEdit")
             End If
         End Set
     End Property
@@ -571,14 +572,14 @@ Public NotInheritable Class TableRelationVM
                 Return typeList
             End If
             With typeList
-                If SourceTable.Equals(DestinationTable) Then
+                If SourceTable.IsNotNull AndAlso SourceTable.Equals(DestinationTable) Then
                     .Add(New LinkTypeVM(LinkType.SELF_REFERENCING))
                 Else
                     'automatischer standardtyp von mir
                     .Insert(0, New LinkTypeVM(LinkType.SINGLE_VALUE))
                     ' Graphical types are offered only when both tables are mappable and the
                     ' filter allows graphic types.
-                    If SourceTable.IsMappable AndAlso RelationTypeFilter.HasGraphicTypes AndAlso DestinationTable.IsMappable Then
+                    If SourceTable.IsNotNull AndAlso SourceTable.IsMappable AndAlso RelationTypeFilter.HasGraphicTypes AndAlso DestinationTable.IsNotNull AndAlso DestinationTable.IsMappable Then
                         .Add(New LinkTypeVM(LinkType.SPATIAL2))
                         .Add(New LinkTypeVM(LinkType.SPATIAL))
                         .Add(New LinkTypeVM(LinkType.POLYGON))
@@ -698,6 +699,9 @@ Public NotInheritable Class TableRelationVM
                 Dim e As Integer = GetMultiEditorCount()
                 Dim mq As Integer = GetMultiSqlCount()
                 Dim s As Integer = GetMacroCount(MacroTypeEnum.Search)
+                If e + mq + s = 0 Then
+                    Return ""
+                End If
                 ' Plural wording is used when the three counts add up to more than one.
                 Dim moreThanOne As Boolean = e + mq + s > 1
                 Dim builder As New Text.StringBuilder()
