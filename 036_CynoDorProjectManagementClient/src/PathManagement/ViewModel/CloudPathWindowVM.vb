@@ -170,6 +170,7 @@ Namespace PathManagement.ViewModel
       If e.PropertyName = "Url" Then
         ' Url decides whether a test can start.
         _checkCommand.Invalidate()
+        Me._okCommand.Invalidate()
       End If
       If e.PropertyName = "Name" Then
         Me._okCommand.Invalidate()
