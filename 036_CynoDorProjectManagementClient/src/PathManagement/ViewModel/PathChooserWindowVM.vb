@@ -58,7 +58,7 @@ Namespace PathManagement.ViewModel
                 ' move does not set CurrentPath. OK stays disabled until the selection changes.
                 _pathListView.MoveCurrentToFirst()
                 AddHandler _pathListView.CurrentChanged, AddressOf PathCurrentChanged
-                RaisePropertyChanged("PathListe")
+                RaisePropertyChanged("PathList")
             End Set
         End Property
 
