@@ -168,6 +168,7 @@ Public Class OptionManagementControlVM
         End Get
         Set(value As Boolean)
             ApplicationInfo.GetInfo().IsLocked = value
+            RaisePropertyChanged("IsLocked")
             RaisePropertyChanged("LockMessage")
         End Set
     End Property
