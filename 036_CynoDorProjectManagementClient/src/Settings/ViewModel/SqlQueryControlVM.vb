@@ -142,9 +142,10 @@ Public Class SqlQueryControlVM
                             Try
                                 line &= String.Format("{0} | ", reader.GetValue(ix).ToString())
                             Catch ex As Exception
+                                line &= " | "
                             End Try
                         Next
-                        If line.Length > 4 Then
+                        If line.Length >= 3 Then
                             ' Drops the trailing " | " separator; e.g. "1 | abc | " becomes "1 |
                             ' abc".
                             line = line.Remove(line.Length - 3)
