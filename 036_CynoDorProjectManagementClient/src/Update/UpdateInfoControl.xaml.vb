@@ -22,6 +22,7 @@ Namespace Update
         Return _CanClose
       End Get
     End Property
+    Private _ItemsSourceDescriptor As System.ComponentModel.DependencyPropertyDescriptor
     Private _ViewModel As UpdateInfoControlModel
     Private ReadOnly Property ViewModel As UpdateInfoControlModel
       Get
@@ -45,14 +46,28 @@ Namespace Update
         ' ListView has no ItemsSource-changed event, so the dependency property descriptor is used
         ' to be notified whenever InfoList gets a new source.
         Dim descriptor As System.ComponentModel.DependencyPropertyDescriptor = System.ComponentModel.DependencyPropertyDescriptor.FromProperty(ItemsControl.ItemsSourceProperty, GetType(ListView))
+        _ItemsSourceDescriptor = descriptor
         If Not IsNothing(descriptor) Then
           descriptor.AddValueChanged(InfoList, AddressOf Listview_ItemsSourceChanged)
+          AddHandler Me.Loaded, AddressOf UpdateInfoControl_Loaded
+          AddHandler Me.Unloaded, AddressOf UpdateInfoControl_Unloaded
         End If
 
       Catch ex As Exception
         ' Setup failures are shown to the user instead of being thrown.
         Fehler.Message.Show(ex)
       End Try
+    End Sub
+
+    Private Sub UpdateInfoControl_Loaded(sender As Object, e As System.Windows.RoutedEventArgs)
+      _ItemsSourceDescriptor.RemoveValueChanged(InfoList, AddressOf Listview_ItemsSourceChanged)
+      _ItemsSourceDescriptor.AddValueChanged(InfoList, AddressOf Listview_ItemsSourceChanged)
+      ' A source set while the control was unloaded is taken up now.
+      Listview_ItemsSourceChanged(InfoList, EventArgs.Empty)
+    End Sub
+
+    Private Sub UpdateInfoControl_Unloaded(sender As Object, e As System.Windows.RoutedEventArgs)
+      _ItemsSourceDescriptor.RemoveValueChanged(InfoList, AddressOf Listview_ItemsSourceChanged)
     End Sub
 
     Private Sub Listview_ItemsSourceChanged(sender As Object, args As EventArgs)
