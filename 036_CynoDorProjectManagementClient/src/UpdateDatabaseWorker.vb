@@ -156,7 +156,7 @@ Public Class UpdateDatabaseWorker : Inherits WaitingWorkerBase
         ' asking.
         If _updateDb.CodeVersion.Major <> _updateDb.DatabaseVersion.Major Then
             If MessageBox.Show($"Wollen Sie CynoDor von Version {_updateDb.DatabaseVersion} auf Version {_updateDb.CodeVersion} aktualisieren.", "CynoDor aktualisieren", MessageBoxButton.YesNo) = MessageBoxResult.No Then
-                Exit Sub
+                Throw New Exception("Aktualisierung wurde abgebrochen.")
             End If
         End If
 
