@@ -158,6 +158,7 @@ Public Class UserAddressItemControl
         InitializeComponent()
 
         ' Fügen Sie Initialisierungen nach dem InitializeComponent()-Aufruf hinzu.
+        AddHandler Me.LostFocus, AddressOf HandleLostFocus
 
     End Sub
 End Class
