@@ -174,8 +174,10 @@ Public Class UserManagementControl
 
             End Select
             ' Every key is marked handled, not only Delete, so no key press from this tree bubbles
-            ' further.
-            e.Handled = True
+            ' further, except keys typed into a TextBox in the tree, which need their text input.
+            If Not TypeOf (e.OriginalSource) Is TextBox Then
+                e.Handled = True
+            End If
         Catch ex As Exception
             Fehler.Message.Show(ex)
         End Try
