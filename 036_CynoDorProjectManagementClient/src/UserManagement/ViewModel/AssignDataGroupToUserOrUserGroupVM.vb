@@ -140,7 +140,7 @@ Namespace UserManagement.ViewModel
                         ' replaced collection.
                         If _sourceDataView.Count > 0 Then
                             Dim choosenElement = CType(_sourceDataView.GetItemAt(0), BaseTreeViewItem)
-                            itemselect = (From g As BaseTreeViewItem In SourceData Where g.Id = choosenElement.Id Select g).First()
+                            itemselect = (From g As BaseTreeViewItem In SourceData Where g.Id = choosenElement.Id Select g).FirstOrDefault()
                             If itemselect IsNot Nothing Then itemselect.IsSelected = True
                         Else
                             itemselect = (From g As BaseTreeViewItem In SourceData Select g).First()
@@ -312,7 +312,7 @@ Namespace UserManagement.ViewModel
                         If _targetDataView.Count > 0 Then
 
                             Dim choosenElement = CType(_targetDataView.GetItemAt(0), BaseTreeViewItem)
-                            itemselect = (From g As BaseTreeViewItem In TargetData Where g.Id = choosenElement.Id Select g).First()
+                            itemselect = (From g As BaseTreeViewItem In TargetData Where g.Id = choosenElement.Id Select g).FirstOrDefault()
                             If itemselect IsNot Nothing Then itemselect.IsSelected = True
 
                         Else
@@ -422,9 +422,8 @@ Namespace UserManagement.ViewModel
                 srcdatavw = _targetDataView
             End If
 
-            If ptvi Is Nothing Then
-                Dim inx = srcdatavw.IndexOf(elm)
-                If srcdatavw.Count > 1 Then
+            Dim inx = srcdatavw.IndexOf(elm)
+            If ptvi Is Nothing AndAlso srcdatavw.Count > 1 Then
                     ' A root folder that still has more than one child stays in the tree, so it is
                     ' returned itself and marked to be expanded.
                     If elm.Children.Count > 1 Then
@@ -512,8 +511,7 @@ Namespace UserManagement.ViewModel
                         End If
                     End If
                 End If
-            End If
-            ' This is also reached for an element that has a parent. The refresh then selects the
+            ' This is also reached when no selectable element is found. The refresh then selects the
             ' first item of the view.
             Return Nothing
         End Function
