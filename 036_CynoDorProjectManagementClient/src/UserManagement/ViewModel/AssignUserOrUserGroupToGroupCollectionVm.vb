@@ -290,7 +290,7 @@ Namespace UserManagement.ViewModel
 
 			Dim targetView As CollectionView = DirectCast(CollectionViewSource.GetDefaultView(Me.TargetData), CollectionView)
 
-			Dim parentNode As SharedUI.ViewModel.TreeViewItemViewModel = itemToMove.Parent
+			Dim parentNode As SharedUI.ViewModel.TreeViewItemViewModel = If(ExtensionFunctions.IsNotNull(itemToMove), itemToMove.Parent, Nothing)
 
 			If ObjectExtensions.IsNull(parentNode) Then
 				Dim index As Integer = targetView.IndexOf(itemToMove)
@@ -318,7 +318,7 @@ Namespace UserManagement.ViewModel
 
 				If parentNode.Children.Count > 1 Then
 					' Es gibt mindestens noch ein Element in der Liste
-					Dim itemToSelect As BaseTreeViewItem = DirectCast(targetView.GetItemAt(If(index <= 0, 1, index - 1)), BaseTreeViewItem)
+					Dim itemToSelect As BaseTreeViewItem = DirectCast(parentNode.Children(If(index <= 0, 1, index - 1)), BaseTreeViewItem)
 
 					If ExtensionFunctions.IsNotNull(itemToMove) Then
 						Me.TargetData.Remove(itemToMove)
