@@ -34,7 +34,7 @@ Namespace UserManagement.ViewModel
             Me.Icon = "/CynoDor.Management;component/Images/group.png"
 
             Me.DescriptionText = "Bitte wählen Sie die Benutzer aus, die Sie der Gruppe zuordnen möchten."
-            Me.SourceHeaderText = "vorhandene Gruppen"
+            Me.SourceHeaderText = "vorhandene Benutzer"
             Me.TargetHeaderText = "zugeordnete Benutzer"
             RefreshSourceData(Nothing)
             RefreshTargetData(Nothing)
