@@ -95,7 +95,9 @@ Namespace UserManagement.ViewModel
                     If {Mode.CreateUser, Mode.EditUser}.Contains(DialogMode) Then
                         UserItem.ValidateName(value, True)
                     Else
-                        UserItem = ApplicationInfo.GetInfo.ProjektManagementDataStoreBL.GetUser(value)
+                        Using ds = ApplicationInfo.GetInfo.ProjektManagementDataStoreBL
+                            UserItem = ds.GetUser(value)
+                        End Using
 
                     End If
 
