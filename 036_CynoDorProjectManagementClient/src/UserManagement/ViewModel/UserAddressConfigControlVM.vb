@@ -15,6 +15,7 @@ Namespace UserManagement.ViewModel
         End Sub
 
         Public Sub ReloadAddressConfigItem(addressItemID As Integer)
+            If AddressConfigItem IsNot Nothing Then RemoveHandler AddressConfigItem.PropertyChanged, AddressOf AddressConfigItem_PropertyChanged
             AddressConfigItem = (From config In SelectedUser.AddressConfiguration Where config.AddressItemID = addressItemID).FirstOrDefault()
             ' SelectedUser must be set and must hold a configuration with this ID before this
             ' runs. Each call replaces AddressConfigItem and attaches the handler to the new item.
