@@ -61,7 +61,8 @@ Namespace UserManagement.ViewModel
 
                 ' Groups were added before users, so a matching group wins over a matching user;
                 ' with no match the selection stays unchanged.
-                Dim searchResult = treeViewItemList.Where(Function(tvi) tvi.IsSelected = False).Select(Function(tvi) tvi)
+                Dim currentIndex As Integer = treeViewItemList.ToList().FindIndex(Function(tvi) IsSameItem(tvi, SelectedTreeViewItem))
+                Dim searchResult = treeViewItemList.Skip(currentIndex + 1).Concat(treeViewItemList.Take(currentIndex + 1)).Where(Function(tvi) Not IsSameItem(tvi, SelectedTreeViewItem))
                 If searchResult.Count > 0 Then
                     SelectedTreeViewItem = DirectCast(searchResult.First(), BaseTreeViewItem)
                     SelectedTreeViewItem.IsSelected = True
@@ -74,6 +75,16 @@ Namespace UserManagement.ViewModel
             End Try
 
         End Sub
+
+        Private Function IsSameItem(a As TreeViewItemViewModel, b As BaseTreeViewItem) As Boolean
+            If TypeOf a Is UserTreeViewItem AndAlso TypeOf b Is UserTreeViewItem Then
+                Return DirectCast(a, UserTreeViewItem).User.Name = DirectCast(b, UserTreeViewItem).User.Name
+            End If
+            If TypeOf a Is UserGroupTreeViewItem AndAlso TypeOf b Is UserGroupTreeViewItem Then
+                Return DirectCast(a, UserGroupTreeViewItem).UserGroup.UserGroupID = DirectCast(b, UserGroupTreeViewItem).UserGroup.UserGroupID
+            End If
+            Return False
+        End Function
 
 #End Region
 
@@ -120,7 +131,7 @@ Namespace UserManagement.ViewModel
                 _SelectedGroupCollection = value
                 ' While a refresh runs, selection changes come from rebuilding the list, so they
                 ' must not overwrite the user's stored start collection.
-                If Not RefreshingGroupCollections Then
+                If Not RefreshingGroupCollections AndAlso ExtensionFunctions.IsNotNull(SelectedUser) AndAlso ExtensionFunctions.IsNotNull(value) Then
                     SelectedUser.StartGroupCollection = value.Id
                 End If
                 RaisePropertyChanged("SelectedGroupCollection")
