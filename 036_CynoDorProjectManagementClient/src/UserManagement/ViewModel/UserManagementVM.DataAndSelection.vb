@@ -41,9 +41,9 @@ Partial Public Class UserManagementVM
         Try
             Using dsBL As ProjektManagementDataStoreBL = ApplicationInfo.GetInfo.ProjektManagementDataStoreBL
 
-                ' These lists are recreated on every run, so a second refresh replaces the first
+                ' The main list is local to each run, so a second refresh cannot touch the first
                 ' one's items.
-                GroupCollectionMainItems = New List(Of BaseTreeViewItem)
+                Dim mainItems As New List(Of BaseTreeViewItem)
                 GroupCollectionSubMainItems = New List(Of BaseGroupTreeViewItem)
 
                 ' For a user, the list holds the user's own group collections sorted by name.
@@ -64,13 +64,13 @@ Partial Public Class UserManagementVM
                                                                                                 Select New GroupCollectionUserGroupTreeViewItem(gc, currentGroup)).FirstOrDefault()
 
                         If Not firstGroupCollectionItem Is Nothing Then
-                            GroupCollectionMainItems.Add(firstGroupCollectionItem)
+                            mainItems.Add(firstGroupCollectionItem)
                         End If
                     Next
 
                     Dim lstUserGroupData As ObservableCollection(Of BaseTreeViewItem) = New ObservableCollection(Of BaseTreeViewItem)
                     lstUserGroupData.AddRangeUnique(groupCollectionTreeViewItems.Cast(Of BaseTreeViewItem))
-                    lstUserGroupData.AddRangeUnique(GroupCollectionMainItems.Cast(Of BaseTreeViewItem))
+                    lstUserGroupData.AddRangeUnique(mainItems.Cast(Of BaseTreeViewItem))
 
                     ' If the selection is neither a user nor a user group, e.Result stays Nothing.
                     ' The completed handler then sets UserGroupCollectionData to Nothing, which
@@ -94,7 +94,6 @@ Partial Public Class UserManagementVM
             End Using
 
         Catch ex As Exception
-            e.Cancel = True
             e.Result = ex
         End Try
     End Sub
@@ -258,7 +257,7 @@ Partial Public Class UserManagementVM
             ' The getter runs the licence check on every read, so each binding refresh re-checks.
             ' The user is matched by Name here, while the setter matches by reference.
             Dim IsReferencedInDatagrid As Boolean = UserData.Any(Function(uItem As TreeViewItemViewModel)
-                                                                     Return TypeOf uItem Is UserTreeViewItem AndAlso DirectCast(uItem, UserTreeViewItem).Name = _selectedUser.Name
+                                                                     Return _selectedUser.IsNotNull() AndAlso TypeOf uItem Is UserTreeViewItem AndAlso DirectCast(uItem, UserTreeViewItem).Name = _selectedUser.Name
                                                                  End Function)
             If IsReferencedInDatagrid = True Then
                 ' Prüfen ob SelectedUser durch einen Datagrid-Control referenziert wird. Nur dann dessen LicenceConflicts prüfen
@@ -279,6 +278,9 @@ Partial Public Class UserManagementVM
             Return _selectedUser
         End Get
         Private Set(ByVal value As UserTreeViewItem)
+            If _selectedUser.IsNotNull() Then
+                RemoveHandler _selectedUser.AddressValueChanged, AddressOf AddressValueChangedHandler
+            End If
             _selectedUser = value
             AddHandler _selectedUser.AddressValueChanged, AddressOf AddressValueChangedHandler
 
@@ -318,7 +320,9 @@ Partial Public Class UserManagementVM
         End Get
         Set(ByVal value As IEnumerable(Of BaseGroupTreeViewItem))
             _userGroupAuthorizationData = value
-            _userGroupAuthorizationData.OrderBy(Function(v As BaseGroupTreeViewItem) v.Name)
+            If _userGroupAuthorizationData.IsNotNull() Then
+                _userGroupAuthorizationData = _userGroupAuthorizationData.OrderBy(Function(v As BaseGroupTreeViewItem) v.Name).ToList()
+            End If
             RaisePropertyChanged("UserGroupAuthorizationData")
         End Set
     End Property
