@@ -37,7 +37,7 @@ Namespace UserManagement.ViewModel
             End Using
 
             Dim newUserOK = OpenNewPasswordWindow(newUser, NewPasswordWindowVM.Mode.CreateUser)
-            If newUserOK.HasValue And newUserOK.Value Then
+            If newUserOK.HasValue AndAlso newUserOK.Value Then
 
                 Using context = ApplicationInfo.GetInfo().ProjektManagementDataStore
 
@@ -143,11 +143,13 @@ Namespace UserManagement.ViewModel
 
                         context.AddToUserUserGroup(everyUserInUG)
                         ' This SaveChanges also writes the address defaults set above; when the
-                        ' group check fails, this method calls no SaveChanges after CreateUser.
+                        ' group check fails, the Else branch below saves them instead.
                         context.SaveChanges()
 
                         Dim allUserst As New UserTreeViewItem With {.User = createdUser, .InterfaceName = "default"}
 
+                    Else
+                        context.SaveChanges()
                     End If
 
 
