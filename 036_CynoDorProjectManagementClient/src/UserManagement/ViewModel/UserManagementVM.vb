@@ -176,7 +176,7 @@ Namespace UserManagement.ViewModel
         Public ReadOnly Property CanClose As Boolean
             Get
                 Try
-                    SelectedTreeViewItem.Save()
+                    If SelectedTreeViewItem IsNot Nothing Then SelectedTreeViewItem.Save()
                     Return True
                 Catch ex As Exception
                     Fehler.Message.Show(ex)
