@@ -42,7 +42,7 @@ Namespace UserManagement.ViewModel
 
             Dim ugrplist As New List(Of UserGroup)
             Using blMan As ProjektManagementDataStoreBL = ApplicationInfo.GetInfo().ProjektManagementDataStoreBL
-                If ugrplist IsNot Nothing AndAlso uGrpsList.Count > 0 Then
+                If uGrpsList IsNot Nothing AndAlso uGrpsList.Count > 0 Then
                     ugrplist = blMan.GetUserGroups(uGrpsList, True, True, True)
                 Else
                     Dim uList As List(Of UserGroup) = blMan.GetUserGroups()
@@ -389,7 +389,7 @@ Namespace UserManagement.ViewModel
                         End If
                         table.AddCell(GetStandartCell(m.Macro.GroupMacro.First.Group.Name))
                     End If
-                    table.AddCell(GetStandartCell(CType(m.Macro.Type, MacroTypeEnum).ToString))
+                    table.AddCell(GetStandartCell(CType(m.Macro.Type, MacroTypeEnum)))
                     table.AddCell(GetStandartCell(m.Macro.Name))
                     table.AddCell(GetStandartCell("Exklusiv"))
                 Next
