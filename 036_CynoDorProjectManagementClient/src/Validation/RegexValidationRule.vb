@@ -17,7 +17,7 @@ Public Class RegexValidationRule : Inherits ValidationRule
             _pattern = value
             ' The regex is built only here, so Pattern must be set before Validate is called. An
             ' invalid pattern throws when it is assigned.
-            _regex = New Regex(_pattern, RegexOptions.IgnoreCase)
+            _regex = New Regex(_pattern)
         End Set
     End Property
 
