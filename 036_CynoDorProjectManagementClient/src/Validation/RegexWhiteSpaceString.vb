@@ -13,7 +13,7 @@ Public Class RegexWhiteSpaceString : Inherits ValidationRule
 
         Dim inputString = TryCast(value, String)
 
-        If inputString.Length = 0 Then
+        If inputString Is Nothing OrElse inputString.Length = 0 Then
             Return New ValidationResult(False, Message)
         ElseIf inputString.Length > 0 AndAlso inputString.Trim.Length = 0 Then
             Return New ValidationResult(False, Message)
