@@ -227,6 +227,7 @@ Public MustInherit Class BaseTreeViewItem
 			End If
 
 		Catch ex As Exception
+			_changeSelection = False
 		End Try
 
 	End Sub
