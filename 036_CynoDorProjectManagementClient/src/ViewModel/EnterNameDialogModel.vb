@@ -72,7 +72,7 @@ Public Class EnterNameDialogModel
     Get
       ' No current item counts as no error.
       If CurrentItem Is Nothing Then Return NameError
-      If CurrentItem.HasValidationErrors Then Return String.Empty
+      If Not CurrentItem.HasValidationErrors Then Return String.Empty
       Return "invalid"
     End Get
     Set(ByVal value As String)
