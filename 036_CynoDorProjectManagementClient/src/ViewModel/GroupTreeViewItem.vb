@@ -182,7 +182,7 @@ Public Class GroupTreeViewItem
     End Sub
 
     Protected Friend Overloads Sub SetIsChecked(ByVal value As Boolean?, ByVal updateChildren As Boolean)
-        _isChecked = New Boolean?(value)
+        _isChecked = value
         RaisePropertyChanged("IsChecked")
     End Sub
 
@@ -306,7 +306,9 @@ Public Class GroupTreeViewItem
     End Property
     Public ReadOnly Property CynoDorRootPath As String
         Get
-            Return ApplicationInfo.GetInfo.ProjektManagementDataStoreBL.GetFilePath("Programmpfad").NetworkPath.ToString
+            Using dataStore As ProjektManagementDataStoreBL = ApplicationInfo.GetInfo.ProjektManagementDataStoreBL
+                Return dataStore.GetFilePath("Programmpfad").NetworkPath.ToString
+            End Using
         End Get
     End Property
 
@@ -654,7 +656,7 @@ Public Class GroupTreeViewItem
             fileName = raAppFilename
         End If
 
-        If fileName.StartsWithIC(CynoDorRootPath) Then
+        If fileName.StartsWithPath(CynoDorRootPath) Then
             Return InOut.GetRelativePath(fileName, CynoDorRootPath)
         Else
             Dim msg As String = String.Format("Die Anwendung {1} befindet sich nicht im CynoDor Programmpfad.{0}Bitte eine Anwendung aus dem CynoDor Programmpfad auswählen.", Environment.NewLine, Path.GetFileName(fileName))
@@ -667,7 +669,7 @@ Public Class GroupTreeViewItem
     ''' is accepted.
     ''' </summary>
     Public Function SetConfigFileName(fileName As String, defVal As String) As String
-        fileName = fileName.Trim
+        fileName = If(fileName, String.Empty).Trim
         If String.IsNullOrEmpty(fileName) Then Return Nothing
 
         Dim raGcFilename = Path.Combine(CynoDorRootPath, fileName)    'nach Änderung auf MOSS ist die gcf nicht mehr in gcf sondern direkt im programmpfad untergebracht
