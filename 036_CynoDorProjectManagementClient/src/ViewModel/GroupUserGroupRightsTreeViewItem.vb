@@ -30,7 +30,7 @@ Public Class GroupUserGroupRightsTreeViewItem : Inherits GroupTreeViewItem
                 Me.Group = value.Group
             End If
 
-            If Me.User Is Nothing Then
+            If Me.UserGroup Is Nothing Then
                 value.UserGroupReference.LazyLoad()
                 Me.UserGroup = value.UserGroup
             End If
