@@ -29,14 +29,14 @@ Public Class MacroUserGroupRightsTreeViewItem : Inherits MacroTreeViewItem
                 Me.Macro = value.Macro
             End If
 
-            If Me.User Is Nothing Then
+            If Me.UserGroup Is Nothing Then
                 value.UserGroupReference.LazyLoad()
                 Me.UserGroup = value.UserGroup
             End If
 
             RefreshGroupUserStatus()
             AddHandler value.PropertyChanged, AddressOf GroupUserGroupPropertyChanged
-            Me.RaisePropertyChanged("GroupUserGroup")
+            Me.RaisePropertyChanged("MacroUserGroup")
         End Set
     End Property
 
