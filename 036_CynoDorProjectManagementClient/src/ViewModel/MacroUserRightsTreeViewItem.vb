@@ -33,7 +33,7 @@ Public Class MacroUserRightsTreeViewItem : Inherits MacroTreeViewItem
 
             AddHandler value.PropertyChanged, AddressOf GroupUser_PropertyChanged
             RefreshGroupUserStatus()
-            Me.RaisePropertyChanged("GroupUser")
+            Me.RaisePropertyChanged("MacroUser")
         End Set
     End Property
 
