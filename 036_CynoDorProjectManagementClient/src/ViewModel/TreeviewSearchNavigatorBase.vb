@@ -64,6 +64,7 @@ Namespace ViewModel
       ' With no previous match, the search starts at the first root and checks that node itself.
       If beginAgain Then 'Scan from the root item on
         Me.SelectedNode = Me.TreeViewItems.FirstOrDefault
+        If Me.SelectedNode Is Nothing Then Exit Sub
       End If
 
       'Find next child in current subtree
@@ -75,6 +76,7 @@ Namespace ViewModel
         If (result.Parent IsNot Nothing) Then
           result.Parent.IsExpanded = True
         End If
+        Me.SelectedNode = CType(result, TNode)
         result.IsSelected = True
       End If
     End Sub
