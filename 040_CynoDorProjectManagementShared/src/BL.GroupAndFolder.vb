@@ -126,10 +126,10 @@ Public Class GroupAndFolderBL
 
             If (Not i.GroupCollection.MetaData Is Nothing) Then
                 xnew = XElement.Parse(i.GroupCollection.MetaData)
-                ' An empty Group container is appended so that the First call below always
-                ' finds one, even when the stored metadata has none.
+                ' An empty Group container is appended when the stored metadata has none, so
+                ' that the First call below always finds one.
                 Dim rootnew As XElement = <MetaData><Group></Group></MetaData>
-                xnew.Add(rootnew.Elements)
+                If Not xnew.Elements(XName.Get("Group", "")).Any Then xnew.Add(rootnew.Elements)
 
             Else
                 xnew = <MetaData><Group></Group></MetaData>
@@ -273,6 +273,8 @@ Public Class GroupAndFolderBL
                             Where gf0.Parent Is Nothing
                             Select gf0).Count()
         Else
+            p.Groups.LazyLoad()
+            p.GroupFolders.LazyLoad()
             newOrderDiff = p.Groups.Count + p.GroupFolders.Count
         End If
 
