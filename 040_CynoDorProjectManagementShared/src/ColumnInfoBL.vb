@@ -96,8 +96,8 @@ Public Class ColumnInfoBL
 
             Dim context = tblColumn
 
-            ' Matching here is case-sensitive, while the deletion check below ignores case.
-            Dim correspondingColumnCount = existingColumns.Where(Function(ci) ci.Name = context.Name).Count
+            ' Matching here ignores case, like the deletion check below.
+            Dim correspondingColumnCount = existingColumns.Where(Function(ci) ci.Name.IsEqual(context.Name, True)).Count
 
             If correspondingColumnCount = 0 Then
 
@@ -117,7 +117,7 @@ Public Class ColumnInfoBL
             Else
 
                 '-> vorhandene Spalte prüfen
-                Dim existingColInfo = existingColumns.Where(Function(ci) ci.Name = context.Name).First
+                Dim existingColInfo = existingColumns.Where(Function(ci) ci.Name.IsEqual(context.Name, True)).First
                 Dim colInfoIsCorrect = existingColInfo.HasSameDbPropertiesAs(tblColumn, tbl.Type, doResetOrder) AndAlso IsColCorrect(existingColInfo, geometryColName)
 
                 If (Not colInfoIsCorrect OrElse Not geoColectionObjectTableCorrection) Then
@@ -228,7 +228,7 @@ Public Class ColumnInfoBL
         Dim tableChanged = False
         RepairGeometryColumn(tbl, existingColumns, addedColumns, changedColumns, colsToDelete, tableChanged)
 
-        ' A non-empty result both marks the table changed and leads the log text.
+        ' A non-empty result both marks the table changed and leads the log sections.
         Dim strMappable As String = SetTableOrderByMappability(tbl)
 
         tableChanged = tableChanged OrElse strMappable.IsNotEmpty
@@ -363,8 +363,12 @@ Public Class ColumnInfoBL
         Else
 
             '-> wenn Änderungen
+            If msgTblChanged.IsNotEmpty Then
+                result = String.Format("{0}{1}", result, msgTblChanged)
+            End If
+
             If mappableMessage.IsNotEmpty Then
-                ' Sections appear in this order: mappability, added, changed, deleted.
+                ' Sections appear in this order: table, mappability, added, changed, deleted.
                 result = String.Format("{0}{1}", result, mappableMessage)
             End If
 
