@@ -13,10 +13,10 @@ Public Class Customer
             Return _name
         End Get
         Set(value As String)
-            ' VB string comparison treats Nothing and "" as equal, so switching between them never
-            ' saves. The check is against the cached field, so a set before any read always
+            ' VB string comparison treats Nothing and "" as equal, so switching from "" to Nothing
+            ' never saves. The check is against the cached field, so a set before any read always
             ' writes.
-            If _name <> value Then
+            If _name Is Nothing OrElse _name <> value Then
                 _name = value
                 ' Each change opens its own store and saves at once, so setting four properties
                 ' makes four separate saves.
@@ -40,8 +40,8 @@ Public Class Customer
             Return _cuID
         End Get
         Set(value As String)
-            ' Same comparison rule as Name: Nothing and "" count as equal, and nothing is saved.
-            If _cuID <> value Then
+            ' Same comparison rule as Name.
+            If _cuID Is Nothing OrElse _cuID <> value Then
                 _cuID = value
                 Using store As ProjektManagementDataStoreBL = ApplicationInfo.GetInfo.ProjektManagementDataStoreBL
                     store.SetCynoDorMetaData(CynoDor.Project.ManagementData.CynoDorMetaDataKey.CustomerID, value, False)
@@ -64,7 +64,7 @@ Public Class Customer
         End Get
         Set(value As String)
             ' Saved immediately through its own store, like Name.
-            If _eMail <> value Then
+            If _eMail Is Nothing OrElse _eMail <> value Then
                 _eMail = value
                 Using store As ProjektManagementDataStoreBL = ApplicationInfo.GetInfo.ProjektManagementDataStoreBL
                     store.SetCynoDorMetaData(CynoDor.Project.ManagementData.CynoDorMetaDataKey.CustomerEmail, value, False)
@@ -87,7 +87,7 @@ Public Class Customer
         End Get
         Set(value As String)
             ' Saved immediately through its own store, like Name.
-            If _telefon <> value Then
+            If _telefon Is Nothing OrElse _telefon <> value Then
                 _telefon = value
                 Using store As ProjektManagementDataStoreBL = ApplicationInfo.GetInfo.ProjektManagementDataStoreBL
                     store.SetCynoDorMetaData(CynoDor.Project.ManagementData.CynoDorMetaDataKey.CustomerTelefon, value, False)
