@@ -326,9 +326,8 @@ Namespace Extensions
         <System.Runtime.CompilerServices.Extension()>
         Public Function GetUserState(usr As User, applicationType As ApplicationTypeEnum) As UserState
             Dim appInfo = ApplicationInfo.GetInfo
-            appInfo.ApplicationType = applicationType
 
-            Select Case appInfo.ApplicationType
+            Select Case applicationType
                 Case ApplicationTypeEnum.ManagementSetting, ApplicationTypeEnum.Transfer
                     Return UserState.Admin
             End Select
@@ -574,6 +573,7 @@ Namespace Extensions
         <System.Runtime.CompilerServices.Extension()>
         Public Function PrimaryKeyColumnInfo(table As Table) As ColumnInfo
             If table.IsNull Then Return Nothing
+            table.ColumnInfo.LazyLoad()
             Dim primaryKeyColumn = table.ColumnInfo.FirstOrDefault(Function(c) c.IsPrimaryKey.HasValue AndAlso c.IsPrimaryKey.Value)
             Return primaryKeyColumn
         End Function
@@ -796,7 +796,7 @@ Namespace Extensions
 
         <System.Runtime.CompilerServices.Extension()>
         Public Function IsReadOnly(ByVal tableRelation As TableRelation, trUser As User) As Boolean
-            Return GetGroupUserState(tableRelation, trUser).Equals(GroupUserState.NoRight)
+            Return Not GetGroupUserState(tableRelation, trUser).Equals(GroupUserState.Write)
         End Function
         <System.Runtime.CompilerServices.Extension()>
         Public Function IsEqual(ByVal tableRelation As TableRelation, ByVal compareTableRelation As TableRelation) As Boolean
