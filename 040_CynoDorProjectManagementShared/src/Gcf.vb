@@ -87,7 +87,9 @@ Public Class Gcf
 						_dataSet = New DataSet()
 						' The embedded schema is loaded before the data so the tables and column
 						' types come from the schema rather than being inferred from the file.
-						_dataSet.ReadXmlSchema(Assembly.GetExecutingAssembly().GetManifestResourceStream("CynoDor.Project.Management.Shared.gcx.xsd"))
+						Using schemaStream = Assembly.GetExecutingAssembly().GetManifestResourceStream("CynoDor.Project.Management.Shared.gcx.xsd")
+							_dataSet.ReadXmlSchema(schemaStream)
+						End Using
 						_dataSet.ReadXml(FileName)
 
 					Case ConfigType.Gcf, ConfigType.Cfg
