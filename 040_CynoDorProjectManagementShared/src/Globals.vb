@@ -160,7 +160,8 @@ Public Class Globals
             ' The viewer runs with its own folder as working directory, so relative paths it uses
             ' resolve there.
             info.WorkingDirectory = IO.Path.GetDirectoryName(strExePath)
-            Process.Start(info)
+            Using proc = Process.Start(info)
+            End Using
         End If
     End Sub
 
