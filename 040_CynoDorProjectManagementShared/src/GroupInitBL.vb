@@ -1042,7 +1042,7 @@ Public Class GroupInitBL
                     flNutzungsart = "SELECT TOP(1000) Nutzungsart, sum(SP_GEOMETRY.STArea()) AS Grafikfläche FROM {Tatsächliche_Nutzung_Flst} GROUP BY Nutzungsart ORDER BY Nutzungsart"
                     FlGemNutzung = "SELECT TOP(1000) Gemarkung, Nutzungsart, Beschreibung, sum(SP_GEOMETRY.STArea()) AS Grafikfläche FROM {Tatsächliche_Nutzung_Flst} GROUP BY Gemarkung, Nutzungsart, Beschreibung ORDER BY Gemarkung, Nutzungsart, Beschreibung"
                 Case IGis.TableType.Oracle
-                    ap = <![CDATA[select "Gemarkung", sum("Fläche") as "Buchfläche", sum(ST_Area("SP_GEOMETRY")) as "Grafikfläche" from {Flurstücke} group by "Gemarkung" order by "Gemarkung"]]>.Value
+                    ap = <![CDATA[select "GEMARKUNG", sum("FLÄCHE") as "BUCHFLÄCHE", sum(SDO_GEOM.SDO_AREA("SP_GEOMETRY", 0.005)) as "GRAFIKFLÄCHE" from {Flurstücke} group by "GEMARKUNG" order by "GEMARKUNG"]]>.Value
                     ' The second argument of SDO_GEOM.SDO_AREA is the tolerance.
                     getFl = <![CDATA[select sum("FLÄCHE") as "BUCHFLÄCHE", sum(SDO_GEOM.SDO_AREA("SP_GEOMETRY", 0.005)) as "GRAFIKFLÄCHE" from {Flurstücke}]]>.Value
                     ' ROWNUM is assigned before ORDER BY, so the sorted query is wrapped and the
@@ -1053,7 +1053,7 @@ Public Class GroupInitBL
                     ap = <![CDATA[select "Gemarkung", sum("Fläche") as "Buchfläche", sum(ST_Area("SP_GEOMETRY")) as "Grafikfläche" from {Flurstücke} group by "Gemarkung" order by "Gemarkung";]]>.Value
                     getFl = <![CDATA[select sum("Fläche") as "Buchfläche", sum(ST_Area("SP_GEOMETRY")) as "Grafikfläche" from {Flurstücke}]]>.Value
                     flNutzungsart = <![CDATA[select "Nutzungsart", sum(ST_Area("SP_GEOMETRY")) as "Grafikfläche" from {Tatsächliche_Nutzung_Flst} group by "Nutzungsart" order by "Nutzungsart" limit 1000]]>.Value
-                    FlGemNutzung = <![CDATA[select "Gemarkung", "Nutzungsart", "Beschreibung", sum(ST_Area("SP_GEOMETRY")) as "Grafikfläche" from {Tatsächliche_Nutzung_Flst} GROUP BY "Gemarkung", "Nutzungsart", "Beschreibung" order by Gemarkung,Nutzungsart,Beschreibung limit 1000]]>.Value
+                    FlGemNutzung = <![CDATA[select "Gemarkung", "Nutzungsart", "Beschreibung", sum(ST_Area("SP_GEOMETRY")) as "Grafikfläche" from {Tatsächliche_Nutzung_Flst} GROUP BY "Gemarkung", "Nutzungsart", "Beschreibung" order by "Gemarkung", "Nutzungsart", "Beschreibung" limit 1000]]>.Value
             End Select
 
             ' SP_GEOMETRY is a placeholder for the geometry column of the table each query reads:
