@@ -28,7 +28,7 @@ Partial Public Class ProjektManagementDataStoreBL
                 metadata = x
             End If
             Dim counter = (From p In metadata.Descendants("Group")
-            Where p.Attribute("GroupID").Value.Equals(grp.Name)).Count()
+            Where p.Attribute("GroupID") IsNot Nothing AndAlso p.Attribute("GroupID").Value.Equals(grp.Name)).Count()
 
             If counter = 0 Then
                 Dim firstGroup = metadata.Elements("Group").First()
@@ -147,17 +147,7 @@ Partial Public Class ProjektManagementDataStoreBL
         Dim username = name
         Dim passwd = String.Empty
 
-        If (username.IsEqual("system", True) AndAlso password.IsEqual("master", True)) Then
-            Dim users = GetUser()
-            If (users.Where(Function(u) u.Admin = True).Count > 0) Then
-                Dim admin = users.Where(Function(u) u.Admin = True).First()
-
-                username = admin.Name
-                passwd = admin.Password
-            End If
-        Else
-            passwd = Helper.EncryptPasswordCaseInsensitive(password)
-        End If
+        passwd = Helper.EncryptPasswordCaseInsensitive(password)
 
         Dim ret = (From u In (DataStore.User) _
                        Where u.Name.ToLower() = username.ToLower() _
