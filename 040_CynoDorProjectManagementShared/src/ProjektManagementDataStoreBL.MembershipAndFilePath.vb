@@ -99,8 +99,7 @@ Partial Public Class ProjektManagementDataStoreBL
     Public Function GetUserinterfacesOrderByName() As IEnumerable(Of String)
         Return (From md In DataStore.CynoDorMetaData
                 Where md.Key.ToLower = "userinterface"
-                Order By md.Value
-                Select md.Value).Distinct().ToList()
+                Select md.Value).Distinct().OrderBy(Function(v) v).ToList()
     End Function
 
 #Region "FilePath"
