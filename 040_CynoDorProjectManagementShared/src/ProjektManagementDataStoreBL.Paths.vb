@@ -20,11 +20,12 @@ Partial Public Class ProjektManagementDataStoreBL
         Dim lstFilePath As List(Of SD.FilePath) = DataStore.FilePath.ToList
         ' The query is lazy over the in-memory list, so each Count or First below runs the filter
         ' again.
-        Dim res = From fp In lstFilePath Where fp.NetworkPath = fileInfo.FullName Select fp
-        ' The UNC form of the path is tried only when no entry matches the path exactly, so exact
+        Dim res = From fp In lstFilePath Where fp.NetworkPath IsNot Nothing AndAlso fileInfo.FullName.StartsWith(fp.NetworkPath, StringComparison.OrdinalIgnoreCase) Select fp
+        ' The UNC form of the path is tried only when no entry contains the plain path, so plain
         ' matches always win.
         If res.Count = 0 Then
-            res = From fp In lstFilePath Where fp.NetworkPath = Helper.ResolveToUnc(fileInfo.FullName) Select fp
+            Dim uncPath As String = Helper.ResolveToUnc(fileInfo.FullName)
+            res = From fp In lstFilePath Where fp.NetworkPath IsNot Nothing AndAlso uncPath IsNot Nothing AndAlso uncPath.StartsWith(fp.NetworkPath, StringComparison.OrdinalIgnoreCase) Select fp
         End If
 
         Return res
