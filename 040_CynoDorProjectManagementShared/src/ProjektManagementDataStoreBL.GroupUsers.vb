@@ -33,18 +33,18 @@ Partial Public Class ProjektManagementDataStoreBL
         Dim ugList As List(Of GroupUserGroup) = (From ug In ugl Select ug).ToList
 
         ' Untergeordnete Gruppen lesen
-        For Each ugloop In (From ug1 In ugList Where ug1.UserGroupReference.IsLoaded = False)
-            ugloop.UserGroupReference.Load()
+        For Each ugloop In ugList
+            If ugloop.UserGroupReference.IsLoaded = False Then ugloop.UserGroupReference.Load()
             If ugloop.UserGroup.UserUserGroup.IsLoaded = False Then
                 ugloop.UserGroup.UserUserGroup.Load()
-                'hier Verbidnung mit Userobejektreferenzen
-                For Each uug In ugloop.UserGroup.UserUserGroup
-                    uug.UserReference.LazyLoad()
-                    If Not retUsers.Where(Function(u) u Is uug.User).Any Then
-                        retUsers.Add(uug.User)
-                    End If
-                Next
             End If
+            'hier Verbidnung mit Userobejektreferenzen
+            For Each uug In ugloop.UserGroup.UserUserGroup
+                uug.UserReference.LazyLoad()
+                If Not retUsers.Where(Function(u) u Is uug.User).Any Then
+                    retUsers.Add(uug.User)
+                End If
+            Next
         Next
         Return retUsers
     End Function
