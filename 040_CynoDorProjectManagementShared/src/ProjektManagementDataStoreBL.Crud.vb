@@ -51,6 +51,8 @@ Partial Public Class ProjektManagementDataStoreBL
         ' saved there, not through this instance's DataStore.
         Using sys = ApplicationInfo.GetInfo.ProjektManagementDataStoreBL
             Dim tblEntity = sys.GetTableByDisplayName(tbl.DisplayName, tbl.Group)
+            ' An unknown display name in this group changes and saves nothing.
+            If tblEntity Is Nothing Then Return
 
             ' First throws if the ID is not in the store. The same applies to ChangeFilePath.
             Dim dbPathEntity = sys.GetDatabasePath.First(Function(p) p.DatabasePathID = dPath.DatabasePathID)
