@@ -77,7 +77,7 @@ Partial Public Class ProjektManagementDataStoreBL
     End Function
 
     Public Function GetGroupCollections(usergrp As UserGroup, id As Guid) As GroupCollection
-        Return DataStore.GroupCollection.Where(Function(gc) gc.UserGroup.UserGroupID = usergrp.UserGroupID).Select(Function(gc) gc).FirstOrDefault()
+        Return DataStore.GroupCollection.Where(Function(gc) gc.UserGroup.UserGroupID = usergrp.UserGroupID AndAlso gc.GroupCollectionID = id).Select(Function(gc) gc).FirstOrDefault()
     End Function
 
 #End Region
