@@ -96,6 +96,7 @@ Partial Public Class ProjektManagementDataStoreBL
                             End If
                         End If
                     Catch ex As Exception
+                        Throw
                     End Try
                 End If
             Case "icon"
