@@ -10,8 +10,8 @@ Partial Public Class ProjektManagementDataStoreBL
             result.Group = Me.GetGroup(group.GroupID)
         End If
         ' Sort is one past the highest Sort in the group across all map layers; with no entries
-        ' Max gives Nothing, so the first gets 1. Example: existing 1, 2, 5 gives 6.
-        result.Sort = If((From s As StaticLabel In DataStore.StaticLabel Where s.Group.GroupID = group.GroupID Select s.Sort).Max, 0) + 1
+        ' Max gives Nothing, so the first gets 1. Example: existing 1, 2, 5 gives 6. Without a group Sort is 1.
+        result.Sort = If(group Is Nothing, 0, If((From s As StaticLabel In DataStore.StaticLabel Where s.Group.GroupID = group.GroupID Select s.Sort).Max, 0)) + 1
         result.DataText = dataText
         result.DataMax = dataMax
         result.DataSelect = dataSelect
