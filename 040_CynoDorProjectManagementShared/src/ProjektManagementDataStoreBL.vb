@@ -101,7 +101,7 @@ Partial Public Class ProjektManagementDataStoreBL
     ''' <returns>Dictionary(Of String, MetaDataConfig)</returns>
     ''' <remarks></remarks>
     Public Function GetMetaDataKeyConfigList(metatyp As MetaDataTable) As Dictionary(Of String, MetaDataConfig)
-        Dim ts = MetaDataTable.UserMetaData.ToString
+        Dim ts = metatyp.ToString
         ' ToDictionary throws when two visible entries share the same Name. Keys keep their
         ' original case.
         Return (From m In ApplicationInfo.GetInfo.ProjektManagementDataStore.MetaDataConfig Where m.Typ.ToLower = ts.ToLower AndAlso m.Hide = False Select m).ToDictionary(Function(t) t.Name)
