@@ -202,6 +202,12 @@ Public Class SearchBL
 
         Dim m = New MacroBL(DataStore).GetMacroWithTableRelation(macroId)
 
+        If m.IsNull Then
+
+            Return result
+
+        End If
+
         For Each relation In m.TableRelations
 
             relation.SourceTableReference.LazyLoad
