@@ -57,7 +57,7 @@ Public Class StyleBL
 				tableParams.Path = IO.Path.Combine(ApplicationInfo.GetInfo.DbTabPath, $"tmpDB{sTable}.tab")
 		End Select
 		CheckTable(tableParams, tbl)
-		If tableParams.TableType.IsDb Then dataGis.Table(tableParams.Name).OpenTable(tableParams)
+		dataGis.Table(tableParams.Name).OpenTable(tableParams)
 	End Sub
 
 	Private Shared Sub CheckTable(ByVal tableParams As IGisData.ITable.TableParams, ByVal tbl As Table)
