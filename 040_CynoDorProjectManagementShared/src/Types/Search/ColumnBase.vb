@@ -3,7 +3,8 @@ Imports System.Xml.Serialization
 
 Namespace Types.Search
 ''' <summary>
-''' Shared column definition. The type is held as its full name in DataTypeString, which XML
+''' Shared column definition. The type is held as its full name in DataTypeString, qualified with
+''' its assembly name when the full name alone does not resolve to it, which XML
 ''' serialization stores. DataType is only derived from that name and is XmlIgnore.
 ''' </summary>
 Public Class ColumnBase
@@ -45,7 +46,11 @@ Public Class ColumnBase
         Set(value As Type)
             ' value must not be Nothing. Listeners receive both DataTypeString and DataType
             ' changes.
-            DataTypeString = value.FullName
+            If Type.GetType(value.FullName) Is value Then
+                DataTypeString = value.FullName
+            Else
+                DataTypeString = value.AssemblyQualifiedName
+            End If
             RaisePropertyChanged("DataType")
         End Set
     End Property
