@@ -90,7 +90,7 @@ Public Class Layout
     Public Overrides Function ToString() As String
         ' With Width 800 and no Height this gives "Ausrichtung: <LayoutType>, Breite: 800".
         ' SearchOperatorHasBorder is not included.
-        Return [String].Format("Ausrichtung: {0}{1} {2}", LayoutType.ToString(),
+        Return [String].Format("Ausrichtung: {0}{1}{2}", LayoutType.ToString(),
                                If(Width.HasValue, [String].Format(", Breite: {0}", Width), ""),
                                If(Height.HasValue, [String].Format(", Höhe: {0}", Height), ""))
 
