@@ -89,7 +89,7 @@ Partial Public Class UserAppDataBL
 			Dim allowedKey As String = UserAppDataKey.IsAllowedForXML.ToString
 			' No matching row yields Nothing here, so the result then rests on the False
 			' fallback passed to ConvertToBoolean.
-			Dim uisAllowed As Boolean = (From uad As UserAppData In pmds.UserAppData Where uad.Key.ToLower = allowedKey AndAlso uad.User.Name = _uid.ToLower Select uad.Value).FirstOrDefault.ConvertToBoolean(False)
+			Dim uisAllowed As Boolean = (From uad As UserAppData In pmds.UserAppData Where uad.Key.ToLower = allowedKey.ToLower AndAlso uad.User.Name.ToLower = _uid.ToLower Select uad.Value).FirstOrDefault.ConvertToBoolean(False)
 			If Not uisAllowed Then Return ""
 			Return _uid
 		End Using
