@@ -129,7 +129,7 @@ Public Class Column
 
     Public Sub New(col As IColumn)
         Name = col.Name
-        DisplayName = col.Name
+        DisplayName = col.DisplayName
         DataType = col.DataType
         Type = col.Type
         DataTypeLength = col.DataTypeLength
@@ -263,8 +263,12 @@ Public Class Column
                 Type = GetType(Double)
                 Searchable = True
 
-            Case "int", "smallint", "integer", "bigint"
+            Case "int", "smallint", "integer"
                 Type = GetType(Integer)
+                Searchable = True
+
+            Case "bigint"
+                Type = GetType(Int64)
                 Searchable = True
 
             Case "char", "varchar", "nchar", "nvarchar", "varchar2", "nvarchar2"
