@@ -153,7 +153,7 @@ Public Class ColumnInfo
             flag = flag AndAlso SequenceNumber = item.DefaultOrder
         End If
 
-        Return flag
+        Return If(flag, False)
     End Function
 
     ''' <summary>
