@@ -280,6 +280,7 @@ Namespace Config.Tables
 
 				' zu liefernder Linktabellenname
 				Dim fromTab As String = Nothing
+				singleLinkInfo = New ILink.LinkInfo()
 
 				' These fields are set on every pass, but NachTabKey and NachTab are set only when
 				' the row's key on the tblName side equals keyCol.
