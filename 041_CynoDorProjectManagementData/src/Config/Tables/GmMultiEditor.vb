@@ -40,9 +40,9 @@ Namespace Config.Tables
             Columns.Add(New DataColumn(ColZielSpalte, GetType(String)) With {.MaxLength = 30})
             Columns.Add(New DataColumn(ColX, GetType(Integer)))
             Columns.Add(New DataColumn(ColY, GetType(Integer)))
-            ' The Caption is the text Suchspalten, which is also the name of the separate
-            ' Suchspalten column. Displays that show captions give both columns that heading.
-            Columns.Add(New DataColumn(ColSpalte, GetType(String)) With {.MaxLength = 50, .Caption = ColSuchspalten})
+            ' The Caption is the text Spalte, the name of this column, so it is told apart
+            ' from the separate Suchspalten column in displays that show captions.
+            Columns.Add(New DataColumn(ColSpalte, GetType(String)) With {.MaxLength = 50, .Caption = ColSpalte})
             Columns.Add(New DataColumn(ColInfo, GetType(String)) With {.MaxLength = 50})
             Columns.Add(New DataColumn(ColKarteityp, GetType(Integer)))
             Columns.Add(New DataColumn(ColSpalten, GetType(Integer)))
