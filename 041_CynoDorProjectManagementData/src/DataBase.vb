@@ -52,7 +52,7 @@ Public MustInherit Class DataBase
     Dim result As New List(Of String)
     Dim tableList = GetSchemaTable("Tables")
     tableList.DefaultView.Sort = "TABLE_NAME"
-    For Each row As DataRow In tableList.Rows
+    For Each row As DataRowView In tableList.DefaultView
       ' Only TABLE_NAME is kept, so equal names in different schemas appear twice; the "Tables"
       ' collection also includes views.
       result.Add(row.Item("TABLE_NAME").ToString())
