@@ -36,7 +36,7 @@ Public Class DatabasePath
     ''' Serializes the lazy creation of _AdditionalSettings, so two threads cannot each build and
     ''' assign their own dictionary.
     ''' </summary>
-    Private ReadOnly _messagesLock As New Object()
+    Private Shared ReadOnly _messagesLock As New Object()
 
     Private Function ToSQLSettings() As CynoDor.Data.SqlServer.SqlSettings
         ' Under integrated security the stored credentials are withheld and empty strings are
@@ -253,9 +253,8 @@ Public Class DatabasePath
         Get
             Dim addSettings As Dictionary(Of String, String)
             SyncLock _messagesLock
-                ' The dictionary is built from MetaData only on first access. Assigning MetaData
-                ' afterwards does not rebuild it, because the MetaData setter never clears
-                ' _AdditionalSettings.
+                ' The dictionary is built from MetaData on first access. Assigning MetaData
+                ' clears _AdditionalSettings, so the next access rebuilds it.
                 If _AdditionalSettings.IsNull Then
                     ' Keys compare case-insensitively, so "schema" and "Schema" name the same
                     ' setting.
@@ -462,6 +461,9 @@ Public Class DatabasePath
         Set(ByVal value As String)
             ReportPropertyChanging("MetaData")
             _MetaData = StructuralObject.SetValidValue(value, True)
+            SyncLock _messagesLock
+                _AdditionalSettings = Nothing
+            End SyncLock
             ReportPropertyChanged("MetaData")
         End Set
     End Property
