@@ -61,12 +61,12 @@ Partial Public Class Macro
             item.GroupReference.LazyLoad
         Next
 
-        TableRelationReference.Load()
+        TableRelationReference.LazyLoad
 
         ' The table references load only when a relation exists.
         If TableRelation.IsNotNull Then
-            TableRelation.DestinationTableReference.Load
-            TableRelation.SourceTableReference.Load
+            TableRelation.DestinationTableReference.LazyLoad
+            TableRelation.SourceTableReference.LazyLoad
         End If
 
     End Sub
