@@ -29,7 +29,7 @@ Public Class GetUserAccessRights
         tSql.AppendLine(" -- Insert statements for procedure here")
         tSql.AppendLine(" DECLARE @isAdmin bit;")
         tSql.AppendLine(" SELECT @isAdmin = [User].Admin FROM [User] WHERE [User].[UserID] = @userID")
-        tSql.AppendLine(" IF @isAdmin = 0")
+        tSql.AppendLine(" IF ISNULL(@isAdmin, 0) = 0")
         tSql.AppendLine("     BEGIN")
         ' When no row matches, the variable keeps the value the caller passed in, which is 0 by
         ' default.
