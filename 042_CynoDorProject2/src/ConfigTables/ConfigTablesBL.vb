@@ -34,9 +34,10 @@ Public Class ConfigTablesBL
         End Get
         Set(ByVal value As List(Of Group))
             _groups = value
-            ' Setting Groups drops the cached macros and rebuilds DeveloperConfiguration for the
-            ' new groups. The cached table relations are kept.
+            ' Setting Groups drops the cached macros and table relations and rebuilds
+            ' DeveloperConfiguration for the new groups.
             _macrosWithTableRelations = Nothing
+            _tableRelations = Nothing
             DeveloperConfiguration = New DeveloperConfiguration(value)
         End Set
     End Property
@@ -254,6 +255,8 @@ Public Class ConfigTablesBL
     Public Sub AddGlobalConfigTables(bl As ProjektManagementDataStoreBL)
         ' Closed first so the tables are written again from the refreshed data.
         CloseGlobalConfigTables()
+        GmMetaUser.Clear()
+        GmMetaProject.Clear()
         RefreshUserData()
         RefreshUserMetaData()
         RefreshUserAdressData()
@@ -287,6 +290,9 @@ Public Class ConfigTablesBL
         ' GmLink is filled in two steps. The group refresh writes per-group links, then the
         ' relationship refresh adds the relation links with Ids after them, so this order sets the
         ' generated Ids.
+        GmMetaGroupFolder.Clear()
+        GmMetaGroup.Clear()
+        GmMetaTable.Clear()
         RefreshGmGroupTableData()
 
         RefreshMacroMultiEditorData()
@@ -471,9 +477,9 @@ Public Class ConfigTablesBL
         If macroTableRelation.TableRelation IsNot Nothing Then
             Dim editorData = MultiEditorData.Deserialize(macroTableRelation.Text)
             If editorData Is Nothing Then
-                ' A failed deserialize throws a plain Exception. RefreshMacroMultiEditorData
-                ' catches only ArgumentException, so this aborts the whole refresh.
-                Throw New Exception("Der MultiEditor konnte nicht geladen werden. Eine genauere Fehlerbeschreibung finden Sie in der CynoDor.Debug.dat")
+                ' A failed deserialize throws an ArgumentException, which RefreshMacroMultiEditorData
+                ' reports before it goes on with the next macro.
+                Throw New ArgumentException("Der MultiEditor konnte nicht geladen werden. Eine genauere Fehlerbeschreibung finden Sie in der CynoDor.Debug.dat")
             End If
             Dim orderedColumnsOfBaseTable = GetCommaSeparatedColumnIndexes(GetOrderedColumnsForFileCard(macroTableRelation.TableRelation.SourceTable))
             Dim orderedColumnsOfSearchDialog = GetCommaSeparatedColumnIndexes(GetOrderedColumnsForSearchDialog(macroTableRelation.TableRelation.DestinationTable))
@@ -693,8 +699,8 @@ Public Class ConfigTablesBL
             Dim grpName As String = row.GetTrimmedRecValueS("GroupName")
             Dim metaKey As String = row.GetTrimmedRecValueS("Key")
             Dim metaValue As String = row.GetTrimmedRecValueS("Value")
-            ' First throws when no group has this DisplayName, which ends the whole save.
-            Dim grp = (From g In Groups Where g.DisplayName = grpName Select g).First()
+            ' First throws when no group has this Name, which ends the whole save.
+            Dim grp = (From g In Groups Where g.Name = grpName Select g).First()
             grp.GroupMetaData.LazyLoad()
             ' ToDictionary throws if a group already holds two metadata entries with the same key.
             Dim grpMetaData = (From m In grp.GroupMetaData Select m).ToDictionary(Function(m) m.Key)
@@ -716,8 +722,9 @@ Public Class ConfigTablesBL
                 Dim s = $"{"Key"}={ADO.Tools.HQ(grpMD.Key)}"
                 ' A key survives if any row of the edited table carries it, whatever its
                 ' GroupName. Group metadata whose key appears in no row is removed from every
-                ' group.
-                If dt.Select(s).Count = 0 Then
+                ' group, except Author, Description and values over 254 characters, which the
+                ' export leaves out.
+                If dt.Select(s).Count = 0 AndAlso Not (grpMD.Key.ToLower() = [Enum].GetName(GetType(GroupMetaDataKey), GroupMetaDataKey.Author).ToLower() OrElse grpMD.Key.ToLower() = [Enum].GetName(GetType(GroupMetaDataKey), GroupMetaDataKey.Description).ToLower() OrElse grpMD.Value.Length > 254) Then
                     toDelete.Add(grpMD)
                 End If
             Next
