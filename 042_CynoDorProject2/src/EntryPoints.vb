@@ -119,7 +119,7 @@ Public Class EntryPoints
 
     Public Sub ShowRelationpathWindow()
         Try
-            If Not BaseGlobals.AppInfo.Groups?.Any Then
+            If Not If(BaseGlobals.AppInfo.Groups?.Any, False) Then
                 ApplicationMessage.MessageBoxWarning("Bitte laden Sie zuerst die Gruppen")
                 Exit Sub
             End If
