@@ -22,11 +22,11 @@ Public Class MIToolDisabler
 
         Dim parentkey As String = String.Format("Software\Mapinfo\{0}\{1}\{2}\Tools", Me.Productname, Me.Applicationname, Me.Version)
         Try
-            Dim toolkey As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.CurrentUser.OpenSubKey(parentkey)
+            Using toolkey As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.CurrentUser.OpenSubKey(parentkey)
             If toolkey IsNot Nothing Then
                 Dim keynames As String() = toolkey.GetSubKeyNames
                 For Each key In keynames
-                    Dim toolStub As Microsoft.Win32.RegistryKey = toolkey.OpenSubKey(key, True)
+                    Using toolStub As Microsoft.Win32.RegistryKey = toolkey.OpenSubKey(key, True)
                     ' The registry values arrive as Object and are converted implicitly into the
                     ' constructor's types.
                     Dim tool As New ViewModel.RegistryToolEntry(toolStub.GetValue("Autoload"), toolStub.GetValue("Description"), toolStub.GetValue("Location"), toolStub.GetValue("Owner"), toolStub.GetValue("Title"))
@@ -36,8 +36,10 @@ Public Class MIToolDisabler
                             Info.AppGis.Execute(String.Format("Terminate Application {0}", Info.AppGis.HandleQuotes(tool.Filename)), True)
                         End If
                     End If
+                    End Using
                 Next
             End If
+            End Using
         Catch ex As Exception
             ' Any failure is only logged, and the remaining tool keys are then not processed.
             Info.Debug.Write(ex)
