@@ -18,7 +18,7 @@ Public Class CoordSysMemberViewModel
     ''' list have no Category reference.
     ''' </summary>
     Public Sub New(member As ProjectionParser.CoordSysMember, parentCategory As CoordSysCategoryViewModel)
-        MyBase.New(parentCategory, True)
+        MyBase.New(parentCategory, False)
         Name = member.Name
         EPSG = member.EPSG
         Category = parentCategory.Name
