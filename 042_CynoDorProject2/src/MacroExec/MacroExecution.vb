@@ -47,10 +47,10 @@ Public Class MacroExecution
             Dim line As String = ""
             Do
                 line = sr.ReadLine()
-            Loop Until line.ToUpper.StartsWith("OPEN TABLE ")
+            Loop Until line Is Nothing OrElse line.ToUpper.StartsWith("OPEN TABLE ")
             ' Skips the whole block of Open Table lines, so copying starts at the first line after
             ' it.
-            Do While line.ToUpper.StartsWith("OPEN TABLE ")
+            Do While line IsNot Nothing AndAlso line.ToUpper.StartsWith("OPEN TABLE ")
                 line = sr.ReadLine()
             Loop
 
