@@ -173,7 +173,7 @@ Partial Public Class ManagementBL
                     If Not Me.Gis.GisApplication.Window(i).Typ() = CynoDor.Contracts.Gis.IGisApplication.IWindow.WindowTyp.Map Then Continue For
                     Dim winId As Integer = CInt(Me.Gis.GisApplication.Window(i).Id)
                     Dim grplist = Me.Gis.GisApplication.Map(winId).GroupLayers.Names
-                    If (grplist.Contains(grp.Name)) Then
+                    If (grplist.Contains(grp.DisplayName)) Then
                         Me.Gis.GisApplication.Execute($"Remove Map Window {winId} GroupLayer ""{grp.DisplayName}"" Interactive", True)
                     End If
                 Catch ex As Exception
@@ -241,7 +241,7 @@ Partial Public Class ManagementBL
 
                         If Gis.GisApplication.Window(i).Typ() = CynoDor.Contracts.Gis.IGisApplication.IWindow.WindowTyp.MapInfo Then
                             If Gis.GisApplication.Window(i).Name.ContainsIC("workbook") Then
-                                Gis.GisApplication.Window(i).Name = Gis.GisApplication.Window(i).Name.Replace("workbook", titel)
+                                Gis.GisApplication.Window(i).Name = Microsoft.VisualBasic.Strings.Replace(Gis.GisApplication.Window(i).Name, "workbook", titel, 1, -1, Microsoft.VisualBasic.CompareMethod.Text)
                             End If
                         End If
 
