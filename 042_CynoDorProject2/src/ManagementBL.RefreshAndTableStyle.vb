@@ -48,8 +48,10 @@ Partial Public Class ManagementBL
             Dim l = New List(Of Group)
             For Each g In Groups
                 Dim u = bl.GetGroup(g.GroupID)
-                u.Table.LazyLoad()
-                l.Add(u)
+                If u.IsNotNull Then
+                    u.Table.LazyLoad()
+                    l.Add(u)
+                End If
             Next
             Groups = l
             ConfigTablesBL.Groups = Groups
