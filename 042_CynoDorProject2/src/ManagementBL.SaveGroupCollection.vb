@@ -129,7 +129,7 @@ Partial Public Class ManagementBL
                                     ' saved entry replaces whichever user's entry matched.
                                     Dim old = oldMapSettings.Elements().FirstOrDefault(Function(p) p.Attribute("GroupId").Value = grp.GroupID.ToString())
                                     If old IsNot Nothing Then
-                                        For Each existing In oldMapSettings.Elements()
+                                        For Each existing In oldMapSettings.Elements().ToList()
                                             ' Elements are compared by serialized text, so every
                                             ' identical copy of the old entry is replaced.
                                             If existing.ToString() = old.ToString() Then
@@ -217,9 +217,10 @@ Partial Public Class ManagementBL
                     Dim layerAlias = layer.Alias
                     Dim charIdx = layerAlias.LastIndexOf("(", StringComparison.Ordinal)
                     ' Strips everything from the last "(" on, so "Roads (1)" becomes "Roads ".
-                    ' Every thematic alias must contain "(": if LastIndexOf finds none it returns
-                    ' -1, and Remove(-1) throws.
-                    layerAlias = layerAlias.Remove(charIdx)
+                    ' An alias without "(" is kept as it is.
+                    If charIdx >= 0 Then
+                        layerAlias = layerAlias.Remove(charIdx)
+                    End If
 
                     ' This is a substring match, so a temp column for layer "Road" also matches
                     ' the alias "Roads ".
