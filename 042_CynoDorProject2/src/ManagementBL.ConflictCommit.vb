@@ -152,7 +152,7 @@ Partial Public Class ManagementBL
                                         If eLayers.Count > 0 Then
                                             Dim lowestMatchingDiff As Integer = eLayers.Select(Function(mo) Math.Abs(mo.diff)).Min()
 
-                                            Dim onlayer = (From m In eLayers Where m.diff = lowestMatchingDiff).ToList().First()
+                                            Dim onlayer = (From m In eLayers Where Math.Abs(m.diff) = lowestMatchingDiff).ToList().First()
                                             ' The new table takes over the neighbour's Order and
                                             ' the rows from there on are shifted.
                                             tabInsertPos = onlayer.projectTable.Order
