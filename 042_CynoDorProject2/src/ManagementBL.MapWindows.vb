@@ -46,7 +46,7 @@ Partial Public Class ManagementBL
         End Function
 
         Public Function GetHashCode(obj As WindowSortTable) As Integer Implements IEqualityComparer(Of WindowSortTable).GetHashCode
-            Return obj.Table.GetHashCode()
+            Return If(obj.Table.Name, "").GetHashCode()
         End Function
     End Class
 
@@ -178,7 +178,7 @@ Partial Public Class ManagementBL
                     ' The saved value is a semicolon-separated list of group GUIDs; empty entries
                     ' are skipped, and a malformed GUID throws and is logged below without running
                     ' the command.
-                    If lastgroup.IsNotEmpty Then
+                    If useUserDefinedOrder AndAlso lastgroup.IsNotEmpty Then
                         Dim gr As List(Of Guid) = lastgroup.Split(";"c).Where(Function(g) Not String.IsNullOrEmpty(g)) _
                                                          .Select(Function(g) New Guid(g)) _
                                                          .ToList()
@@ -191,6 +191,8 @@ Partial Public Class ManagementBL
                         Else
                             cmd &= $" Set Map Window FrontWindow() Order GroupLayers 1 DestGroupLayer 0 Position {GrPos}"
                         End If
+                    ElseIf cmd_ungroup.IsNotEmpty Then
+                        cmd = $"{cmd_ungroup} {cmd}"
                     End If
                 Else
                     mapSetting = GetMapSettings(grp)
