@@ -268,6 +268,7 @@ Partial Public Class ManagementBL
                     ' inner message names the path that was tried.
                     savedPath = Nothing
                     ConflictManangement(newFilename, tbl, showmsgonlyonce)
+                    Return
                 End If
             End If
         Catch ex As Exception
@@ -286,7 +287,7 @@ Partial Public Class ManagementBL
         Do Until cont
             ' The limit is checked before the attempt is counted; once reached, a notice ends
             ' the process instead of another prompt.
-            If counter > 10 Then
+            If counter >= 10 Then
                 Project.Management.Shared.Helper.MessageBoxOk(
                     $"Nach dem {10}. Versuch eine neue Datei zuzuordnen, wird der Vorgang nun abgebrochen.", TaskDialog.TaskDialogIcon.Information)
                 Return
@@ -341,11 +342,13 @@ Partial Public Class ManagementBL
                         Case TableTypeEnum.Database
 
                             Dim externalDbPath As DatabasePath = window.SelectedItem.DatabasePath
-                            OpenTableGisDb(tbl)
 
                             Using ProjektManagementDataStoreBL = Globals.Info.ProjektManagementDataStoreBL()
                                 ProjektManagementDataStoreBL.ChangeDatabasePath(tbl, externalDbPath)
                             End Using
+
+                            tbl.DatabasePathReference.Load()
+                            OpenTableGisDb(tbl)
 
                             If Project.Management.Shared.Helper.MessageBoxYesNo("Der Pfad wurde erfolgreich zugewiesen. Soll er bei den nächsten Pfadkonflikten auch verwendet werden?", title:=Nothing, TaskDialog.TaskDialogIcon.Warning) = MessageBoxResult.Yes Then
                                 ' Every table in the group that is still missing and whose
