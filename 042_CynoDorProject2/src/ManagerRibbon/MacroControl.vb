@@ -137,10 +137,7 @@ Public Class MacroControl
 
     Private Function GetRequiresFrontWindow() As Control.FrontWindowEnum
         Select Case Marco.MacroType
-            Case MacroTypeEnum.Thematische_Karte
-            Case MacroTypeEnum.Sonstiges
-            Case MacroTypeEnum.Kartenansicht
-            Case MacroTypeEnum.Kartenmacro
+            Case MacroTypeEnum.Thematische_Karte, MacroTypeEnum.Sonstiges, MacroTypeEnum.Kartenansicht, MacroTypeEnum.Kartenmacro
                 Return Control.FrontWindowEnum.Map
             Case MacroTypeEnum.Analysis
         End Select
