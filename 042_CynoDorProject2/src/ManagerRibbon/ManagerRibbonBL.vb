@@ -58,7 +58,7 @@ Public Class ManagerRibbonBl
             For Each macroGroup In macroList.GroupBy(Function(g) g.Macro.MacroType)
                 macroType = macroGroup.Key
 
-                If macroGroup.Count > 2 Then
+                If group IsNot Nothing Then
                     Dim macroContainer = GetMacroContainer(group, macroType)
                     RemoveRibbonButtonContainer(macroContainer)
                 End If
