@@ -250,6 +250,7 @@ Partial Public Class MapBasicEntryPoints
             If isWinUserRights AndAlso User.IsNull() Then
                 loginName = windowsUser
                 InitUser(windowsUser)
+                If User.IsNull() Then Return False
 
                 If loadedGroupCollectionId.IsEmpty() Then
                     loadedGroupCollectionId =
@@ -929,7 +930,7 @@ Partial Public Class MapBasicEntryPoints
                     ' prüfen ob Name schon in DB vorhanden
                     Dim gruppensammlung = ds.GetGroupCollection(win.ViewModel.Name, User.UserID)
 
-                    If gruppensammlung.IsNull() Then
+                    If gruppensammlung.IsNull() OrElse win.ViewModel.AllowOverride Then
                         Usergrp = Nothing
                         Dim mgr As New ManagementBL(Usergrp, Globals.AppInfo.Groups)
 
@@ -1306,14 +1307,16 @@ Partial Public Class MapBasicEntryPoints
 
             If tableId.IsNullOrEmpty Then Return
 
-            Dim table = Globals.Info.ProjektManagementDataStoreBL _
-                .GetTable(New Guid(tableId))
+            Using ds = Globals.Info.ProjektManagementDataStoreBL
+                Dim table = ds _
+                    .GetTable(New Guid(tableId))
 
-            table.GroupReference.LazyLoad()
+                table.GroupReference.LazyLoad()
 
-            Dim grp = table.Group
-            Globals.Info.AccessLog.EnableLogging(grp)
-            Globals.Info.AccessLog.WriteLog(category, table.DisplayName, text)
+                Dim grp = table.Group
+                Globals.Info.AccessLog.EnableLogging(grp)
+                Globals.Info.AccessLog.WriteLog(category, table.DisplayName, text)
+            End Using
 
         Catch ex As Exception
             Message.Show(ex)
