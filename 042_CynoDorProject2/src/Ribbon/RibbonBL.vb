@@ -956,7 +956,7 @@ Public Class RibbonBL
             controlStatisticGemarkungNutzungsart.IconDLL = ""
             controlStatisticGemarkungNutzungsart.SmallIconName = "Icons\Statistic16x16.png"
             controlStatisticGemarkungNutzungsart.LargeIconName = "Icons\Statistic32x32.png"
-            controlStatisticGemarkungNutzungsart.RunCommand = "ALKIS_StatistikGemNutzungsart"
+            controlStatisticGemarkungNutzungsart.Calling = "ALKIS_StatistikGemNutzungsart"
             controlStatisticGemarkungNutzungsart.ToolTipDescription = "ALKIS"
             controlStatisticGemarkungNutzungsart.ToolTipText = "Erstellt eine Statistik über alle Gemarkungen mit den Nutzungsarten."
             controlStatisticGemarkungNutzungsart.Visible = True
