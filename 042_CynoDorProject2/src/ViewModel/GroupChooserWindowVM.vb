@@ -231,6 +231,7 @@ Namespace ViewModel
                 ' check below reads the stored table list rather than the tree item's copy.
                 For Each itemGroup In loadingGroups.Select(Function(gr) Globals.Info.ProjektManagementDataStoreBL.GetGroup(gr.GroupID))
                     itemGroup.Table.LazyLoad
+                    Dim claimedNames = New List(Of String)
                     For Each tbl In itemGroup.Table.Where(Function(t) t.OpenInMi)
                         ' A table is rejected if the management layer reports a clash, or if an
                         ' earlier group in this same pass already claimed its display name. One
@@ -247,9 +248,11 @@ Namespace ViewModel
                                 groupsConf.AddUnique(itemGroup, False)
                             Else
                                 mapLayoutList.Add(tbl.DisplayName, tbl.OpenInMi)
+                                claimedNames.Add(tbl.DisplayName)
                             End If
                         End If
                     Next
+                    If groupsConf.Contains(itemGroup) Then claimedNames.ForEach(Sub(n) mapLayoutList.Remove(n))
                 Next
 
                 Dim tablesToRemove = New List(Of String)
