@@ -49,6 +49,7 @@ Public Class GroupCollectionChooserWindowVM
                 Me._selectedTreeViewItem = Nothing
                 SelectedGroupCollection = Nothing
                 CanDeleteOrRename = False
+                RaisePropertyChanged(Function() Me.SelectedTreeViewItem)
             End If
             RaisePropertyChanged(Function() CanDeleteOrRename)
             ' Invalidate re-evaluates CanExecute, so OK follows the new selection.
@@ -149,6 +150,8 @@ Public Class GroupCollectionChooserWindowVM
                     standardCol.Parent.IsExpanded = True
                 End If
                 Me.SelectedTreeViewItem.IsSelected = True
+            Else
+                Me.SelectedTreeViewItem = Nothing
             End If
         End Using
 
@@ -190,7 +193,7 @@ Public Class GroupCollectionChooserWindowVM
         End Get
         Set(value As Boolean)
             Me._isDefaultCollection = value
-            RaisePropertyChanged("stdCollection")
+            RaisePropertyChanged("IsDefaultCollection")
         End Set
     End Property
 
