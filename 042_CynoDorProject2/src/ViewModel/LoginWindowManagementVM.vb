@@ -471,9 +471,9 @@ Public Class LoginWindowManagementVM
 
                 Dim loginUser As User = Nothing
                 If IntegratedSecurity And IntegratedAuthenticationEnabled Then
+                    LoginName = Environment.UserName
                     Dim userName = Info.ProjektManagementDataStoreBL.GetWindowUserName
                     If Not String.IsNullOrEmpty(userName) Then LoginName = userName
-                    LoginName = Environment.UserName
                     loginUser = ManagementBL.GetUser(LoginName)
                 ElseIf Not String.IsNullOrEmpty(Password) Then
                     loginUser = ManagementBL.GetUser(LoginName, Password)
