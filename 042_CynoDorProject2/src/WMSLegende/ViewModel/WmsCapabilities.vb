@@ -51,10 +51,12 @@ Namespace WMSLegende.ViewModel
                     ' This is a blocking request, made on first access only. Network or parse
                     ' errors propagate to the caller.
                     Dim requestObject = WebRequest.Create(CapabilitiesUrl)
-                    Dim response = requestObject.GetResponse
-                    Dim fromServer = response.GetResponseStream
                     Dim capabilitiesAsXmlDocument = New XmlDocument
-                    capabilitiesAsXmlDocument.Load(fromServer)
+                    Using response = requestObject.GetResponse
+                        Using fromServer = response.GetResponseStream
+                            capabilitiesAsXmlDocument.Load(fromServer)
+                        End Using
+                    End Using
 
                     ' The root element's namespace is registered under the "NSM" prefix so all
                     ' XPath queries can name WMS elements. NamespaceManager stays Nothing until
