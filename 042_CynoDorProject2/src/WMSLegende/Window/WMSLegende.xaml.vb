@@ -38,6 +38,7 @@ Namespace WMSLegende.Window
 				Viewmodel.OpenRasterInMapInfo(tempPath)
 
 			Catch ex As Exception
+				Fehler.Message.Show(ex)
 
 			Finally
 
