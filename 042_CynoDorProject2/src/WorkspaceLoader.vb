@@ -1,4 +1,5 @@
 Imports System.Text
+Imports System.Text.RegularExpressions
 
 Imports CynoDor.Contracts.Gis
 Imports CynoDor.Gis.MapInfo
@@ -314,7 +315,10 @@ Public Class WorkspaceLoader
                     line = stream.ReadLine
                     Do While Not line Is Nothing AndAlso String.IsNullOrEmpty(line.Trim)
                         line = stream.ReadLine
-                        If line.IsNull Then line = ""
+                        If line.IsNull Then
+                            line = ""
+                            Exit Do
+                        End If
 
                         line = line.Trim
                     Loop
@@ -327,7 +331,7 @@ Public Class WorkspaceLoader
                             line = line.Trim
                             sb.AppendLine(line)
                             line = stream.ReadLine
-                            line = line.Trim
+                            line = line?.Trim
 
                             Do While Not line Is Nothing AndAlso Not line.StartsWithIC("SET ") AndAlso Not line.StartsWithIC("LAYER ") AndAlso Not line.StartsWithIC("GROUPLAYER ")
                                 line = line.Trim
@@ -458,9 +462,11 @@ Public Class WorkspaceLoader
 
                 Using repo = Globals.Info.ProjektManagementDataStoreBL
                     Dim t = repo.GetRestoreTable(tableName)
-                    ' GetTempFileName creates an empty file in the temp folder, and only its
-                    ' base name is used here.
-                    Dim tmpTableName = System.IO.Path.GetFileNameWithoutExtension(IO.Path.GetTempFileName)
+                    ' GetTempFileName creates an empty file in the temp folder. Only its base
+                    ' name is used here, so the file is deleted at once.
+                    Dim tmpTempFile = IO.Path.GetTempFileName
+                    Dim tmpTableName = System.IO.Path.GetFileNameWithoutExtension(tmpTempFile)
+                    IO.File.Delete(tmpTempFile)
                     If t IsNot Nothing Then
                         Dim doc = System.Xml.Linq.XDocument.Parse(t.ColumnInfo)
 
@@ -499,9 +505,9 @@ Public Class WorkspaceLoader
 
                     Dim message As String = $"Die Spalte {invalidColumnName.Highlight} wurde in der Tabelle {errorTableName.Highlight} nicht gefunden und auf die erste Spalte zurückgesetzt."
 
-                    ' Every occurrence of the name preceded by a space is replaced, and the
+                    ' Every occurrence of the whole name preceded by a space is replaced, and the
                     ' retried command then uses col1 in its place.
-                    workspaceCommand = workspaceCommand.Replace(" " & invalidColumnName, " col1")
+                    workspaceCommand = Regex.Replace(workspaceCommand, " " & Regex.Escape(invalidColumnName) & "(?!\w)", " col1")
                     ErrorList.Add(New WorkspaceLoaderError(message, ex.ErrorCode) With
                                   {.TableName = errorTableName})
 
@@ -516,7 +522,7 @@ Public Class WorkspaceLoader
                     If Not String.IsNullOrEmpty(errorTableName2) Then
                         Dim message As String = $"Die Spalte {invalidColumnName.Highlight} wurde in der Tabelle {errorTableName2.Highlight} nicht gefunden und auf die erste Spalte zurückgesetzt."
 
-                        workspaceCommand = workspaceCommand.Replace(" " & invalidColumnName, " col1")
+                        workspaceCommand = Regex.Replace(workspaceCommand, " " & Regex.Escape(invalidColumnName) & "(?!\w)", " col1")
                         ErrorList.Add(New WorkspaceLoaderError(message, ex.ErrorCode) With
                                       {.TableName = errorTableName2})
 
