@@ -16,6 +16,7 @@ Public Class CheckedTextBox
 
         ' Fügen Sie Initialisierungen nach dem InitializeComponent()-Aufruf hinzu.
         Me.mainGrd.DataContext = Me
+        AddHandler Me.LostFocus, AddressOf HandleLostFocus
 
     End Sub
 
@@ -116,8 +117,7 @@ Public Class CheckedTextBox
         Dim obj = TryCast(d, CheckedTextBox)
         If obj IsNot Nothing Then
             ' Remove then add keeps exactly one LostFocus subscription however often Text changes.
-            ' The handler is first attached here, so until Text changes from its default, typing
-            ' never updates Text.
+            ' The constructor attaches the handler first, so typing updates Text from the start.
             RemoveHandler obj.LostFocus, AddressOf HandleLostFocus
             obj.TxtBox.Text = obj.Text
             AddHandler obj.LostFocus, AddressOf HandleLostFocus
