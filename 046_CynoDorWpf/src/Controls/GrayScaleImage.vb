@@ -68,9 +68,9 @@ Namespace Controls
 
 		Public Shared Sub GrayScalePropertyChanged(sender As DependencyObject, e As DependencyPropertyChangedEventArgs)
 			Dim grayimage As GrayScaleImage = CType(sender, GrayScaleImage)
-			' The original is captured only while OriginalSource is Nothing, and switching back
-			' shows that image.
-			If IsNothing(grayimage.OriginalSource) Then grayimage.OriginalSource = grayimage.Source
+			' The original is captured when gray is switched on or while OriginalSource is Nothing,
+			' and switching back shows that image.
+			If IsNothing(grayimage.OriginalSource) OrElse grayimage.GrayScale = False Then grayimage.OriginalSource = grayimage.Source
 			TryGreyScale(grayimage)
 		End Sub
 	End Class
