@@ -15,7 +15,7 @@ Namespace Controls
 		''' The default is True, and this property also binds two-way by default.
 		''' </summary>
 		Public Shared ReadOnly IsCheckboxFocusableProperty As DependencyProperty = _
-			DependencyProperty.Register("IsCheckboxFocusDisabled", GetType(Boolean), GetType(ImageCheckBox), New FrameworkPropertyMetadata(True, FrameworkPropertyMetadataOptions.BindsTwoWayByDefault))
+			DependencyProperty.Register("IsCheckboxFocusable", GetType(Boolean), GetType(ImageCheckBox), New FrameworkPropertyMetadata(True, FrameworkPropertyMetadataOptions.BindsTwoWayByDefault))
 
 		Public Property ImageSource As String
 			Get
