@@ -43,7 +43,7 @@ Namespace Converter
             If value Is Nothing OrElse parameter Is Nothing Then
                 Return Nothing
             Else
-                ' Only True produces a member; False returns Nothing, so only the control switched
+                ' Only True produces a member; False returns Binding.DoNothing, so only the control switched
                 ' on writes a member back.
                 Dim useValue As Boolean = CType(value, Boolean)
                 Dim parameter_string As String = parameter.ToString()
@@ -53,7 +53,7 @@ Namespace Converter
                     ' parameter must match the member's exact spelling, or Parse throws.
                     Return [Enum].Parse(targetType, parameter_string)
                 Else
-                    Return Nothing
+                    Return Binding.DoNothing
                 End If
             End If
         End Function
