@@ -15,7 +15,7 @@ Public Class EnumMatchToVisibilityConverter
     Public Function Convert(value As Object, targetType As Type, parameter As Object, culture As System.Globalization.CultureInfo) As Object Implements System.Windows.Data.IValueConverter.Convert
 
         If value Is Nothing OrElse parameter Is Nothing Then
-            Return False
+            Return Visibility.Hidden
         End If
 
         ' Because the comparison uses text, the parameter can be written as plain text in XAML.
