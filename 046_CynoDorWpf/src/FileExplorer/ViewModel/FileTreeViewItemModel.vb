@@ -189,7 +189,8 @@ Namespace FileExplorer.ViewModel
         ''' </summary>
         Public Sub ExecuteDisplayInWinExplorerCommand()
             Try
-                With New System.Diagnostics.Process
+                Using proc As New System.Diagnostics.Process
+                With proc
                     With .StartInfo
                         .FileName = "explorer.exe"
                         ' The quotes keep a folder path with spaces as a single argument. Explorer
@@ -199,6 +200,7 @@ Namespace FileExplorer.ViewModel
                     ' Start returns at once and does not wait for Explorer.
                     .Start()
                 End With
+                End Using
             Catch ex As Exception
                 Fehler.Message.Show(New Exception("Beim Öffnen des Explorers ist ein Fehler aufgetreten.", ex))
             End Try
