@@ -16,7 +16,7 @@ Public Class WpfImage
         Set(value As System.Drawing.Bitmap)
             mDrawingBitmap = value
             'Hier kann die Drawing-Grafik in die WPF-Grafik übernommen werden)
-            mWpfBitmapImage = LoadBitmapImageFromDrawingBitmap(mDrawingBitmap)
+            mWpfBitmapImage = LoadBitmapImageFromDrawingBitmap(If(mDrawingBitmap Is Nothing, Nothing, DirectCast(mDrawingBitmap.Clone(), System.Drawing.Bitmap)))
         End Set
     End Property
 
