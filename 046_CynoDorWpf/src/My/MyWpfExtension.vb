@@ -87,8 +87,8 @@ Namespace My
 
             ''' <summary>
             ''' Thread-static, so every thread starts with Nothing here, which is why the table is
-            ''' created lazily below. Keys are window types whose creation began on this thread; the
-            ''' values are unused.
+            ''' created lazily below. Keys are window types whose creation is under way on this thread;
+            ''' the values are unused.
             ''' </summary>
             <Global.System.ThreadStaticAttribute()> Private Shared s_WindowBeingCreated As Global.System.Collections.Hashtable
             ''' <summary>
@@ -110,7 +110,11 @@ Namespace My
                     ' The type is recorded before New T() runs so that a reentrant read from the
                     ' constructor hits the check above.
                     s_WindowBeingCreated.Add(GetType(T), Nothing)
-                    Return New T()
+                    Try
+                        Return New T()
+                    Finally
+                        s_WindowBeingCreated.Remove(GetType(T))
+                    End Try
                 Else
                     Return instance
                 End If
