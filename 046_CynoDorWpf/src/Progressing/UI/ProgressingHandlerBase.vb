@@ -219,7 +219,7 @@ Public MustInherit Class ProgressingHandlerBase
         ' Nothing, is treated as success and closes the window.
         If TryCast(e.Result, Exception).IsNull Then
             CloseWindow()
-        Else
+        ElseIf Not IsNothing(_ProgressingWindow) Then
             ' if the result is not null, then this is an exception, that
             ' probably the user should know
             _ProgressingWindow.ViewModel.PrepareClosingByUser()
