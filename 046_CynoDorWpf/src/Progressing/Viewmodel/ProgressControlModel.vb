@@ -73,7 +73,7 @@ Public Class ProgressControlModel
         ElseIf ValueStyle = ProgressValueStyle.Percentage Then
             ' VB's / on Integers yields a Double. Flooring means 100 % appears only when Value
             ' reaches Maximum. Example: 7 of 9 gives 77.77…, shown as "77 %".
-            Dim percent As Double = Value / Maximum * 100
+            Dim percent As Double = If(Maximum = 0, 0.0, Value / Maximum * 100)
             Dim wholePercent As Integer = CInt(Math.Floor(percent))
             ValueText = wholePercent.ToString & " %"
         Else
