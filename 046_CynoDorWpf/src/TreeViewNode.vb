@@ -53,7 +53,9 @@ Public Class TreeViewNode
 
     Public ReadOnly Property Parent As CynoDor.Wpf.ViewModel.ITreeViewNode Implements CynoDor.Wpf.ViewModel.ITreeViewNode.Parent
         Get
-            Return Node.Parent
+            Dim parentItem = TryCast(Node.Parent, System.Windows.Controls.TreeViewItem)
+            If parentItem Is Nothing Then Return Nothing
+            Return New TreeViewNode() With {.Node = parentItem}
         End Get
     End Property
 
