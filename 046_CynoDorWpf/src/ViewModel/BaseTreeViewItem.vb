@@ -94,7 +94,8 @@ Namespace ViewModel
         End Function
         Public Overridable Function CanChildMoveDown(ByVal item As BaseTreeViewItem) As Boolean
             If item.IsNull OrElse Children.IsNull Then Return False
-            Return Children.IndexOf(item) < Children.Count - 1
+            Dim index As Integer = Children.IndexOf(item)
+            Return index >= 0 AndAlso index < Children.Count - 1
         End Function
 
         ''' <summary>
@@ -211,7 +212,7 @@ Namespace ViewModel
                                 ' notification arrives.
                                 If (Input.Keyboard.IsKeyDown(Input.Key.LeftShift) Or Input.Keyboard.IsKeyDown(Input.Key.RightShift)) Then
                                     ' we want to modify selection collection
-                                    If _lastSelectedItem IsNot Nothing Then
+                                    If _lastSelectedItem IsNot Nothing AndAlso itemCollection.Contains(_lastSelectedItem) Then
                                         Dim start = _lastSelectedItem
                                         Dim [end] = tvi
                                         'hack: now lets find a top and bottom
@@ -248,6 +249,7 @@ Namespace ViewModel
                                     Else
                                         ' this is the first item user clicked on with shift key down
                                         _lastSelectedItem = tvi
+                                        If tvi.IsChecked Then SelectedItems.Add(tvi) Else SelectedItems.Remove(tvi)
                                     End If
                                 Else
                                     ' shift key is not down
