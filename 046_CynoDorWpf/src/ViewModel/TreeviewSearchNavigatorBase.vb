@@ -55,10 +55,15 @@ Public Class TreeviewSearchNavigatorBase(Of TNode As ITreeViewNode)
         ' With no selection, the first top-level node is itself a candidate. Otherwise the search
         ' starts after the selection.
         If noneSelection Then SelectedNode = TreeViewItems.FirstOrDefault
+        If SelectedNode Is Nothing Then Return
         Dim newSelection As ITreeViewNode = FindNextRecursively(SelectedNode, 0, noneSelection, True, pattern, checkingDelegate)
         If newSelection IsNot Nothing Then
-            ' Only the direct parent is expanded, and SelectedNode is not updated here.
-            If newSelection.Parent IsNot Nothing Then newSelection.Parent.IsExpanded = True
+            ' All ancestors are expanded, and SelectedNode is not updated here.
+            Dim ancestor As ITreeViewNode = newSelection.Parent
+            While ancestor IsNot Nothing
+                ancestor.IsExpanded = True
+                ancestor = ancestor.Parent
+            End While
             newSelection.IsSelected = True
         End If
     End Sub
