@@ -269,9 +269,9 @@ Namespace Windows
                 Private Function EnumResNameProc(ByVal hModule As IntPtr, ByVal lpszType As IntPtr, ByVal lpszName As IntPtr, ByVal lParam As IntPtr) As Boolean
                     On Error Resume Next
                     Dim resName As String
-                    ' Name values up to 32767 are taken as numeric IDs and turned into decimal
+                    ' Name values up to 65535 are taken as numeric IDs and turned into decimal
                     ' text. Larger values are read as a pointer to a UTF-16 name.
-                    If lpszName.ToInt32() > 32767 Then
+                    If (lpszName.ToInt64() >> 16) <> 0 Then
                         resName = Marshal.PtrToStringUni(lpszName)
                     Else
                         resName = lpszName.ToString()
