@@ -384,8 +384,8 @@ Public Class XmlINI
         Dim rootName As XNamespace = XNamespace.Get("")
         Dim attributeName As XName = rootName.GetName("Name")
 
-        ' Every matching section must carry a Name attribute, otherwise reading its Value fails.
-        Return (From element As XElement In RootElement.Elements Where element.Name = sectionName Select element.Attribute("Name").Value).ToList()
+        ' Matching sections without a Name attribute are skipped.
+        Return (From element As XElement In RootElement.Elements Where element.Name = sectionName AndAlso element.Attribute("Name") IsNot Nothing Select element.Attribute("Name").Value).ToList()
     End Function
 
     Public Function ManagementConfigurationList() As List(Of String)
@@ -394,27 +394,26 @@ Public Class XmlINI
 
     ''' <summary>
     ''' Copies the five connection keys from the named ManagementConfiguration profile into the
-    ''' single SQL-Server section. A profile must contain all five: a missing key reads as Nothing
-    ''' and its write throws, leaving earlier keys copied and saved.
+    ''' single SQL-Server section. A key missing from the profile is written as an empty string.
     ''' </summary>
     Public Sub SetCynoDorManagement(name As String)
         If (name Is Nothing) Then Return
         Try
             Dim aktValue As String = ReadXMLString("ManagementConfiguration", name, ElementnameSqlServer)
             ' Each write saves on its own, and the final Save writes once more.
-            WriteXMLString("SQL-Server", ElementnameSqlServer, aktValue)
+            WriteXMLString("SQL-Server", ElementnameSqlServer, If(aktValue, String.Empty))
 
             aktValue = ReadXMLString("ManagementConfiguration", name, ElementnameSqlDatabase)
-            WriteXMLString("SQL-Server", ElementnameSqlDatabase, aktValue)
+            WriteXMLString("SQL-Server", ElementnameSqlDatabase, If(aktValue, String.Empty))
 
             aktValue = ReadXMLString("ManagementConfiguration", name, ElementnameSqlIntegratedSecurity)
-            WriteXMLString("SQL-Server", ElementnameSqlIntegratedSecurity, aktValue)
+            WriteXMLString("SQL-Server", ElementnameSqlIntegratedSecurity, If(aktValue, String.Empty))
 
             aktValue = ReadXMLString("ManagementConfiguration", name, ElementnameSqlUserName)
-            WriteXMLString("SQL-Server", ElementnameSqlUserName, aktValue)
+            WriteXMLString("SQL-Server", ElementnameSqlUserName, If(aktValue, String.Empty))
 
             aktValue = ReadXMLString("ManagementConfiguration", name, ElementnameSqlUserPassword)
-            WriteXMLString("SQL-Server", ElementnameSqlUserPassword, aktValue)
+            WriteXMLString("SQL-Server", ElementnameSqlUserPassword, If(aktValue, String.Empty))
         Finally
             Save()
         End Try
