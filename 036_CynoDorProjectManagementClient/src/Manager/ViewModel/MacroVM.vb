@@ -408,6 +408,7 @@ Namespace Manager.ViewModel
 				' wieder neu laden, da ansonsten Sort-objekt nicht aktuell
 				ReloadMacro()
 				RaisePropertyChanged(Function() Sort)
+				RaisePropertyChanged(Function() SortEdit)
 			End Set
 		End Property
 		Private _oldGroupID As Guid
