@@ -96,8 +96,8 @@ Namespace Manager.ViewModel
 
     Private ReadOnly Property WindowId As Integer
       Get
-        ' Zero means not yet read, so the lookup repeats until a map is in front; once found, the
-        ' id is kept for later calls.
+        ' Zero means not yet read, so the lookup repeats until a map is in front. GetContent clears
+        ' it, so each theme reads the map that is in front at that time.
         If _windowId = 0 Then
           _windowId = Gis.GisApplication.FrontMapAlias
         End If
@@ -108,6 +108,8 @@ Namespace Manager.ViewModel
 
     Private Function GetContent() As ThemeShadeVM
       Dim res As ThemeShadeVM = Nothing
+
+      _windowId = 0
 
       ' A missing front map is reported as MapInfo not being active.
       If WindowId > 0 Then
