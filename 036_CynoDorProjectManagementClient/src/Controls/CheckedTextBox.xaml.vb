@@ -21,6 +21,7 @@ Public Class CheckedTextBox
         ' Fügen Sie Initialisierungen nach dem InitializeComponent()-Aufruf hinzu.
 
         mainGrd.DataContext = Me
+        AddHandler Me.LostFocus, AddressOf HandleLostFocus
     End Sub
 
 
@@ -134,8 +135,7 @@ Public Class CheckedTextBox
        DependencyProperty.Register("Text", GetType(String), GetType(CheckedTextBox), New FrameworkPropertyMetadata("", FrameworkPropertyMetadataOptions.BindsTwoWayByDefault, AddressOf OnTextChanged, Nothing, True, UpdateSourceTrigger.PropertyChanged))
     ''' <summary>
     ''' Detaching before writing and reattaching after keeps exactly one LostFocus handler however
-    ''' often Text changes. The LostFocus write-back is only wired after Text has changed at least
-    ''' once.
+    ''' often Text changes.
     ''' </summary>
     Private Shared Sub OnTextChanged(ByVal d As System.Windows.DependencyObject, ByVal e As System.Windows.DependencyPropertyChangedEventArgs)
         Dim sender As CheckedTextBox = TryCast(d, CheckedTextBox)
