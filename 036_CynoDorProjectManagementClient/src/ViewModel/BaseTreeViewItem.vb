@@ -57,7 +57,8 @@ Public MustInherit Class BaseTreeViewItem
 
 	Public Overridable Function CanChildMoveDown(item As BaseTreeViewItem) As Boolean
 		If item.IsNull OrElse Children.IsNull() Then Return False
-		Return (Children.IndexOf(item) < Children.Count - 1)
+		Dim index As Integer = Children.IndexOf(item)
+		Return (index >= 0 AndAlso index < Children.Count - 1)
 	End Function
 
 	Public Overridable ReadOnly Property FirstChildOrder As Integer
@@ -163,7 +164,7 @@ Public MustInherit Class BaseTreeViewItem
 					If itemList IsNot Nothing Then
 						If Keyboard.IsKeyDown(Key.LeftShift) Or Keyboard.IsKeyDown(Key.RightShift) Then
 							'Shift+Click going on here
-							If _lastSelectedItem IsNot Nothing Then
+							If _lastSelectedItem IsNot Nothing AndAlso itemList.Contains(_lastSelectedItem) Then
 								Dim startTvi As TreeViewItemViewModel = _lastSelectedItem
 								Dim stopTvi As TreeViewItemViewModel = tvi
 								Dim startIndex As Integer = GetItemIndex(startTvi, itemList)
@@ -191,9 +192,10 @@ Public MustInherit Class BaseTreeViewItem
 								tvi.IsSelected = True
 
 							Else
-								' With no anchor yet, a shift-click only records this item as the
-								' start of the next range.
+								' With no anchor yet (or one in another list), a shift-click records
+								' this item as the start of the next range.
 								_lastSelectedItem = tvi
+								If tvi.IsChecked Then SelectedItems.Add(tvi) Else SelectedItems.Remove(tvi)
 							End If
 
 
