@@ -72,10 +72,12 @@ Namespace ViewModel
 
       'Expand the parent item and flag the found item as selected
       If result IsNot Nothing Then
-        ' Only the direct parent is expanded.
-        If (result.Parent IsNot Nothing) Then
-          result.Parent.IsExpanded = True
-        End If
+        ' All ancestors are expanded, so a match deep in a collapsed branch is shown.
+        Dim ancestor As ITreeViewNode = result.Parent
+        While ancestor IsNot Nothing
+          ancestor.IsExpanded = True
+          ancestor = ancestor.Parent
+        End While
         Me.SelectedNode = CType(result, TNode)
         result.IsSelected = True
       End If
