@@ -245,6 +245,7 @@ namespace CynoDor.SharedUI.ViewModel
                     }
                 }
             } catch (Exception) {
+                _changeSelection = false;
             }
         }
 
