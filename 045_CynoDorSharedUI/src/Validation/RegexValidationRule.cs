@@ -5,7 +5,8 @@ using System.Windows.Controls;
 namespace CynoDor.SharedUI.Validation
 {
     /// <summary>
-    /// Passes when the text contains a match for Pattern, ignoring case. A null value always fails.
+    /// Passes when the text contains a match for Pattern (case matters; see
+    /// RegexValidationRuleCaseInSensitive). A null value always fails.
     /// </summary>
     public class RegexValidationRule : ValidationRule
     {
@@ -21,7 +22,7 @@ namespace CynoDor.SharedUI.Validation
                 _pattern = value;
                 // Compiled once whenever the pattern is set; an invalid pattern throws here and
                 // not at validation time.
-                _regex = new Regex(_pattern, RegexOptions.IgnoreCase);
+                _regex = new Regex(_pattern);
             }
         }
 
