@@ -697,7 +697,7 @@ Public Class GroupTreeViewItem
             If (File.Exists(gcfGcFilename)) Then
                 gcfFile = gcfGcFilename
             End If
-            If (gcfFile.StartsWithIC(CynoDorRootPath)) Then
+            If (gcfFile.StartsWithPath(CynoDorRootPath)) Then
                 Dim grpInitBl As New GroupInitBL
                 grpInitBl.ImportGcf(gcfFile, Group)
             End If
