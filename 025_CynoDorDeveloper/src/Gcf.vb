@@ -92,7 +92,9 @@ Public Class Gcf
                     Dim asm As Assembly = Assembly.GetAssembly(CynoDor.Project.Management.[Shared].Globals.AppInfo.GetType)
                     ' Loading the embedded schema before ReadXml gives the columns their schema
                     ' types instead of types inferred from the XML text.
-                    _dataSet.ReadXmlSchema(asm.GetManifestResourceStream("CynoDor.Project.Management.Shared.gcx.xsd"))
+                    Using schemaStream = asm.GetManifestResourceStream("CynoDor.Project.Management.Shared.gcx.xsd")
+                        _dataSet.ReadXmlSchema(schemaStream)
+                    End Using
                     _dataSet.ReadXml(Path)
                     ' Makes string comparisons in RowFilter ignore case, so table names and Typ
                     ' values match regardless of case.
@@ -697,7 +699,9 @@ Public Class Gcf
 
         _dataSet = New DataSet
         Dim asm As Assembly = Assembly.GetAssembly(CynoDor.Project.Management.[Shared].Globals.AppInfo.GetType)
-        _dataSet.ReadXmlSchema(asm.GetManifestResourceStream("CynoDor.Project.Management.Shared.gcx.xsd"))
+        Using schemaStream = asm.GetManifestResourceStream("CynoDor.Project.Management.Shared.gcx.xsd")
+            _dataSet.ReadXmlSchema(schemaStream)
+        End Using
 
         ' Written from the schema alone, so the file holds empty tables. Default values and styles
         ' below are added only in memory.
