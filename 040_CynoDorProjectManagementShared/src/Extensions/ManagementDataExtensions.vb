@@ -384,7 +384,7 @@ Namespace Extensions
 
                 If usrCount > 0 Then Throw New KeyException("Dieser Benutzername existiert schon!", ExceptionKeyEnums.UserName, ExceptionTypeEnums.[Error])
 
-                Dim aliasKey = UserAppDataKey.User_AliasName.ToString()
+                Dim aliasKey = UserAppDataKey.UserAliasName.ToString()
                 Dim aliasCount = checkAlias AndAlso (From u In mgmtStore.UserAppData Where u.Value.Trim.ToLower = value.ToLower AndAlso u.Key.ToLower = aliasKey.ToLower).Any
 
                 If aliasCount Then Throw New KeyException("Dieser Benutzername wird bereits als Alias verwendet!", ExceptionKeyEnums.UserNameAlias, ExceptionTypeEnums.[Error])
