@@ -192,4 +192,12 @@ Public Class Part040_ManagementSharedTests
         Dim link = gcf.GetLink(CInt(control.GetFunktionItemValue(CynoDor.Contracts.Developer.IGcfControlInfo.ItemNameEnum.ItemName)))
         Assert.Equal("Schaden", gcf.GetLinkedTableName(gcf.GetTableName(CInt(control.DialogId)), link))
     End Sub
+
+    <Fact>
+    Public Sub UserState_AskedForAnotherApplicationType_LeavesTheApplicationsOwnType()
+        Info.ApplicationType = ApplicationTypeEnum.CynoDorProject
+        Dim usr As New User With {.UserID = Guid.NewGuid, .Name = "Meier"}
+        Assert.Equal(UserState.Admin, usr.GetUserState(ApplicationTypeEnum.ManagementSetting))
+        Assert.Equal(ApplicationTypeEnum.CynoDorProject, Info.ApplicationType)
+    End Sub
 End Class
