@@ -68,9 +68,8 @@ namespace CynoDor.Project.Contracts.DataTypes.Search
 
         public override string ToString()
         {
-            // Without a width, the height part still begins with a space, e.g. "Ausrichtung: X ,
-            // Höhe: 300".
-            return $"Ausrichtung: {LayoutType}{(Width.HasValue ? $", Breite: {Width}" : "")} {(Height.HasValue ? $", Höhe: {Height}" : "")}";
+            // Without a width this gives e.g. "Ausrichtung: X, Höhe: 300".
+            return $"Ausrichtung: {LayoutType}{(Width.HasValue ? $", Breite: {Width}" : "")}{(Height.HasValue ? $", Höhe: {Height}" : "")}";
         }
     }
 }
