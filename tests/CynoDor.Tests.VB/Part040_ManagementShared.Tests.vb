@@ -141,6 +141,17 @@ Public Class Part040_ManagementSharedTests
         Dim read = macro.Search()
         Assert.Equal("Flurstück", read.Name)
         Assert.Equal("Flurstücke", read.Tables.Single.Name)
+        ' A geometry column keeps its type (GeomType of 041) through the stored search, as result and as search column.
+        Dim geometry = ColumnInfo.CreateColumnInfo(Guid.NewGuid, "OBJ", "Objekt", "", "geometry", 1)
+        geometry.IsSpatial = True
+        Dim result As New ResultTable With {.Name = "Flurstücke"}
+        result.ResultColumns.Add(New ResultColumn With {.Name = "OBJ", .DataType = geometry.Type})
+        data.ResultTables.Add(result)
+        data.Tables.Single.SearchColumns.Add(New SearchColumn With {.Name = "OBJ", .DataType = geometry.Type})
+        macro.Text = data.Serialize()
+        read = macro.Search()
+        Assert.Equal(GetType(GeomType), read.ResultTables.Single.ResultColumns.Single.DataType)
+        Assert.Equal(GetType(GeomType), read.Tables.Single.SearchColumns.Single.DataType)
         macro.Type = MacroTypeEnum.Macro
         Assert.Null(macro.Search())
         Assert.Equal("Neue Suche", MacroTypeEnum.Search.GetNewString())
