@@ -76,6 +76,20 @@ Public Class Part042_Project2Tests
         Assert.Equal("leer", MapBasicEntryPoints.GetIniWert("Part042", key & "x", "leer"))
     End Sub
 
+    <Theory>
+    <InlineData(CynoDor.Project.ManagementData.MacroTypeEnum.Thematische_Karte)>
+    <InlineData(CynoDor.Project.ManagementData.MacroTypeEnum.Kartenansicht)>
+    <InlineData(CynoDor.Project.ManagementData.MacroTypeEnum.Sonstiges)>
+    Public Sub MacroButton_OfAMapMacroNeedsAMapWindow(type As CynoDor.Project.ManagementData.MacroTypeEnum)
+        ' The ribbon builds a group's macro button from its menu entry (ManagerRibbonBl.AddRibbonButton).
+        Dim entry As New ManagerRibbon.MenuMacro With {.Macro = New CynoDor.Project.ManagementData.Macro With {.Name = "Thema", .MacroType = type}}
+
+        Dim button = New ManagerRibbon.MacroControl(entry, "btnThema", False, 0, "TabGruppe").RibbonControl
+
+        Assert.Equal(CynoDor.Gis.MapInfo64.Serializer.Control.FrontWindowEnum.Map, button.RequiresFrontWindow)
+        Assert.Equal("Es wird ein aktives Kartenfenster benötigt.", button.ToolTipDisabledText)
+    End Sub
+
     <Fact>
     Public Sub CheckLicense_GivesNoLicenceWithoutTheManagementDatabase()
         ' The licence is looked up in the management database (SQL Server), which does not run here; the check stops there
