@@ -136,7 +136,7 @@ Partial Public Class ManagementBL
                                 If tables Is Nothing OrElse tables.Count = 0 Then
                                     tabInsertPos = 1
                                 Else
-                                    Dim maptables As List(Of IGisApplication.IMapper.ILayer) = map.GroupLayer(g.Name).Layers.ToList()
+                                    Dim maptables As List(Of IGisApplication.IMapper.ILayer) = map.GroupLayer(g.DisplayName).Layers.ToList()
                                     Dim dbtables As List(Of Table) = tables.ToList()
                                     ' Position des zuzuordnenden Layers in der Karte ermitteln
                                     Dim layerIndex As Integer = map.Layer(tblAlias).Index
@@ -171,7 +171,7 @@ Partial Public Class ManagementBL
                                                 ' hold this alias yet.
                                                 If sameLayerCount = 0 Then
                                                     ' Layer, die schon durch gleiche umgruppierte Layer eingereiht wurden, nicht noch einmal einreihen
-                                                    MapInfoGis.MiDo("Set map Window " & map.Id & " Order Layers " & tblAlias & " DestGroupLayer " & Gis.GisApplication.HandleQuotes(g.Name) & " Position " & l_nInsertPosDelta.ToString(), True)
+                                                    MapInfoGis.MiDo("Set map Window " & map.Id & " Order Layers " & tblAlias & " DestGroupLayer " & Gis.GisApplication.HandleQuotes(g.DisplayName) & " Position " & l_nInsertPosDelta.ToString(), True)
                                                 End If
                                             Else
                                                 tabInsertPos += 1
