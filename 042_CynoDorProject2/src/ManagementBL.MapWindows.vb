@@ -161,7 +161,7 @@ Partial Public Class ManagementBL
                         Dim win As Integer = CInt(MapInfoGis.MiEval("FrontWindow()", True))
                         'bestimmen, wie viele Gruppen im selben Kartenfenster geöffnt sind
                         Dim ggroups As IGisApplication.IMapper.IGroupLayers = Gis.GisApplication.Map(win).GroupLayers
-                        Dim dupl As List(Of Group) = (From pg As Group In Groups Join mg As String In ggroups.Names() On pg.Name Equals mg Select pg).ToList()
+                        Dim dupl As List(Of Group) = (From pg As Group In Groups Join mg As String In ggroups.Names() On pg.DisplayName Equals mg Select pg).ToList()
                         ' Counts groups of this collection, other than this one, whose names
                         ' already appear as group layers in the front window.
                         Dim gcount As Integer = (From gr As Group In dupl Where Not gr.GroupID = grp.GroupID Select gr.GroupID).Count()
