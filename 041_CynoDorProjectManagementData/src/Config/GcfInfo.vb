@@ -703,7 +703,7 @@ Public Class GcfControlInfo
 
         Dim s As String() = Filter.Split("="c)
 
-        If s.Count = 0 Then
+        If s.Count < 2 Then
             Throw New NotImplementedException("Dieser Operator im Filter wird nicht unterstützt")
         End If
 
@@ -798,7 +798,7 @@ Public Class GcfLinkInfo
 
     Public Property KeineLoeschweitergabe As Boolean
         Get
-            Return GetStringValue("KeineLoeschWeitergabe")
+            Return GetBooleanValue("KeineLoeschWeitergabe")
         End Get
         Set(value As Boolean)
             _row("KeineLoeschWeitergabe") = value
