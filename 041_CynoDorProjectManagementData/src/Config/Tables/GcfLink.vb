@@ -486,7 +486,7 @@ Namespace Config.Tables
 					.NachTab = GetTrimmedRecValueS(dr, ColTab2),
 					.NachTabKey = GetTrimmedRecValueS(dr, ColLink2),
 					.LinkTyp = GetTrimmedRecValueS(dr, ColLinktyp),
-					.KeineLoeschWeitergabe = GetTrimmedRecValueS(dr, ColKeineLoeschweitergabe)
+					.KeineLoeschWeitergabe = GetRecValueB(dr, ColKeineLoeschweitergabe)
 				}
 				riVor = True
 			ElseIf GetTrimmedRecValueS(dr, ColTab2) = vonTab Then
