@@ -277,7 +277,7 @@ Public Class GcfControlInfo : Inherits GcfInfo
     Public Function GetFilterValues() As IEnumerable(Of KeyValuePair(Of String, Object)) Implements Contracts.Developer.IGcfControlInfo.GetFilterValues
         Dim lst As New List(Of KeyValuePair(Of String, Object))
         Dim filtExprList As String() = Filter.Split({"="c})
-        If filtExprList.Count = 0 Then Throw New NotImplementedException("Dieser Operator im Filter wird nicht unterstützt")
+        If filtExprList.Count < 2 Then Throw New NotImplementedException("Dieser Operator im Filter wird nicht unterstützt")
         lst.Add(New KeyValuePair(Of String, Object)(filtExprList(0), filtExprList(1).Trim(""""c, "'"c)))
 
         Return lst
