@@ -70,11 +70,13 @@ Public Class GcfLinkInfo : Inherits GcfInfo
         End Set
     End Property
     ''' <summary>
-    ''' The trimmed text is converted with CBool, so it must be True or False or a number.
+    ''' An empty or null cell reads False. Other text is converted with CBool, so it must be
+    ''' True or False or a number.
     ''' </summary>
     Public Property KeineLoeschweitergabe As Boolean
         Get
-            Return CBool(DataTools.GetTrimmedRecValueS(_row, "KeineLoeschWeitergabe"))
+            Dim s As String = DataTools.GetTrimmedRecValueS(_row, "KeineLoeschWeitergabe")
+            Return s.Length > 0 AndAlso CBool(s)
         End Get
         Set(ByVal value As Boolean)
             _row.Item("KeineLoeschWeitergabe") = value
