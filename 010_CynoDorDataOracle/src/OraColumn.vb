@@ -112,8 +112,10 @@ Public Class OraColumn
 				[Type] = GetType(Decimal) : Searchable = True
 			Case "float"
 				[Type] = GetType(Double) : Searchable = True
-			Case "int", "smallint", "integer", "bigint"
+			Case "int", "smallint", "integer"
 				[Type] = GetType(Integer) : Searchable = True
+			Case "bigint"
+				[Type] = GetType(Long) : Searchable = True
 			Case "varchar2", "char", "varchar", "nchar", "nvarchar", "nvarchar2"
 				[Type] = GetType(String) : Searchable = True
 			Case Else
