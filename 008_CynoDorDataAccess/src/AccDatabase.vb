@@ -337,8 +337,8 @@ Public Class AccDatabase
             ' leaving out views and system tables.
             Dim dt As DataTable = conn.GetOleDbSchemaTable(OleDbSchemaGuid.Tables, New Object() {Nothing, Nothing, Nothing, "TABLE"})
             dt.DefaultView.Sort = "TABLE_NAME"
-            Return (From rec As DataRow In dt
-                    Select rec.GetString("TABLE_NAME")).ToList()
+            Return (From rec As DataRowView In dt.DefaultView
+                    Select rec.Row.GetString("TABLE_NAME")).ToList()
 
         Finally
             CloseConnection(conn)
@@ -876,9 +876,9 @@ Public Class AccDatabase
 
             ' The query is deferred, but it runs over the schema rows already loaded into dt.
             ' Enumerating after Finally has closed the connection therefore still works.
-            Return From rec As DataRow In dt
+            Return From rec As DataRowView In dt.DefaultView
                     Select New AccTable() With {
-                        .Name = rec.GetString("TABLE_NAME")
+                        .Name = rec.Row.GetString("TABLE_NAME")
                     }
 
         Finally
