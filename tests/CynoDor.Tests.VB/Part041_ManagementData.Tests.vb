@@ -114,6 +114,10 @@ Public Class Part041_ManagementDataTests
     Dim stored As New DatabasePath With {.MetaData = dbPath.MetaData}
     Assert.Equal(5433, stored.Port)
     Assert.True(stored.Direct)
+    ' MetaData assigned again after a setting was read gives the new settings.
+    stored.MetaData = "Schema=geo;Port=5434"
+    Assert.Equal(5434, stored.Port)
+    Assert.Equal("geo", stored.Schema)
   End Sub
 
   <Fact>
@@ -151,6 +155,19 @@ Public Class Part041_ManagementDataTests
     Assert.Equal("x", infos(0).Name)
   End Sub
 
+  ''' <summary>A bigint column of the database holds values past the 32-bit range; a stored column without length counts as changed.</summary>
+  <Fact>
+  Public Sub Column_BigintAndStoredColumnCompare()
+    Dim col As New Column("FLST_ID") With {.DataType = "bigint"}
+    Dim dt As New DataTable()
+    dt.Columns.Add(col.ToDataColumn())
+    dt.Rows.Add(5000000000L)
+    Assert.Equal(5000000000L, CLng(dt.Rows(0)(0)))
+    Dim copy As New Column(New Column("FLST_ID", "Flurstück") With {.DataType = "bigint"})
+    Dim stored As New ColumnInfo With {.Name = "FLST_ID", .DataType = "bigint", .NetType = copy.Type.FullName, .DataTypeDecimals = 0, .Index = copy.DefaultOrder}
+    Assert.False(stored.HasSameDbPropertiesAs(copy, CynoDor.Contracts.Gis.IGis.TableType.Sql, False))
+  End Sub
+
   Private Shared Function NewLinks() As GcfLink
     Dim dt As New DataTable(GcfLink.TableName)
     For Each ci In GcfLink.GetTabInfo().ColumnInfos
@@ -180,6 +197,24 @@ Public Class Part041_ManagementDataTests
     Assert.Equal("STR_ID", back.VonTabKey)
     Assert.Empty(links.GetForwardLinkInfosList("Haus", "Strasse"))
     Assert.Throws(Of InvalidExpressionException)(Function() links.GetLinkInfos("Foto", "Notiz"))
+  End Sub
+
+  ''' <summary>Each single link on the key gives its own target; a link row without KeineLoeschWeitergabe value reads False.</summary>
+  <Fact>
+  Public Sub GcfLink_JoinLinkedTablesOfOneKey()
+    Dim dt As New DataTable(GcfLink.TableName)
+    For Each ci In GcfLink.GetTabInfo().ColumnInfos
+      dt.Columns.Add(ci.ColumnName, Type.GetType(ci.DataTypeFullName))
+    Next
+    dt.Rows.Add(1, "Strasse", "ID", "Haus", "STR_ID", "Einzellink", "", "", False)
+    dt.Rows.Add(2, "Strasse", "ID", "Laterne", "STR_NR", "Einzellink", "", "", DBNull.Value)
+    Dim links As New GcfLink(dt)
+    Dim singles As New List(Of ILink.LinkInfo)
+    links.GetJoinLinkedTables("Strasse", "ID", singles)
+    Assert.Equal({"Haus", "Laterne"}, singles.Select(Function(l) l.NachTab))
+    Assert.Equal({"STR_ID", "STR_NR"}, singles.Select(Function(l) l.NachTabKey))
+    Assert.False(links.GetLinkInfos("Strasse", "Laterne")(0).KeineLoeschWeitergabe)
+    Assert.False(New Config.GcfLinkInfo(dt.Rows(1)).KeineLoeschweitergabe)
   End Sub
 
   ''' <summary>Every schema definition in Tables gives the updater a table with its name, columns and key.</summary>
