@@ -36,6 +36,21 @@ Public Class Part048_CynoDorTests
         Assert.Equal({"Test"}, again.ManagementConfigurationList())
         Assert.Equal("127.0.0.1", again.GetString("SQL-Server", XmlINI.ElementnameSqlServer, ""))
         Assert.Equal("Database1", again.GetString("SQL-Server", XmlINI.ElementnameSqlDatabase, ""))
+
+        ' A profile under integrated security has no user name or password; switching to it
+        ' copies its keys and empties the others.
+        again.WriteString("ManagementConfiguration", "Integriert", XmlINI.ElementnameSqlServer, "srv2")
+        again.WriteString("ManagementConfiguration", "Integriert", XmlINI.ElementnameSqlDatabase, "Kataster")
+        again.WriteString("ManagementConfiguration", "Integriert", XmlINI.ElementnameSqlIntegratedSecurity, "True")
+        again.SetCynoDorManagement("Integriert")
+        Assert.Equal("srv2", again.GetString("SQL-Server", XmlINI.ElementnameSqlServer, ""))
+        Assert.Equal("Kataster", again.GetString("SQL-Server", XmlINI.ElementnameSqlDatabase, ""))
+        Assert.Equal("", again.GetString("SQL-Server", XmlINI.ElementnameSqlUserName, "x"))
+        ' A ManagementConfiguration section written without a name is not listed.
+        Dim other As New XmlINI(Path.Combine(_dir, "Ohne.Config.xml"))
+        other.WriteString("ManagementConfiguration", XmlINI.ElementnameSqlServer, "srv3")
+        other.WriteString("ManagementConfiguration", "Test", XmlINI.ElementnameSqlServer, "srv4")
+        Assert.Equal({"Test"}, other.ManagementConfigurationList())
     End Sub
 
     <Fact>
