@@ -63,9 +63,8 @@ Namespace Controls
         Public Shared Sub GrayScalePropertyChanged(sender As DependencyObject, e As DependencyPropertyChangedEventArgs)
             Dim grayimage As GrayScaleImage = CType(sender, GrayScaleImage)
 
-            ' Only the first change caches Source. A Source set later is not restored when
-            ' GrayScale returns to True.
-            If grayimage.OriginalSource Is Nothing Then grayimage.OriginalSource = grayimage.Source   ''save.
+            ' Switching gray on caches the current Source, which GrayScale True restores.
+            If grayimage.OriginalSource Is Nothing OrElse grayimage.GrayScale = False Then grayimage.OriginalSource = grayimage.Source   ''save.
 
             TryGreyScale(grayimage)
         End Sub
