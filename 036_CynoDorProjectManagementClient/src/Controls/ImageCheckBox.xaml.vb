@@ -59,10 +59,9 @@ Public Class ImageCheckBox
     End Property
 
     ''' <summary>
-    ''' Registered under the name "IsCheckboxFocusDisabled" although the wrapper is
-    ''' IsCheckboxFocusable. Bindings by name must use the registered name. The default is True.
+    ''' The default is True.
     ''' </summary>
-    Public Shared ReadOnly IsCheckboxFocusableProperty As DependencyProperty = DependencyProperty.Register("IsCheckboxFocusDisabled", GetType(Boolean), GetType(ImageCheckBox),
+    Public Shared ReadOnly IsCheckboxFocusableProperty As DependencyProperty = DependencyProperty.Register("IsCheckboxFocusable", GetType(Boolean), GetType(ImageCheckBox),
         New FrameworkPropertyMetadata(True, FrameworkPropertyMetadataOptions.BindsTwoWayByDefault))
 #End Region
 
