@@ -49,8 +49,8 @@ Namespace Controls
 			End Get
 			Set(value As GridLengthCollection)
 				Me._columns = value
+				Me.ColumnDefinitions.Clear()
 				If Me._columns IsNot Nothing Then
-					Me.ColumnDefinitions.Clear()
 					For Each length As GridLength In Me._columns
 						Me.ColumnDefinitions.Add(New ColumnDefinition() With { _
 							.Width = length _
