@@ -35,11 +35,12 @@ Public Class Grid
         End Get
         Set
             m_Columns = Value
+            ' Each assignment replaces all column definitions with one per length; Nothing leaves
+            ' no columns.
+            ColumnDefinitions.Clear()
             If m_Columns Is Nothing Then
                 Return
             End If
-            ' A non-null collection replaces all column definitions with one per length.
-            ColumnDefinitions.Clear()
             For Each length As GridLength In m_Columns
                 ColumnDefinitions.Add(New ColumnDefinition() With { _
                     .Width = length _
