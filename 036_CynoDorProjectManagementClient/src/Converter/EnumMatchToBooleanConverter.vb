@@ -23,7 +23,7 @@ Public Class EnumMatchToBooleanConverter
 
     ''' <summary>
     ''' Only True maps back, parsing the parameter as a member of targetType. Enum.Parse throws if
-    ''' no member matches. False returns Nothing.
+    ''' no member matches. False returns Binding.DoNothing and leaves the source alone.
     ''' </summary>
     Function ConvertBack(value As Object, targetType As Type, parameter As Object, culture As System.Globalization.CultureInfo) As Object Implements IValueConverter.ConvertBack
 
@@ -37,7 +37,7 @@ Public Class EnumMatchToBooleanConverter
             Return [Enum].Parse(targetType, targetValue)
         End If
 
-        Return Nothing
+        Return Binding.DoNothing
 
     End Function
 
