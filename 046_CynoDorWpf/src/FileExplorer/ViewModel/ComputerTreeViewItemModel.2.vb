@@ -74,7 +74,7 @@ Namespace FileExplorer.ViewModel
                     Catch ex As IOException
                         label = Nothing
                     End Try
-                    If (label IsNot Nothing) Then
+                    If (Not String.IsNullOrEmpty(label)) Then
                         _name = String.Format("{0} ({1})", label, DriveInfo.Name)
                     Else
                         _name = DriveInfo.Name
