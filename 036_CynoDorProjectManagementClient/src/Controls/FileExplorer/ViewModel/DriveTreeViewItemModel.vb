@@ -61,7 +61,7 @@ Public Class DriveTreeViewItemModel : inherits FileExplorerTreeViewItemModelBase
                 Catch ex As IOException
                     label = Nothing
                 End Try
-                If label IsNot Nothing Then
+                If Not String.IsNullOrEmpty(label) Then
                     Me._name = String.Format("{0} ({1})", label, DriveInfo.Name)
                 Else
                     Me._name = DriveInfo.Name
