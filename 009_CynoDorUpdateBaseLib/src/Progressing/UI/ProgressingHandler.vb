@@ -109,7 +109,7 @@ Public MustInherit Class ProgressingHandlerBase
         ' failure it stays open so the user can read the error and close it.
         If ObjectExtensions.IsNull(TryCast(e.Result, Exception)) Then
             Me.CloseWindow()
-        Else
+        ElseIf Not IsNothing(Me.ProgressingWindow) Then
             Me.ProgressingWindow.ViewModel.PrepareClosingByUser()
         End If
     End Sub
