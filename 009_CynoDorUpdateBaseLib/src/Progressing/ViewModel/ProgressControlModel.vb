@@ -47,8 +47,7 @@ Public Class ProgressControlModel
       Return _value
     End Get
     Set(ByVal inValue As Integer)
-      ' Every setter recomputes ValueText, so in Percentage style set Maximum above zero before
-      ' Value or ValueStyle. A zero Maximum gives NaN or Infinity, which CInt rejects.
+      ' Every setter recomputes ValueText; a zero Maximum shows "0 %".
       _value = inValue
       SetValueText()
       RaisePropertyChanged("Value")
@@ -76,7 +75,7 @@ Public Class ProgressControlModel
     ElseIf ValueStyle = ProgressValueStyle.Percentage Then
       ' Example: Value 37, Maximum 80 gives 46.25, shown as "46 %". Flooring reaches 100 % only
       ' when Value reaches Maximum.
-      Dim percentValue As Integer = CInt(Math.Floor(Value / Maximum * 100))
+      Dim percentValue As Integer = If(Maximum = 0, 0, CInt(Math.Floor(Value / Maximum * 100)))
       ValueText = percentValue.ToString + " %"
     Else
       ValueText = String.Empty
