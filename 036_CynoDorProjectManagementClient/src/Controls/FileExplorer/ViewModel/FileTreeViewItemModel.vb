@@ -158,14 +158,15 @@ Public Class FileTreeViewItemModel
 
     Public Sub ExecuteDisplayInWinExplorerCommand()
         Try
-            Dim p As New System.Diagnostics.Process()
-            With p.StartInfo
-                .FileName = "explorer.exe"
-                ' Opens the folder that contains the file, not the file itself.
-                .Arguments = Me.FileInfo.DirectoryName
-            End With
-            ' Start does not wait for Explorer; a failed launch ends up in the catch below.
-            p.Start()
+            Using p As New System.Diagnostics.Process()
+                With p.StartInfo
+                    .FileName = "explorer.exe"
+                    ' Opens the folder that contains the file, not the file itself.
+                    .Arguments = Me.FileInfo.DirectoryName
+                End With
+                ' Start does not wait for Explorer; a failed launch ends up in the catch below.
+                p.Start()
+            End Using
         Catch ex As Exception
             Message.Show(New Exception("Beim Öffnen des Explorers ist ein Fehler aufgetreten.", ex))
         End Try
