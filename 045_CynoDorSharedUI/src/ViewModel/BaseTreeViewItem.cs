@@ -65,8 +65,9 @@ namespace CynoDor.SharedUI.ViewModel
             {
                 return false;
             }
-            // The last child cannot move down.
-            return Children.IndexOf(item) < Children.Count - 1;
+            // The last child and a non-child (IndexOf -1) cannot move down.
+            int index = Children.IndexOf(item);
+            return index >= 0 && index < Children.Count - 1;
         }
 
         /// <summary>
@@ -197,7 +198,7 @@ namespace CynoDor.SharedUI.ViewModel
                             // and the clicked item is checked and all other siblings are
                             // unchecked.
                             if (Keyboard.IsKeyDown(Key.LeftShift) || Keyboard.IsKeyDown(Key.RightShift)) {
-                                if (_lastSelectedItem != null) {
+                                if (_lastSelectedItem != null && itemsList.Contains(_lastSelectedItem)) {
                                     //Select multiple items
                                     int swVal1 = GetItemIndex(_lastSelectedItem, itemsList);
                                     int swVal2 = GetItemIndex(tvi, itemsList);
@@ -219,9 +220,10 @@ namespace CynoDor.SharedUI.ViewModel
                                     tvi.IsSelected = true;
                                 }
                                 else {
-                                    // A shift-click with no anchor only records the clicked item
-                                    // as the anchor.
+                                    // A shift-click with no anchor among the siblings records the
+                                    // clicked item as the anchor and as its own selection.
                                     _lastSelectedItem = tvi; //First item
+                                    if (tvi.IsChecked) SelectedItems.Add(tvi); else SelectedItems.Remove(tvi);
                                 }
                             } else {
                                 //Select single items
