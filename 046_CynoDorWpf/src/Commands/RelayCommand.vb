@@ -78,7 +78,17 @@ Public Class RelayCommand(Of T)
         Return _canExecute.Invoke(Nothing)
     End Function
 
-    Public Event CanExecuteChanged As EventHandler Implements ICommand.CanExecuteChanged
+    Public Custom Event CanExecuteChanged As EventHandler Implements ICommand.CanExecuteChanged
+        AddHandler(value As EventHandler)
+            AddHandler CommandManager.RequerySuggested, value
+        End AddHandler
+        RemoveHandler(value As EventHandler)
+            RemoveHandler CommandManager.RequerySuggested, value
+        End RemoveHandler
+        RaiseEvent(sender As Object, e As EventArgs)
+            CommandManager.InvalidateRequerySuggested()
+        End RaiseEvent
+    End Event
 
     Public Sub Execute(parameter As Object) Implements ICommand.Execute
         ' Als een actie is gekoppeld, dan ook uitvoeren
