@@ -277,7 +277,7 @@ Namespace ViewModel
                     End Select
                 End If
             Catch ex As Exception
-
+                _changeSelection = False
             End Try
         End Sub
 
