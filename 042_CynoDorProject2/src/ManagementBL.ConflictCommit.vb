@@ -136,7 +136,7 @@ Partial Public Class ManagementBL
                                 If tables Is Nothing OrElse tables.Count = 0 Then
                                     tabInsertPos = 1
                                 Else
-                                    Dim maptables As List(Of IGisApplication.IMapper.ILayer) = map.GroupLayer(g.Name).Layers.ToList()
+                                    Dim maptables As List(Of IGisApplication.IMapper.ILayer) = map.GroupLayer(g.DisplayName).Layers.ToList()
                                     Dim dbtables As List(Of Table) = tables.ToList()
                                     ' Position des zuzuordnenden Layers in der Karte ermitteln
                                     Dim layerIndex As Integer = map.Layer(tblAlias).Index
@@ -152,7 +152,7 @@ Partial Public Class ManagementBL
                                         If eLayers.Count > 0 Then
                                             Dim lowestMatchingDiff As Integer = eLayers.Select(Function(mo) Math.Abs(mo.diff)).Min()
 
-                                            Dim onlayer = (From m In eLayers Where m.diff = lowestMatchingDiff).ToList().First()
+                                            Dim onlayer = (From m In eLayers Where Math.Abs(m.diff) = lowestMatchingDiff).ToList().First()
                                             ' The new table takes over the neighbour's Order and
                                             ' the rows from there on are shifted.
                                             tabInsertPos = onlayer.projectTable.Order
@@ -171,7 +171,7 @@ Partial Public Class ManagementBL
                                                 ' hold this alias yet.
                                                 If sameLayerCount = 0 Then
                                                     ' Layer, die schon durch gleiche umgruppierte Layer eingereiht wurden, nicht noch einmal einreihen
-                                                    MapInfoGis.MiDo("Set map Window " & map.Id & " Order Layers " & tblAlias & " DestGroupLayer " & Gis.GisApplication.HandleQuotes(g.Name) & " Position " & l_nInsertPosDelta.ToString(), True)
+                                                    MapInfoGis.MiDo("Set map Window " & map.Id & " Order Layers " & tblAlias & " DestGroupLayer " & Gis.GisApplication.HandleQuotes(g.DisplayName) & " Position " & l_nInsertPosDelta.ToString(), True)
                                                 End If
                                             Else
                                                 tabInsertPos += 1

@@ -141,6 +141,17 @@ Public Class Part040_ManagementSharedTests
         Dim read = macro.Search()
         Assert.Equal("Flurstück", read.Name)
         Assert.Equal("Flurstücke", read.Tables.Single.Name)
+        ' A geometry column keeps its type (GeomType of 041) through the stored search, as result and as search column.
+        Dim geometry = ColumnInfo.CreateColumnInfo(Guid.NewGuid, "OBJ", "Objekt", "", "geometry", 1)
+        geometry.IsSpatial = True
+        Dim result As New ResultTable With {.Name = "Flurstücke"}
+        result.ResultColumns.Add(New ResultColumn With {.Name = "OBJ", .DataType = geometry.Type})
+        data.ResultTables.Add(result)
+        data.Tables.Single.SearchColumns.Add(New SearchColumn With {.Name = "OBJ", .DataType = geometry.Type})
+        macro.Text = data.Serialize()
+        read = macro.Search()
+        Assert.Equal(GetType(GeomType), read.ResultTables.Single.ResultColumns.Single.DataType)
+        Assert.Equal(GetType(GeomType), read.Tables.Single.SearchColumns.Single.DataType)
         macro.Type = MacroTypeEnum.Macro
         Assert.Null(macro.Search())
         Assert.Equal("Neue Suche", MacroTypeEnum.Search.GetNewString())
@@ -191,5 +202,13 @@ Public Class Part040_ManagementSharedTests
         Assert.Equal("Schaeden", control.GetFunktionItemValue(CynoDor.Contracts.Developer.IGcfControlInfo.ItemNameEnum.ItemFunctionName))
         Dim link = gcf.GetLink(CInt(control.GetFunktionItemValue(CynoDor.Contracts.Developer.IGcfControlInfo.ItemNameEnum.ItemName)))
         Assert.Equal("Schaden", gcf.GetLinkedTableName(gcf.GetTableName(CInt(control.DialogId)), link))
+    End Sub
+
+    <Fact>
+    Public Sub UserState_AskedForAnotherApplicationType_LeavesTheApplicationsOwnType()
+        Info.ApplicationType = ApplicationTypeEnum.CynoDorProject
+        Dim usr As New User With {.UserID = Guid.NewGuid, .Name = "Meier"}
+        Assert.Equal(UserState.Admin, usr.GetUserState(ApplicationTypeEnum.ManagementSetting))
+        Assert.Equal(ApplicationTypeEnum.CynoDorProject, Info.ApplicationType)
     End Sub
 End Class

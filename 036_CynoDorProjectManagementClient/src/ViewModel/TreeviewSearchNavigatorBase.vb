@@ -64,6 +64,7 @@ Namespace ViewModel
       ' With no previous match, the search starts at the first root and checks that node itself.
       If beginAgain Then 'Scan from the root item on
         Me.SelectedNode = Me.TreeViewItems.FirstOrDefault
+        If Me.SelectedNode Is Nothing Then Exit Sub
       End If
 
       'Find next child in current subtree
@@ -71,10 +72,13 @@ Namespace ViewModel
 
       'Expand the parent item and flag the found item as selected
       If result IsNot Nothing Then
-        ' Only the direct parent is expanded.
-        If (result.Parent IsNot Nothing) Then
-          result.Parent.IsExpanded = True
-        End If
+        ' All ancestors are expanded, so a match deep in a collapsed branch is shown.
+        Dim ancestor As ITreeViewNode = result.Parent
+        While ancestor IsNot Nothing
+          ancestor.IsExpanded = True
+          ancestor = ancestor.Parent
+        End While
+        Me.SelectedNode = CType(result, TNode)
         result.IsSelected = True
       End If
     End Sub
