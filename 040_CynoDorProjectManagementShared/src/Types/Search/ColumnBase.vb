@@ -46,14 +46,19 @@ Public Class ColumnBase
         Set(value As Type)
             ' value must not be Nothing. Listeners receive both DataTypeString and DataType
             ' changes.
-            If Type.GetType(value.FullName) Is value Then
-                DataTypeString = value.FullName
-            Else
-                DataTypeString = value.AssemblyQualifiedName
-            End If
+            DataTypeString = StoredTypeName(value)
             RaisePropertyChanged("DataType")
         End Set
     End Property
+
+    ''' <summary>
+    ''' The full name, qualified with the assembly name when the full name alone does not resolve
+    ''' to the type.
+    ''' </summary>
+    Protected Shared Function StoredTypeName(value As Type) As String
+        If Type.GetType(value.FullName) Is value Then Return value.FullName
+        Return value.AssemblyQualifiedName
+    End Function
 
     ''' <summary>
     ''' Ist die Spalte ein Primärschlüssel

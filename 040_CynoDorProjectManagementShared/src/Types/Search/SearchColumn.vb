@@ -43,11 +43,7 @@ Public Class SearchColumn
         Set(value As Type)
             ' value must not be Nothing. String changes only the operator, so a column switched
             ' from Boolean to String keeps the CheckBox control.
-            If Type.GetType(value.FullName) Is value Then
-                DataTypeString = value.FullName
-            Else
-                DataTypeString = value.AssemblyQualifiedName
-            End If
+            DataTypeString = StoredTypeName(value)
             Select Case value.FullName
                 Case GetType(String).FullName
                     SearchOperator = ComparisonType.Like
