@@ -680,9 +680,7 @@ Public Class ConfigTablesBL
     Private Sub RefreshGmMetaGroupData()
         For Each grp In Groups
             grp.GroupMetaData.LazyLoad()
-            ' Author and Description are never written. The key comparison ignores case, and
-            ' values over 254 characters are skipped.
-            For Each md In (From m In grp.GroupMetaData Where Not (m.Key.ToLower() = [Enum].GetName(GetType(GroupMetaDataKey), GroupMetaDataKey.Author).ToLower() OrElse m.Key.ToLower() = [Enum].GetName(GetType(GroupMetaDataKey), GroupMetaDataKey.Description).ToLower()) AndAlso m.Value.Length <= 254 Select m)
+            For Each md In (From m In grp.GroupMetaData Where IsExported(m) Select m)
                 Dim row As GmMetaGroup.GmMetaGroupRow = GmMetaGroup.NewRow()
                 row.GroupName = md.Group.Name
                 row.Key = md.Key
@@ -693,6 +691,14 @@ Public Class ConfigTablesBL
         Next
     End Sub
 
+
+    ''' <summary>
+    ''' Author and Description are never written. The key comparison ignores case, and values over
+    ''' 254 characters are skipped.
+    ''' </summary>
+    Private Shared Function IsExported(md As GroupMetaData) As Boolean
+        Return Not (md.Key.ToLower() = [Enum].GetName(GetType(GroupMetaDataKey), GroupMetaDataKey.Author).ToLower() OrElse md.Key.ToLower() = [Enum].GetName(GetType(GroupMetaDataKey), GroupMetaDataKey.Description).ToLower()) AndAlso md.Value.Length <= 254
+    End Function
 
     Private Sub SaveMapInfoConfigTableGmMetaGroup(dt As DataTable)
         For Each row As DataRow In dt.Rows
@@ -724,7 +730,7 @@ Public Class ConfigTablesBL
                 ' GroupName. Group metadata whose key appears in no row is removed from every
                 ' group, except Author, Description and values over 254 characters, which the
                 ' export leaves out.
-                If dt.Select(s).Count = 0 AndAlso Not (grpMD.Key.ToLower() = [Enum].GetName(GetType(GroupMetaDataKey), GroupMetaDataKey.Author).ToLower() OrElse grpMD.Key.ToLower() = [Enum].GetName(GetType(GroupMetaDataKey), GroupMetaDataKey.Description).ToLower() OrElse grpMD.Value.Length > 254) Then
+                If dt.Select(s).Count = 0 AndAlso IsExported(grpMD) Then
                     toDelete.Add(grpMD)
                 End If
             Next
