@@ -18,7 +18,7 @@ Namespace Manager.ViewModel
 		''' <summary>
 		''' zulässige Dateierweiterungen für Textmakros
 		''' </summary>
-		Const ValidExtensions = ".txt,.style,.theme,.view"
+		Shared ReadOnly ValidExtensions As String() = {".txt", ".style", ".theme", ".view"}
 
 		Friend Count As Integer
 
@@ -178,7 +178,7 @@ Namespace Manager.ViewModel
 				Else
 					Dim fileInfo As New FileInfo(FullFileName)
 
-					If ValidExtensions.Split(","c).Contains(fileInfo.Extension.ToLower) Then
+					If ValidExtensions.Contains(fileInfo.Extension.ToLower) Then
 						Try
 							' Reading and writing both use code page 1252, so content survives a
 							' round trip without a change of encoding.
@@ -203,7 +203,7 @@ Namespace Manager.ViewModel
 
 					' Writes go to the file only for listed extensions. For other linked files the
 					' value is dropped, but the change is still announced.
-					If ValidExtensions.Split(","c).Contains(fileInfo.Extension.ToLower) Then
+					If ValidExtensions.Contains(fileInfo.Extension.ToLower) Then
 						File.WriteAllText(FullFileName, Value, System.Text.Encoding.GetEncoding(1252))
 					End If
 				End If
@@ -231,7 +231,7 @@ Namespace Manager.ViewModel
 		''' <returns></returns>
 		Public ReadOnly Property IsTextFile As Boolean
 			Get
-				Return Macro.IsNotNull AndAlso Not IsTextMacro AndAlso ValidExtensions.Split(","c).Contains(Path.GetExtension(FileName).ToLower)
+				Return Macro.IsNotNull AndAlso Not IsTextMacro AndAlso ValidExtensions.Contains(Path.GetExtension(FileName).ToLower)
 			End Get
 		End Property
 
