@@ -615,7 +615,7 @@ Public NotInheritable Class TableRelationVM
     ''' <remarks></remarks>
     Public ReadOnly Property DestinationColumnEditable As Boolean
         Get
-            '<Bug 5013> Ausgrauen um LoadRelatedTable nicht zu überschreiben
+            'Ausgrauen um LoadRelatedTable nicht zu überschreiben
             If TableRelation.IsNotNull AndAlso RelationType.Equals(New LinkTypeVM(LinkType.SELF_REFERENCING)) Then
                 Return False
             End If
