@@ -247,9 +247,8 @@ Namespace UserManagement.ViewModel
                 oEnterNameDialog.ViewModel.User = SelectedUser.User
 
                 If Owner.IsNotNull Then oEnterNameDialog.Owner = Window.GetWindow(Owner)
-                Dim ret = oEnterNameDialog.ShowDialog()
 
-                If ret = True Then
+                If oEnterNameDialog.ShowDialog() = True Then
                     Using oProjektManagementDataStore = ApplicationInfo.GetInfo.ProjektManagementDataStoreBL
 
                         Dim storedCollection = oProjektManagementDataStore.GetGroupCollection(coll.GroupCollectionID)
