@@ -350,8 +350,7 @@ Namespace Manager.ViewModel
                     End If
 
                     If result = True Then
-                        Dim res = ManagementShared.Helper.MessageBoxYesNo(mes, "Warnung", SharedUI.Windows.TaskDialog.TaskDialogIcon.Warning)
-                        If res <> MessageBoxResult.Yes Then Exit Sub
+                        If ManagementShared.Helper.MessageBoxYesNo(mes, "Warnung", SharedUI.Windows.TaskDialog.TaskDialogIcon.Warning) <> MessageBoxResult.Yes Then Exit Sub
                     Else
                         ManagementShared.Helper.MessageBoxOk(mes, "Warnung", SharedUI.Windows.TaskDialog.TaskDialogIcon.Warning)
                         Exit Sub
