@@ -389,8 +389,7 @@ Namespace Manager.ViewModel
                 ' Read-only items are still refused one by one, and macro counts are not shown.
                 If SelectedTableRelations.Count > 1 Then
                     mes = String.Format("Wollen Sie die selektierten Elemente wirklich löschen?")
-                    Dim res = ManagementShared.Helper.MessageBoxYesNo(mes, "Warnung", SharedUI.Windows.TaskDialog.TaskDialogIcon.Warning)
-                    If res <> MessageBoxResult.Yes Then Exit Sub
+                    If ManagementShared.Helper.MessageBoxYesNo(mes, "Warnung", SharedUI.Windows.TaskDialog.TaskDialogIcon.Warning) <> MessageBoxResult.Yes Then Exit Sub
                     For Each tab As TableRelationVM In SelectedTableRelations
                         DeleteTableRelation(tab, False)
                     Next
