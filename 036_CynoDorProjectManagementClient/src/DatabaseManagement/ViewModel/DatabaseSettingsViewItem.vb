@@ -124,11 +124,9 @@ Public Class DatabaseSettingsViewItem
 
             If (sql.DataBaseExists(DatabaseName)) Then
                 If (askForAdd) Then
-                    Dim result = MessageBoxYesNo($"Die Datenbank {DatabaseName.Highlight()} existiert schon.{Environment.NewLine}Wollen Sie den Eintrag trotzdem hinzufügen?", title:=Nothing, icon:=TaskDialogIcon.Question)
-
                     ' On confirmation the existing database is kept as is: no create and no schema
                     ' check.
-                    Return result = MessageBoxResult.Yes
+                    Return MessageBoxYesNo($"Die Datenbank {DatabaseName.Highlight()} existiert schon.{Environment.NewLine}Wollen Sie den Eintrag trotzdem hinzufügen?", title:=Nothing, icon:=TaskDialogIcon.Question) = MessageBoxResult.Yes
                 Else
                     MessageBoxWarning($"Die Datenbank {DatabaseName.Highlight()} existiert schon.")
                     Return False
