@@ -89,11 +89,9 @@ Namespace ImExport.ViewModel
             Try
 
                 Dim message = $"Möchten Sie den Eintrag {SelectedEntry.Entry.Highlight} löschen?"
-                Dim result = Helper.MessageBoxYesNo(message, title:=Nothing, SharedUI.Windows.TaskDialog.TaskDialogIcon.Warning)
-
                 ' Only an explicit Yes removes the entry; any other answer leaves the list
                 ' unchanged.
-                If result = MessageBoxResult.Yes Then
+                If Helper.MessageBoxYesNo(message, title:=Nothing, SharedUI.Windows.TaskDialog.TaskDialogIcon.Warning) = MessageBoxResult.Yes Then
                     FileFilter.FilterEntries.Remove(SelectedEntry)
                 End If
 
