@@ -93,8 +93,7 @@ Namespace UserManagement.ViewModel
             Using db = ApplicationInfo.GetInfo().ProjektManagementDataStore
                 Dim tableStyleCount As Integer
                 If user IsNot Nothing Then
-                    Dim result = Helper.MessageBoxYesNo($"Möchten Sie die Layereigenschaften aller Tabellen des Benutzers {SelectedTreeViewItem.Name.Highlight()} auf den Standard zurücksetzen?", title:=Nothing, CynoDor.SharedUI.Windows.TaskDialog.TaskDialogIcon.Question)
-                    If result = MessageBoxResult.Yes Then
+                    If Helper.MessageBoxYesNo($"Möchten Sie die Layereigenschaften aller Tabellen des Benutzers {SelectedTreeViewItem.Name.Highlight()} auf den Standard zurücksetzen?", title:=Nothing, CynoDor.SharedUI.Windows.TaskDialog.TaskDialogIcon.Question) = MessageBoxResult.Yes Then
                         'Prüfen ob TableStyle vorhanden sind
                         tableStyleCount = (From ts In db.TableStyle
                                            Join u In db.User On ts.User.UserID Equals u.UserID
