@@ -76,8 +76,7 @@ Namespace UserManagement.ViewModel
                     Exit Sub
                 End If
 
-                Dim result = Helper.MessageBoxYesNo($"Möchten Sie den Benutzer {SelectedTreeViewItem.Name.Highlight()} wirklich löschen?", title:=Nothing, CynoDor.SharedUI.Windows.TaskDialog.TaskDialogIcon.Question)
-                If result = MessageBoxResult.Yes Then
+                If Helper.MessageBoxYesNo($"Möchten Sie den Benutzer {SelectedTreeViewItem.Name.Highlight()} wirklich löschen?", title:=Nothing, CynoDor.SharedUI.Windows.TaskDialog.TaskDialogIcon.Question) = MessageBoxResult.Yes Then
                     Dim element As TreeViewItemViewModel = GetElementBefore(SelectedTreeViewItem)
                     ' Re-queried so that the entity passed to DeleteObject is one tracked by db.
                     Dim _user As User = (From u In db.User Where u.UserID = user.UserID Select u).First()
