@@ -33,8 +33,7 @@ Namespace UserManagement.ViewModel
                         Exit Sub
                     End If
                 End If
-                Dim result = Helper.MessageBoxYesNo($"Möchten Sie den Benutzer {SelectedTreeViewItem.Name.Highlight()} wirklich aus der Benutzergruppe entfernen?", title:=Nothing, CynoDor.SharedUI.Windows.TaskDialog.TaskDialogIcon.Question)
-                If result = MessageBoxResult.Yes Then
+                If Helper.MessageBoxYesNo($"Möchten Sie den Benutzer {SelectedTreeViewItem.Name.Highlight()} wirklich aus der Benutzergruppe entfernen?", title:=Nothing, CynoDor.SharedUI.Windows.TaskDialog.TaskDialogIcon.Question) = MessageBoxResult.Yes Then
                     If userGroup.Name = "Administratoren" Then
                         ' Sets the flag on both the tree's user and the entity queried from db, so
                         ' the display and the saved store agree.
