@@ -153,11 +153,8 @@ Namespace GroupManagement.ViewModel
                 dlg.GroupVM = Me.GroupVM
                 dlg.Owner = Application.Current.MainWindow
 
-                Dim result = dlg.ShowDialog()
-
-
                 ' ShowDialog returns a nullable Boolean; Nothing counts as cancelled.
-                If result.GetValueOrDefault Then
+                If dlg.ShowDialog().GetValueOrDefault Then
                     Dim uID = dlg.SelectedUser.UserID.ToString
                     Dim element = <Setting Description=<%= dlg.Description %>
                                       Application=<%= dlg.Application %>
@@ -216,10 +213,7 @@ Namespace GroupManagement.ViewModel
                 dlg.Application = applicationText
                 dlg.Configuration = configurationText
 
-                Dim result = dlg.ShowDialog()
-
-
-                If result.GetValueOrDefault Then
+                If dlg.ShowDialog().GetValueOrDefault Then
                     Dim uID = dlg.SelectedUser.UserID.ToString
                     Dim element = <Setting Description=<%= dlg.Description %>
                                       Application=<%= dlg.Application %>
