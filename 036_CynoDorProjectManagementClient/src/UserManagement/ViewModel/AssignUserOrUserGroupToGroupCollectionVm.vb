@@ -217,13 +217,11 @@ Namespace UserManagement.ViewModel
 									If groupsOfNichtStatusGroupUser.Count > 0 Then
 										Dim message As String = "Der gewählte Benutzer hat keine Rechte an folgenden Gruppen:" & Environment.NewLine & String.Join(", ", groupsOfNichtStatusGroupUser) & Environment.NewLine & "Soll dem Benutzer an den Gruppen das Leserecht gesetzt werden?"
 
-										Dim res As System.Windows.MessageBoxResult = [Shared].Helper.MessageBoxYesNo(message, title:=Nothing, SharedUI.Windows.TaskDialog.TaskDialogIcon.Warning)
-
 										' Answering No leaves the whole method at once. Nothing is
 										' copied for this or any later recipient and the window
 										' stays open, but recipients handled earlier were already
 										' saved.
-										If res = MessageBoxResult.No Then
+										If [Shared].Helper.MessageBoxYesNo(message, title:=Nothing, SharedUI.Windows.TaskDialog.TaskDialogIcon.Warning) = MessageBoxResult.No Then
 											Return
 										Else
 											' Each missing group is given read state for the user.
@@ -250,12 +248,10 @@ Namespace UserManagement.ViewModel
 								If groupsOfNichtStatusGroupUserGroup.Count > 0 Then
 									Dim message As String = String.Format("Die Benutzergruppe {0} hat keine Rechte an folgenden Gruppen:{1}{2}{3}Soll der Benutzergruppe an den Gruppen das Leserecht gesetzt werden?", tvi.UserGroup.Name.Highlight(), Environment.NewLine, String.Join(", ", groupsOfNichtStatusGroupUserGroup), Environment.NewLine)
 
-									Dim res As System.Windows.MessageBoxResult = [Shared].Helper.MessageBoxYesNo(message, title:=Nothing, SharedUI.Windows.TaskDialog.TaskDialogIcon.Warning)
-
 									' Unlike the user branch, answering No here still copies the
 									' collection to the user group; only the read rights are left
 									' out.
-									If res = MessageBoxResult.Yes Then
+									If [Shared].Helper.MessageBoxYesNo(message, title:=Nothing, SharedUI.Windows.TaskDialog.TaskDialogIcon.Warning) = MessageBoxResult.Yes Then
 										For Each grp As ManagementData.Group In (selectedGroupCollection.GroupCollectionGroup.Select(Function(cgc) [Shared].ProjektManagementDataStoreBL.Group(cgc))).Except(statusUserGroups.Select(Function(g) g)).Select(Function(gnr) gnr)
 											Dim usergroupGroup As ManagementData.GroupUserGroup = GAPDMBL.CreateGroupUserGroup(grp.GroupID, tvi.UserGroup.UserGroupID)
 											GAPDMBL.AddToGroupUserGroup(usergroupGroup)
