@@ -137,11 +137,11 @@ Partial Public Class GroupUserRightsTreeViewItem
     Private Sub RefreshGroupUserStatus()
         If GroupUser IsNot Nothing Then
             Select Case GroupUser.UserStatus
-                Case 3
+                Case GroupUserState.Read
                     StatusRead = True
-                Case 2
+                Case GroupUserState.Write
                     StatusWrite = True
-                Case 1
+                Case GroupUserState.Modify
                     StatusModify = True
             End Select
         End If
@@ -153,11 +153,11 @@ Partial Public Class GroupUserRightsTreeViewItem
     Private Sub SetUserStatus()
         If GroupUser IsNot Nothing Then
             If StatusModify Then
-                GroupUser.UserStatus = 1
+                GroupUser.UserStatus = GroupUserState.Modify
             ElseIf StatusWrite Then
-                GroupUser.UserStatus = 2
+                GroupUser.UserStatus = GroupUserState.Write
             Else
-                GroupUser.UserStatus = 3
+                GroupUser.UserStatus = GroupUserState.Read
             End If
         End If
     End Sub
