@@ -43,14 +43,14 @@ Public Class ErrorMessageTreeViewItemModel
 
     End Sub
 
-    Private _childenView As CollectionView
+    Private _childrenView As CollectionView
     Public Overloads Property Children As ObservableCollection(Of TreeViewItemViewModel)
         Get
             Try
                 ' Sorting by message is set on the shared default view when Children is read. Any
                 ' failure here is ignored, and the unsorted collection is returned.
-                _childenView = CollectionViewSource.GetDefaultView(MyBase.Children)
-                _childenView.SortDescriptions.Add(New SortDescription("Name", ListSortDirection.Ascending))
+                _childrenView = CollectionViewSource.GetDefaultView(MyBase.Children)
+                _childrenView.SortDescriptions.Add(New SortDescription("Name", ListSortDirection.Ascending))
             Catch
             End Try
             Return MyBase.Children

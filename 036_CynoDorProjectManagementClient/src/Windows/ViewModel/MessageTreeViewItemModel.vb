@@ -44,16 +44,16 @@ Namespace Windows.ViewModel
 
         End Sub
 
-        Dim _childenView As System.Windows.Data.CollectionView
+        Dim _childrenView As System.Windows.Data.CollectionView
         Overloads Property Children As ObservableCollection(Of TreeViewItemViewModel)
             Get
 
                 ' Errors while setting up the sorted default view are swallowed, so the getter
                 ' still returns the children.
                 Try
-                    _childenView = System.Windows.Data.CollectionViewSource.GetDefaultView(MyBase.Children)
+                    _childrenView = System.Windows.Data.CollectionViewSource.GetDefaultView(MyBase.Children)
                     Dim sorts As New SortDescription("Name", ListSortDirection.Ascending)
-                    _childenView.SortDescriptions.Add(sorts)
+                    _childrenView.SortDescriptions.Add(sorts)
                 Catch
 
                 End Try
