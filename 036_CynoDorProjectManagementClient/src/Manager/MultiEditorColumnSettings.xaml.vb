@@ -3,7 +3,7 @@ Imports CynoDor.Project.Management.Client.Fehler
 Namespace Manager
 Public Class MultiEditorColumnSettings
 
-    Private _columSettings As GroupManagement.ViewModel.ColumnSettingsVM
+    Private _columnSettings As GroupManagement.ViewModel.ColumnSettingsVM
 
     Public Sub New()
         InitializeComponent()
@@ -15,14 +15,14 @@ Public Class MultiEditorColumnSettings
         Get
             ' Read once and cached. If reading fails, the error is logged, Nothing is returned and
             ' the next read tries again.
-            If _columSettings Is Nothing Then
+            If _columnSettings Is Nothing Then
                 Try
-                    _columSettings = ColumnSettingsCtrl.ViewModel
+                    _columnSettings = ColumnSettingsCtrl.ViewModel
                 Catch ex As Exception
                     Protocol.Write(ex)
                 End Try
             End If
-            Return _columSettings
+            Return _columnSettings
         End Get
     End Property
 
