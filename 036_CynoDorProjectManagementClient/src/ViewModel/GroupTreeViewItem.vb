@@ -133,7 +133,7 @@ Public Class GroupTreeViewItem
         End Get
     End Property
 
-    Private _imgeSource As String
+    Private _imageSource As String
     Public Property ImgeSource As String
         Get
 
@@ -145,24 +145,24 @@ Public Class GroupTreeViewItem
                 If (User IsNot Nothing AndAlso Group IsNot Nothing) Then
                     Dim userState = dataStore.GetGroupUserState(User.UserID, Group.GroupID)
                     If userState = GroupUserState.Administrator Then
-                        _imgeSource = "/CynoDor.Management;component/Images/book_open.png"
+                        _imageSource = "/CynoDor.Management;component/Images/book_open.png"
                     ElseIf userState = GroupUserState.Write Then
-                        _imgeSource = "/CynoDor.Management;component/Images/edit.png"
+                        _imageSource = "/CynoDor.Management;component/Images/edit.png"
                     ElseIf userState = GroupUserState.Modify Then
-                        _imgeSource = "/CynoDor.Management;component/Images/modify.png"
+                        _imageSource = "/CynoDor.Management;component/Images/modify.png"
                     Else
-                        _imgeSource = "/CynoDor.Management;component/Images/book_open.png"
+                        _imageSource = "/CynoDor.Management;component/Images/book_open.png"
                     End If
                 Else
                     Return Nothing
                 End If
             End Using
 
-            Return _imgeSource
+            Return _imageSource
         End Get
         Set(value As String)
             ' Nothing is ignored, but the change is still raised so bindings read the icon again.
-            If value IsNot Nothing Then _imgeSource = value
+            If value IsNot Nothing Then _imageSource = value
             RaisePropertyChanged("ImgeSource")
         End Set
     End Property
