@@ -242,16 +242,16 @@ Public Class AssignmentWindowVM
 
 
 
-    Private _loadingVisiblity As Visibility
+    Private _loadingVisibility As Visibility
     ''' <summary>
     ''' Gets or Sets the visibility for the loading
     ''' </summary>
     Public Property LoadingVisibility() As Visibility
         Get
-            Return _loadingVisiblity
+            Return _loadingVisibility
         End Get
         Set(ByVal Value As Visibility)
-            _loadingVisiblity = Value
+            _loadingVisibility = Value
             Me.RaisePropertyChanged("LoadingVisibility")
         End Set
     End Property
