@@ -260,13 +260,13 @@ Namespace ImExport.ViewModel
 
 #Region "Command"
 
-        Private _openFilterDialgCommand As ICommand
+        Private _openFilterDialogCommand As ICommand
         Public ReadOnly Property OpenFilterDialogCommand As ICommand
             Get
                 ' The filter dialog only applies to data folder exports, so the command is
                 ' disabled otherwise.
-                If _openFilterDialgCommand.IsNull Then _openFilterDialgCommand = New ViewModelCommand(Of ExportDlgVM)(Me, Function() DoExportDataFolder, Sub() ExecuteOpenFilterDialogCommand())
-                Return _openFilterDialgCommand
+                If _openFilterDialogCommand.IsNull Then _openFilterDialogCommand = New ViewModelCommand(Of ExportDlgVM)(Me, Function() DoExportDataFolder, Sub() ExecuteOpenFilterDialogCommand())
+                Return _openFilterDialogCommand
             End Get
         End Property
 
