@@ -399,11 +399,11 @@ Namespace ImExport.ViewModel
         End Sub
 
         Private Sub Worker_GetImExportDataCompleted(sender As Object, e As RunWorkerCompletedEventArgs)
-            Dim exportInitalizer = TryCast(e.Result, ExportDataInitializer)
+            Dim exportInitializer = TryCast(e.Result, ExportDataInitializer)
             ' Without a result, the flags keep their defaults and loading still ends.
-            If exportInitalizer.IsNotNull Then
+            If exportInitializer.IsNotNull Then
 
-                With exportInitalizer
+                With exportInitializer
                     DoExportGroup = True
                     HasDbMacros = .HasDbMacros
                     ' This must come before DoExportFileMacros. A false value clears file macros,
