@@ -883,8 +883,8 @@ Namespace ViewModel
         ''' </summary>
         Private Sub TestConnectionSettings()
             If Not ProjektManagementDataStoreBL.TestConnectionSettings.Value Then
-                Dim mangementDatabaseWindow = New DatabaseManagement.DatabaseManagementWindow()
-                mangementDatabaseWindow.ShowDialog()
+                Dim managementDatabaseWindow = New DatabaseManagement.DatabaseManagementWindow()
+                managementDatabaseWindow.ShowDialog()
 
                 ApplicationInfo.GetInfo.RefreshConfig()
             End If
