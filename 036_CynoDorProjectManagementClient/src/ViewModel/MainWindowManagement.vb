@@ -906,31 +906,31 @@ Namespace ViewModel
         End Enum
 
         ''' <summary>
-        ''' If no toggle is checked, startupTabNumer stays at its default, Group (0), and that value
+        ''' If no toggle is checked, startupTabNumber stays at its default, Group (0), and that value
         ''' is saved. Nothing is saved while no user is logged in.
         ''' </summary>
         Public Sub SaveUserStartupTab()
             If ApplicationInfo.GetInfo.User IsNot Nothing Then
-                Dim startupTabNumer As StartupTab
+                Dim startupTabNumber As StartupTab
                 If ShowGroupCommandIsChecked Then
-                    startupTabNumer = StartupTab.Group
+                    startupTabNumber = StartupTab.Group
                 ElseIf ShowUserCommandIsChecked Then
-                    startupTabNumer = StartupTab.User
+                    startupTabNumber = StartupTab.User
                 ElseIf ShowUserInterfaceCommandIsChecked Then
-                    startupTabNumer = StartupTab.UserInterface
+                    startupTabNumber = StartupTab.UserInterface
                 ElseIf ShowManagerCommandIsChecked Then
-                    startupTabNumer = StartupTab.Manager
+                    startupTabNumber = StartupTab.Manager
                 ElseIf ShowPathCommandIsChecked Then
-                    startupTabNumer = StartupTab.Path
+                    startupTabNumber = StartupTab.Path
                 ElseIf ShowImExportCommandIsChecked Then
-                    startupTabNumer = StartupTab.ImExport
+                    startupTabNumber = StartupTab.ImExport
                 ElseIf ShowOptionCommandIsChecked Then
-                    startupTabNumer = StartupTab.Options
+                    startupTabNumber = StartupTab.Options
                 ElseIf ShowUpdateCommandIsChecked Then
-                    startupTabNumer = StartupTab.Update
+                    startupTabNumber = StartupTab.Update
                 End If
 
-                UserAppDataBL.AddUpdateUserAppData(ApplicationInfo.GetInfo.User, ApplicationNameKey.Management, UserAppDataKey.ManagementStartupTab, startupTabNumer)
+                UserAppDataBL.AddUpdateUserAppData(ApplicationInfo.GetInfo.User, ApplicationNameKey.Management, UserAppDataKey.ManagementStartupTab, startupTabNumber)
             End If
         End Sub
 
