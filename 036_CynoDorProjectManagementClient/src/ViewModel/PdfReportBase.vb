@@ -161,22 +161,22 @@ Namespace ViewModel
         ''' name.
         ''' </summary>
         Protected Function GetItalicCell(value As MacroTypeEnum) As PdfPCell
-            Dim transled As String = Nothing
+            Dim translated As String = Nothing
             Select Case value
                 Case MacroTypeEnum.MENU
-                    transled = "Makro"
+                    translated = "Makro"
                 Case MacroTypeEnum.CELLSTYLE
-                    transled = "Darstellung"
+                    translated = "Darstellung"
                 Case MacroTypeEnum.VIEW
-                    transled = "Ansicht"
+                    translated = "Ansicht"
                 Case MacroTypeEnum.TOPIC
-                    transled = "Thema"
+                    translated = "Thema"
                 Case MacroTypeEnum.WINDOWSET
-                    transled = "Fenster-Set"
+                    translated = "Fenster-Set"
                 Case Else
-                    transled = value.ToString
+                    translated = value.ToString
             End Select
-            Return GetItalicCell(transled)
+            Return GetItalicCell(translated)
         End Function
 
         Protected Function GetStandartCell(ByVal value As String, colspan As Integer) As PdfPCell
