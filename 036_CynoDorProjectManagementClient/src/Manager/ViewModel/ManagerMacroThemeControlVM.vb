@@ -155,7 +155,7 @@ Namespace Manager.ViewModel
                 Dim i2 As Integer = newText.IndexOf(" ") + i1
                 newText = shadeText.Substring(0, i1) & layerName & shadeText.Remove(0, i2)
 
-                Dim textLegen As String = String.Empty
+                Dim textLegend As String = String.Empty
 
                 Dim layerID As Integer = shade.Layerid
                 Dim legend As MIWorkspaceParser.Legend =
@@ -163,10 +163,10 @@ Namespace Manager.ViewModel
                   Select(Function(l) l).FirstOrDefault
 
                 If legend IsNot Nothing Then
-                  textLegen = legend.Text.ToString()
+                  textLegend = legend.Text.ToString()
                   Dim layerPrev As String = String.Format("layer {0}", legend.layerid)
                   ' The legend then refers to "layer prev" instead of its exported layer number.
-                  textLegen = textLegen.Replace(layerPrev, "layer prev")
+                  textLegend = textLegend.Replace(layerPrev, "layer prev")
                 End If
 
                 ' Sections are separated by blank lines: shade, optional style replacement,
@@ -175,7 +175,7 @@ Namespace Manager.ViewModel
                 If Not String.IsNullOrEmpty(shade.StyleReplace) Then
                   macroText &= shade.StyleReplace & Environment.NewLine & Environment.NewLine
                 End If
-                macroText &= textLegen & Environment.NewLine & Environment.NewLine
+                macroText &= textLegend & Environment.NewLine & Environment.NewLine
                 macroText &= "Open Window Legend"
                 Dim vm As New ThemeShadeVM With {.Shade = shade, .LayerName = layerName, .MacroText = macroText}
                 shades.Add(vm)
