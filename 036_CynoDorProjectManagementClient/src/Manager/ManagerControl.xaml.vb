@@ -76,9 +76,9 @@ Public Class ManagerControl
         If e.IsNull() Then Return
         ' SelectionChanged bubbles up from nested selectors such as list boxes, so events not
         ' raised by a TabControl are ignored here.
-        Dim tabTtrl As TabControl = TryCast(e.Source, TabControl)
-        If tabTtrl.IsNull Then Return
-        Dim itm As ContentControl = tabTtrl.SelectedItem
+        Dim tabCtrl As TabControl = TryCast(e.Source, TabControl)
+        If tabCtrl.IsNull Then Return
+        Dim itm As ContentControl = tabCtrl.SelectedItem
         If TypeOf itm.Content Is BaseManagerControl Then
             Dim EventCtrl As BaseManagerControl = itm.Content
             ' Only the tab just selected is reloaded, so its data is current when shown.
