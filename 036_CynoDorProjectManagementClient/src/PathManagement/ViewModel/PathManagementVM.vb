@@ -235,13 +235,13 @@ Namespace PathManagement.ViewModel
             ' its own change notification.
             DatabaseItems.Clear()
             Using manDbContext As CynoDor_ProjektManagementDataStore = ApplicationInfo.GetInfo().ProjektManagementDataStore
-                Dim dbPathModelsFactoryes As List(Of DbLinkModelFactory) =
+                Dim dbPathModelsFactories As List(Of DbLinkModelFactory) =
                     manDbContext.DatabasePath.
                         OrderBy(Function(dp) dp.Name).
                         Select(Function(dp) New DbLinkModelFactory With {.DatabasePath = dp}).
                         ToList()
 
-                For Each dbFactory As DbLinkModelFactory In dbPathModelsFactoryes
+                For Each dbFactory As DbLinkModelFactory In dbPathModelsFactories
                     DatabaseItems.Add(dbFactory.DbPathModel)
                 Next
             End Using
