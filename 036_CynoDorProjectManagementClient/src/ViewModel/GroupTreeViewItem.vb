@@ -619,14 +619,14 @@ Public Class GroupTreeViewItem
         If (ObjectExtensions.IsNull(Group)) Then Exit Sub
 
         Dim grpCount As Integer
-        Dim neweGrp As Group
+        Dim storedGroup As Group
 
         Using dataStore As CynoDor_ProjektManagementDataStore = ApplicationInfo.GetInfo.ProjektManagementDataStore
             grpCount = dataStore.Group.Where(Function(g) g.GroupID = Group.GroupID).Count
             If grpCount = 1 Then
-                neweGrp = dataStore.Group.Where(Function(g) g.GroupID = Group.GroupID).Select(Function(g) g).First
-                neweGrp.Table.LazyLoad
-                For Each tbl As Table In neweGrp.Table.OrderBy(Function(t) t.Order).ThenBy(Function(t) t.DisplayName).Select(Function(t) t)
+                storedGroup = dataStore.Group.Where(Function(g) g.GroupID = Group.GroupID).Select(Function(g) g).First
+                storedGroup.Table.LazyLoad
+                For Each tbl As Table In storedGroup.Table.OrderBy(Function(t) t.Order).ThenBy(Function(t) t.DisplayName).Select(Function(t) t)
                     tbl.ColumnInfo.LazyLoad
                     If Not tbl.Hide.GetValueOrDefault Or LoadHiddenTables Then Children.Add(New TableTreeViewItem(tbl, Me))
                 Next
