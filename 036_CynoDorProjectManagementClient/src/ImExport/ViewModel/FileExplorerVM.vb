@@ -139,8 +139,8 @@ Public Class FileExplorerVM
         Else
             'network drive
 
-            Dim translais() As String = di.FullName.Substring(2).Split("\"c)
-            Dim netComputerName = translais(0).ToLower()
+            Dim pathParts() As String = di.FullName.Substring(2).Split("\"c)
+            Dim netComputerName = pathParts(0).ToLower()
 
             Dim netRootTvItem = ExplorerItems.Where(
             Function(d) TypeOf d Is NetworkRootTreeViewItemModel).Select(Function(d) CType(d, NetworkRootTreeViewItemModel)).First()
