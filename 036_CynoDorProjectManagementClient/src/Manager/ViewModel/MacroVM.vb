@@ -78,21 +78,21 @@ Namespace Manager.ViewModel
 						_macro.GroupMacro.LazyLoad()
 
 						If _macro.GroupMacro.Count > 0 Then
-							Dim groupableplanning = _macro.GroupMacro.First()
-							groupableplanning.GroupReference.LazyLoad()
+							Dim firstGroupMacro = _macro.GroupMacro.First()
+							firstGroupMacro.GroupReference.LazyLoad()
 							' GroupItem's setter runs UpdateGroup, so loading a macro that has a
 							' group also writes its group link to the database. _oldGroupID is
 							' assigned only after that call.
-							GroupItem = New GroupTreeViewItem() With {.Group = groupableplanning.Group}
+							GroupItem = New GroupTreeViewItem() With {.Group = firstGroupMacro.Group}
 
 							' A folder parent is attached only when both the group and its folder
 							' exist.
-							If groupableplanning.Group.IsNotNull AndAlso groupableplanning.Group.GroupFolder.IsNotNull Then
-								Dim itm As New GroupFolderTreeViewItem() With {.GroupFolder = groupableplanning.Group.GroupFolder}
+							If firstGroupMacro.Group.IsNotNull AndAlso firstGroupMacro.Group.GroupFolder.IsNotNull Then
+								Dim itm As New GroupFolderTreeViewItem() With {.GroupFolder = firstGroupMacro.Group.GroupFolder}
 								GroupItem.Parent = itm
 							End If
 
-							_oldGroupID = groupableplanning.Group.GroupID
+							_oldGroupID = firstGroupMacro.Group.GroupID
 						End If
 					Catch ex As Exception
 						Fehler.Protocol.Write(ex)
