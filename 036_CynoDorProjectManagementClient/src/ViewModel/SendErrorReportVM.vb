@@ -193,10 +193,10 @@ Namespace ViewModel
                     If IO.File.Exists(mapbasicDebugFile) Then InOut.CopyFile(mapbasicDebugFile, mapbasicLog, True)
                     If IO.File.Exists(dbgfile) Then InOut.CopyFile(dbgfile, dbgLog, True)
 
-                    Dim attz = IO.Path.Combine(Tmpdebug, Tmpdebugzip)
+                    Dim zipPath = IO.Path.Combine(Tmpdebug, Tmpdebugzip)
 
 
-                    If IO.File.Exists(attz) Then
+                    If IO.File.Exists(zipPath) Then
                     Else
                         Dim cdir As New IO.DirectoryInfo(Tmpdebug)
                         Zip.CreateDirectory(cdir, cdir, Tmpdebugzip, True)
