@@ -346,7 +346,7 @@ Namespace Manager.ViewModel
 			End If
 
 			Using bl = ApplicationInfo.GetInfo().ProjektManagementDataStoreBL
-				If Macro.Type = 4 OrElse Macro.Type = 6 Then
+				If Macro.Type = MacroTypeEnum.MultiSQL OrElse Macro.Type = MacroTypeEnum.MultiEditor Then
 					DeleteOldGroupMacro(_oldGroupID, bl)
 				Else
 					DeleteOldGroupMacros(bl)
