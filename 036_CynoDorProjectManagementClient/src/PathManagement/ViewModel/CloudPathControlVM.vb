@@ -56,7 +56,7 @@ Namespace PathManagement.ViewModel
       Try
         Using dataStore = ApplicationInfo.GetInfo.ProjektManagementDataStore
           Dim newPath = ManagementData.CloudPath.CreateCloudPath(Guid.NewGuid)
-          newPath.Type = 0
+          newPath.Type = CloudPathType.FTP
           Dim path = New CloudPathVI(newPath)
           ' The new entry joins the list only when the dialog is accepted. On cancel it is
           ' dropped.
