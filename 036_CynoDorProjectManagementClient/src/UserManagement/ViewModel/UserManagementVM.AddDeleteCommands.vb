@@ -207,24 +207,24 @@ Namespace UserManagement.ViewModel
 
         Private Sub DeleteUserGroup()
 
-            Dim coe = CType(SelectedTreeViewItem, UserGroupTreeViewItem)
+            Dim userGroupItem = CType(SelectedTreeViewItem, UserGroupTreeViewItem)
 
-            Select Case coe.UserGroup.Name
+            Select Case userGroupItem.UserGroup.Name
                 ' "Jeder" is also the group new users join automatically, so removing it would
                 ' leave the count check in ExecuteAddUserCommand at zero.
                 Case "Administratoren", "Jeder"
-                    Helper.MessageBoxWarning($"Die Gruppe {coe.UserGroup.Name.Highlight()} kann nicht gelöscht werden!")
+                    Helper.MessageBoxWarning($"Die Gruppe {userGroupItem.UserGroup.Name.Highlight()} kann nicht gelöscht werden!")
                     Return
             End Select
 
-            Dim messagetest = $"Möchten Sie die Benutzergruppe {coe.UserGroup.Name.Highlight()} mit allen Benutzerzuordnungen wirklich entfernen?"
+            Dim messagetest = $"Möchten Sie die Benutzergruppe {userGroupItem.UserGroup.Name.Highlight()} mit allen Benutzerzuordnungen wirklich entfernen?"
 
             ' Any answer other than Yes leaves the group and its memberships untouched.
             If Helper.MessageBoxYesNo(messagetest, title:=Nothing, TaskDialog.TaskDialogIcon.FatalError) = MessageBoxResult.Yes Then
 
                 ' The neighbour is taken before the delete so that RefreshUserData has a node to
                 ' select once this one is gone.
-                Dim neuer_selektierter = GetElementBefore(coe)
+                Dim neuer_selektierter = GetElementBefore(userGroupItem)
 
                 Dim groupToDelete As UserGroup
 
@@ -233,15 +233,15 @@ Namespace UserManagement.ViewModel
 
                     ' Memberships are looked up by group id in the store but only when the tree
                     ' node shows children. They are saved in the same SaveChanges as the group.
-                    If coe.Children.Count > 0 Then
-                        For Each obj In (From uug In context.UserUserGroup Where uug.UserGroup.UserGroupID = coe.UserGroup.UserGroupID).ToList
+                    If userGroupItem.Children.Count > 0 Then
+                        For Each obj In (From uug In context.UserUserGroup Where uug.UserGroup.UserGroupID = userGroupItem.UserGroup.UserGroupID).ToList
                             context.DeleteObject(obj)
                         Next
                     End If
 
                     ' First throws if the group is no longer in the store. The exception reaches
                     ' the catch in ExecuteDeleteCommand.
-                    groupToDelete = (From ug In context.UserGroup Where ug.UserGroupID = coe.UserGroup.UserGroupID).Select(Function(ug) ug).First
+                    groupToDelete = (From ug In context.UserGroup Where ug.UserGroupID = userGroupItem.UserGroup.UserGroupID).Select(Function(ug) ug).First
 
                     context.DeleteObject(groupToDelete)
                     context.SaveChanges()
