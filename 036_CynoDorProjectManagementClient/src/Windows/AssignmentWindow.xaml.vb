@@ -79,9 +79,9 @@ Public Class AssignmentWindow
     If item Is Nothing Then Exit Sub
 
     ' Double-clicks on empty space or on data that is not a BaseTreeViewItem do nothing.
-    Dim bob = TryCast(item.DataContext, Client.ViewModel.BaseTreeViewItem)
-    If ObjectExtensions.IsNull(bob) Then Exit Sub
-    ViewModel.MoveSelectedSourceToTargetAndRefresh(bob)
+    Dim clickedItem = TryCast(item.DataContext, Client.ViewModel.BaseTreeViewItem)
+    If ObjectExtensions.IsNull(clickedItem) Then Exit Sub
+    ViewModel.MoveSelectedSourceToTargetAndRefresh(clickedItem)
   End Sub
 
   Private Sub TargetTreeViewMouseDoubleClick(sender As Object, e As MouseButtonEventArgs)
@@ -92,9 +92,9 @@ Public Class AssignmentWindow
 
     If item Is Nothing Then Exit Sub
 
-    Dim bob = TryCast(item.DataContext, Client.ViewModel.BaseTreeViewItem)
-    If ObjectExtensions.IsNull(bob) Then Exit Sub
-    ViewModel.MoveSelectedTargetToSourceAndRefresh(bob)
+    Dim clickedItem = TryCast(item.DataContext, Client.ViewModel.BaseTreeViewItem)
+    If ObjectExtensions.IsNull(clickedItem) Then Exit Sub
+    ViewModel.MoveSelectedTargetToSourceAndRefresh(clickedItem)
   End Sub
 
   Private Sub SourceTreeViewKeyUp(sender As Object, e As KeyEventArgs)
