@@ -61,7 +61,7 @@ Namespace Controls.FileExplorer.BL
 
         <DllImport("Netapi32", SetLastError:=True, CharSet:=CharSet.Auto),
          SuppressUnmanagedCodeSecurity>
-        Public Shared Function NetServerEnum(ServerNane As String,
+        Public Shared Function NetServerEnum(ServerName As String,
                                              dwLevel As Integer,
                                              ByRef pBuf As IntPtr,
                                              dwPrefMaxLen As Integer,
