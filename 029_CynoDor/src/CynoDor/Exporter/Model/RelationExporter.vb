@@ -129,13 +129,13 @@ Namespace CynoDor.Exporter.Model
             End If
         End Function
 
-        Private Function GetConnectionStringEntry(connectrionstring As String, key As String) As String
+        Private Function GetConnectionStringEntry(connectionString As String, key As String) As String
             Try
-                If connectrionstring.Contains(key) Then
+                If connectionString.Contains(key) Then
                     ' Returns the text after the first "=" of the first entry starting with the
                     ' key, e.g. "UID" in "DSN=x;UID=adm" gives "adm". An entry with a leading
                     ' space, like "; UID=adm", does not match, and the error ends in "".
-                    Return connectrionstring.Split(";"c).Where(Function(x) x.StartsWith(key, StringComparison.CurrentCultureIgnoreCase)).First().ToString().Split("="c)(1)
+                    Return connectionString.Split(";"c).Where(Function(x) x.StartsWith(key, StringComparison.CurrentCultureIgnoreCase)).First().ToString().Split("="c)(1)
                 Else
                     Return ""
                 End If
