@@ -11,8 +11,8 @@ namespace CynoDor.Win
     [ComVisible(false)]
     public class Tools
     {
-        private static bool _isListetVortEnabled;
-        private static bool _isListetVortEnabledVal;
+        private static bool _framework20Checked;
+        private static bool _framework20Exists;
 
         /// <summary>
         /// Pfad der herausgesucht wird
@@ -170,13 +170,13 @@ namespace CynoDor.Win
         {
             bool funcValue = default(bool);
             // The registry is read once; later calls return the cached result.
-            if (_isListetVortEnabled)
+            if (_framework20Checked)
             {
-                funcValue = _isListetVortEnabledVal;
+                funcValue = _framework20Exists;
             }
             else
             {
-                _isListetVortEnabled = true;
+                _framework20Checked = true;
                 Microsoft.Win32.RegistryKey regKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey(@"SOFTWARE\Microsoft\.NETFramework\policy\v2.0");
                 if (regKey != null)
                 {
@@ -184,10 +184,10 @@ namespace CynoDor.Win
                     // exactly 50727-50727; a missing key gives false.
                     if (Convert.ToString(regKey.GetValue("50727")) == "50727-50727")
                     {
-                        _isListetVortEnabledVal = true;
+                        _framework20Exists = true;
                     }
                 }
-                funcValue = _isListetVortEnabledVal;
+                funcValue = _framework20Exists;
             }
             return funcValue;
         }
