@@ -1152,7 +1152,7 @@ try	{
     /// <summary>
     /// The window count comes straight from NumWindows().
     /// </summary>
-    public override int Count { get { return (int)Conversions.ToInteger(MIAppGis.MiEval("NumWindows()", false)); } }
+    public override int Count { get { return Conversions.ToInteger(MIAppGis.MiEval("NumWindows()", false)); } }
 
     public override void SetMapCenter(string x, string y, int zoom, string unit)
     {
