@@ -249,7 +249,7 @@ namespace CynoDor.Data.PostgreSQL
             // A plain string is compared against Name, so a column named "id" equals "id". Any
             // object that is neither a string nor a PgColumn is unequal.
             if (obj is String s)
-                return Equals(Convert.ToString(s));
+                return Equals(s);
             if (obj is PgColumn column)
                 return Equals((IColumn)column);
             return false;
