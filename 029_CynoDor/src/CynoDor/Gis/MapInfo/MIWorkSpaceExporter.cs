@@ -22,7 +22,7 @@ namespace CynoDor.Gis.MapInfo
         {
             string projectWindowName;
             // Returns null when no map window is in front.
-            if (Conversions.ToBoolean(Conversions.ToInteger(mapinfoApplication.FrontMapAlias()) > 0))
+            if (Conversions.ToInteger(mapinfoApplication.FrontMapAlias()) > 0)
             {
                 string originalWindowName = null;
                 int projektWindowId = 0;
@@ -56,7 +56,7 @@ namespace CynoDor.Gis.MapInfo
 
                 // The name is restored only if a map is still in front and the original name was
                 // actually read.
-                if (Conversions.ToBoolean(Conversions.ToInteger(mapinfoApplication.FrontMapAlias()) > 0) && !string.IsNullOrEmpty(originalWindowName))
+                if (Conversions.ToInteger(mapinfoApplication.FrontMapAlias()) > 0 && !string.IsNullOrEmpty(originalWindowName))
                 {
                     mapinfoApplication.Window(projektWindowId).Name = originalWindowName;
                 }
