@@ -326,8 +326,7 @@ namespace CynoDor.Gis.MapInfo
             {
                 try
                 {
-                    var tmp = MI.Eval(kom);
-                    return tmp;
+                    return MI.Eval(kom);
                 }
                 catch (Exception ex)
                 {
@@ -339,9 +338,7 @@ namespace CynoDor.Gis.MapInfo
             {
                 try
                 {
-                    var tmp = MI.Eval(kom);
-
-                    return tmp;
+                    return MI.Eval(kom);
                 }
                 catch (Exception ex)
                 {
