@@ -1141,8 +1141,8 @@ namespace CynoDor.Data.PostgreSQL
                 case IGisData.DbExpression.ConvertWktToGeom:
                     // The SRID is optional. For example ST_GeomFromText('POINT(1 2)', 4326), or
                     // without the second argument when it is left out.
-                    var srridSql = arguments.Length > 1 ? $", {arguments[1]}" : "";
-                    return $@"ST_GeomFromText({arguments[0]}{srridSql})";
+                    var sridSql = arguments.Length > 1 ? $", {arguments[1]}" : "";
+                    return $@"ST_GeomFromText({arguments[0]}{sridSql})";
                 case IGisData.DbExpression.ConvertGeomToWkt:
                     return $@"ST_AsText({arguments[0]})";
                 case IGisData.DbExpression.Concat:
