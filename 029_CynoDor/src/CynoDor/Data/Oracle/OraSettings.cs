@@ -27,12 +27,12 @@ public class OraSettings : IDbSettings
     {
         _AdditionalParameters = new List<IDbSettings.DbParameter>
         {
-            insr("unicode", true),
-            insr("direct", false),
+            BoolParameter("unicode", true),
+            BoolParameter("direct", false),
             new("sid", "")
         };
         return;
-        IDbSettings.DbParameter insr(string name, bool value) => new(name, value.ToString());
+        IDbSettings.DbParameter BoolParameter(string name, bool value) => new(name, value.ToString());
     }
 
 
