@@ -137,7 +137,7 @@ namespace CynoDor.Fehler
 
             if (_exception.InnerException != null)
             {
-                strMsg = strMsg + " -> " + GetInnerExeptionMessage(_exception);
+                strMsg = strMsg + " -> " + GetInnerExceptionMessage(_exception);
             }
             strMsg = strMsg + System.Environment.NewLine;
 
@@ -194,7 +194,7 @@ namespace CynoDor.Fehler
             return strMsg;
         }
 
-        private string GetInnerExeptionMessage(Exception ex)
+        private string GetInnerExceptionMessage(Exception ex)
         {
             if (ex.InnerException == null)
             {
@@ -202,7 +202,7 @@ namespace CynoDor.Fehler
             }
             else
             {
-                return GetInnerExeptionMessage(ex.InnerException);
+                return GetInnerExceptionMessage(ex.InnerException);
             }
         }
 
