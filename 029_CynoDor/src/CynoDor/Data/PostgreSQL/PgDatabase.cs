@@ -685,7 +685,7 @@ namespace CynoDor.Data.PostgreSQL
         {
             var dataType = "";
             int dataTypeLength = 0;
-            int numbericScale = 0;
+            int numericScale = 0;
             var defaultOrder = 0;
             schema = this.GetSchema(schema);
             var query =
@@ -705,7 +705,7 @@ namespace CynoDor.Data.PostgreSQL
                             // Length and scale are reset for every row. Types that are not in the
                             // switch report 0 for both.
                             dataTypeLength = 0;
-                            numbericScale = 0;
+                            numericScale = 0;
                             var columnName = reader.GetString("column_name");
                             dataType = reader.GetString("data_type");
                             var isKey = columnName == keyName;
@@ -725,7 +725,7 @@ namespace CynoDor.Data.PostgreSQL
                                 case "integer":
                                 case "bigint":
                                     dataTypeLength = reader.GetInt32("numeric_precision");
-                                    numbericScale = 0;
+                                    numericScale = 0;
                                     break;
                                 case "decimal":
                                 case "numeric":
@@ -733,7 +733,7 @@ namespace CynoDor.Data.PostgreSQL
                                 case "double precision":
                                 case "float":
                                     dataTypeLength = reader.GetInt32("numeric_precision");
-                                    numbericScale = reader.GetInt32("numeric_scale");
+                                    numericScale = reader.GetInt32("numeric_scale");
                                     break;
                                 case "timestamp":
                                 case "date":
@@ -755,7 +755,7 @@ namespace CynoDor.Data.PostgreSQL
                                 DisplayName = columnName,
                                 DataType = dataType,
                                 DataTypeLength = dataTypeLength,
-                                DataTypeDecimalplaces = numbericScale,
+                                DataTypeDecimalplaces = numericScale,
                                 DefaultOrder = defaultOrder
                             };
                             defaultOrder++;
