@@ -305,12 +305,12 @@ namespace CynoDor.Data
             UserName = !string.IsNullOrEmpty(username) ? username : Environment.UserName;
             Password = password;
             IntegratedSecurity = integratedsecurity;
-            int odbn_client_nr;
+            int clientVersion;
             // Non-numeric values or values of 9 and below give 0, which lets GetSqlNativeClient
             // pick the client itself, 10 first.
-            if (int.TryParse(odbcclientversion.Trim(), out odbn_client_nr) && odbn_client_nr > 9)
+            if (int.TryParse(odbcclientversion.Trim(), out clientVersion) && clientVersion > 9)
             {
-                OdbcClientVersion = odbn_client_nr;
+                OdbcClientVersion = clientVersion;
             }
             else
             {
