@@ -162,7 +162,7 @@ namespace CynoDor.Data.Oracle
                 if (addKey)
                     dataAdapter.MissingSchemaAction = MissingSchemaAction.AddWithKey;
 
-                ((OracleDataAdapter)dataAdapter).SelectCommand.Transaction = _transaction;
+                dataAdapter.SelectCommand.Transaction = _transaction;
                 var dt = new DataTable();
                 dt.BeginInit();
                 dt.BeginLoadData();
@@ -791,7 +791,7 @@ namespace CynoDor.Data.Oracle
 
                 dataAdapter = new OracleDataAdapter(sql, OraConn);
                 dataAdapter.MissingSchemaAction = MissingSchemaAction.AddWithKey;
-                ((OracleDataAdapter)dataAdapter).SelectCommand.Transaction = _transaction;
+                dataAdapter.SelectCommand.Transaction = _transaction;
                 // The command builder derives the INSERT, UPDATE and DELETE commands from the
                 // select. This needs a primary key on the target table.
                 mySqlCBuilder = new OracleCommandBuilder(dataAdapter);
