@@ -1738,8 +1738,7 @@ Public Class Data
             End Function
 
             Private Function GetColumnsInfo() As IGisData.ITable.IColumns
-                Dim tabel = MixDataGis.GetTempTable(Table.Name)
-                Return tabel.Columns
+                Return MixDataGis.GetTempTable(Table.Name).Columns
             End Function
 
 #End Region
