@@ -1796,8 +1796,7 @@ Public Class Data
             End Property
 
             Private Function GetRowsInfo() As IGisData.ITable.IRows
-                Dim tabel = MixDataGis.GetTempTable(Table.Name)
-                Return tabel.Rows
+                Return MixDataGis.GetTempTable(Table.Name).Rows
             End Function
 
         End Class
