@@ -272,7 +272,7 @@ Public Class Data
         Dim nachTabName = linkInf.NachTab
         Dim vonTab = TableManager.GetTempTable(vonTabName)
         Dim nachTab = TableManager.GetTempTable(nachTabName)
-        Dim tabel = TableManager.GetTempTable(sourceTab)
+        Dim sourceTable = TableManager.GetTempTable(sourceTab)
         Dim key As String = linkInf.VonTabKey
         Dim column As String = linkInf.NachTabKey
         Dim keyValue As String
@@ -284,15 +284,15 @@ Public Class Data
         ' Database to MapInfo. With exactly one source row, the key is read as a scalar and
         ' MapInfo filters the destination by equality, with no intermediate table.
         If (vonTab.TableType.IsDb AndAlso nachTab.TableType.IsMi) Then
-            If (tabel.Rows.Count = 1) Then
+            If (sourceTable.Rows.Count = 1) Then
                 ' The where clause is appended only when it is not empty.
-                Dim whereDbms = $"SELECT {tabel.Column(key).NameSql} FROM {tabel.NameSql}{If([where].IsNotEmpty(True), $" WHERE {[where]}", "")}"
-                keyValue = tabel.ExecuteScalar(whereDbms, True).ConvertToString("")
+                Dim whereDbms = $"SELECT {sourceTable.Column(key).NameSql} FROM {sourceTable.NameSql}{If([where].IsNotEmpty(True), $" WHERE {[where]}", "")}"
+                keyValue = sourceTable.ExecuteScalar(whereDbms, True).ConvertToString("")
                 tempTable = MiDataGis.CreateTempTable(nachTabName, resultTab, column, keyValue, True)
             Else
                 ' With any other row count, the filtered rows go into the "_Sel" table. That table
                 ' is then opened in MapInfo with only the key column, so MapInfo can run the join.
-                Dim dbTabel As IGisData.ITable = CreateTempTable(sourceTab, tmpTableName, [where])
+                Dim dbTable As IGisData.ITable = CreateTempTable(sourceTab, tmpTableName, [where])
 
                 Dim tableParams As New IGisData.ITable.TableParams
                 tableParams.CloseIfOpen = True
@@ -302,8 +302,8 @@ Public Class Data
                 tableParams.DbmsOpenType = IGisData.ITable.DbmsOpenType.Tab
 
                 'Primärschlüssel und Spalten aus Vo, die für die Suchbedinung benötigt werden
-                tableParams.DbmsTable = dbTabel.UserTableName
-                tableParams.DbmsSchema = dbTabel.Schema
+                tableParams.DbmsTable = dbTable.UserTableName
+                tableParams.DbmsSchema = dbTable.Schema
                 tableParams.DbmsQuery = key
 
                 tableParams.NoAddToBaseTableList = True
