@@ -918,8 +918,7 @@ Public Class Data
     Public Function FormatUserTableName(tablename As String) As String
         Dim tmp = tablename.EnsureEndsWith($"_{SessionId}")
         If tmp.Length > 32 Then
-            Dim tmpName As String = $"{tablename.Take(23).ToArray.Join("")}{GetHash(tablename)}_{SessionId}"
-            Return tmpName
+            Return $"{tablename.Take(23).ToArray.Join("")}{GetHash(tablename)}_{SessionId}"
         End If
         Return tmp
     End Function
