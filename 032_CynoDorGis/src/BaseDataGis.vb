@@ -453,7 +453,7 @@ Public MustInherit Class BaseDataGis
     ''' </summary>
     Public Overridable Function GetMaxSortGroupColumns(sourceCols As List(Of String)) As List(Of String) Implements IGisData.ITable.GetMaxSortGroupColumns
       Dim lst As New List(Of String)
-      Dim maxWith As Integer = 0
+      Dim maxWidth As Integer = 0
       ' Max. 5 Columns abprüfen
       For Each colname In sourceCols.Take(5)
         Dim col As IGisData.ITable.IColumn = Column(colname)
@@ -462,11 +462,11 @@ Public MustInherit Class BaseDataGis
           Dim colW = col.Width
           ' The loop stops at the first column that would go over 254, so a narrower column
           ' further on is never tried.
-          If maxWith + colW > 254 Then
+          If maxWidth + colW > 254 Then
             Exit For
           Else
             lst.Add(colname)
-            maxWith += colW
+            maxWidth += colW
           End If
         End If
       Next
