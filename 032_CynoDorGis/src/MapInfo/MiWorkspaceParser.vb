@@ -531,10 +531,10 @@ Public Class MiWorkspaceParser
 
                     If displayValue.StartsWithIC("range") Then
                         ' The value and its label must be separated by two spaces.
-                        Dim inde = displayValue.IndexOf("  ", StringComparison.Ordinal)
-                        Dim shadecolumnvalue = displayValue.Substring("range ".Length, inde - "range ".Length).TrimStart(""""c).TrimEnd(""""c)
+                        Dim rangeIndex = displayValue.IndexOf("  ", StringComparison.Ordinal)
+                        Dim shadecolumnvalue = displayValue.Substring("range ".Length, rangeIndex - "range ".Length).TrimStart(""""c).TrimEnd(""""c)
                         rangeinfo.Shadecolumnvalue = shadecolumnvalue
-                        displayValue = displayValue.Substring(inde)
+                        displayValue = displayValue.Substring(rangeIndex)
                     End If
 
                     rangeinfo.DisplayValue = displayValue.Trim.TrimStart(""""c).TrimEnd(""""c)
