@@ -886,8 +886,7 @@ Namespace MapInfo
 
                 CloseQueryTab()
 
-                Dim temp As Integer = CInt(MiEval(String.Format("TableInfo({0}, {1})", "tmpSelFromTblGraph", 8)))
-                If temp = 0 Then ' TableInfo(nTable,1) hat statt 1 einen 0 Wert geliefert. Deshalb, dann alle Datensätze anzeigen.
+                If CInt(MiEval(String.Format("TableInfo({0}, {1})", "tmpSelFromTblGraph", 8))) = 0 Then ' TableInfo(nTable,1) hat statt 1 einen 0 Wert geliefert. Deshalb, dann alle Datensätze anzeigen.
                     Me.MiDo(String.Format("Select * from {0}", "tmpSelFromTblGraph"))
                     Me.MiDo(String.Format("Close Table {0} ", "tmpSelFromTblGraph"))
                     Return True
