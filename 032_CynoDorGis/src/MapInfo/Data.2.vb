@@ -432,11 +432,9 @@ Namespace MapInfo
                 str.Append(col & ",")
             Next
 
-            Dim tmp As String = str.ToString
-
             If where.IsNotEmpty(True) Then sWhere = " WHERE " & where
 
-            colsTrim = tmp.Trim(","c)
+            colsTrim = str.ToString.Trim(","c)
 
             If Not MiDo(String.Format("SELECT {0} FROM {1} {3} INTO {2} NOSELECT", colsTrim, sourceTab, resultTab, sWhere)) Then
                 Return Nothing
