@@ -88,12 +88,10 @@ Namespace SQLServer
 		Protected Overrides Function HandleOrderBy(orderBy As String) As String
 			Dim colParts As String() = Regex.Replace(orderBy, "\s+", " ").Split(","c)
 
-			Dim res As List(Of String) = ( _
+			Return ( _
 			 From col In colParts
 			 Select colparts2 = col.Trim.Split(" "c)
-			 Select HandleColumnName(colparts2(0).Trim) & If(colparts2.Length > 1, $" {colparts2(1)}", "")).ToList()
-
-			Return res.Join(", ")
+			 Select HandleColumnName(colparts2(0).Trim) & If(colparts2.Length > 1, $" {colparts2(1)}", "")).ToList().Join(", ")
 		End Function
 
 		Public Overrides Function Execute(command As String, Optional showErrMsg As Boolean = True) As Boolean
