@@ -127,7 +127,7 @@ namespace ValnoRia
 					return 0; // Directory already exists
 				}
 
-				DirectoryInfo di = Directory.CreateDirectory(path);
+				Directory.CreateDirectory(path);
 				return 1;
 			}
 			catch (Exception e)
