@@ -161,8 +161,7 @@ namespace CynoDor.AddIn
                                 CallMapBasicSubroutine("RunMacro", new[] { MapBasicEntryPoints.GetMacroText(parameters[1]) });
                                 break;
                             case MacroTypeEnum.MultiSQL:
-                                var pars = new[] { parameters[2], MapBasicEntryPoints.GetMacroText(parameters[1]) };
-                                CallMapBasicSubroutine("RunMultiSQL", pars);
+                                CallMapBasicSubroutine("RunMultiSQL", new[] { parameters[2], MapBasicEntryPoints.GetMacroText(parameters[1]) });
                                 break;
                             default:
                                 // All other macro types need parameters[1] to be a GUID; a
