@@ -348,11 +348,11 @@ namespace CynoDor.AddIn
         /// The DockingProperties differ when the window is closed or the AddIn unloaded.
         /// </summary>
         /// <param name="windowInfo"></param>
-        void SaveWindowState(IWindowInfo windowInfo, bool windowsVisible)
+        void SaveWindowState(IWindowInfo windowInfo, bool windowVisible)
         {
             var dockingProperties = new WindowsDockingProperties(windowInfo, MapInfoApplication);
 
-            Globals.Info.Ini.WriteBoolean(windowInfo.Name, "Visible", windowsVisible);
+            Globals.Info.Ini.WriteBoolean(windowInfo.Name, "Visible", windowVisible);
             Globals.Info.Ini.WriteString(windowInfo.Name, "SideInDockedMode", dockingProperties.SideInDockedMode);
             Globals.Info.Ini.WriteString(windowInfo.Name, "SideInFloatMode", dockingProperties.SideInFloatMode);
             Globals.Info.Ini.WriteString(windowInfo.Name, "TargetNameInDockedMode", dockingProperties.TargetNameInDockedMode);
