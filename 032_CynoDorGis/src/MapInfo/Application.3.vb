@@ -1178,9 +1178,8 @@ Namespace MapInfo
 
             Public Overrides ReadOnly Property CoordSysEpsgCode As Integer
                 Get
-                    Dim val = MiApplicationGis.MiEval($"CoordSysStringToEPSG(MapperInfo({Id}, {17}))")
                     ' -1 when the result does not convert to Integer.
-                    Return val.ConvertTo(Of Integer)(-1)
+                    Return MiApplicationGis.MiEval($"CoordSysStringToEPSG(MapperInfo({Id}, {17}))").ConvertTo(Of Integer)(-1)
                 End Get
             End Property
 
