@@ -1195,9 +1195,8 @@ Namespace MapInfo
 
             Public Overrides ReadOnly Property Scale As Double
                 Get
-                    Dim val = MiApplicationGis.MiEval($"MapperInfo({Id}, {2})")
                     ' 0 when the result cannot be parsed.
-                    Return val.ConvertTo(Of Double)(0, Globals.CultureInfoEn)
+                    Return MiApplicationGis.MiEval($"MapperInfo({Id}, {2})").ConvertTo(Of Double)(0, Globals.CultureInfoEn)
                 End Get
             End Property
 
