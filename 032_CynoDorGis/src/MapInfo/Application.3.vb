@@ -980,8 +980,7 @@ Namespace MapInfo
             Public Overrides ReadOnly Property Count As Integer
                 Get
                     ' The Eval string is converted to Integer implicitly.
-                    Dim gis = MIAppGis.MiEval("NumWindows()", False)
-                    Return gis
+                    Return MIAppGis.MiEval("NumWindows()", False)
                 End Get
             End Property
 
