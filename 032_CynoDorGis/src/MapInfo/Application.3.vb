@@ -2376,8 +2376,7 @@ Namespace MapInfo
 
             Public Overrides ReadOnly Property Count As Integer
                 Get
-                    Dim gis = MiAppGis.MiEval("Numtables()", False)
-                    Return Integer.Parse(gis)
+                    Return Integer.Parse(MiAppGis.MiEval("Numtables()", False))
                 End Get
             End Property
 
