@@ -1236,7 +1236,7 @@ Partial Public Class Data
             Get
                 ' Names that are empty or longer than 30 characters are reported as not open
                 ' without asking MapInfo. A lookup that throws also counts as not open.
-                If Name Is Nothing OrElse Name.Length > 30 Then Return False
+                If Name Is Nothing OrElse Name.Length > MaxTableNameLength Then Return False
                 Dim tbl As Object = Nothing
                 Try
                     tbl = MiDataGis.MiMapGen().GetTable(Name)
