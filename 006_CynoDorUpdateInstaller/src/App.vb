@@ -317,9 +317,7 @@ Partial Public Class UpdateInstaller
 
             Dim dbVersionKey As String = Config.Client.GetComponentByName(ui.ComponentName).GetDbVersionKey(ui.NewestVersion.StageWithVersion)
 
-            Dim uds As CynoDorMetaData = Globals.AppInfo.ProjektManagementDataStoreBL.GetCynoDorMetaData().Where(Function(m) m.Key = dbVersionKey).FirstOrDefault()
-
-            If uds IsNot Nothing Then
+            If Globals.AppInfo.ProjektManagementDataStoreBL.GetCynoDorMetaData().Where(Function(m) m.Key = dbVersionKey).FirstOrDefault() IsNot Nothing Then
                 ui.FileState = Contracts.Update.UpdateFileStates.HistorizeAlreadyInstalled
             End If
 
