@@ -311,14 +311,14 @@ Partial Public Class UpdateInstaller
     End Function
 
 
-    Private Sub CheckUpdateInfosHistoricizing(uis As ViewModel.UpdateInfoModelCollection)
+    Private Sub CheckUpdateInfosHistoricizing(updateInfos As ViewModel.UpdateInfoModelCollection)
 
-        For Each ui As ViewModel.UpdateInfoModel In uis.Values
+        For Each updateInfo As ViewModel.UpdateInfoModel In updateInfos.Values
 
-            Dim dbVersionKey As String = Config.Client.GetComponentByName(ui.ComponentName).GetDbVersionKey(ui.NewestVersion.StageWithVersion)
+            Dim dbVersionKey As String = Config.Client.GetComponentByName(updateInfo.ComponentName).GetDbVersionKey(updateInfo.NewestVersion.StageWithVersion)
 
             If Globals.AppInfo.ProjektManagementDataStoreBL.GetCynoDorMetaData().Where(Function(m) m.Key = dbVersionKey).FirstOrDefault() IsNot Nothing Then
-                ui.FileState = Contracts.Update.UpdateFileStates.HistorizeAlreadyInstalled
+                updateInfo.FileState = Contracts.Update.UpdateFileStates.HistorizeAlreadyInstalled
             End If
 
         Next
