@@ -101,17 +101,17 @@ Public Class LicenseInfoViewModel
             ' turn.
             Dim licAppl = licLogs.Select(Function(lcl) New With {.application = GetApp(appLic, lcl.License), .licenseinfo = lcl}).ToList
 
-            Dim licRefratorGrp = From lic In licAppl Group By application = lic.application Into applictionGroup = Group, Count() Order By application
+            Dim licApplGrp = From lic In licAppl Group By application = lic.application Into applicationGroup = Group, Count() Order By application
 
-            For Each item In licRefratorGrp
+            For Each item In licApplGrp
                 Dim licList = New List(Of LicenseLog)
-                For Each licLog In item.applictionGroup
+                For Each licLog In item.applicationGroup
                     licList.Add(licLog.licenseinfo)
                 Next
                 Dim ltv As ApplicationTreeViewItem = Nothing
                 If uExists Then
-                    Dim apppName = item.application
-                    Dim list = treeViewItemList.Where(Function(z) DirectCast(z, ApplicationTreeViewItem).Application = apppName).ToList()
+                    Dim applName = item.application
+                    Dim list = treeViewItemList.Where(Function(z) DirectCast(z, ApplicationTreeViewItem).Application = applName).ToList()
                     If list.Count > 0 Then
                         ltv = DirectCast(list(0), ApplicationTreeViewItem)
                         ltv.LicenseLogList = licList
