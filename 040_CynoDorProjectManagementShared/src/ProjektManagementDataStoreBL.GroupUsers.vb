@@ -219,16 +219,16 @@ Partial Public Class ProjektManagementDataStoreBL
         If state = ManagementData.UserState.UserDeactivated Then
             Return ManagementData.UserState.UserDeactivated
         End If
-        Dim gugret As Integer = GetGroupUserStatus(userid, groupid)
-        Dim gusret As Integer = GetGroupUserGroupStatus(userid, groupid)
-        If gugret = 0 AndAlso gusret = 0 Then
+        Dim groupUserStatus As Integer = GetGroupUserStatus(userid, groupid)
+        Dim groupUserGroupStatus As Integer = GetGroupUserGroupStatus(userid, groupid)
+        If groupUserStatus = 0 AndAlso groupUserGroupStatus = 0 Then
             Return ManagementData.UserState.UserDeactivated
-        ElseIf gugret = 0 AndAlso gusret <> 0 Then
-            Return gusret
-        ElseIf gugret <> 0 AndAlso gusret = 0 Then
-            Return gugret
+        ElseIf groupUserStatus = 0 AndAlso groupUserGroupStatus <> 0 Then
+            Return groupUserGroupStatus
+        ElseIf groupUserStatus <> 0 AndAlso groupUserGroupStatus = 0 Then
+            Return groupUserStatus
         Else
-            Return gugret
+            Return groupUserStatus
         End If
     End Function
     Public Function GetGroupUserStatus(ByVal userid As Guid, ByVal groupid As Guid) As Integer
