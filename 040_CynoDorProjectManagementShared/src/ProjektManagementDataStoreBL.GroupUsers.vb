@@ -127,8 +127,8 @@ Partial Public Class ProjektManagementDataStoreBL
     End Sub
 
     Public Function GroupOveridesSettingsUser(ByVal groupId As Guid, ByVal userId As Guid) As XElement
-        Dim groupOverides As XElement = GetGroupOveridesSettings(groupId)
-        Return GroupOveridesSettingsUser(groupOverides, userId)
+        Dim groupOverrides As XElement = GetGroupOveridesSettings(groupId)
+        Return GroupOveridesSettingsUser(groupOverrides, userId)
     End Function
     Public Shared Function GroupOveridesSettingsUser(ByVal overrideSettings As XElement, ByVal userId As Guid) As XElement
         'XElement Bought side effect free "no module state " alle datenn kommen transpiren aus einder XElement Instanz
