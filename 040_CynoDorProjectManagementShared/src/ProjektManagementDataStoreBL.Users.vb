@@ -96,12 +96,12 @@ Partial Public Class ProjektManagementDataStoreBL
             Return Nothing
         Else
             Try
-                Dim datex = GetGroupOveridesSettings(groupId)
-                If (From ll In datex.Elements Select ll.Attribute(XName.Get("UserID"))).ToList.Count > 0 Then
+                Dim overrideSettings = GetGroupOveridesSettings(groupId)
+                If (From ll In overrideSettings.Elements Select ll.Attribute(XName.Get("UserID"))).ToList.Count > 0 Then
                     ' Distinct drops repeated user IDs. Nothing, not an empty list, is returned
                     ' when the meta value is empty, there are no entries, or reading fails; a
                     ' failure is only logged.
-                    Dim t As IEnumerable(Of Guid) = (From ll In datex.Elements Select ToGuid(ll.Attribute(XName.Get("UserID")).Value)).Distinct.ToList
+                    Dim t As IEnumerable(Of Guid) = (From ll In overrideSettings.Elements Select ToGuid(ll.Attribute(XName.Get("UserID")).Value)).Distinct.ToList
                     If (t.Count > 0) Then
                         Return t
                     Else
