@@ -152,9 +152,9 @@ Partial Public Class ProjektManagementDataStoreBL
         End If
         If (group.IsNotNull AndAlso group.Name <> "Administratoren") Then
             ' First throws when the group's ID is not in the store.
-            Dim useradac As UserGroup = (From ug In DataStore.UserGroup Where ug.UserGroupID = group.UserGroupID).First()
-            If useradac.IsNotNull Then
-                AddUserToUserGroup(newUser, useradac, False)
+            Dim storedGroup As UserGroup = (From ug In DataStore.UserGroup Where ug.UserGroupID = group.UserGroupID).First()
+            If storedGroup.IsNotNull Then
+                AddUserToUserGroup(newUser, storedGroup, False)
             End If
         End If
         DataStore.SaveChanges()
