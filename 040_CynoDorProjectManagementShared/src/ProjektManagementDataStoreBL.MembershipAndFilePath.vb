@@ -52,17 +52,17 @@ Partial Public Class ProjektManagementDataStoreBL
         Dim userId As Guid = [user].UserID
         Dim groupId As Guid = [userGroup].UserGroupID
 
-        Dim uro As User = (From u In Me.DataStore.User Where u.UserID = userId).FirstOrDefault
+        Dim storedUser As User = (From u In Me.DataStore.User Where u.UserID = userId).FirstOrDefault
         ' First throws if the group is not in the store.
         Dim uge As UserGroup = (From ug In Me.DataStore.UserGroup Where ug.UserGroupID = groupId).First
         ' Existiert er schon ?
         Dim userGroupCount As Integer = (From uug In Me.DataStore.UserUserGroup Where uug.UserGroup.UserGroupID = uge.UserGroupID AndAlso
-                                         uug.User.UserID = uro.UserID).Count
+                                         uug.User.UserID = storedUser.UserID).Count
 
         If userGroupCount = 0 Then
             ' ... existiert nicht, dann mache alles
             Dim group As UserUserGroup = UserUserGroup.CreateUserUserGroup(Guid.NewGuid())
-            group.User = uro
+            group.User = storedUser
             group.UserGroup = uge
             DataStore.AddToUserUserGroup(group)
 
@@ -70,7 +70,7 @@ Partial Public Class ProjektManagementDataStoreBL
             ' the stored entity, and only when a new membership is created.
             If userGroup.Name = "Administratoren" Then
                 [user].Admin = True
-                uro.Admin = True
+                storedUser.Admin = True
             End If
 
             ' With saveChanges False the caller must save. AddUserToUserGroups relies on this to
