@@ -122,15 +122,15 @@ Partial Public Class ProjektManagementDataStoreBL
             name = GetNextFreeName(name, AddressOf DatabasePathExists)
         End If
 
-        Dim datase As SD.DatabasePath = SD.DatabasePath.CreateDatabasePath(id, name, serverName, databaseName)
-        datase.Type = databaseType
-        datase.Description = description
+        Dim dbPath As SD.DatabasePath = SD.DatabasePath.CreateDatabasePath(id, name, serverName, databaseName)
+        dbPath.Type = databaseType
+        dbPath.Description = description
 
-        DataStore.AddToDatabasePath(datase)
+        DataStore.AddToDatabasePath(dbPath)
         ' The entry is saved immediately, so the caller gets a persisted object.
         DataStore.SaveChanges()
 
-        Return datase
+        Return dbPath
 
     End Function
 
