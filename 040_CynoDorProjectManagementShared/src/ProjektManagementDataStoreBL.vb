@@ -226,10 +226,9 @@ Partial Public Class ProjektManagementDataStoreBL
     ''' </summary>
     Public Function GetCynoDorWebClientWithProxy() As System.Net.WebClient
         ''  Webclient starten
-        Dim wcl As New System.Net.WebClient With {
+        Return New System.Net.WebClient With {
                 .Proxy = System.Net.WebRequest.GetSystemWebProxy()
                 }
-        Return wcl
     End Function
 #End Region
 
