@@ -22,10 +22,9 @@ Partial Public Class ProjektManagementDataStoreBL
             If gcg.GroupCollection.MetaData IsNot Nothing Then
                 metadata = XElement.Parse(gcg.GroupCollection.MetaData)
             Else
-                Dim x = New XElement("MetaData", _
+                metadata = New XElement("MetaData", _
                                      New XElement("Group", _
                                                   ""))
-                metadata = x
             End If
             Dim counter = (From p In metadata.Descendants("Group")
             Where p.Attribute("GroupID") IsNot Nothing AndAlso p.Attribute("GroupID").Value.Equals(grp.Name)).Count()
