@@ -81,9 +81,7 @@ Namespace Extensions
                 group.GroupFolderReference.LazyLoad()
                 If group.GroupFolder.IsNotNull Then
 
-                    Dim check = Not groupFolders.Contains(group.GroupFolder)
-
-                    If check Then
+                    If Not groupFolders.Contains(group.GroupFolder) Then
 
                         For Each additionalFolder In GetGroupFolders(group.GroupFolder)
                             If Not groupFolders.Contains(additionalFolder) Then
