@@ -60,8 +60,7 @@ Partial Public Class ProjektManagementDataStoreBL
     Public Function GetUserExcludeGroupusers(ByVal groupId As Guid) As IEnumerable(Of User)
         ' With no override ids, every group user is returned unfiltered.
         If GetGroupOveridesSettingsUserIDs(groupId) Is Nothing Then
-            Dim veryfirst As IEnumerable(Of User) = GroupAllUsers(groupId)
-            Return veryfirst
+            Return GroupAllUsers(groupId)
         End If
 
         Dim users As List(Of User) = (From g In GetGroupOveridesSettingsUserIDs(groupId) Select GetUser(g)).ToList
