@@ -89,7 +89,7 @@ Public Class ColumnInfoBL
 
         ' This is computed once for the whole table. When it is False, every column with a
         ' matching name enters the correction branch, even if that column is correct on its own.
-        Dim geoColectionObjectTableCorrection As Boolean = CheckGeometryCols(existingColumns, geometryColName)
+        Dim geoCollectionObjectTableCorrection As Boolean = CheckGeometryCols(existingColumns, geometryColName)
 
         '-> Neu in DB eingefügte Spalten speichern
         For Each tblColumn As Column In existingTableColumns
@@ -120,7 +120,7 @@ Public Class ColumnInfoBL
                 Dim existingColInfo = existingColumns.Where(Function(ci) ci.Name.IsEqual(context.Name, True)).First
                 Dim colInfoIsCorrect = existingColInfo.HasSameDbPropertiesAs(tblColumn, tbl.Type, doResetOrder) AndAlso IsColCorrect(existingColInfo, geometryColName)
 
-                If (Not colInfoIsCorrect OrElse Not geoColectionObjectTableCorrection) Then
+                If (Not colInfoIsCorrect OrElse Not geoCollectionObjectTableCorrection) Then
                     '-> Prüfung, ob vorhandener Spaltendatensatz korrigiert werden muss
                     If doCorrectData Then
 
