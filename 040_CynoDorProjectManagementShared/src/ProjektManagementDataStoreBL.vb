@@ -184,23 +184,23 @@ Partial Public Class ProjektManagementDataStoreBL
             Dim myProxy As New WebProxy(proxyserver, port)
 
             '' Auslesen der By-Pass-Server-Einstellung
-            Dim bool As Boolean = False
+            Dim bypassOnLocal As Boolean = False
             ' ProxySetting drives BypassProxyOnLocal. A missing or unparsable value means
             ' False.
-            Boolean.TryParse(GetCynoDorMetaData(CynoDorMetaDataKey.ProxySetting), bool)
+            Boolean.TryParse(GetCynoDorMetaData(CynoDorMetaDataKey.ProxySetting), bypassOnLocal)
 
 
             '' Auslesen, ob Anmeldedaten verwendet werden sollen
-            Dim bool2 As Boolean = False
-            Boolean.TryParse(GetCynoDorMetaData(CynoDorMetaDataKey.ProxyUseCredentials), bool2)
+            Dim useCredentials As Boolean = False
+            Boolean.TryParse(GetCynoDorMetaData(CynoDorMetaDataKey.ProxyUseCredentials), useCredentials)
 
 
-            myProxy.BypassProxyOnLocal = bool
+            myProxy.BypassProxyOnLocal = bypassOnLocal
             Dim user As String = GetCynoDorMetaData(CynoDorMetaDataKey.ProxyCredentialUserName)
 
             ' Stored credentials are used only when the flag parses as True and a user name
             ' exists. Otherwise the current user's default credentials apply.
-            If bool2 AndAlso Not String.IsNullOrEmpty(user) Then
+            If useCredentials AndAlso Not String.IsNullOrEmpty(user) Then
 
                 '' Auslesen des User und
                 Dim pw = Helper.DecryptPassword(GetCynoDorMetaData(CynoDorMetaDataKey.ProxyCredentialPassword))
