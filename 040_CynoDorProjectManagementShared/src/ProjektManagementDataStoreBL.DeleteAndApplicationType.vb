@@ -16,7 +16,7 @@ Partial Public Class ProjektManagementDataStoreBL
 #Region "Properties"
 #End Region
 
-    Public Sub SaveGroupFolderMetaChanges(meta As GroupFolderMetaData, metakeyname As String, metavalue As String, categryvalue As String, description As String)
+    Public Sub SaveGroupFolderMetaChanges(meta As GroupFolderMetaData, metakeyname As String, metavalue As String, categoryValue As String, description As String)
 
         ' A null meta or an id with no matching record changes nothing.
         If meta IsNot Nothing Then
@@ -34,7 +34,7 @@ Partial Public Class ProjektManagementDataStoreBL
             If matchGroupFolderMeta.Count > 0 Then
                 matchGroupFolderMeta.First().Key = keyname
                 matchGroupFolderMeta.First().Value = metavalue
-                matchGroupFolderMeta.First().Category = categryvalue
+                matchGroupFolderMeta.First().Category = categoryValue
                 matchGroupFolderMeta.First().Description = description
                 SaveChanges()
             End If

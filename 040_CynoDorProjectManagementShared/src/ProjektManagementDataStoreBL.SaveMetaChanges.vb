@@ -85,14 +85,14 @@ Partial Public Class ProjektManagementDataStoreBL
     ''' <summary>
     ''' Key comes from meta; Value and Category come from the arguments.
     ''' </summary>
-    Public Sub SaveTableMetaChanges(meta As TableMetaData, defaultvalue As String, categryvalue As String)
+    Public Sub SaveTableMetaChanges(meta As TableMetaData, defaultvalue As String, categoryValue As String)
         If Not (meta Is Nothing) Then
             If meta.EntityState <> EntityState.Unchanged Then
                 Dim tabmeta As IQueryable(Of TableMetaData) = Me.DataStore.TableMetaData.Where(Function(m) m.TableMetaDataID = meta.TableMetaDataID).Select(Function(m) m)
                 If tabmeta.Count > 0 Then
                     tabmeta.First.Key = meta.Key
                     tabmeta.First.Value = defaultvalue
-                    tabmeta.First.Category = categryvalue
+                    tabmeta.First.Category = categoryValue
                     Me.SaveChanges()
                 End If
             End If
@@ -103,7 +103,7 @@ Partial Public Class ProjektManagementDataStoreBL
     ''' Same rules as the five-argument group overload: no EntityState check, and a Nothing key name
     ''' keeps meta.Key.
     ''' </summary>
-    Public Sub SaveTableMetaChanges(meta As TableMetaData, metakeyname As String, metavalue As String, categryvalue As String, description As String)
+    Public Sub SaveTableMetaChanges(meta As TableMetaData, metakeyname As String, metavalue As String, categoryValue As String, description As String)
         If Not (meta Is Nothing) Then
             Dim tabmeta As IQueryable(Of TableMetaData) = Me.DataStore.TableMetaData.Where(Function(m) m.TableMetaDataID = meta.TableMetaDataID).Select(Function(m) m)
             Dim keyname As String
@@ -115,7 +115,7 @@ Partial Public Class ProjektManagementDataStoreBL
             If tabmeta.Count > 0 Then
                 tabmeta.First.Key = keyname
                 tabmeta.First.Value = metavalue
-                tabmeta.First.Category = categryvalue
+                tabmeta.First.Category = categoryValue
                 tabmeta.First.Description = description
                 Me.SaveChanges()
             End If
@@ -141,14 +141,14 @@ Partial Public Class ProjektManagementDataStoreBL
     ''' <summary>
     ''' Key comes from meta; Value and Category come from the arguments.
     ''' </summary>
-    Public Sub SaveGroupFolderMetaChanges(meta As GroupFolderMetaData, defaultvalue As String, categryvalue As String)
+    Public Sub SaveGroupFolderMetaChanges(meta As GroupFolderMetaData, defaultvalue As String, categoryValue As String)
         If Not (meta Is Nothing) Then
             If meta.EntityState <> EntityState.Unchanged Then
                 Dim groupFolderMetaDatas As IQueryable(Of GroupFolderMetaData) = Me.DataStore.GroupFolderMetaData.Where(Function(m) m.GroupFolderMetaDataID = meta.GroupFolderMetaDataID).Select(Function(m) m)
                 If groupFolderMetaDatas.Count > 0 Then
                     groupFolderMetaDatas.First.Key = meta.Key
                     groupFolderMetaDatas.First.Value = defaultvalue
-                    groupFolderMetaDatas.First.Category = categryvalue
+                    groupFolderMetaDatas.First.Category = categoryValue
                     Me.SaveChanges()
                 End If
             End If

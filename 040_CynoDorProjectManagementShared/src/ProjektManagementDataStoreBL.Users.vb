@@ -47,7 +47,7 @@ Partial Public Class ProjektManagementDataStoreBL
         End If
     End Sub
 
-    Public Sub SaveUserMetaChanges(meta As UserMetaData, metakeyname As String, defaultvalue As String, categryvalue As String, description As String)
+    Public Sub SaveUserMetaChanges(meta As UserMetaData, metakeyname As String, defaultvalue As String, categoryValue As String, description As String)
         If meta Is Nothing Then Exit Sub
 
         Dim metacheck = (From m In DataStore.UserMetaData
@@ -62,7 +62,7 @@ Partial Public Class ProjektManagementDataStoreBL
         If metacheck.Count > 0 Then
             metacheck.First.Key = key
             metacheck.First.Value = defaultvalue
-            metacheck.First.Category = categryvalue
+            metacheck.First.Category = categoryValue
             metacheck.First.Description = description
             SaveChanges()
         End If
