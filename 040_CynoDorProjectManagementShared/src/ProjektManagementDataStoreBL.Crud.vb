@@ -116,7 +116,7 @@ Partial Public Class ProjektManagementDataStoreBL
     End Sub
 
     Public Sub AddTableToRecycleBin(tbl As Table)
-        RecyleBin.RecycleTable(tbl)
+        RecycleBin.RecycleTable(tbl)
     End Sub
 
 #End Region

@@ -84,7 +84,7 @@ Partial Public Class ProjektManagementDataStoreBL
         ' RecycleTable runs while the table is still in the store. Other entity types are
         ' deleted without a recycle copy.
         If tbl IsNot Nothing Then
-            Me.RecyleBin.RecycleTable(tbl)
+            Me.RecycleBin.RecycleTable(tbl)
         End If
         DataStore.DeleteObject(entity)
     End Sub
@@ -153,7 +153,7 @@ Partial Public Class ProjektManagementDataStoreBL
     End Sub
 
     Public Function GetRestoreTable(tableName As String) As RecycleBinTable
-        Return RecyleBin.GetRecycleTable(tableName)
+        Return RecycleBin.GetRecycleTable(tableName)
     End Function
 
     Public Shared Function GetLastApplicationType(user As User) As ApplicationTypeEnum

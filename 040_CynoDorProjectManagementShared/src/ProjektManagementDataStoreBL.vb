@@ -61,14 +61,14 @@ Partial Public Class ProjektManagementDataStoreBL
 #End Region
 
 #Region "Papierkorb"
-    Private _recyleBin As RecycleBinBL
-    Private ReadOnly Property RecyleBin As RecycleBinBL
+    Private _recycleBin As RecycleBinBL
+    Private ReadOnly Property RecycleBin As RecycleBinBL
         Get
             ' Created on first access and bound to the same DataStore as this instance.
-            If _recyleBin Is Nothing Then
-                _recyleBin = New RecycleBinBL(DataStore)
+            If _recycleBin Is Nothing Then
+                _recycleBin = New RecycleBinBL(DataStore)
             End If
-            Return _recyleBin
+            Return _recycleBin
         End Get
     End Property
 #End Region
