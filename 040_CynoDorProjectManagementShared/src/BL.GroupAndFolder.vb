@@ -5,7 +5,7 @@ Imports System.Data.Entity
 Public Class GroupAndFolderBL
     Inherits BaseBL
 
-    Private _recyleBin As RecycleBinBL
+    Private _recycleBin As RecycleBinBL
 
     Public Sub New(ByVal pm As CynoDor_ProjektManagementDataStore)
         MyBase.New(pm)
@@ -14,21 +14,21 @@ Public Class GroupAndFolderBL
     ''' <summary>
     ''' Created on first use and shares this instance's data store.
     ''' </summary>
-    Private ReadOnly Property RecyleBin As RecycleBinBL
+    Private ReadOnly Property RecycleBin As RecycleBinBL
         Get
-            If _recyleBin Is Nothing Then
-                _recyleBin = New RecycleBinBL(Me.DataStore)
+            If _recycleBin Is Nothing Then
+                _recycleBin = New RecycleBinBL(Me.DataStore)
             End If
-            Return _recyleBin
+            Return _recycleBin
         End Get
     End Property
 
     Public Sub AddTableToRecycleBin(ByVal tbl As Table)
-        Me.RecyleBin.RecycleTable(tbl)
+        Me.RecycleBin.RecycleTable(tbl)
     End Sub
 
     Public Function GetRestoreTable(ByVal tableName As String) As RecycleBinTable
-        Return Me.RecyleBin.GetRecycleTable(tableName)
+        Return Me.RecycleBin.GetRecycleTable(tableName)
     End Function
 
     ''' <summary>
@@ -452,7 +452,7 @@ Public Class GroupAndFolderBL
     Public Sub DeleteObject(ByVal entity As Object)
         Dim tbl = TryCast(entity, Table)
         If tbl IsNot Nothing Then
-            Me.RecyleBin.RecycleTable(tbl)
+            Me.RecycleBin.RecycleTable(tbl)
         End If
 
         Me.DataStore.DeleteObject(entity)
