@@ -570,14 +570,14 @@ Public Class ColumnInfoBL
             Dim fileName = tbl.FilePath.GetFullName(tbl.FileName)
 
             If File.Exists(fileName) Then
-                result = tbl.SetOrderByMappabilty(MITabFileInfo.TableIsMappable(fileName))
+                result = tbl.SetOrderByMappability(MITabFileInfo.TableIsMappable(fileName))
             End If
 
         Else
 
             ' Database tables without DatabasePath are skipped.
             If tbl.DatabasePath.IsNotNull Then
-                result = tbl.SetOrderByMappabilty(DatabaseInfo.TableIsMappable(tbl))
+                result = tbl.SetOrderByMappability(DatabaseInfo.TableIsMappable(tbl))
             End If
 
         End If

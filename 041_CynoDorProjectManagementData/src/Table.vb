@@ -87,7 +87,7 @@ Public Class Table
 
     ''' <summary>
     ''' Order doubles as the mapping flag: above zero is mappable, zero is not. A negative value
-    ''' counts as not mappable and is left alone by SetOrderByMappabilty.
+    ''' counts as not mappable and is left alone by SetOrderByMappability.
     ''' </summary>
     Public Function IsMappable() As Boolean
         Return Me.Order > 0
@@ -97,7 +97,7 @@ Public Class Table
     ''' Returns a one-line message ending in a newline when the state changes, or an empty string
     ''' when it was already as asked. The caller can therefore append the results of several calls.
     ''' </summary>
-    Public Function SetOrderByMappabilty(isMappable As Boolean) As String
+    Public Function SetOrderByMappability(isMappable As Boolean) As String
         Dim info = String.Empty
         If isMappable Then
             ' Only a table at zero gets a new position. A table that is already mappable keeps its
