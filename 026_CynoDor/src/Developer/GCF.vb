@@ -522,7 +522,6 @@ Namespace Developer
             Dim filter As String = String.Format("DialogID={0} And (ParentControlID={1} {2})", dialogId, parentControlId,
                                                                     If(parentControlId = 0, " Or ParentControlID Is Null", ""))
 
-            '#Issue 7725
             Return DirectCast(GetControlInfos(filter & String.Format(" AND (Typ = '{0}' OR Typ = '{1}' OR Typ = '{2}' OR Typ = '{3}' OR Typ = '{4}' OR Typ = '{5}')",
                                                 CTL_DOCUMENTBOX, CTL_DIALOGBOX, CTL_LINKBOX, CTL_TABBOX, CTL_TABBOXPAGE, CTL_GROUPBOX)), GcfControlInfo())
         End Function
