@@ -463,7 +463,7 @@ Public Class MultiEditorGisPickerBL
 				templayerlist.Add(n)
 			End If
 		Next
-		' Elemente aus layerlist herausnehmen wenn in templayerlist (UT Bug 13244)
+		' Elemente aus layerlist herausnehmen wenn in templayerlist
 		For Each s As String In templayerlist
 			Dim indx = layerlist.IndexOf(s)
 			If indx > -1 Then
