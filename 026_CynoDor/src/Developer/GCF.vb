@@ -332,7 +332,7 @@ Namespace Developer
         ''' Gibt Spalte mit Sortierreihenfolge aus Relationen als Schlüsselspalte an Dialoginfo weiter.
         ''' </summary>
         ''' <param name="dlgInfo">GcfDialogInfo</param>
-        ''' <remarks>15.04.10, #7216</remarks>
+        ''' <remarks>15.04.10</remarks>
         Private Sub InitDialogInfo(ByRef dlgInfo As GcfDialogInfo)
             ' A PrimaryKey entry in MetaRelationen for the dialog's table overrides the
             ' Schluesselspalte read from the dialog row. Without such an entry the row's value
@@ -459,7 +459,7 @@ Namespace Developer
         ''' </summary>
         ''' <param name="id">ID des Controls</param>
         ''' <returns>Objekt der Infoklasse</returns>
-        ''' <remarks>31.03.09, #7216</remarks>
+        ''' <remarks>31.03.09</remarks>
         Public Function GetControlInfo(id As Long) As GcfControlInfo
             Dim controlInfo As GcfControlInfo
             Dim control As DataRow
@@ -515,7 +515,7 @@ Namespace Developer
         ''' <param name="dialogId">Dialog-ID</param>
         ''' <param name="parentControlId">Parent-ID</param>
         ''' <returns>Feld mit Objekten der Infoklasse</returns>
-        ''' <remarks>07.08.09, #8079</remarks>
+        ''' <remarks>07.08.09</remarks>
         Public Function GetSelectionAndContainerControlInfos(dialogId As Long, parentControlId As Long) As GcfControlInfo()
             ' A parent ID of 0 also takes controls whose ParentControlID is null, so both count as
             ' top level.
@@ -532,7 +532,7 @@ Namespace Developer
         ''' <param name="dialogId">Dialog-ID</param>
         ''' <param name="parentControlId">Parent-ID</param>
         ''' <returns>Feld mit Objekten der Infoklasse</returns>
-        ''' <remarks>04.04.09, #7216</remarks>
+        ''' <remarks>04.04.09</remarks>
         Public Function GetControlInfos(dialogId As Long, parentControlId As Long) As GcfControlInfo()
             ' As above, parent 0 also includes controls with a null ParentControlID.
             Return DirectCast(Me.GetControlInfos(String.Format("DialogID={0} AND (ParentControlID={1} {2})",
@@ -544,7 +544,7 @@ Namespace Developer
         ''' </summary>
         ''' <param name="filter">Filterausdruck</param>
         ''' <returns>Feld mit Objekten der Infoklasse</returns>
-        ''' <remarks>30.03.09, #7216</remarks>
+        ''' <remarks>30.03.09</remarks>
         Public Function GetControlInfos(filter As String) As IGcfControlInfo() Implements IGcfInfo.GetControlInfos
             Return GetControlInfos(filter, False)
         End Function
@@ -558,7 +558,7 @@ Namespace Developer
         ''' </summary>
         ''' <param name="filter">Filterausdruck</param>
         ''' <returns>Feld mit Objekten der Infoklasse</returns>
-        ''' <remarks>30.03.09, #7216</remarks>
+        ''' <remarks>30.03.09</remarks>
         Public Function GetControlInfos(filter As String, showNegativeIDs As Boolean) As GcfControlInfo()
             Dim controlInfos As GcfControlInfo()
             Dim controls As DataView
@@ -603,7 +603,7 @@ Namespace Developer
         ''' <param name="dialogId">Dialog-ID</param>
         ''' <param name="ctlTyp">Control-Typ</param>
         ''' <returns>Feld mit Objekten der Infoklasse</returns>
-        ''' <remarks>30.03.09, #7216</remarks>
+        ''' <remarks>30.03.09</remarks>
         Public Function GetControlInfosByTyp(dialogId As Long, ctlTyp As String) As GcfControlInfo()
             ' Only controls with a ParentControlID below 1 are returned.
             Return DirectCast(GetControlInfos(String.Format("DialogID = {0} AND ParentControlID < 1 AND Typ = '{1}'", dialogId, ctlTyp)), GcfControlInfo())
@@ -614,7 +614,7 @@ Namespace Developer
         ''' </summary>
         ''' <param name="ctlTyp">Control-Typ</param>
         ''' <returns>Feld mit Objekten der Infoklasse</returns>
-        ''' <remarks>27.08.10, #7792</remarks>
+        ''' <remarks>27.08.10</remarks>
         Public Function GetControlInfosByTyp(ctlTyp As String) As GcfControlInfo()
             Return DirectCast(GetControlInfos(String.Format(" Typ = '{0}'", ctlTyp)), GcfControlInfo())
         End Function
@@ -625,7 +625,7 @@ Namespace Developer
         ''' <param name="dialogId">Dialog-ID</param>
         ''' <param name="ctlTyp">Control-Typ</param>
         ''' <returns>Feld mit Objekten der Infoklasse</returns>
-        ''' <remarks>05.04.11, #8821</remarks>
+        ''' <remarks>05.04.11</remarks>
         Public Function GetAllControlInfosByTyp(dialogId As Long, ctlTyp As String) As GcfControlInfo()
             Return DirectCast(GetControlInfos(String.Format("DialogID = {0} AND Typ = '{1}'", dialogId, ctlTyp)), GcfControlInfo())
         End Function
@@ -635,7 +635,7 @@ Namespace Developer
         ''' </summary>
         ''' <param name="styleName"></param>
         ''' <returns>Objekt der Infoklasse</returns>
-        ''' <remarks>30.03.09, #7216</remarks>
+        ''' <remarks>30.03.09</remarks>
         Public Function GetStyleInfo(styleName As String) As GcfStyleInfo
             Dim style As DataRowView
             Dim styles As DataView
@@ -820,7 +820,7 @@ Namespace Developer
             ' from its Schluesselspalte, and written to the database at once. Dialogs without a
             ' key column are skipped by AddMetaRelationenInfo.
             If relations.Count = 0 Then
-                'Neusortierung der Dialoge auf Basis von Schluesselspalte aus GcfDialoginfo. #7216
+                'Neusortierung der Dialoge auf Basis von Schluesselspalte aus GcfDialoginfo.
                 For Each dlgInfo In If(GetDialogInfos(), New GcfDialogInfo() {})
                     AddMetaRelationenInfo(dlgInfo.Tabelle, GcfMetaRelationenInfo.Keys.PrimaryKey.ToString, dlgInfo.Schluesselspalte)
                 Next
@@ -960,7 +960,7 @@ Namespace Developer
         ''' Speichert aktuelles Gcf-Objekt unter übergebenen Pfad (cft oder gcf)
         ''' </summary>
         ''' <param name="path">Zielpfad</param>
-        ''' <remarks>25.05.09, #7216</remarks>
+        ''' <remarks>25.05.09</remarks>
         Public Sub SaveAS(path As String)
             Dim db As AccDatabase
             Dim up As UpgradeDeveloperMdb
@@ -991,7 +991,7 @@ Namespace Developer
         ''' <summary>
         ''' Entfernt die temporäre Gcf-Datei
         ''' </summary>
-        ''' <remarks>9.3.09, #7243</remarks>
+        ''' <remarks>9.3.09</remarks>
         Public Sub CleanUp()
             ' Only a gcf created by InitNewGcf is deleted; a file opened from disk stays. Delete
             ' errors are ignored.
@@ -1072,7 +1072,7 @@ Namespace Developer
         ''' <summary>
         ''' Erzeugt in der Styletabelle Standardstyles
         ''' </summary>
-        ''' <remarks>06.06.11, #9304</remarks>
+        ''' <remarks>06.06.11</remarks>
         Private Sub AddDefaultStyleTable()
             ' -1 leaves the size or colour column unset. E.g. Ueberschrift gets size 10 and red
             ' 100, while green and blue stay empty.
@@ -1086,7 +1086,7 @@ Namespace Developer
         ''' <summary>
         ''' Erzeugt eine Zeile in der Styletabelle
         ''' </summary>
-        ''' <since>06.06.11, #9304</since>
+        ''' <since>06.06.11</since>
         Private Sub AddDefaultStyleRow(name As String, fontSize As Single, fontBold As Boolean, fontItalic As Boolean, fontUnderline As Boolean, colorRed As Single, colorGreen As Single, colorBlue As Single)
             Dim dt As DataTable = DataSet.Tables("Style")
             Dim dr As DataRow
@@ -1154,7 +1154,7 @@ Namespace Developer
         ''' <param name="subject">Identifiziert die Tabelle</param>
         ''' <param name="filter">Filter</param>
         ''' <returns>DataRow mit Ergebnis. Nothing wenn nichts gefunden</returns>
-        ''' <remarks>30.03.09, #7216</remarks>
+        ''' <remarks>30.03.09</remarks>
         Private Function GetRowByFilter(subject As Subjects, filter As String) As DataRow
             'DataTable wählen
             Dim tableName As String = System.Enum.GetName(subject.GetType(), subject)
@@ -1210,7 +1210,7 @@ Namespace Developer
         ''' <param name="subject">Kennzeichnet die Tabelle.</param>
         ''' <param name="filter">Filter.</param>
         ''' <returns>DataView zur Anzeige und Bearbeitung der Sichten.Nothing, wenn nichts gefunden.</returns>
-        ''' <remarks>28.04.09, #7216</remarks>
+        ''' <remarks>28.04.09</remarks>
         Private Function GetViewByFilter(subject As Subjects, filter As String) As DataView
             Dim view As DataView
             'DataTable wählen
