@@ -698,20 +698,20 @@ Namespace Developer
 
         Friend Function GetDocumentBoxFilePath(tblName As String) As String
 
-            Dim rtc = ""
-            Dim retVal = DataGis.Table(tblName).FilePath
+            Dim docPath = ""
+            Dim filefullname = DataGis.Table(tblName).FilePath
 
             ' The result is empty when the table file does not exist. Otherwise it is a folder
             ' named after the table, next to the table file. For example, ...\Daten\Bau.tab with
             ' "Bau" gives ...\Daten\Bau.
-            If IO.File.Exists(retVal) Then
-                Dim krpFI As New IO.FileInfo(retVal)
-                rtc = IO.Path.Combine(krpFI.Directory.FullName, tblName)
+            If IO.File.Exists(filefullname) Then
+                Dim krpFI As New IO.FileInfo(filefullname)
+                docPath = IO.Path.Combine(krpFI.Directory.FullName, tblName)
             Else
                 ' hier kein Ordner anlegen, nur wenn ein KarteiBL geöffnet wird der Ordner angelegt wird
             End If
 
-            Return rtc
+            Return docPath
 
         End Function
 
