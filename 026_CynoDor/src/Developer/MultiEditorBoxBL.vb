@@ -719,11 +719,11 @@ Namespace Developer
         Public Function GetTablePath(seltable As String) As String
 
             Dim base = SelectionNameManager.GetBaseTableName(seltable)
-            Dim retVal = DataGis.Table(base).FilePath
+            Dim filefullname = DataGis.Table(base).FilePath
             ' Returns an empty string when the table file does not exist.
-            If IO.File.Exists(retVal) Then
+            If IO.File.Exists(filefullname) Then
 
-                Dim krpFI As New IO.FileInfo(retVal)
+                Dim krpFI As New IO.FileInfo(filefullname)
                 Return krpFI.Directory.FullName
             Else
                 Return ""
