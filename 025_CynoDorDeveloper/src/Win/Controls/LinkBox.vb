@@ -54,7 +54,7 @@ Friend Class LinkBox
     End Sub
 
     Private Sub InitializeControl(ByVal lInitButton As Boolean)
-        Dim y As Integer = CInt(16)
+        Dim y As Integer = 16
         Dim lblValues As System.Windows.Forms.Label
 
         Dim devValueStyle = GetDevFontStyle(GcfStyleInfo.DeveloperFontStyleType.Value)
