@@ -64,7 +64,7 @@ Namespace Controls
         Private Sub InitializeControl(lInitButton As Boolean)
             Dim lbl As Label
             Dim lblVal As Label
-            Dim x As Integer = 16
+            Dim y As Integer = 16
 
             Dim attrName As String
             Dim attributes As String()
@@ -109,7 +109,7 @@ Namespace Controls
                         lbl.ForeColor = font.ForeColor
                     End If
 
-                    lbl.Top = x
+                    lbl.Top = y
                     lbl.Text = ctlItem.Text1
 
                     attrName = ctlItem.DbSpalte
@@ -153,12 +153,12 @@ Namespace Controls
 
                     lblVal.Text = attrName
                     lblVal.AutoSize = True
-                    lblVal.Top = x
+                    lblVal.Top = y
                     ' The value column starts at the configured column width. With SpaltenAbstand
                     ' = 10 and Breite1 = 5, Left = 50.
                     lblVal.Left = SpaltenAbstand * (ctlItem.Breite1 + 1) - 10
 
-                    x += lbl.Height + 1
+                    y += lbl.Height + 1
                     GroupBox.Controls.Add(lbl)
                     GroupBox.Controls.Add(lblVal)
                 Else
