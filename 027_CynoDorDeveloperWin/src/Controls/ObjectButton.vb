@@ -17,12 +17,12 @@ Friend Class ObjectButton
             InitializeComponent()
 
             'CustomButton
-            Dim xx As Int32 = BL.GetSpecialButtonPicIndex(ctrlInfo)
+            Dim picIndex As Int32 = BL.GetSpecialButtonPicIndex(ctrlInfo)
             ' A negative index means no picture is set.
-            If xx < 0 Then
+            If picIndex < 0 Then
                 Button.StandardImage = PictureButton.PicIndex.NotSet
             Else
-                Button.StandardImage = CType(xx, PictureButton.PicIndex)
+                Button.StandardImage = CType(picIndex, PictureButton.PicIndex)
             End If
             Button.Appearance.TextHAlign = Infragistics.Win.HAlign.Left
 
