@@ -268,10 +268,10 @@ Partial Friend Class DialogBox
   ''' </summary>
   Friend Sub SetFormatAndAttachment(column As GcfDialogInfo.Column)
     'felder für farben und unterstrichen einstellen
-    Dim tmp As String = column.Format.Replace("a", "\a").Replace("A", "\A").Replace("C", "\C").Replace("n", "\n"). _
+    Dim infragisticsFormat As String = column.Format.Replace("a", "\a").Replace("A", "\A").Replace("C", "\C").Replace("n", "\n"). _
         Replace("9", "\9").Replace("&", "\&").Replace("?", "\?").Replace("#", "\#"). _
         Replace("<", "\<").Replace(">", "\>")
-    Dim inputMask As KarteiBL.ControlInputMask = KarteiBL.GetInputMask(tmp)
+    Dim inputMask As KarteiBL.ControlInputMask = KarteiBL.GetInputMask(infragisticsFormat)
     DialogGrid.InitGridMask(column.Name, inputMask.InputMask)
   End Sub
 #End Region
