@@ -273,7 +273,7 @@ Friend Class TreeBox
         Static _starter As Boolean
         Try
             ' nur den TreeViewButton behandeln
-            If CStr(e.Button.Key) = "TreeView" Then
+            If e.Button.Key = "TreeView" Then
                 ' The table and settings load on the first drop-down only, unless item 18 asks for
                 ' a reload every time.
                 If Not _starter OrElse _alwaysNew Then
