@@ -294,7 +294,7 @@ Partial Friend Class DialogBox
 
   Private Function DatarowFromUltraGridRow(ugrow As UltraGridRow) As DataRow
     ' Assumes the grid row wraps a DataRowView, which holds while DataSource is a DataTable.
-    Return DirectCast(DirectCast(ugrow.ListObject, DataRowView).Row, DataRow)
+    Return DirectCast(ugrow.ListObject, DataRowView).Row
   End Function
 
   Private Property Dt() As DataTable
