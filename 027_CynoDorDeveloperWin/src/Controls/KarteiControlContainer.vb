@@ -224,13 +224,13 @@ Friend Class KarteiControlContainer
             If TypeOf baseCtl Is GroupBox Then
                 Dim gb As GroupBox = CType(baseCtl, GroupBox)
                 For Each childCtl As Control In gb.Gb1.Controls
-                    SetToolTip(CType(childCtl, Control))
+                    SetToolTip(childCtl)
                 Next childCtl
             ElseIf TypeOf baseCtl Is TabBox Then
                 Dim tab As TabBox = CType(baseCtl, TabBox)
                 For Each page As Control In tab.Tbc1.Controls
                     For Each childCtl As Control In page.Controls
-                        SetToolTip(CType(childCtl, Control))
+                        SetToolTip(childCtl)
                     Next childCtl
                 Next page
             Else
