@@ -23,7 +23,7 @@ Namespace Controls
 
             Try
                 'Initialisierungen der Control-Eigenschaften aus Table
-                Dim sRes As Integer = BL.GetSpecialButtonPicIndex(ctlInfo)
+                Dim index As Integer = BL.GetSpecialButtonPicIndex(ctlInfo)
 
                 ' Moving the button to -1 and widening it by 2 pushes it one pixel past each edge,
                 ' so a 100 x 25 button becomes 102 x 27.
@@ -35,8 +35,8 @@ Namespace Controls
                     .Height += 2
 
                     ' A negative index means no icon, and the default text alignment is kept.
-                    If (sRes >= 0) Then
-                        .StandardImage = CType(sRes, CynoDor.Win.Controls.PictureButton.PicIndex)
+                    If (index >= 0) Then
+                        .StandardImage = CType(index, CynoDor.Win.Controls.PictureButton.PicIndex)
 
                         .Appearance.TextHAlign = Infragistics.Win.HAlign.Left
                     End If
