@@ -14,8 +14,8 @@ Namespace PlugIn
 
       Select Case value
         Case Dialog.Kanten.SpecialActionFilmStarter
-          Dim count As Integer = GetCountFilmObjekte(GetStringValueFomCurrentRow("Objektbezeichnung"),
-                                                         GetIntValueFomCurrentRow("Objektart"), GetIntValueFomCurrentRow("Typ"))
+          Dim count As Integer = GetCountFilmObjekte(GetStringValueFromCurrentRow("Objektbezeichnung"),
+                                                         GetIntValueFromCurrentRow("Objektart"), GetIntValueFromCurrentRow("Typ"))
           caption = String.Format(ctlInfo.Text1, count)
       End Select
     End Sub
@@ -29,8 +29,8 @@ Namespace PlugIn
 
       Select Case value
         Case Dialog.Kanten.SpecialActionFilmStarter
-          Dim count As Integer = GetCountFilmObjekte(GetStringValueFomCurrentRow("Objektbezeichnung"),
-                                                         GetIntValueFomCurrentRow("Objektart"), GetIntValueFomCurrentRow("Typ"))
+          Dim count As Integer = GetCountFilmObjekte(GetStringValueFromCurrentRow("Objektbezeichnung"),
+                                                         GetIntValueFromCurrentRow("Objektart"), GetIntValueFromCurrentRow("Typ"))
           enabled = count > 0
         Case Dialog.Kanten.SpecialActionKnotenAblauf, Dialog.Kanten.SpecialActionKnotenZulauf,
            Dialog.Kanten.SpecialActionAnschlussObjektbezeichnung
@@ -185,7 +185,7 @@ Namespace PlugIn
     ''' <summary>
     ''' The row helpers return the type's default (Nothing, 0, False) when there is no row.
     ''' </summary>
-    Private Function GetStringValueFomRow(name As String, row As DataRow) As String
+    Private Function GetStringValueFromRow(name As String, row As DataRow) As String
       Dim result As String = Nothing
 
       If row.IsNotNull Then
@@ -195,7 +195,7 @@ Namespace PlugIn
       Return result
     End Function
 
-    Private Function GetIntValueFomRow(name As String, row As DataRow) As Integer
+    Private Function GetIntValueFromRow(name As String, row As DataRow) As Integer
       Dim result As Integer
 
       If row.IsNotNull Then
@@ -205,7 +205,7 @@ Namespace PlugIn
       Return result
     End Function
 
-    Private Function GetBoolValueFomRow(name As String, row As DataRow) As Boolean
+    Private Function GetBoolValueFromRow(name As String, row As DataRow) As Boolean
       Dim result As Boolean
 
       If row.IsNotNull Then
@@ -215,7 +215,7 @@ Namespace PlugIn
       Return result
     End Function
 
-    Private Function GetDecimalValueFomRow(name As String, row As DataRow) As Decimal
+    Private Function GetDecimalValueFromRow(name As String, row As DataRow) As Decimal
       Dim result As Decimal
 
       If row.IsNotNull Then
@@ -229,12 +229,12 @@ Namespace PlugIn
     ''' Each call fetches the current row again, so one caption or enabled check reads the table
     ''' three times.
     ''' </summary>
-    Private Function GetStringValueFomCurrentRow(name As String) As String
-      Return GetStringValueFomRow(name, GetCurrentRow())
+    Private Function GetStringValueFromCurrentRow(name As String) As String
+      Return GetStringValueFromRow(name, GetCurrentRow())
     End Function
 
-    Private Function GetIntValueFomCurrentRow(name As String) As Integer
-      Return GetIntValueFomRow(name, GetCurrentRow())
+    Private Function GetIntValueFromCurrentRow(name As String) As Integer
+      Return GetIntValueFromRow(name, GetCurrentRow())
     End Function
 
   End Class
