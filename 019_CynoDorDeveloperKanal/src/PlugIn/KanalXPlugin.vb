@@ -106,7 +106,7 @@ Namespace PlugIn
     ''' Anlagentyp. For example, Objektart 2 with Typ 2 is looked up as Typ 4. A result that cannot
     ''' be converted gives -1, so the button stays disabled.
     ''' </summary>
-    Private Function GetCountFilmObjekte(ojektBez As String, objektart As Integer, typ As Integer) As Integer
+    Private Function GetCountFilmObjekte(objektBez As String, objektart As Integer, typ As Integer) As Integer
       Dim tableFilmObjekte As IGisData.ITable = DataGis.Table("FilmObjekte")
       Dim anlagentyp As Integer = GetAnlagentyp(objektart, typ)
 
@@ -115,7 +115,7 @@ Namespace PlugIn
       Dim result As Integer = tableFilmObjekte.ExecuteScalar(
                     String.Format("SELECT Count(*) FROM {0} WHERE {1} = {2} and {3}= {4}",
                                   tableFilmObjekte.NameSql, tableFilmObjekte.Column("Objektbezeichnung").NameSql,
-                                  tableFilmObjekte.HandleQuotes(ojektBez), tableFilmObjekte.Column("Typ").NameSql,
+                                  tableFilmObjekte.HandleQuotes(objektBez), tableFilmObjekte.Column("Typ").NameSql,
                                   anlagentyp), True).ConvertToInt(-1)
 
       Return result
