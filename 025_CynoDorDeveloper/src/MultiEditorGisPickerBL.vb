@@ -86,7 +86,7 @@ Public Class MultiEditorGisPickerBL
   Private _gisTab As String
   Private _gispickerCfg As Gcf
   Private _dataTable As String
-  Private _isInititialized As Boolean
+  Private _isInitialized As Boolean
   Private _HeaderTitle As String
   Private _MultieditorDataTable As DataTable
   Private _HeaderColumns As List(Of Config.GcfDialogInfo.Column)
@@ -97,9 +97,9 @@ Public Class MultiEditorGisPickerBL
     _DataGis = mainGis.GisData
   End Sub
 
-  Public ReadOnly Property IsInititialized As Boolean
+  Public ReadOnly Property IsInitialized As Boolean
     Get
-      Return _isInititialized
+      Return _isInitialized
     End Get
   End Property
 
@@ -109,7 +109,7 @@ Public Class MultiEditorGisPickerBL
     End Get
   End Property
 
-  Public Overloads Sub InititializeBl(rechtswert As Double, hochwert As Double, radius As Double, winId As Integer)
+  Public Overloads Sub InitializeBl(rechtswert As Double, hochwert As Double, radius As Double, winId As Integer)
     Dim gisTable As String = Nothing
     Dim TablenameList As List(Of String) = GetTableList(rechtswert, hochwert, radius, winId)
 
@@ -144,14 +144,14 @@ Public Class MultiEditorGisPickerBL
         SetGispickerGcf(GisPickerType.GisPicker)
       End If
 
-      _isInititialized = True
+      _isInitialized = True
     End If
   End Sub
 
   ''' <summary>
   ''' Requires an existing selection and throws WRN_0006 when there is none.
   ''' </summary>
-  Public Overloads Sub InititializeBl(datatTable As String)
+  Public Overloads Sub InitializeBl(datatTable As String)
     Dim pickerType As GisPickerType = GisPickerType.AutoMenue
     _gisTab = DataGis.Selection.BaseTableName
     If String.IsNullOrEmpty(_gisTab) Then
@@ -160,16 +160,16 @@ Public Class MultiEditorGisPickerBL
     _dataTable = datatTable
     pickerType = CheckSelection(pickerType)
     SetGispickerGcf(pickerType)
-    _isInititialized = True
+    _isInitialized = True
   End Sub
 
-  Public Overloads Sub InititializeBl()
+  Public Overloads Sub InitializeBl()
     Dim pickerType As GisPickerType = GisPickerType.Karte
     _gisTab = DataGis.Selection.BaseTableName
     pickerType = CheckSelection(pickerType)
     SetGispickerGcf(pickerType)
 
-    _isInititialized = True
+    _isInitialized = True
   End Sub
 
   Private Function GetTableList(rechtswert As Double, hochwert As Double, radius As Double, winId As Integer) As List(Of String)

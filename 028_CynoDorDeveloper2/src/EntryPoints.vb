@@ -369,10 +369,10 @@ Public Class EntryPoints
         Dim gis = AppInfoWin.MainGis
         Dim multiEditor = New Developer.MultiEditorGisPickerBL(gis)
         AddHandler multiEditor.ChooseTable, AddressOf DlgGispickerChooseTable
-        ' If InititializeBl leaves the business logic uninitialized, 0 is returned and no
+        ' If InitializeBl leaves the business logic uninitialized, 0 is returned and no
         ' dialog is shown.
-        multiEditor.InititializeBl(rechtswert, hochwert, radius, winId)
-        If Not multiEditor.IsInititialized Then
+        multiEditor.InitializeBl(rechtswert, hochwert, radius, winId)
+        If Not multiEditor.IsInitialized Then
             Return 0
         End If
         Return GetGispickerDlg(multiEditor)
@@ -391,8 +391,8 @@ Public Class EntryPoints
         Dim multiEditor = New Developer.MultiEditorGisPickerBL(gis)
         AddHandler multiEditor.ChooseTable, AddressOf DlgGispickerChooseTable
         gis.GisData.Selection.Set(selectionType, baseTableName)
-        multiEditor.InititializeBl()
-        If Not multiEditor.IsInititialized Then
+        multiEditor.InitializeBl()
+        If Not multiEditor.IsInitialized Then
             Return 0
         End If
         Return GetGispickerDlg(multiEditor)
@@ -413,8 +413,8 @@ Public Class EntryPoints
         Dim multiEditor = New Developer.MultiEditorGisPickerBL(gis)
         AddHandler multiEditor.ChooseTable, AddressOf DlgGispickerChooseTable
         gis.GisData.Selection.Set(selectionType, baseTableName)
-        multiEditor.InititializeBl(tableName)
-        If Not multiEditor.IsInititialized Then
+        multiEditor.InitializeBl(tableName)
+        If Not multiEditor.IsInitialized Then
             Return 0
         End If
         Return GetGispickerDlg(multiEditor)

@@ -104,7 +104,7 @@ Public Class MultiEditorGisPickerBL
 	Private _gisTab As String
 	Private _gispickerCfg As Gcf
 	Private _dataTable As String
-	Private _isInititialized As Boolean
+	Private _isInitialized As Boolean
 	Private _HeaderTitle As String
 	Private _MultieditorDataTable As DataTable
 	Private _HeaderColumns As List(Of GcfDialogInfo.Column)
@@ -113,9 +113,9 @@ Public Class MultiEditorGisPickerBL
 	''' <summary>
 	''' Set only once a table is resolved and its config built.
 	''' </summary>
-	Public ReadOnly Property IsInititialized As Boolean
+	Public ReadOnly Property IsInitialized As Boolean
 		Get
-			Return _isInititialized
+			Return _isInitialized
 		End Get
 	End Property
 
@@ -173,7 +173,7 @@ Public Class MultiEditorGisPickerBL
 #End Region
 
 #Region "Methods"
-	Public Sub InititializeBl(rechtswert As Double, hochwert As Double, radius As Double, winId As Integer)
+	Public Sub InitializeBl(rechtswert As Double, hochwert As Double, radius As Double, winId As Integer)
 		Dim tabstr As String = Nothing
 		Dim tablist As List(Of String) = GetTableList(rechtswert, hochwert, radius)
 		' Both a missing link table and an empty list report WRN_0053.
@@ -194,33 +194,33 @@ Public Class MultiEditorGisPickerBL
 				plist = tablist.ToArray
 			End If
 			' The handler must set chosenTable. If no handler runs, or it leaves Nothing, nothing
-			' is built and IsInititialized stays False.
+			' is built and IsInitialized stays False.
 			RaiseEvent ChooseTable(plist, tabstr)
 		End If
 		If Not tabstr Is Nothing Then
 			_gisTab = tabstr
 			SetGispickerGcf(GisPickerType.GisPicker, rechtswert, hochwert, radius)
-			_isInititialized = True
+			_isInitialized = True
 		End If
 	End Sub
 
-	Public Sub InititializeBl(datatTable As String)
+	Public Sub InitializeBl(datatTable As String)
 		Dim pickerType As GisPickerType = GisPickerType.AutoMenue
 		_gisTab = DataGis.Selection.BaseTableName
 		If String.IsNullOrEmpty(_gisTab) Then Throw New InfoException(WRN_0006)
 		_dataTable = datatTable
 		pickerType = CheckSelection(pickerType)
 		SetGispickerGcf(pickerType)
-		_isInititialized = True
+		_isInitialized = True
 	End Sub
 
-	Public Sub InititializeBl()
+	Public Sub InitializeBl()
 		Dim pickerType As GisPickerType = GisPickerType.Karte
 
 		_gisTab = DataGis.Selection.BaseTableName
 		pickerType = CheckSelection(pickerType)
 		SetGispickerGcf(pickerType)
-		_isInititialized = True
+		_isInitialized = True
 	End Sub
 
 
