@@ -151,13 +151,13 @@ Public Class MultiEditorGisPickerBL
   ''' <summary>
   ''' Requires an existing selection and throws WRN_0006 when there is none.
   ''' </summary>
-  Public Overloads Sub InitializeBl(datatTable As String)
+  Public Overloads Sub InitializeBl(dataTable As String)
     Dim pickerType As GisPickerType = GisPickerType.AutoMenue
     _gisTab = DataGis.Selection.BaseTableName
     If String.IsNullOrEmpty(_gisTab) Then
       Throw New InfoException(Resources.Resources.WRN_0006)
     End If
-    _dataTable = datatTable
+    _dataTable = dataTable
     pickerType = CheckSelection(pickerType)
     SetGispickerGcf(pickerType)
     _isInitialized = True

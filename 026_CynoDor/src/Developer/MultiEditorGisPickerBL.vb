@@ -204,11 +204,11 @@ Public Class MultiEditorGisPickerBL
 		End If
 	End Sub
 
-	Public Sub InitializeBl(datatTable As String)
+	Public Sub InitializeBl(dataTable As String)
 		Dim pickerType As GisPickerType = GisPickerType.AutoMenue
 		_gisTab = DataGis.Selection.BaseTableName
 		If String.IsNullOrEmpty(_gisTab) Then Throw New InfoException(WRN_0006)
-		_dataTable = datatTable
+		_dataTable = dataTable
 		pickerType = CheckSelection(pickerType)
 		SetGispickerGcf(pickerType)
 		_isInitialized = True
