@@ -130,7 +130,6 @@ Public Class EntryPoints
             ShowDeveloperKartei(applicationName, completeCfgName, (userStatus < 3), AppInfoWin.DataGis.Selection.BaseTableType, selectionTable, New List(Of String))
 
         Else
-            'UA-2051
             ShowMultiEditorKarteiPicker(AppInfoWin.DataGis.Selection.BaseTableType, selectionTable)
         End If
     End Sub
