@@ -615,7 +615,7 @@ Public Class EntryPoints
             Return False
         End If
         ApplicationInfo.GetInfo.Debug.Write($"tableid {tableId}", "CommitTable")
-        Dim commited = False
+        Dim committed = False
         Try
             With ApplicationInfo.GetInfo().ProjektManagementDataStoreBL
                 Dim table = .GetTable(tableId.ConvertTo(Of Guid)())
@@ -627,19 +627,19 @@ Public Class EntryPoints
                 Dim group = table.Group
                 ' If the group's AutoCommit equals "Group" (case-insensitive), every open
                 ' table of the group is saved; otherwise only this table is saved. Only
-                ' database tables or groups are refreshed afterwards. commited becomes True
+                ' database tables or groups are refreshed afterwards. committed becomes True
                 ' even when nothing had changed.
                 If group.IsNotNull AndAlso (group.AutoCommit).IsEqual("Group", True) Then
                     ApplicationInfo.GetInfo.Debug.Write($"Savegroup {group.Name}", "CommitTable")
                     SaveGroup(group)
-                    commited = True
+                    committed = True
                     If group.IsDatabase Then
                         RefreshGroup(group)
                     End If
                 Else
                     ApplicationInfo.GetInfo.Debug.Write($"Savetable {table.DisplayName}", "CommitTable")
                     SaveTable(table)
-                    commited = True
+                    committed = True
                     If table.IsDatabase Then
                         RefreshTable(table)
                     End If
@@ -648,7 +648,7 @@ Public Class EntryPoints
         Catch ex As Exception
             ApplicationInfo.GetInfo().Message.Show(ex)
         End Try
-        Return commited
+        Return committed
     End Function
 
     ''' <summary>
