@@ -588,14 +588,14 @@ Public Class EntryPoints
 
         Try
             DebugLog("BEGIN", "KanalStrangverfolgung")
-            Dim vs As New Developer.Kanal.Strangverfolgung(AppInfoWin.MainGis.GisData)
+            Dim strangverfolgung As New Developer.Kanal.Strangverfolgung(AppInfoWin.MainGis.GisData)
             Try
                 ' The result is 1 on success, and -1 after an exception has been shown.
-                vs.Verfolgung(knoten, inFliessrichtung)
+                strangverfolgung.Verfolgung(knoten, inFliessrichtung)
                 Return 1
             Finally
-                If vs IsNot Nothing Then
-                    vs = Nothing
+                If strangverfolgung IsNot Nothing Then
+                    strangverfolgung = Nothing
                 End If
             End Try
         Catch ex As Exception
