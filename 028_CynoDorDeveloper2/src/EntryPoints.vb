@@ -511,7 +511,7 @@ Public Class EntryPoints
         InitDevApp(applicationName, configurationFile)
 
         ' Init is called with 1 here, whereas the dialog paths pass 0.
-        Dim anymore = bl.Init(Gcf, AppInfoWin.MainGis, 1)
+        bl.Init(Gcf, AppInfoWin.MainGis, 1)
         bl.ExecutePlugInFunction(functionName)
 
     End Sub
