@@ -1401,8 +1401,8 @@ Namespace Global.CynoDor.Developer
             Dim pfad As String = _dataGis.Table(tableAlias).FilePath
             Dim metaData As New MetaData(pfad)
             metaData.SetValue(ConstMetaKey, "")
-            Dim sucess As Boolean = metaData.Update()
-            If sucess = False Then
+            Dim success As Boolean = metaData.Update()
+            If success = False Then
                 msg = WRN_0096
                 msg = String.Format(msg, ConstMetaKey, pfad, System.Environment.NewLine)
                 Return False
@@ -1439,8 +1439,8 @@ Namespace Global.CynoDor.Developer
             Dim pfad As String = _dataGis.Table(tableAlias).FilePath
             Dim metaData As New MetaData(pfad)
             metaData.SetValue(ConstMetaKey, syncId)
-            Dim sucess As Boolean = metaData.Update()
-            If sucess = False Then Return False
+            Dim success As Boolean = metaData.Update()
+            If success = False Then Return False
             Return True
         End Function
 
