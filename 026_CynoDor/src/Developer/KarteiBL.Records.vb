@@ -593,11 +593,11 @@ Partial Public Class KarteiBL : Implements IKarteiBl
     Private Sub AddSelectionsToDataSet()
 
         ApplicationInfoDev.GetInfo.Debug.Write("BEGIN", "KarteiBL AddSelectionsToDataSet")
-        Dim mianSelName As String = GetSelectionNameMain()
+        Dim mainSelName As String = GetSelectionNameMain()
         Dim grafikSelName As String = GetSelectionNameGrafik()
         For Each selectionName As String In SelectionNameManager.GetTempTableNames()
             ' The main and graphic selections are not added to the data set.
-            If selectionName = mianSelName OrElse selectionName = grafikSelName Then Continue For
+            If selectionName = mainSelName OrElse selectionName = grafikSelName Then Continue For
             Dim dataTable As DataTable = DataGis.Table(selectionName).GetDataTable()
             If dataTable.IsNotNull Then AddDataTable(dataTable)
         Next
