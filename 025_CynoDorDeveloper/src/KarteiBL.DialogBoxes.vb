@@ -553,13 +553,13 @@ Partial Public Class KarteiBL
         ' -> wir suchen nach dem Innendialogcontrol, dessen Itm_15 mit der gesuchten dialogBoxId übereinstimmt
         Dim condition As String = String.Format("DialogID = {0} AND TYP = '{1}' AND Funktion LIKE '*{2}={3}*'",
                                                 DlgInfo.ID, "InnerDialog", IGcfControlInfo.ItemNameEnum.Itm_15, dialogBoxId)
-        Dim innerCitrlInfos As List(Of IGcfControlInfo) = Gcf.GetControlInfos(condition)
+        Dim innerCtrlInfos As List(Of IGcfControlInfo) = Gcf.GetControlInfos(condition)
         ' Enummentieren, um das passende zu finden
-        If innerCitrlInfos.IsNull Then
+        If innerCtrlInfos.IsNull Then
             Return 0
         End If
 
-        For Each ctlInfo As IGcfControlInfo In innerCitrlInfos
+        For Each ctlInfo As IGcfControlInfo In innerCtrlInfos
             If ctlInfo.GetFunktionItemValue(IGcfControlInfo.ItemNameEnum.Itm_15).ConvertTo(0) = dialogBoxId Then
                 Return ctlInfo.Id
             End If
