@@ -288,7 +288,7 @@ Public Class Gcf
         ' Uses the named table when it is open, otherwise the current selection.
         Dim dt As DataTable = If(subSelectionName IsNot Nothing AndAlso gisData.Table(subSelectionName).Open, gisData.Table(subSelectionName).GetDataTable, gisData.Selection.Data)
         Dim idList As New List(Of Long)
-        Dim feturecount As Integer = dt.Rows.Count
+        Dim featureCount As Integer = dt.Rows.Count
         Dim conditionList As New List(Of String)
         For Each conditionRecord As DataRowView In sourceView
             Dim condition As String = conditionRecord.GetTrimmedRecValueS("Condition")
@@ -297,7 +297,7 @@ Public Class Gcf
             ' A condition qualifies only if it keeps every row of dt, that is, all selected
             ' features satisfy it. With 5 rows, a filter keeping 5 adds its ID and one keeping 3
             ' does not. dt's DefaultView is left filtered by the last condition.
-            If dt.DefaultView.Count = feturecount Then
+            If dt.DefaultView.Count = featureCount Then
                 Dim conditionId As Long = conditionRecord.Get("ID", CLng(-1))
                 If conditionId <> -1 Then
                     idList.Add(conditionId)
