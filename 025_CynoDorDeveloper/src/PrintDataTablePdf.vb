@@ -274,9 +274,9 @@ Public Class KarteiPrintPageEvents
         ' define the table
         Dim datumTable = New PdfPTable(2) With {.TotalWidth = document.PageSize.GetRight(50) - doc.GetLeft(50)}
         ' Border 1 is the top border in iTextSharp, so only a line above the footer is drawn.
-        Dim cellDateum As PdfPCell = New PdfPCell(cell01) With {.Border = 1}
+        Dim cellDatum As PdfPCell = New PdfPCell(cell01) With {.Border = 1}
         Dim cellPage As PdfPCell = New PdfPCell(cell02) With {.Border = 1, .HorizontalAlignment = Element.ALIGN_RIGHT}
-        datumTable.AddCell(cellDateum)
+        datumTable.AddCell(cellDatum)
         datumTable.AddCell(cellPage)
 
         ' Placed 50 points from the left and 20 points above the bottom edge; the width is the
