@@ -258,8 +258,7 @@ Namespace Developer
             cell.Border = 0
             cell.Colspan = 4
             cell.BackgroundColor = Color.LIGHT_GRAY
-            Dim blubb As New PdfPCell(cell)
-            Return blubb
+            Return New PdfPCell(cell)
         End Function
 
 
