@@ -403,17 +403,17 @@ Friend Class KarteiButtons
      End Sub
 
      Private Sub BtnApplyClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnApply.Click
-          Dim hea As New IKarteiBl.SaveDataEventArgs()
+          Dim saveDataArgs As New IKarteiBl.SaveDataEventArgs()
           Try
                Me.ParentForm.Cursor = Cursors.WaitCursor
 
-               hea.SenderFunction = IKarteiBl.SenderFunctionEnum.ApplyClick
+               saveDataArgs.SenderFunction = IKarteiBl.SenderFunctionEnum.ApplyClick
 
-               _karteiBL.ApplyData(hea)
+               _karteiBL.ApplyData(saveDataArgs)
                ' ObjectHasChanged is reset regardless of Cancel. Only AddNewDialogBoxData depends
                ' on it.
                _karteiBL.ObjectHasChanged = False
-               If hea.Cancel = False Then
+               If saveDataArgs.Cancel = False Then
                     _karteiBL.AddNewDialogBoxData = False
                End If
 
