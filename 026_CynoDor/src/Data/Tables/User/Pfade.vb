@@ -328,7 +328,6 @@ Namespace Global.CynoDor.Data.Tables.User
         ''' <returns>True, wenn relativer Pfad ermittelt werden kann, andersenfalls False</returns>
         Public Function GetRelativPfad(ByVal fixPfad As String, ByVal pfad As String, ByRef relativPfad As String) As Boolean
             'Checks whether "fixPfad" is a part of "pfad".
-            Dim zwerg As String = ""
             relativPfad = ""
 
             ' Both paths are trimmed first, so surrounding blanks in the table or the input do not
@@ -340,8 +339,7 @@ Namespace Global.CynoDor.Data.Tables.User
             ' the trimmed parent path. Example: "\\srv\winbank" and "\\SRV\winbank\proj\a.dat"
             ' give "\proj\a.dat".
             If InStr(UCase(pfad), UCase(fixPfad)) Then
-                zwerg = Mid(pfad, Len(fixPfad) + 1, Len(pfad))
-                relativPfad = zwerg
+                relativPfad = Mid(pfad, Len(fixPfad) + 1, Len(pfad))
                 Return True
             Else
                 Return False
