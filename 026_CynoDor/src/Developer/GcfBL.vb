@@ -191,7 +191,7 @@ Public Class GcfBL
                 ReDim Preserve controlTyp(rowCounter)
                 ReDim Preserve rowHeight(rowCounter)
 
-                Dim rowsRequiered = 1
+                Dim rowsRequired = 1
 
                 'Das Memofeld automatisch vergrößern
                 If automaticRowHeight Then
@@ -201,22 +201,22 @@ Public Class GcfBL
                         If addMemoColumn Then
                             ' E.g. width 200 with 33.6 gives (4 + (5.95 + 1) × 8) / 12 ≈ 4.97,
                             ' stored as 5 rows.
-                            rowsRequiered = (4 + (colWidth / maxDataRowLines + 1) * 8) / 12
-                            If rowsRequiered < 1 Then rowsRequiered = 1
+                            rowsRequired = (4 + (colWidth / maxDataRowLines + 1) * 8) / 12
+                            If rowsRequired < 1 Then rowsRequired = 1
                         Else
                             If colWidth = 0 Then
-                                rowsRequiered = 1
+                                rowsRequired = 1
                             Else
                                 ' Sample text of full column length is wrapped at (Breite − 1) ×
                                 ' 10 pixels, scaled from 96 dpi. Its height is divided by the row
                                 ' spacing: 60 pixels with spacing 21 gives 3 rows.
-                                Dim fontRrowCalculate As Font = ApplicationInfoDev.GetInfo.GetDefaultFont
+                                Dim fontRowCalculate As Font = ApplicationInfoDev.GetInfo.GetDefaultFont
                                 Dim bmp As Bitmap = New Bitmap(1, 1, PixelFormat.Format32bppArgb)
                                 Dim dpiX As Single
                                 Dim g As Graphics = Graphics.FromImage(bmp)
                                 dpiX = g.DpiX
                                 Dim colWidthText As String = dataGis.Table(tableName).Column(columnName).GetDataWithLength(colWidth)
-                                rowsRequiered = CInt(Math.Ceiling(CInt(g.MeasureString(colWidthText, fontRrowCalculate, CInt((heightRow - 1) * 10 * (dpiX / 96))).Height) / (zeilenabstand * (dpiX / 96))))
+                                rowsRequired = CInt(Math.Ceiling(CInt(g.MeasureString(colWidthText, fontRowCalculate, CInt((heightRow - 1) * 10 * (dpiX / 96))).Height) / (zeilenabstand * (dpiX / 96))))
                                 g.Dispose()
                                 bmp.Dispose()
                             End If
@@ -224,11 +224,11 @@ Public Class GcfBL
                     End If
                 End If
                 ' Heights are stored as Byte, hence the cap.
-                If rowsRequiered > 255 Then rowsRequiered = 255
+                If rowsRequired > 255 Then rowsRequired = 255
 
-                Dim rowsRequieredByte = CByte(rowsRequiered)
-                rowHeight(rowCounter) = rowsRequieredByte
-                maxHeight += rowsRequieredByte
+                Dim rowsRequiredByte = CByte(rowsRequired)
+                rowHeight(rowCounter) = rowsRequiredByte
+                maxHeight += rowsRequiredByte
                 If addMemoColumn Then
                     controlTyp(rowCounter) = "MultiTextBox"
                 Else
