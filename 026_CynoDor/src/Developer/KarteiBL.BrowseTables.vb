@@ -462,10 +462,10 @@ Partial Public Class KarteiBL
 
     Private Sub RemoveNonPrintableColumnsFromDataTable(mainDt As DataTable)
         ' Names are compared in lower case, so HiddenColumns has to hold lower-case names.
-        Dim nonPrintebleCols = mainDt.Columns.Cast(Of Object).Where(
+        Dim nonPrintableCols = mainDt.Columns.Cast(Of Object).Where(
             Function(col As DataColumn) Gis.BaseDataGis.HiddenColumns.Contains(col.ColumnName.ToLower())).ToList()
 
-        For Each col As DataColumn In nonPrintebleCols
+        For Each col As DataColumn In nonPrintableCols
             mainDt.Columns.Remove(col)
         Next
     End Sub
