@@ -196,7 +196,7 @@ Partial Class EditBox
         IsReadOnly = Not ((Not IsBaseReadonly) AndAlso _
                CtlInfo.GetFunktionItemValue(IGcfControlInfo.ItemNameEnum.InputLook) = "") _
                OrElse CtlInfo.GetFunktionItemValue(IGcfControlInfo.ItemNameEnum.OutputLook) <> ""
-        Dim decPlcas As Integer
+        Dim decPlaces As Integer
         Dim maskInput As String
         Dim bgColor As Color = GetBgColor(IsReadOnly)
         TabStop = Not IsReadOnly
@@ -208,7 +208,7 @@ Partial Class EditBox
                 NegativeStyle = Color.FromName(negSt)
             End If
         End If
-        Dim formtSplit() As String
+        Dim formatSplit() As String
         If CtlInfo.DbSpalte <> "" Then
             ' A bound database column decides the type. Format is used only when DbSpalte is
             ' empty. Example: Format "{double:-7.2}" splits at "." to "2}", which parses to 2 and
@@ -216,11 +216,11 @@ Partial Class EditBox
             ' Dez_Zahl.
             _colDataType = KarteiBL.DataGIS.Table(KarteiBL.DlgInfo.Tabelle).Column(CtlInfo.DbSpalte).DataTyp
         ElseIf CtlInfo.Format <> "" Then
-            formtSplit = CtlInfo.Format.Split("."c)
-            If formtSplit.Length > 1 AndAlso Not Integer.TryParse(formtSplit(1).Replace("}", ""), decPlcas) Then
+            formatSplit = CtlInfo.Format.Split("."c)
+            If formatSplit.Length > 1 AndAlso Not Integer.TryParse(formatSplit(1).Replace("}", ""), decPlaces) Then
                 _colDataType = IColumn.ColDataType.Dez_Zahl
             Else
-                If decPlcas = 0 Then
+                If decPlaces = 0 Then
                     _colDataType = IColumn.ColDataType.Ganze_Zahl
                 Else
                     _colDataType = IColumn.ColDataType.Dez_Zahl
@@ -252,12 +252,12 @@ Partial Class EditBox
                         ' Without a configured mask, it is built from the column definition. The
                         ' separator and the decimals are subtracted from the total width. Example:
                         ' width 10 and 2 decimals give 10 - 3 = 7 and the mask "{double:-7.2}".
-                        decPlcas = KarteiBL.DataGIS.Table(KarteiBL.DlgInfo.Tabelle).Column(CtlInfo.DbSpalte).DecPlaces
+                        decPlaces = KarteiBL.DataGIS.Table(KarteiBL.DlgInfo.Tabelle).Column(CtlInfo.DbSpalte).DecPlaces
                         Dim colWidth As Integer = KarteiBL.DataGIS.Table(KarteiBL.DlgInfo.Tabelle).Column(CtlInfo.DbSpalte).Width
-                        If decPlcas > 0 Then
-                            colWidth -= 1 + decPlcas
+                        If decPlaces > 0 Then
+                            colWidth -= 1 + decPlaces
                         End If
-                        maskInput = "{double:-" + colWidth.ToString() + "." + decPlcas.ToString() + "}"
+                        maskInput = "{double:-" + colWidth.ToString() + "." + decPlaces.ToString() + "}"
                     End If
                     Try
                         _maskEditor.InputMask = maskInput
