@@ -49,14 +49,14 @@ Namespace Controls
             For Each selectionTableName As String In MeBoxBL.SelectionList
                 Dim tab As UltraTab = tabCtl.Tabs.Add(selectionTableName)
 
-                Dim selctionTemptableName As String = MeBoxBL.GetSelectionTempTableName(selectionTableName)
+                Dim selectionTemptableName As String = MeBoxBL.GetSelectionTempTableName(selectionTableName)
                 ' Adding is turned off only when all three hold: the link is a kfe connection, the
                 ' table is open, and it is not read-only.
                 Dim allowAdd As Boolean = True
                 Dim linkRow As DataRow = MeBoxBL.GetLinkRowByBaseTable(selectionTableName)
                 If linkRow IsNot Nothing Then
-                    Dim linkVerbinung As String = linkRow("Verbindung").ToString.Trim
-                    If linkVerbinung.IsEqual(ILink.LinkVerbindung.kfe.ToString, True) Then
+                    Dim linkVerbindung As String = linkRow("Verbindung").ToString.Trim
+                    If linkVerbindung.IsEqual(ILink.LinkVerbindung.kfe.ToString, True) Then
                         If MeBoxBL.TableIsOpen(selectionTableName) Then
                             If Not MeBoxBL.TableIsReadonly(selectionTableName) Then
                                 allowAdd = False
@@ -65,7 +65,7 @@ Namespace Controls
                     End If
                 End If
                 ' The grid kind is looked up by the temp table name, not by the selection name.
-                Select Case MeBoxBL.GetKarteityp(selctionTemptableName)
+                Select Case MeBoxBL.GetKarteityp(selectionTemptableName)
                     Case MultiEditorBoxBL.KarteiTyp.DocumentGrid
                         Dim grd As New BaseDocumentGrid With {.HiddenColName = KarteiBL.DataGIS.KeyColName, .Dock = DockStyle.Fill}
                         grd.InitCtlLayout(allowAdd, True, False, True)
@@ -296,13 +296,13 @@ Namespace Controls
         Private Sub InitData(tab As UltraTab)
             If tab Is Nothing Then Exit Sub
 
-            Dim selctionTemptableName As String = MeBoxBL.GetTempTableName(tab.Key)
+            Dim selectionTemptableName As String = MeBoxBL.GetTempTableName(tab.Key)
             ' Without a temp table the tab is left as it is.
-            If selctionTemptableName Is Nothing Then
+            If selectionTemptableName Is Nothing Then
                 Exit Sub
             End If
             Dim dt As DataTable
-            Select Case MeBoxBL.GetKarteityp(selctionTemptableName)
+            Select Case MeBoxBL.GetKarteityp(selectionTemptableName)
                 Case MultiEditorBoxBL.KarteiTyp.DocumentGrid
                     Dim grd As BaseDocumentGrid = CType(tab.TabPage.Controls("grd" & tab.Key), BaseDocumentGrid)
                     dt = MeBoxBL.GetDataTableDocuByBaseName(tab.Key)
@@ -316,12 +316,12 @@ Namespace Controls
 
         Private Sub InitData(tab As UltraTab, dt As DataTable)
             ' Here the grid kind comes from the table's own name.
-            Dim selctionName As String = dt.TableName
+            Dim selectionName As String = dt.TableName
             ' Captions are set before binding, so the grid picks up the aliases.
             MeBoxBL.SetColumnCaptionsWithAlias(dt, tab.Key)
-            Select Case MeBoxBL.GetKarteityp(selctionName)
+            Select Case MeBoxBL.GetKarteityp(selectionName)
                 Case MultiEditorBoxBL.KarteiTyp.DocumentGrid
-                    Dim cols As List(Of GcfDialogInfo.Column) = MeBoxBL.GetDocumentBoxColumns(selctionName)
+                    Dim cols As List(Of GcfDialogInfo.Column) = MeBoxBL.GetDocumentBoxColumns(selectionName)
 
                     Dim grd As BaseDocumentGrid = CType(tab.TabPage.Controls("grd" & tab.Key), BaseDocumentGrid)
                     Dim baseTableName As String = KarteiBL.GetBaseTableNameFromSelectionName(dt.TableName)
