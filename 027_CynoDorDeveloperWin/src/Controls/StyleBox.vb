@@ -327,13 +327,13 @@ Namespace Controls
 					' Parent-Node suchen oder neu instanzieren
 					' #################################################################
 					Dim groupText As String = dr(ColnameGroup).ToString
-					Dim parntKey As String = GetParentKey(dr)
+					Dim parentKey As String = GetParentKey(dr)
 					' The parent key is the group text, so rows of one group join the same node
 					' regardless of row order. The first row of a group creates the node and
 					' becomes its Tag.
-					Dim parentNode As Infragistics.Win.UltraWinTree.UltraTreeNode = .GetNodeByKey(parntKey)
+					Dim parentNode As Infragistics.Win.UltraWinTree.UltraTreeNode = .GetNodeByKey(parentKey)
 					If parentNode.IsNull Then
-						parentNode = .Nodes.Add(parntKey, groupText)
+						parentNode = .Nodes.Add(parentKey, groupText)
 						parentNode.Tag = dr
 					End If
 
