@@ -94,10 +94,10 @@ Partial Class DropList
 
   Private Function GetListViewItem(ByVal value As String) As Infragistics.Win.ValueListItem
 
-    Dim itemeEnum As Infragistics.Win.ValueListItemEnumerator = ComboBox.Items.GetEnumerator()
+    Dim itemEnum As Infragistics.Win.ValueListItemEnumerator = ComboBox.Items.GetEnumerator()
 
-    Do While itemeEnum.MoveNext()
-      Dim item As Infragistics.Win.ValueListItem = itemeEnum.Current
+    Do While itemEnum.MoveNext()
+      Dim item As Infragistics.Win.ValueListItem = itemEnum.Current
       ' This compares as strings, so values of any type match their text form. The first match
       ' wins, and no match returns Nothing, which clears the selection in SetValue.
       If item.DataValue.ToString() = value Then
