@@ -447,13 +447,13 @@ namespace CynoDor.Gis.MapInfo64.Ribbon
 				ribbon.Tabs.Add(tab);
 			}
 
-			foreach (var delegThang in MapInfoApplication.Ribbon.ContextualTabGroups)
+			foreach (var contextualTabGroup in MapInfoApplication.Ribbon.ContextualTabGroups)
 			{
 				// Contextual tabs are numbered from zero inside each contextual group, so their
 				// indexes can repeat across groups and those of the regular tabs.
-				for (var ti = 0; ti < delegThang.Tabs.Count; ti++)
+				for (var ti = 0; ti < contextualTabGroup.Tabs.Count; ti++)
 				{
-					var miTab = delegThang.Tabs[ti];
+					var miTab = contextualTabGroup.Tabs[ti];
 					var tab = new Serializer.Tab()
 					{
 						Index = ti,
