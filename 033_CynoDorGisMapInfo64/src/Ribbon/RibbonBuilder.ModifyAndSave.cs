@@ -654,10 +654,10 @@ namespace CynoDor.Gis.MapInfo64.Ribbon
 
 			#endregion
 
-			if (miControl is IRibbonButtonControl toogleButtonControl)
+			if (miControl is IRibbonButtonControl toggleButtonControl)
 			{
-				control.IsToggle = toogleButtonControl.IsToggle;
-				control.IsSelected = toogleButtonControl.IsSelected;
+				control.IsToggle = toggleButtonControl.IsToggle;
+				control.IsSelected = toggleButtonControl.IsSelected;
 			}
 
 			if (miControl is ICommandControl commandControl)
