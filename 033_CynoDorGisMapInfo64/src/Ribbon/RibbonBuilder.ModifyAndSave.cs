@@ -703,10 +703,10 @@ namespace CynoDor.Gis.MapInfo64.Ribbon
 				control.Controls = GetControls(controllGroup.Controls, miControl.Name, tabName);
 			}
 
-			if (miControl is IRibbonGalleryControl gallayControll)
+			if (miControl is IRibbonGalleryControl galleryControl)
 			{
-				control.Inline = gallayControll.Inline;
-				control.Controls = GetControls(gallayControll, miControl.Name, tabName);
+				control.Inline = galleryControl.Inline;
+				control.Controls = GetControls(galleryControl, miControl.Name, tabName);
 			}
 
 			if (miControl is IRibbonGalleryItem)
