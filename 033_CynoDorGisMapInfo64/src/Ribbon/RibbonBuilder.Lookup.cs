@@ -50,7 +50,7 @@ namespace CynoDor.Gis.MapInfo64.Ribbon
         /// <summary>
         /// Any native type without a matching case, including future SDK values, maps to Unknown.
         /// </summary>
-        private Control.TypeEnum GetControType(ControlType controlType)
+        private Control.TypeEnum GetControlType(ControlType controlType)
         {
             switch (controlType)
             {

@@ -605,7 +605,7 @@ namespace CynoDor.Gis.MapInfo64.Ribbon
 				SmallIconName = ResourceReader.GetSmallIconName(miControl.Name, parentName, tabName, miControl.ControlType),
 				LargeIconName = ResourceReader.GetLargeIconName(miControl.Name, parentName, tabName, miControl.ControlType),
 				Application = AppNameMapInfo,
-				Type = GetControType(miControl.ControlType),
+				Type = GetControlType(miControl.ControlType),
 
 				RequiresEditable = Serializer.Control.BoolEnum.None,
 				RequiresMappable = Serializer.Control.BoolEnum.None,
