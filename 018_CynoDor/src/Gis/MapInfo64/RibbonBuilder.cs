@@ -2035,7 +2035,7 @@ namespace CynoDor.Gis.MapInfo64
                 SmallIconName = ResourceReader.GetSmallIconName(miControl.Name, parentName, tabName, miControl.ControlType),
                 LargeIconName = ResourceReader.GetLargeIconName(miControl.Name, parentName, tabName, miControl.ControlType),
                 Application = AppMapInfo,
-                Type = GetControType(miControl.ControlType),
+                Type = GetControlType(miControl.ControlType),
                 RequiresEditable = Control.BoolEnum.None,
                 RequiresMappable = Control.BoolEnum.None,
                 RequiresReadOnly = Control.BoolEnum.None,
@@ -2182,7 +2182,7 @@ namespace CynoDor.Gis.MapInfo64
         /// <summary>
         /// Product types without a case become Unknown; only the mini toolbar export drops them.
         /// </summary>
-        private Control.TypeEnum GetControType(ControlType controlType)
+        private Control.TypeEnum GetControlType(ControlType controlType)
         {
             switch (controlType)
             {

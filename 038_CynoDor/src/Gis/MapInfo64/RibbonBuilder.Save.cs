@@ -225,7 +225,7 @@ namespace CynoDor.Gis.MapInfo64
                 SmallIconName = ResourceReader.GetSmallIconName(miControl.Name, parentName, tabName, miControl.ControlType),
                 LargeIconName = ResourceReader.GetLargeIconName(miControl.Name, parentName, tabName, miControl.ControlType),
                 Application = RibbonBuilder.AppMapInfo,
-                Type = GetControType(miControl.ControlType),
+                Type = GetControlType(miControl.ControlType),
                 RequiresEditable = CynoDor.Gis.MapInfo64.Serializer.Control.BoolEnum.None,
                 RequiresMappable = CynoDor.Gis.MapInfo64.Serializer.Control.BoolEnum.None,
                 RequiresReadOnly = CynoDor.Gis.MapInfo64.Serializer.Control.BoolEnum.None,
@@ -371,7 +371,7 @@ namespace CynoDor.Gis.MapInfo64
         /// Maps MapInfo control types to serializer types. Any type not listed becomes Unknown,
         /// which the mini toolbar export skips.
         /// </summary>
-        private CynoDor.Gis.MapInfo64.Serializer.Control.TypeEnum GetControType(MapInfo.Types.ControlType controlType)
+        private CynoDor.Gis.MapInfo64.Serializer.Control.TypeEnum GetControlType(MapInfo.Types.ControlType controlType)
         {
             switch (controlType)
             {

@@ -684,7 +684,7 @@ namespace CynoDor.Gis.MapInfo64.Ribbon
                 SmallIconName = this.ResourceReader.GetSmallIconName(miControl.Name, parentName, tabName, miControl.ControlType),
                 LargeIconName = this.ResourceReader.GetLargeIconName(miControl.Name, parentName, tabName, miControl.ControlType),
                 Application = AppNameMapInfo,
-                Type = GetControType(miControl.ControlType),
+                Type = GetControlType(miControl.ControlType),
                 RequiresEditable = Serializer.Control.BoolEnum.None,
                 RequiresMappable = Serializer.Control.BoolEnum.None,
                 RequiresReadOnly = Serializer.Control.BoolEnum.None,
