@@ -7,7 +7,7 @@ namespace CynoDor.Gis.MapInfo64.Command
 {
     /// <summary>
     /// Like SimpleCommand, but Execute also receives the CmdControlInfo, and a null parameter falls
-    /// back to CommandParamter.
+    /// back to CommandParameter.
     /// </summary>
     internal class DelegateCommand : ICommand
     {
@@ -45,10 +45,10 @@ namespace CynoDor.Gis.MapInfo64.Command
             _controlInfo = controlInfo;
             _execute = execute;
             _canExecute = canExecute;
-            CommandParamter = commandParameter;
+            CommandParameter = commandParameter;
         }
 
-        public string CommandParamter { get; set; }
+        public string CommandParameter { get; set; }
 
         public bool CanExecute(object parameter)
         {
@@ -56,9 +56,9 @@ namespace CynoDor.Gis.MapInfo64.Command
             if (_canExecute == null)
                 return true;
 
-            // The fallback CommandParamter may itself be null, so the predicate must accept null.
+            // The fallback CommandParameter may itself be null, so the predicate must accept null.
             if (parameter == null)
-                parameter = CommandParamter;
+                parameter = CommandParameter;
 
             return _canExecute(parameter);
         }
@@ -66,7 +66,7 @@ namespace CynoDor.Gis.MapInfo64.Command
         public void Execute(object parameter)
         {
             if (parameter == null)
-                parameter = CommandParamter;
+                parameter = CommandParameter;
 
             _execute(_controlInfo, parameter);
         }
