@@ -61,10 +61,10 @@ namespace CynoDor.Gis.MapInfo64
             _controlInfo = controlInfo;
             _execute = execute;
             _canExecute = canExecute;
-            CommandParamter = commandParameter;
+            CommandParameter = commandParameter;
         }
 
-        public string CommandParamter { get; set; }
+        public string CommandParameter { get; set; }
 
         public bool CanExecute(object parameter)
         {
@@ -75,7 +75,7 @@ namespace CynoDor.Gis.MapInfo64
             // A null parameter falls back to the string given at construction. The predicate and
             // the action therefore see the same value when the binding sets no CommandParameter.
             if (parameter == null)
-                parameter = CommandParamter;
+                parameter = CommandParameter;
 
             return _canExecute(parameter);
         }
@@ -83,7 +83,7 @@ namespace CynoDor.Gis.MapInfo64
         public void Execute(object parameter)
         {
             if (parameter == null)
-                parameter = CommandParamter;
+                parameter = CommandParameter;
 
             // The control info is passed first so the handler can tell controls apart by name,
             // toggle flag and type.

@@ -31,21 +31,21 @@ namespace CynoDor.Gis.MapInfo64
             _controlInfo = controlInfo;
             _execute = execute;
             _canExecute = canExecute;
-            CommandParamter = commandParameter;
+            CommandParameter = commandParameter;
         }
 
-        public string CommandParamter { get; set; }
+        public string CommandParameter { get; set; }
 
 
         /// <summary>
-        /// A null binding parameter is replaced by CommandParamter, so a button can carry a fixed
+        /// A null binding parameter is replaced by CommandParameter, so a button can carry a fixed
         /// string. Without a predicate the command can always execute.
         /// </summary>
         public bool CanExecute(object parameter)
         {
             if (parameter == null)
             {
-                parameter = CommandParamter;
+                parameter = CommandParameter;
             }
 
             return _canExecute == null ? true : _canExecute(parameter);
@@ -55,7 +55,7 @@ namespace CynoDor.Gis.MapInfo64
         {
             if (parameter == null)
             {
-                parameter = CommandParamter;
+                parameter = CommandParameter;
             }
 
             // The handler gets this button's CmdControlInfo as well as the parameter. _execute
