@@ -89,7 +89,7 @@ namespace CynoDor.Gis.MapInfo64.Error
             if (Exception.InnerException != null)     {
                 // Only the innermost message is appended, so messages of intermediate wrappers are
                 // left out.
-                msg += " -> " + GetInnerExeptionMessage(Exception);
+                msg += " -> " + GetInnerExceptionMessage(Exception);
             }            msg += Environment.NewLine;
             msg += "(" + Exception.GetType().FullName + ")" + Environment.NewLine;
 
@@ -130,7 +130,7 @@ namespace CynoDor.Gis.MapInfo64.Error
             return msg;
         }
 
-        private string GetInnerExeptionMessage(Exception ex)   {
+        private string GetInnerExceptionMessage(Exception ex)   {
             while (true)     {
                 if (ex.InnerException == null)
                 {
