@@ -505,9 +505,9 @@ namespace CynoDor.RibbonSDK
             var toAdd = newChildControls.Where(c => existingChildControls.All(ec => ec.Name != c.Name));
             var toDelete = existingChildControls.Where(ec => newChildControls.All(nc => nc.Name != ec.Name)).ToList();
             // Removals run before additions, so a child moved elsewhere is not duplicated.
-            foreach (var exisitng in toDelete)
+            foreach (var existing in toDelete)
             {
-                RemoveControl(exisitng.Name);
+                RemoveControl(existing.Name);
             }
 
             foreach (var newChild in toAdd.ToList())
