@@ -998,10 +998,10 @@ namespace CynoDor.RibbonSDK
             return 0;
         }
 
-        public static int CreateControl(Control ctrl, ParentTypesEnum parenType, string parentTab, string parentGroup)
+        public static int CreateControl(Control ctrl, ParentTypesEnum parentType, string parentTab, string parentGroup)
         {
             ctrl.Application = ctrl.Application ?? _AddinName;
-            switch (parenType)
+            switch (parentType)
             {
                 case ParentTypesEnum.BackstageOptionTab:
                     if (GetAllowedChildrentypes(typeof(BackstageOptionTabControlsEnum), ctrl.Type.ToString()))
