@@ -365,9 +365,8 @@ namespace CynoDor.RibbonSDK
 
             // Element names are matched as Application plus Name, first with the given name as it
             // is, then with the add-in name put in front.
-            var x = xEleRibbon.XPathSelectElements("*/*").Descendants().FirstOrDefault(e => (e.Attribute("Application")?.Value + e.Attribute("Name")?.Value).IsEqual(name, true)) ??
-                    xEleRibbon.XPathSelectElements("*/*").Descendants().FirstOrDefault(e => (e.Attribute("Application")?.Value + e.Attribute("Name")?.Value).IsEqual(AddinName() + name, true));
-            return x;
+            return xEleRibbon.XPathSelectElements("*/*").Descendants().FirstOrDefault(e => (e.Attribute("Application")?.Value + e.Attribute("Name")?.Value).IsEqual(name, true)) ??
+                   xEleRibbon.XPathSelectElements("*/*").Descendants().FirstOrDefault(e => (e.Attribute("Application")?.Value + e.Attribute("Name")?.Value).IsEqual(AddinName() + name, true));
         }
 
         public static XDocument GetCurrentApplicationRibbon
