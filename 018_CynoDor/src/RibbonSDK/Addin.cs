@@ -1759,12 +1759,10 @@ namespace CynoDor.RibbonSDK
 
         public static void ShowNotification(string message, string title)
         {
-            var t = string.IsNullOrEmpty(title) ? "Ribbon SDK" : title;
-
             MapInfoApplication.ShowNotification(new NotificationObject
             {
                 Message = message,
-                Title = t,
+                Title = string.IsNullOrEmpty(title) ? "Ribbon SDK" : title,
                 Type = NotificationType.Information
             });
         }
