@@ -534,8 +534,7 @@ namespace CynoDor.RibbonSDK
                 return;
 
             // The XML element name must match an enum member, otherwise Enum.Parse throws.
-            var ret = (RibbonElementTypesEnum)Enum.Parse(typeof(RibbonElementTypesEnum), element.Name.ToString());
-            switch (ret)
+            switch ((RibbonElementTypesEnum)Enum.Parse(typeof(RibbonElementTypesEnum), element.Name.ToString()))
             {
                 case RibbonElementTypesEnum.Tab:
                     RibbonBuilder.RemoveRibbonTab(name, app);
