@@ -1055,8 +1055,7 @@ namespace CynoDor.RibbonSDK
             if (element == null)
                 return;
 
-            var ret = (RibbonElementTypesEnum)Enum.Parse(typeof(RibbonElementTypesEnum), element.Name.ToString());
-            if (ret != RibbonElementTypesEnum.Control)
+            if ((RibbonElementTypesEnum)Enum.Parse(typeof(RibbonElementTypesEnum), element.Name.ToString()) != RibbonElementTypesEnum.Control)
                 return;
 
             IMapInfoControlCollection miControls;
