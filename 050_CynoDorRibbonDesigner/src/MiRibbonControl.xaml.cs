@@ -85,7 +85,7 @@ namespace CynoDor.RibbonDesigner
             }
         }
 
-        private void SelectCurrntTab()
+        private void SelectCurrentTab()
         {
             var item = SelectedVI as MiUiChildVI;
             // Walks up to the item directly under the bar, which is its tab. If the selection is
@@ -115,7 +115,7 @@ namespace CynoDor.RibbonDesigner
         public void SelectedVI_Changed()
         {
             ViewModel.SelectedVI = SelectedVI;
-            SelectCurrntTab();
+            SelectCurrentTab();
         }
 
         public void RibbonBarVI_Changed()
