@@ -51,9 +51,9 @@ namespace MarketplaceContentManagement.RepoImplementations
 
                         // The download link is requested for the exact version picked from the
                         // details response, so this call has to come after the details are parsed.
-                        using (var webReponse = CredentialManager.DefaultCredentialManager.MakeRequest(parentWin, GetDownloadUri(appStoreId, appStoreAddInItem.Version), 30, 30, true))
+                        using (var downloadUrlResponse = CredentialManager.DefaultCredentialManager.MakeRequest(parentWin, GetDownloadUri(appStoreId, appStoreAddInItem.Version), 30, 30, true))
                         {
-                            apiResponse = webReponse.GetJsonResponse<ApiResponse>();
+                            apiResponse = downloadUrlResponse.GetJsonResponse<ApiResponse>();
 
                             var productDownloadMessage = GetProductDownloadUrlMessageFromApiResponse(apiResponse);
                             // A null or empty presigned URL makes this constructor throw, and that
