@@ -213,7 +213,7 @@ Partial Public Class ManagementBL
             For i = 0 To map.Layers.Count - 1
                 Dim layer = map.Layer(i)
                 If layer.Typ = IGisApplication.IMapper.ILayer.LayerTyp.Thematic Then
-                    ' Bugfix [#11803] - bekommt im Layer name ein (1) für count der vorkommt
+                    ' Bugfix - bekommt im Layer name ein (1) für count der vorkommt
                     Dim layerAlias = layer.Alias
                     Dim charIdx = layerAlias.LastIndexOf("(", StringComparison.Ordinal)
                     ' Strips everything from the last "(" on, so "Roads (1)" becomes "Roads ".
