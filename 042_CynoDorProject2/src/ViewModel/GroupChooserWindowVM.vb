@@ -335,8 +335,7 @@ Namespace ViewModel
             If lastIds.IsNotEmpty() Then
                 ' Duplicates and empty parts are dropped, so "a;;a" gives a single ID. New Guid
                 ' throws on a malformed part, and that exception reaches the caller.
-                Dim a = From v In lastIds.Split(";"c).Distinct Where Not String.IsNullOrEmpty(v) Select g = New Guid(v)
-                Return a.ToList
+                Return (From v In lastIds.Split(";"c).Distinct Where Not String.IsNullOrEmpty(v) Select g = New Guid(v)).ToList
             Else
                 Return New List(Of Guid)
             End If
