@@ -436,8 +436,7 @@ Partial Public Class ManagementBL
                 ' advances when no window was closed; the count is read again on every pass.
                 Dim i As Integer = 1
                 Do
-                    Dim a As Integer = Integer.Parse(MapInfoGis.MiEval($"WindowInfo(WindowID({i}),3)", True))
-                    If a = 3 Then 'Layoutfenster
+                    If Integer.Parse(MapInfoGis.MiEval($"WindowInfo(WindowID({i}),3)", True)) = 3 Then 'Layoutfenster
                         MapInfoGis.MiDo($"Close Window WindowID({i})", True)
                     Else
                         i += 1
