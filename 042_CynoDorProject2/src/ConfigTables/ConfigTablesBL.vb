@@ -725,12 +725,11 @@ Public Class ConfigTablesBL
         For Each grp In Groups
             Dim toDelete As New List(Of GroupMetaData)
             For Each grpMD In grp.GroupMetaData
-                Dim s = $"{"Key"}={ADO.Tools.HQ(grpMD.Key)}"
                 ' A key survives if any row of the edited table carries it, whatever its
                 ' GroupName. Group metadata whose key appears in no row is removed from every
                 ' group, except Author, Description and values over 254 characters, which the
                 ' export leaves out.
-                If dt.Select(s).Count = 0 AndAlso IsExported(grpMD) Then
+                If dt.Select($"{"Key"}={ADO.Tools.HQ(grpMD.Key)}").Count = 0 AndAlso IsExported(grpMD) Then
                     toDelete.Add(grpMD)
                 End If
             Next
