@@ -7,7 +7,7 @@ Namespace WMSLegende.ViewModel
         Inherits SharedUI.ViewModel.ViewModelBase
         Public Property ParentLayerName As String
         Public Property ParentLayerTitle As String
-        Public Property WmsLegendenList As List(Of WmsCapatilitiesLayer)
+        Public Property WmsLegendenList As List(Of WmsCapabilitiesLayer)
     End Class
 
 

@@ -83,11 +83,11 @@ Namespace WMSLegende.ViewModel
             End Get
         End Property
 
-        Private _RootLayers As List(Of WmsCapatilitiesLayer)
-        Public ReadOnly Property RootLayers As List(Of WmsCapatilitiesLayer)
+        Private _RootLayers As List(Of WmsCapabilitiesLayer)
+        Public ReadOnly Property RootLayers As List(Of WmsCapabilitiesLayer)
             Get
                 If _RootLayers Is Nothing Then
-                    _RootLayers = New List(Of WmsCapatilitiesLayer)
+                    _RootLayers = New List(Of WmsCapabilitiesLayer)
                     ' With no Capability element, the result is an empty list.
                     Dim xPath = String.Format("./{0}:Capability", NamespaceKey)
 
@@ -97,20 +97,20 @@ Namespace WMSLegende.ViewModel
                     xPath = String.Format("./{0}:Layer", NamespaceKey)
                     ' Each top-level Layer under Capability becomes a root layer with no parent.
                     Dim toRetList = From xlayer In capaElement.XPathSelectElements(xPath, NamespaceManager) _
-                                     Where xlayer.XPathSelectElements(xPath, NamespaceManager) IsNot Nothing Select New WmsCapatilitiesLayer(xlayer, Nothing, NamespaceKey, NamespaceManager)
+                                     Where xlayer.XPathSelectElements(xPath, NamespaceManager) IsNot Nothing Select New WmsCapabilitiesLayer(xlayer, Nothing, NamespaceKey, NamespaceManager)
                     _RootLayers = toRetList.ToList
                 End If
 
                 Return _RootLayers
             End Get
         End Property
-        Private _Layerlist As List(Of WmsCapatilitiesLayer)
-        Private ReadOnly Property LayerList As List(Of WmsCapatilitiesLayer)
+        Private _Layerlist As List(Of WmsCapabilitiesLayer)
+        Private ReadOnly Property LayerList As List(Of WmsCapabilitiesLayer)
             Get
                 If _Layerlist Is Nothing Then
                     ' Descendants come before their ancestors. For R with children A (with child
                     ' A1) and B, the list is A1, A, B, R.
-                    _Layerlist = New List(Of WmsCapatilitiesLayer)
+                    _Layerlist = New List(Of WmsCapabilitiesLayer)
                     For Each layer In RootLayers
                         AddChildLayers(layer, _Layerlist)
                         _Layerlist.Add(layer)
@@ -140,7 +140,7 @@ Namespace WMSLegende.ViewModel
         ''' <summary>
         ''' Appends all descendants of sourceLayer, deepest first, in child order.
         ''' </summary>
-        Private Sub AddChildLayers(sourceLayer As WmsCapatilitiesLayer, ByRef layerlist As List(Of WmsCapatilitiesLayer))
+        Private Sub AddChildLayers(sourceLayer As WmsCapabilitiesLayer, ByRef layerlist As List(Of WmsCapabilitiesLayer))
 
             For Each child In sourceLayer.ChildLayer
                 AddChildLayers(child, layerlist)

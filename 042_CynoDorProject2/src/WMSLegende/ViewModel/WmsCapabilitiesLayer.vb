@@ -8,7 +8,7 @@ Namespace WMSLegende.ViewModel
     ''' Wraps one Layer element of the capabilities document. Every value is read lazily and cached
     ''' on first access.
     ''' </summary>
-    Public Class WmsCapatilitiesLayer
+    Public Class WmsCapabilitiesLayer
 
         Private _xlinkNamespace As XNamespace
         Private ReadOnly Property XlinkNamespace As XNamespace
@@ -21,7 +21,7 @@ Namespace WMSLegende.ViewModel
             End Get
         End Property
 
-        Sub New(lLayerxml As System.Xml.Linq.XElement, lParentLayer As WmsCapatilitiesLayer, lNamespaceKey As String, lNamespaceManager As XmlNamespaceManager)
+        Sub New(lLayerxml As System.Xml.Linq.XElement, lParentLayer As WmsCapabilitiesLayer, lNamespaceKey As String, lNamespaceManager As XmlNamespaceManager)
             _NamespaceManager = lNamespaceManager
             _NamespaceKey = lNamespaceKey
             _LayerXML = lLayerxml
@@ -51,24 +51,24 @@ Namespace WMSLegende.ViewModel
             End Get
         End Property
 
-        Private _ChildLayers As List(Of WmsCapatilitiesLayer)
-        Public ReadOnly Property ChildLayer As List(Of WmsCapatilitiesLayer)
+        Private _ChildLayers As List(Of WmsCapabilitiesLayer)
+        Public ReadOnly Property ChildLayer As List(Of WmsCapabilitiesLayer)
             Get
                 If _ChildLayers Is Nothing Then
-                    _ChildLayers = New List(Of WmsCapatilitiesLayer)
+                    _ChildLayers = New List(Of WmsCapabilitiesLayer)
 
                     ' Only direct Layer children are taken here; deeper layers are built through
                     ' each child's own ChildLayer, with Me as their parent.
                     Dim xPath = String.Format("./{0}:Layer", NamespaceKey)
-                    _ChildLayers = (From xlayer In LayerXml.XPathSelectElements(xPath, NamespaceManager) Select New WmsCapatilitiesLayer(xlayer, Me, NamespaceKey, NamespaceManager)).ToList
+                    _ChildLayers = (From xlayer In LayerXml.XPathSelectElements(xPath, NamespaceManager) Select New WmsCapabilitiesLayer(xlayer, Me, NamespaceKey, NamespaceManager)).ToList
                 End If
 
                 Return _ChildLayers
             End Get
         End Property
-        Private _ParentLayer As WmsCapatilitiesLayer
+        Private _ParentLayer As WmsCapabilitiesLayer
 
-        Public ReadOnly Property ParentLayer As WmsCapatilitiesLayer
+        Public ReadOnly Property ParentLayer As WmsCapabilitiesLayer
             Get
                 Return _ParentLayer
             End Get
