@@ -151,7 +151,7 @@ namespace CynoDor.Wpf.Layout
 
         #region Events, Handlers, Delegates
 
-        public event ButtonClickEventHander ButtonClick;
+        public event ButtonClickEventHandler ButtonClick;
 
         /// <summary>
         /// ButtonClick subscribers always run before the bound command. The event fires even when

@@ -3,5 +3,5 @@ namespace CynoDor.Wpf.Layout
     /// <summary>
     /// Handler of DialogLayoutControl.ButtonClick.
     /// </summary>
-    public delegate void ButtonClickEventHander(object sender, ButtonClickEventArgs e);
+    public delegate void ButtonClickEventHandler(object sender, ButtonClickEventArgs e);
 }
