@@ -65,10 +65,10 @@ Public Class ConfigTablesBL
                         Dim macroTableRelationOld = _macrosWithTableRelations.FirstOrDefault(Function(m) m.Type = MacroTypeEnum.MultiEditor AndAlso m.TableRelation.TableRelationID = macroTableRelation.TableRelation.TableRelationID)
                         If macroTableRelationOld.IsNotNull() Then
                             Dim MultiEditorData1 = macroTableRelation.MultiEditor
-                            Dim MultiEditorDat2 = macroTableRelationOld.MultiEditor
-                            If Not MultiEditorData1.IsNull() AndAlso Not (MultiEditorDat2.IsNull()) Then
+                            Dim MultiEditorData2 = macroTableRelationOld.MultiEditor
+                            If Not MultiEditorData1.IsNull() AndAlso Not (MultiEditorData2.IsNull()) Then
                                 'Keep previous MultiEditor cause it was a Filecard Definition before or the one with Filecard definition
-                                If CInt(MultiEditorData1.FileCard) < CInt(MultiEditorDat2.FileCard) Then
+                                If CInt(MultiEditorData1.FileCard) < CInt(MultiEditorData2.FileCard) Then
                                     Continue For
                                 Else
                                     _macrosWithTableRelations.Remove(macroTableRelationOld)
