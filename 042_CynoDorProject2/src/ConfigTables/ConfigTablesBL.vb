@@ -523,26 +523,26 @@ Public Class ConfigTablesBL
         Return (From c In colList Order By c.DefaultOrder Select c.Index + 1).ToList().Join(",")
     End Function
 
-    Private Function LimitColumns(columStr As String, limit As Integer, column As String, ByRef err As List(Of String)) As String
-        If columStr.IsEmpty Then
-            Return columStr
+    Private Function LimitColumns(columnStr As String, limit As Integer, column As String, ByRef err As List(Of String)) As String
+        If columnStr.IsEmpty Then
+            Return columnStr
         End If
         ' A string of exactly limit characters passes unchanged and is not reported.
-        If columStr.Length > limit Then
-            If columStr.Length > limit Then
+        If columnStr.Length > limit Then
+            If columnStr.Length > limit Then
                 err.Add(column)
             End If
-            columStr = StringExtensions.TrimToMaxLength(columStr, limit)
+            columnStr = StringExtensions.TrimToMaxLength(columnStr, limit)
             ' Cuts back to the last comma so no partial index is left. This also drops the last
             ' entry when the cut falls exactly on its end. Example: "12,13,14" with limit 5
             ' becomes "12,13", then "12".
-            Dim x As Integer = columStr.LastIndexOf(","c)
-            If x < columStr.Length Then
-                columStr = columStr.Substring(0, x)
+            Dim x As Integer = columnStr.LastIndexOf(","c)
+            If x < columnStr.Length Then
+                columnStr = columnStr.Substring(0, x)
             End If
 
         End If
-        Return columStr
+        Return columnStr
     End Function
 
     Public Sub RefreshMacroMultiEditorData()
