@@ -191,7 +191,7 @@ Partial Public Class ManagementBL
 
         ' Temp columns come from the whole-workspace export (id 0), while shades come from each
         ' map's own export below.
-        Dim tempColums = parser.TempColumns
+        Dim tempColumns = parser.TempColumns
         Dim mapIds As List(Of Integer) = New List(Of Integer)()
         Dim showInfo = False
         ' Map ids are collected before any layer is removed, so window enumeration is not affected
@@ -224,7 +224,7 @@ Partial Public Class ManagementBL
 
                     ' This is a substring match, so a temp column for layer "Road" also matches
                     ' the alias "Roads ".
-                    Dim layerTempColumns = tempColums.Where(Function(c) layerAlias.Contains(c.TableName)).Select(Function(c) c.Name)
+                    Dim layerTempColumns = tempColumns.Where(Function(c) layerAlias.Contains(c.TableName)).Select(Function(c) c.Name)
                     If layerTempColumns.Count > 0 Then
                         Dim sbl = $"Hinweis: Mindestens eine Ihrer Thematischen Karten benötigt eine temporäre Spalte, die nicht in der Gruppe/Collection gespeichert werden kann. Beim Speichern werden diese Thematischen Karten entfernt."
                         ' The prompt appears at most once per save. Answering No aborts the whole
