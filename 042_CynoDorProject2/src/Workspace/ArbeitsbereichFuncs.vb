@@ -103,13 +103,13 @@ Namespace Workspace
 				Loop
 			End Using
 
-			Dim openProjektTabels As New List(Of String)
+			Dim openProjektTables As New List(Of String)
 			Dim info = Globals.Info
 			Using dataBl As ProjektManagementDataStoreBL = info.ProjektManagementDataStoreBL
 
 				For Each projektGroup As Group In (From g In Groups Select dataBl.GetGroup(g.GroupID))
 					projektGroup.Table.LazyLoad()
-					openProjektTabels.AddRange((From t In projektGroup.Table Select t.DisplayName).ToList)
+					openProjektTables.AddRange((From t In projektGroup.Table Select t.DisplayName).ToList)
 				Next
 
 			End Using
@@ -118,7 +118,7 @@ Namespace Workspace
 			' Names are compared without regard to case and listed sorted. The warning is thrown
 			' before any command runs, so nothing is half restored.
 			For Each tablemName As String In (From t In openTables Order By t Select t)
-				If openProjektTabels.Where(Function(t) t.IsEqual(tablemName, True)).Count() = 0 Then
+				If openProjektTables.Where(Function(t) t.IsEqual(tablemName, True)).Count() = 0 Then
 					sbTablesAreNotOpen.AppendLine($" - {tablemName}")
 				End If
 			Next
