@@ -117,9 +117,9 @@ Namespace Workspace
 			Dim sbTablesAreNotOpen As New StringBuilder
 			' Names are compared without regard to case and listed sorted. The warning is thrown
 			' before any command runs, so nothing is half restored.
-			For Each tablemName As String In (From t In openTables Order By t Select t)
-				If openProjektTables.Where(Function(t) t.IsEqual(tablemName, True)).Count() = 0 Then
-					sbTablesAreNotOpen.AppendLine($" - {tablemName}")
+			For Each tableName As String In (From t In openTables Order By t Select t)
+				If openProjektTables.Where(Function(t) t.IsEqual(tableName, True)).Count() = 0 Then
+					sbTablesAreNotOpen.AppendLine($" - {tableName}")
 				End If
 			Next
 
