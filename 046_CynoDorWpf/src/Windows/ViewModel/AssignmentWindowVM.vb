@@ -195,14 +195,14 @@ Public Class AssignmentWindowVM
 		End Set
 	End Property
 
-	Private _loadingVisiblity As Visibility
+	Private _loadingVisibility As Visibility
 
 	Public Property LoadingVisibility As Visibility
 		Get
-			Return _loadingVisiblity
+			Return _loadingVisibility
 		End Get
 		Set(value As Visibility)
-			_loadingVisiblity = value
+			_loadingVisibility = value
 			RaisePropertyChanged("LoadingVisibility")
 		End Set
 	End Property
