@@ -899,10 +899,10 @@ Public Class ConfigTablesBL
                 ' Expects the column name between the first pair of single quotes. Any parse
                 ' failure leaves the original message unchanged.
                 Dim col As String = msg.Split(New Char() {"'"c})(1)
-                Dim captiom As String = dt.Columns(col).Caption
+                Dim caption As String = dt.Columns(col).Caption
                 ' The column caption is shown instead of its name when one is set.
-                If Not String.IsNullOrEmpty(captiom) Then
-                    col = captiom
+                If Not String.IsNullOrEmpty(caption) Then
+                    col = caption
                 End If
                 msg = $"Die Spalte {col.Highlight()} kann nicht festgelegt werden. {msg.Split(New Char() {"."c})(1)}"
             Catch ex2 As Exception
