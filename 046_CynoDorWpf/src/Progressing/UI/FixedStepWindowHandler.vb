@@ -27,7 +27,7 @@ Public Class FixedStepWindowHandler
     ''' <remarks></remarks>
     Public Sub New(ByVal worker As FixedStepWorkerBase, Optional ByVal confirmClosing As Boolean = False, Optional ByVal allowCancel As Boolean = False, Optional ByVal waitForCompletion As Boolean = False)
         ' Each handler instance gets a fresh window. The base constructor hooks its Closed event.
-        MyBase.New(New StepWindow, worker, confirmClosing, allowCancel, waitForCompletioN)
+        MyBase.New(New StepWindow, worker, confirmClosing, allowCancel, waitForCompletion)
     End Sub
 
 #End Region

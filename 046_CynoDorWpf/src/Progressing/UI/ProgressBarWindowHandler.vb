@@ -28,7 +28,7 @@ Public Class ProgressBarWindowHandler
     ''' <param name="waitForCompletion">True, if running the worker should result to a blocking the caller thread</param>
     ''' <remarks></remarks>
     Public Sub New(ByVal worker As ProgressBarWorkerBase, ByVal maxNumberOfBars As Integer, ByVal style As Viewmodel.ProgressValueStyle, Optional ByVal confirmClosing As Boolean = False, Optional ByVal allowCancel As Boolean = False, Optional ByVal waitForCompletion As Boolean = False)
-        MyBase.New(New ProgressBarWindow, worker, confirmClosing, allowCancel, waitForCompletioN)
+        MyBase.New(New ProgressBarWindow, worker, confirmClosing, allowCancel, waitForCompletion)
 
         ' These are only stored here and reach the window in RunAsync.
         Me.MaxNumberOfBars = maxNumberOfBars
