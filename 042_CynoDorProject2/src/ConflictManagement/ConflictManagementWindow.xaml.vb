@@ -30,7 +30,7 @@ Public Class ConflictManagementWindow
 
     Private _viewModel As ConflictManagementVM
 
-    Sub New(ByVal newRel As List(Of TableVM), ByVal oldRel As List(Of TableVM), ByVal konfliktRel As List(Of TableVM), ByVal groupList As List(Of LinqGroupListItem), ByVal lNoModyfyGroup As Dictionary(Of String, String))
+    Sub New(ByVal newRel As List(Of TableVM), ByVal oldRel As List(Of TableVM), ByVal konfliktRel As List(Of TableVM), ByVal groupList As List(Of LinqGroupListItem), ByVal lNoModifyGroup As Dictionary(Of String, String))
         InitializeComponent()
         Try
             If newRel.Count + oldRel.Count = 0 Then
@@ -87,7 +87,7 @@ Public Class ConflictManagementWindow
             End If
 
 
-            Me.GroupsNotAllowToModify = lNoModyfyGroup
+            Me.GroupsNotAllowToModify = lNoModifyGroup
             Me.ViewModel.GroupList = groupList
             Me.DataContext = ViewModel
             btnHelp.HelpDirectory = Globals.Info.HelpDirectory
