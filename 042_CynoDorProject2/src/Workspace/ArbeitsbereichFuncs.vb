@@ -134,7 +134,7 @@ Namespace Workspace
 
 				Dim n = info.MainGis.GisApplication.Windows.Count
 				If n > 0 Then
-					Dim activWindowName As String = IO.Path.GetFileNameWithoutExtension(fileName)
+					Dim activeWindowName As String = IO.Path.GetFileNameWithoutExtension(fileName)
 					info.MainGis.GisApplication.Window(-1)
 
 					' First clear any existing "Hauptfenster" name, so that afterwards only the
@@ -154,7 +154,7 @@ Namespace Workspace
 
 					For index As Integer = 0 To n - 1
 						If info.MainGis.GisApplication.Window(index).Typ = IGisApplication.IWindow.WindowTyp.Document Then
-							If info.MainGis.GisApplication.Window(index).Name.IsEqual(activWindowName, True) Then
+							If info.MainGis.GisApplication.Window(index).Name.IsEqual(activeWindowName, True) Then
 								info.MainGis.GisApplication.Window(index).Name = "Hauptfenster"
 								info.MainGis.GisApplication.Window(index).ShowCloseButton = False
 							End If
