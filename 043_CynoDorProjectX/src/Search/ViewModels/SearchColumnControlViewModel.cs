@@ -314,7 +314,7 @@ namespace CynoDor.ProjectX.Search.ViewModels
                 _comparisonOperators = new ObservableCollection<ComparisonTypeViewModel>(GetComparisonTypeList());
                 _comparisonOperatorsView = (CollectionView)CollectionViewSource.GetDefaultView(_comparisonOperators);
                 _comparisonOperatorsView.MoveCurrentTo(ComparisonOperator);
-                _comparisonOperatorsView.CurrentChanged += ComparisionOperatorChanged;
+                _comparisonOperatorsView.CurrentChanged += ComparisonOperatorChanged;
                 return _comparisonOperators;
             }
         }
@@ -439,7 +439,7 @@ namespace CynoDor.ProjectX.Search.ViewModels
             if (SearchOnClear) DoSearch(true);
         }
 
-        private void ComparisionOperatorChanged(object sender, EventArgs e)
+        private void ComparisonOperatorChanged(object sender, EventArgs e)
         {
             // This keeps ComparisonOperator in step with the selection in the default collection
             // view. The setter's equality check stops the round trip from looping.
