@@ -377,7 +377,7 @@ namespace CynoDor.ProjectX.Search.ViewModels
         /// last one used for the list. The comparison passes true to IsEqual, as shown, so
         /// reopening the drop-down under an unchanged query reuses the cached list.
         /// </summary>
-        private void OnDropDownOpend(object sender, EventArgs e)
+        private void OnDropDownOpened(object sender, EventArgs e)
         {
             try
             {
@@ -679,7 +679,7 @@ namespace CynoDor.ProjectX.Search.ViewModels
                     case SearchContolType.ComboBox:
                     {
                         var ctl = new SearchInputControl();
-                        ctl.DropDownOpened += OnDropDownOpend;
+                        ctl.DropDownOpened += OnDropDownOpened;
                         ctl.Search += OnSearch;
                         ctl.Clear += OnClear;
                     
