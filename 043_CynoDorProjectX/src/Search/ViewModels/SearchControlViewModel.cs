@@ -391,7 +391,7 @@ namespace CynoDor.ProjectX.Search.ViewModels
 
             foreach (var rt in searchCfg.ResultTables)
             {
-                // The tag carries the result table id as a string. SetectedTabChangedHandler
+                // The tag carries the result table id as a string. SelectedTabChangedHandler
                 // parses it back into a Guid to find the matching view model.
                 var resultControl = new ResultTableControlView { Tag = rt.Id.ToString() };
                 var viewmodel = new ResultTableControlViewModel(resultControl, rt,
@@ -402,7 +402,7 @@ namespace CynoDor.ProjectX.Search.ViewModels
 
             // The handler is attached after the tabs are filled, so adding the items does not
             // trigger a table switch during setup.
-            tabControl.SelectionChanged += SetectedTabChangedHandler;
+            tabControl.SelectionChanged += SelectedTabChangedHandler;
 
             SearchResultContainer = searchResultGrid;
 
@@ -606,7 +606,7 @@ namespace CynoDor.ProjectX.Search.ViewModels
             CanShowFileCard = CanShowInMap = count > 0;
         }
 
-        private void SetectedTabChangedHandler(object sender, SelectionChangedEventArgs e)
+        private void SelectedTabChangedHandler(object sender, SelectionChangedEventArgs e)
         {
             // SelectionChanged bubbles up from selectors inside the result views. Only changes
             // raised by a tab control itself should switch the active table.
