@@ -544,14 +544,14 @@ namespace CynoDor.ProjectX.Search.ViewModels
                 if (!SearchEngine.CreateSelection(ResultTabVM, IGis.TableType.MapInfo)) return;
                 // Missing metadata is converted to a double and passed to ShowSelection as the
                 // corner radius factor.
-                var cornerFeactor = ResultTable.GetTableMetaDataValue(TableMetaDataKey.CornerRadiusFactor, false).ConvertTo<double>();
+                var cornerFactor = ResultTable.GetTableMetaDataValue(TableMetaDataKey.CornerRadiusFactor, false).ConvertTo<double>();
 
                 // The dialog is minimized before the map selection is shown and closed only
                 // afterwards. If ShowSelection throws, the dialog stays minimized instead of
                 // closing.
                 if (CloseOnShowInMap) RequestViewState?.Invoke(ViewStateType.Minimize);
 
-                Globals.InfoDev.AppGis.ShowSelection("", cornerFeactor);
+                Globals.InfoDev.AppGis.ShowSelection("", cornerFactor);
 
                 if (CloseOnShowInMap) RequestViewState?.Invoke(ViewStateType.Close);
             }
