@@ -246,8 +246,8 @@ namespace CynoDor.ProjectX.Manager
 
             using (ProjektManagementDataStoreBL context = Globals.AppInfo.ProjektManagementDataStoreBL)
             {
-                var orgiginalMacro = context.GetMacro(macro.MacroID);
-                orgiginalMacro.Text = macroText;
+                var originalMacro = context.GetMacro(macro.MacroID);
+                originalMacro.Text = macroText;
                 context.SaveChanges();
             }
         }
