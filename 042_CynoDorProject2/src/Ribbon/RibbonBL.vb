@@ -156,7 +156,7 @@ Public Class RibbonBL
                                                     .Caption = "Direktwahl",
                                                     .Type = Serializer.Control.TypeEnum.ToolButton,
                                                     .Calling = "AutokarteiDirekt",
-                                                    .DrawMode = 34,
+                                                    .DrawMode = Global.CynoDor.Gis.MapInfo64.Contracts.MapInfoDrawMode.Point,
                                                     .Cursor = "128",
                                                     .SmallIconName = "Icons\karteikartedirekt16x16.png",
                                                     .LargeIconName = "Icons\karteikartedirekt32x32.png",
@@ -543,7 +543,7 @@ Public Class RibbonBL
             ' The gallery numbers its own entries from 0, independently of ctrlIndex.
             Dim controlStaticLabelManually As Serializer.Control = Controls.GetDeveloperControl(labelIndex)
             controlStaticLabelManually.Type = Serializer.Control.TypeEnum.ToolButton
-            controlStaticLabelManually.DrawMode = 34
+            controlStaticLabelManually.DrawMode = Global.CynoDor.Gis.MapInfo64.Contracts.MapInfoDrawMode.Point
             controlStaticLabelManually.Cursor = "128"
             controlStaticLabelManually.Name = $"{group.GetRibbonGroupName}StaticLabelManually"
             controlStaticLabelManually.IconDLL = ""
