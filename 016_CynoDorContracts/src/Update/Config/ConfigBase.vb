@@ -129,11 +129,11 @@ Public MustInherit Class ConfigBase
       Return String.Empty
     End Function
 
-    Public Function GetIconSourcePath(copmonentName As String, Optional basePath As String = "") As String
+    Public Function GetIconSourcePath(componentName As String, Optional basePath As String = "") As String
       If String.IsNullOrEmpty(basePath) Then
         basePath = IconPath
       End If
-      Dim ret = String.Format("{0}/{1}", basePath, GetComponentByName(copmonentName).IconSource)
+      Dim ret = String.Format("{0}/{1}", basePath, GetComponentByName(componentName).IconSource)
       ' ".png" is added only when IconSource has no extension: "CynoDor_16x16" gets the suffix,
       ' "compression.gif" is kept. An unknown component name throws.
       If String.IsNullOrEmpty(Path.GetExtension(ret)) Then
