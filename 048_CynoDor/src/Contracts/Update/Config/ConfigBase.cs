@@ -126,9 +126,9 @@ namespace CynoDor.Contracts.Update.Config
             return componentName;
         }
 
-        public string GetIconSourcePath(string copmonentName)
+        public string GetIconSourcePath(string componentName)
         {
-            var source = IconPath + "/" + this.GetComponentByName(copmonentName).IconSource;
+            var source = IconPath + "/" + this.GetComponentByName(componentName).IconSource;
             // Only a source with no extension gets ".png" added; an explicit extension is kept.
             if (string.IsNullOrEmpty(Path.GetExtension(source)))
             {
