@@ -140,7 +140,7 @@ namespace CynoDor.GeoTracker.Tracker
 
     public bool StartTracking(TrackTypeEnum trackingType)
     {
-      if (IsTracking || !CheckTrackingPrerequesites()) return false;
+      if (IsTracking || !CheckTrackingPrerequisites()) return false;
       try
       {
         _trackingType = trackingType;
@@ -211,9 +211,9 @@ namespace CynoDor.GeoTracker.Tracker
       }
     }
 
-    private bool CheckTrackingPrerequesites()
+    private bool CheckTrackingPrerequisites()
     {
-      if (!CheckGpsPrerequesites()) return false;
+      if (!CheckGpsPrerequisites()) return false;
 
       // A cached id can point to a map window that has since been closed. The cache is reset and
       // resolved again before giving up.
@@ -351,7 +351,7 @@ namespace CynoDor.GeoTracker.Tracker
 
     public void CenterTrackingPosition(Position position, bool onlyIfOutOfSight = false)
     {
-      if (!CheckTrackingPrerequesites()) return;
+      if (!CheckTrackingPrerequisites()) return;
 
       // With onlyIfOutOfSight set, the map is only panned when the position has left the visible
       // extent. This avoids recentring on every update.
@@ -406,7 +406,7 @@ namespace CynoDor.GeoTracker.Tracker
     {
       try
       {
-        if (IsRecording || !CheckRecordingPrerequesites()) return false;
+        if (IsRecording || !CheckRecordingPrerequisites()) return false;
 
         _recordingType = recordingtype;
         var position = _locater.GetPositionAsync(DefaultTimeSpan, true);
@@ -463,9 +463,9 @@ namespace CynoDor.GeoTracker.Tracker
       }
     }
 
-    private bool CheckRecordingPrerequesites(bool addToMap = true)
+    private bool CheckRecordingPrerequisites(bool addToMap = true)
     {
-      if (!CheckGpsPrerequesites()) return false;
+      if (!CheckGpsPrerequisites()) return false;
 
       // Forgets a remembered table that has been closed in the meantime. An open table whose alias
       // starts with GeoRecording (ignoring case) is then reused before a new one is created.
@@ -512,7 +512,7 @@ namespace CynoDor.GeoTracker.Tracker
     /// </summary>
     public void RecordCurrentPosition()
     {
-      if (!CheckRecordingPrerequesites()) return;
+      if (!CheckRecordingPrerequisites()) return;
       var position = _locater.GetPositionAsync(DefaultTimeSpan, true);
       RecordPosition(position.Result, LogTypeEnum.Symbol);
       SetTableUserClose(RecordingTable, true);
@@ -640,12 +640,12 @@ namespace CynoDor.GeoTracker.Tracker
 
     public async Task<Position> GetCurrentPosition()
     {
-      if (!CheckGpsPrerequesites()) return null;
+      if (!CheckGpsPrerequisites()) return null;
       var position = await _locater.GetPositionAsync(DefaultTimeSpan, true);
       return position;
     }
 
-    private bool CheckGpsPrerequesites()
+    private bool CheckGpsPrerequisites()
     {
       // Re-entrancy guard. A nested check while one is already waiting for a position reports
       // failure instead of waiting a second time.
