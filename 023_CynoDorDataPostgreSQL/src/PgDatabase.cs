@@ -804,19 +804,19 @@ namespace CynoDor.Data.PostgreSQL
                         // Zeilen vorhanden
                         while (dr.Read())
                         {
-                            var connstraintType = dr.GetString(0);
-                            var connstraintName = dr.GetString(1);
-                            var connectionInfo = new ConstraintInfo(connstraintName);
-                            switch (connstraintType)
+                            var constraintType = dr.GetString(0);
+                            var constraintName = dr.GetString(1);
+                            var constraintInfo = new ConstraintInfo(constraintName);
+                            switch (constraintType)
                             {
                                 case "CHECK":
-                                    connectionInfo.Type = ConstraintInfo.ConstraintType.CheckConstraint;
+                                    constraintInfo.Type = ConstraintInfo.ConstraintType.CheckConstraint;
                                     break;
                                 case "PRIMARY KEY":
-                                    connectionInfo.Type = ConstraintInfo.ConstraintType.PrimaryKey;
+                                    constraintInfo.Type = ConstraintInfo.ConstraintType.PrimaryKey;
                                     break;
                             }
-                            var strQuery2 = String.Format("select column_name from information_schema.constraint_column_usage where upper(table_name)='{0}' and upper(constraint_name)='{1}';", EscapeLiteral(tableName.ToUpper()), EscapeLiteral(connstraintName.ToUpper()));
+                            var strQuery2 = String.Format("select column_name from information_schema.constraint_column_usage where upper(table_name)='{0}' and upper(constraint_name)='{1}';", EscapeLiteral(tableName.ToUpper()), EscapeLiteral(constraintName.ToUpper()));
                             // A second connection is used here because the constraint reader still
                             // holds the shared connection open.
                             using (var con2 = new NpgsqlConnection(ConnectionString()))
@@ -831,15 +831,15 @@ namespace CynoDor.Data.PostgreSQL
                                     {
                                         while (dr2.Read())
                                         {
-                                            connectionInfo.ColumnNames.Add(dr2.GetString(0));
+                                            constraintInfo.ColumnNames.Add(dr2.GetString(0));
                                         }
                                     }
                                 }
                             }
-                            if (connectionInfo.Type == ConstraintInfo.ConstraintType.CheckConstraint)
+                            if (constraintInfo.Type == ConstraintInfo.ConstraintType.CheckConstraint)
                             {
                                 // Muss noch den Check-Constraint holen
-                                strQuery2 = String.Format("select check_clause from information_schema.check_constraints where upper(constraint_name)='{0}';", EscapeLiteral(connstraintName.ToUpper()));
+                                strQuery2 = String.Format("select check_clause from information_schema.check_constraints where upper(constraint_name)='{0}';", EscapeLiteral(constraintName.ToUpper()));
                                 using (var con2 = new NpgsqlConnection(ConnectionString()))
                                 {
                                     con2.Open();
@@ -852,13 +852,13 @@ namespace CynoDor.Data.PostgreSQL
                                         {
                                             while (dr2.Read())
                                             {
-                                                connectionInfo.Constraint = dr2.GetString(0);
+                                                constraintInfo.Constraint = dr2.GetString(0);
                                             }
                                         }
                                     }
                                 }
                             }
-                            tableInfo.ConstraintInfos.Add(connectionInfo);
+                            tableInfo.ConstraintInfos.Add(constraintInfo);
                         }
                     }
                     else
