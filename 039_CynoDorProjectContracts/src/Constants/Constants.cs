@@ -66,10 +66,10 @@ namespace CynoDor.Project.Contracts.Constants
         public static readonly string[] MacroFileExtensions = new[] { FileExtTxt, FileExtStyle, FileExtTheme, FileExtView };
 
         /// <summary>
-        /// This is the same as SpecialApplictionNames without AppObjektgestaltung. Keep both arrays
+        /// This is the same as SpecialApplicationNames without AppObjektgestaltung. Keep both arrays
         /// in step when adding a module.
         /// </summary>
-        public static readonly string[] CfgApplictionNames = new[] { AppPit, AppFriedhof, AppWasser };
-        public static readonly string[] SpecialApplictionNames = new[] { AppPit, AppFriedhof, AppWasser, AppObjektgestaltung };
+        public static readonly string[] CfgApplicationNames = new[] { AppPit, AppFriedhof, AppWasser };
+        public static readonly string[] SpecialApplicationNames = new[] { AppPit, AppFriedhof, AppWasser, AppObjektgestaltung };
     }
 }
