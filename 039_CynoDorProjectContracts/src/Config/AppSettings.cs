@@ -59,11 +59,11 @@ namespace CynoDor.Project.Contracts.Config
             if (ManagementConfigurations == null)
                 ManagementConfigurations = new List<ManagementConfiguration>();
 
-            var ckonfig = ManagementConfigurations.FirstOrDefault(mc => mc.Name == managementName);
+            var config = ManagementConfigurations.FirstOrDefault(mc => mc.Name == managementName);
             // When no named entry exists, a copy of the default entry is made. The copy is not
             // added to ManagementConfigurations, so it is saved only through SaveCurrentConfig,
             // into the default entry.
-            if (ckonfig == null)
+            if (config == null)
             {
                 if (SqlServer == null)
                 {
@@ -78,10 +78,10 @@ namespace CynoDor.Project.Contracts.Config
                         return null;
                 }
 
-                ckonfig = ManagementConfiguration.FromSqlServer(SqlServer, managementName);
+                config = ManagementConfiguration.FromSqlServer(SqlServer, managementName);
             }
 
-            _currentConfig = ckonfig;
+            _currentConfig = config;
             return _currentConfig;
         }
 
