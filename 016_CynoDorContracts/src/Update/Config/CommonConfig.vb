@@ -18,9 +18,9 @@ Namespace Update.Config
         ''' exists but holds invalid XML throws from XmlSerializer and does not fall back. A Nothing
         ''' path makes File.Exists return False, so loading moves on to the next source.
         ''' </summary>
-        Public Shared Function Deserialize(confgFile As String, Optional getdefaultConfig As Func(Of CommonConfig) = Nothing) As CommonConfig
-            If File.Exists(confgFile) Then
-                Using stream = New FileStream(confgFile, FileMode.Open, FileAccess.Read)
+        Public Shared Function Deserialize(configFile As String, Optional getdefaultConfig As Func(Of CommonConfig) = Nothing) As CommonConfig
+            If File.Exists(configFile) Then
+                Using stream = New FileStream(configFile, FileMode.Open, FileAccess.Read)
                     Dim Serializer As New XmlSerializer(GetType(CommonConfig))
                     Return CType(Serializer.Deserialize(stream), CommonConfig)
                 End Using
