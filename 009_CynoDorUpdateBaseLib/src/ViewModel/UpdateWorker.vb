@@ -40,7 +40,7 @@ Public Class UpdateWorker(Of T As {New, Model.ClientCynoDorInfo})
 
 #Region "Methods"
 
-    Public Sub Init(doNewRequest As Boolean, appname As String, custumerId As String, server As String, database As String)
+    Public Sub Init(doNewRequest As Boolean, appname As String, customerId As String, server As String, database As String)
         Try
             ' This check runs before Info.Init, so a state set here already affects the
             ' IsUpdateServiceAvailable value passed to Init.
@@ -48,7 +48,7 @@ Public Class UpdateWorker(Of T As {New, Model.ClientCynoDorInfo})
                 UpdatingState = UpdatingStates.NetworkNotAvailable
             End If
 
-            Info.Init((doNewRequest AndAlso IsUpdateServiceAvailable), appname, custumerId, server, database, MinimumStage)
+            Info.Init((doNewRequest AndAlso IsUpdateServiceAvailable), appname, customerId, server, database, MinimumStage)
         Catch ex As InfoException
             UpdatingState = UpdatingStates.NoNetwork
             RequestError = ex
@@ -177,17 +177,17 @@ Public Class UpdateWorker(Of T As {New, Model.ClientCynoDorInfo})
         Return result
     End Function
 
-    Protected Function GetUpdateInfosViaServiceOrDownloadedFiles(ByRef loadingSuccessfull As Boolean,
+    Protected Function GetUpdateInfosViaServiceOrDownloadedFiles(ByRef loadingSuccessful As Boolean,
                                                                  commandmode As DoCommandMode,
-                                                                 custumerId As String) As UpdateInfoModelCollection
+                                                                 customerId As String) As UpdateInfoModelCollection
         Dim list As New UpdateInfoModelCollection
         Try
-            ' When the service is unavailable, an empty list is returned and loadingSuccessfull is
+            ' When the service is unavailable, an empty list is returned and loadingSuccessful is
             ' left untouched.
             If IsUpdateServiceAvailable Then
                 Dim notInstalled As UpdateInfoModelCollection
                 Try
-                    notInstalled = GetUpdateInfosFromNotInstalledFiles(custumerId)
+                    notInstalled = GetUpdateInfosFromNotInstalledFiles(customerId)
                 Catch ex As Exception
                     Throw New Exception("Fehler beim Ermitteln der Zip-Files", ex)
                 End Try
@@ -229,9 +229,9 @@ Public Class UpdateWorker(Of T As {New, Model.ClientCynoDorInfo})
             End If
         Catch ex As Exception
             GetInfo.Protocol.Write(ex)
-            ' loadingSuccessfull is only ever set to False here, so the caller must set it to True
+            ' loadingSuccessful is only ever set to False here, so the caller must set it to True
             ' beforehand.
-            loadingSuccessfull = False
+            loadingSuccessful = False
             UpdatingState = UpdatingStates.NoNetwork
             RequestError = ex
         End Try
