@@ -26,7 +26,7 @@ namespace CynoDor.MapAndReport.Tools.MapInfoExport
 		public double CenterY;
 		public readonly Image Image;
 		public MapInfoExporter.ImageFileType FileType;
-		public readonly List<Layer> DynamlicLayers = new List<Layer>();
+		public readonly List<Layer> DynamicLayers = new List<Layer>();
 
 		private MapInfoExporter MapInfoExporter { get; }
 		private static MapProperties _defaultMapProperties;

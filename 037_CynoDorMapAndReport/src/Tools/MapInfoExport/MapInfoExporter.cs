@@ -414,7 +414,7 @@ namespace CynoDor.MapAndReport.Tools.MapInfoExport
 
                         layer.Id = dynamicsLayerCounter;
                         AddOrRefreshDynamicLayer(mapInfo, layer);
-                        mapImage.DynamlicLayers.Add(layer);
+                        mapImage.DynamicLayers.Add(layer);
                         dynamicsLayerCounter++;
                     }
 
@@ -601,7 +601,7 @@ namespace CynoDor.MapAndReport.Tools.MapInfoExport
                         if (MultiReport)
                         {
                             SelectCurrentItem();
-                            foreach (var layer in mapImage.DynamlicLayers)
+                            foreach (var layer in mapImage.DynamicLayers)
                             {
                                 RefreshDynamicLayer(mapImage.WindowId, layer);
                             }
