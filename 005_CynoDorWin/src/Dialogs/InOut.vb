@@ -30,7 +30,7 @@ Namespace Dialogs
       ' server name.
       If startFolder.StartsWith("\\") Then
         Dim ps = startFolder.Split("\"c)
-        Dim s As String = ps(2)
+        Dim serverName As String = ps(2)
         If startFolder.LastIndexOf("\") > 2 Then 'also mehr als ein "\"
           ' For "\\srv\" the fourth part is empty and the path is used unchanged.
           If ps(3) <> "" Then 'aber nicht "\\"
@@ -39,7 +39,7 @@ Namespace Dialogs
             Else
               ' A UNC folder that does not exist falls back to the server itself, e.g.
               ' "\\srv\gone\x" opens at "\\srv".
-              dlgFolder.SelectedPath = "\\" & s
+              dlgFolder.SelectedPath = "\\" & serverName
             End If
           Else
             dlgFolder.SelectedPath = startFolder
