@@ -568,8 +568,7 @@ namespace CynoDor.ViewModels
         {
             using (ProjektManagementDataStoreBL projectManagementDataStoreBL = Globals.AppInfo.ProjektManagementDataStoreBL)
             {
-                string s = Globals.AppInfo.UserSettings.LastUser;
-                User user = projectManagementDataStoreBL.GetUser(s);
+                User user = projectManagementDataStoreBL.GetUser(Globals.AppInfo.UserSettings.LastUser);
                 if (user != null)
                 {
                     if (ProjektManagementDataStoreBL.GetLastApplicationType(user) == ApplicationTypeEnum.Management)
