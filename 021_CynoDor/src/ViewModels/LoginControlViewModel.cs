@@ -261,8 +261,7 @@ namespace CynoDor.ViewModels
                 if (User != null)
                 {
                     _latestTenGroupCollections = new List<GroupCollectionVM>();
-                    string s = User.GetStartGroupCollection(false);
-                    if (s.IsEmpty())
+                    if (User.GetStartGroupCollection(false).IsEmpty())
                     {
                         _latestTenGroupCollections.Add(new GroupCollectionVM { Type = GroupCollectionVM.CollectionType.All });
                         _latestTenGroupCollections.Add(new GroupCollectionVM { Type = GroupCollectionVM.CollectionType.FromDb });
@@ -304,8 +303,7 @@ namespace CynoDor.ViewModels
             try
             {
                 var webClient = new WebClient { Proxy = WebRequest.GetSystemWebProxy() };
-                string s = webClient.DownloadString(uri);
-                string value = Regex.Match(s, "\\<title\\b[^>]*\\>\\s*(?<Title>[\\s\\S]*?)\\</title\\>", RegexOptions.IgnoreCase).Groups["Title"].Value;
+                string value = Regex.Match(webClient.DownloadString(uri), "\\<title\\b[^>]*\\>\\s*(?<Title>[\\s\\S]*?)\\</title\\>", RegexOptions.IgnoreCase).Groups["Title"].Value;
                 if (!string.IsNullOrEmpty(value)) return value;
             }
             catch (Exception ex)
