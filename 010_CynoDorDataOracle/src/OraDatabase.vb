@@ -1015,8 +1015,7 @@ Public Class OraDatabase
 		If columnInfo.IsNotNull AndAlso columnInfo.DefaultValue.IsNotEmpty Then
 			' Only string defaults are quoted. Every other default is inserted into the DDL as
 			' written.
-			Dim val As String = If(columnInfo.DataTypeFullName = GetType(String).FullName, Hq(columnInfo.DefaultValue), columnInfo.DefaultValue)
-			Return String.Format(" DEFAULT {0}", val)
+			Return String.Format(" DEFAULT {0}", If(columnInfo.DataTypeFullName = GetType(String).FullName, Hq(columnInfo.DefaultValue), columnInfo.DefaultValue))
 		End If
 
 		Return ""
