@@ -23,11 +23,11 @@ namespace CynoDor.Shared.Tools
         if (!(this.OsVersion == "") && !this.OsVersion.StartsWith("10."))
           return;
         this.OsFullName = Registry.RegistryRead("HKEY_LOCAL_MACHINE\\SOFTWARE\\Microsoft\\Windows NT\\CurrentVersion", "ProductName", this.OsFullName);
-        string str1 = Registry.RegistryRead("HKEY_LOCAL_MACHINE\\SOFTWARE\\Microsoft\\Windows NT\\CurrentVersion", "ReleaseId", "");
-        string str2 = Registry.RegistryRead("HKEY_LOCAL_MACHINE\\SOFTWARE\\Microsoft\\Windows NT\\CurrentVersion", "CurrentBuild", this.OsVersion);
-        string str3 = Registry.RegistryRead("HKEY_LOCAL_MACHINE\\SOFTWARE\\Microsoft\\Windows NT\\CurrentVersion", "UBR", "");
+        string releaseId = Registry.RegistryRead("HKEY_LOCAL_MACHINE\\SOFTWARE\\Microsoft\\Windows NT\\CurrentVersion", "ReleaseId", "");
+        string currentBuild = Registry.RegistryRead("HKEY_LOCAL_MACHINE\\SOFTWARE\\Microsoft\\Windows NT\\CurrentVersion", "CurrentBuild", this.OsVersion);
+        string ubr = Registry.RegistryRead("HKEY_LOCAL_MACHINE\\SOFTWARE\\Microsoft\\Windows NT\\CurrentVersion", "UBR", "");
         // Example: ReleaseId 1909, CurrentBuild 18363 and UBR 1234 give 1909 (Build 18363.1234).
-        this.OsVersion = string.Format("{0} (Build {1}.{2})", (object) str1, (object) str2, (object) str3);
+        this.OsVersion = string.Format("{0} (Build {1}.{2})", (object) releaseId, (object) currentBuild, (object) ubr);
       }
       catch
       {
