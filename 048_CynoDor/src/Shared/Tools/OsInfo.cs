@@ -27,7 +27,7 @@ namespace CynoDor.Shared.Tools
         string currentBuild = Registry.RegistryRead("HKEY_LOCAL_MACHINE\\SOFTWARE\\Microsoft\\Windows NT\\CurrentVersion", "CurrentBuild", this.OsVersion);
         string ubr = Registry.RegistryRead("HKEY_LOCAL_MACHINE\\SOFTWARE\\Microsoft\\Windows NT\\CurrentVersion", "UBR", "");
         // Example: ReleaseId 1909, CurrentBuild 18363 and UBR 1234 give 1909 (Build 18363.1234).
-        this.OsVersion = string.Format("{0} (Build {1}.{2})", (object) releaseId, (object) currentBuild, (object) ubr);
+        this.OsVersion = string.Format("{0} (Build {1}.{2})", releaseId, currentBuild, ubr);
       }
       catch
       {
