@@ -130,22 +130,22 @@ namespace CynoDor.Shared.Tools
     {
       if (string.IsNullOrEmpty(baseName))
         baseName = "Neu";
-      string str = "";
-      int num1 = 0;
-      string str1;
+      string fileName = "";
+      int count = 0;
+      string date;
       if (!withDate)
-        str1 = string.Empty;
+        date = string.Empty;
       else
-        str1 = DateTime.Now.ToString("_yyyyMMdd");
-      string str2 = str1;
-      while (num1 >= 0)
+        date = DateTime.Now.ToString("_yyyyMMdd");
+      string str2 = date;
+      while (count >= 0)
       {
-        str = string.Format("{0}{1}{2}.{3}", (object) baseName, (object) str2, num1 == 0 ? (object) string.Empty : (object) string.Format(" ({0})", (object) num1), (object) extension);
-        if (!File.Exists(str))
+        fileName = string.Format("{0}{1}{2}.{3}", (object) baseName, (object) str2, count == 0 ? (object) string.Empty : (object) string.Format(" ({0})", (object) count), (object) extension);
+        if (!File.Exists(fileName))
           break;
-        ++num1;
+        ++count;
       }
-      return str;
+      return fileName;
     }
 
     /// <summary>
