@@ -137,10 +137,9 @@ namespace CynoDor.Shared.Tools
         date = string.Empty;
       else
         date = DateTime.Now.ToString("_yyyyMMdd");
-      string str2 = date;
       while (count >= 0)
       {
-        fileName = string.Format("{0}{1}{2}.{3}", (object) baseName, (object) str2, count == 0 ? (object) string.Empty : (object) string.Format(" ({0})", (object) count), (object) extension);
+        fileName = string.Format("{0}{1}{2}.{3}", (object) baseName, (object) date, count == 0 ? (object) string.Empty : (object) string.Format(" ({0})", (object) count), (object) extension);
         if (!File.Exists(fileName))
           break;
         ++count;
