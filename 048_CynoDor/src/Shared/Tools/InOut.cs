@@ -50,7 +50,7 @@ namespace CynoDor.Shared.Tools
     /// </summary>
     public static bool FileIsWriteable(string fName)
     {
-      StreamWriter streamWriter = (StreamWriter) null;
+      StreamWriter streamWriter = null;
       try
       {
         if (!File.Exists(fName))
@@ -360,7 +360,7 @@ namespace CynoDor.Shared.Tools
     /// <param name="encoding">Encoding des Strings</param>
     public static void WriteAllText(string file, string text, bool append, Encoding encoding)
     {
-      StreamWriter streamWriter = (StreamWriter) null;
+      StreamWriter streamWriter = null;
       try
       {
         // When appending, the existing file's encoding is detected from its byte order mark so
@@ -368,7 +368,7 @@ namespace CynoDor.Shared.Tools
         // 10-character read. On an IOException the given encoding is kept.
         if (append && File.Exists(file))
         {
-          StreamReader streamReader = (StreamReader) null;
+          StreamReader streamReader = null;
           try
           {
             streamReader = new StreamReader(file, encoding, true);
@@ -504,7 +504,7 @@ namespace CynoDor.Shared.Tools
           // Closed before deleting, because this instance's own open handle would block the
           // delete.
           this.LockFile.Close();
-          this.LockFile = (StreamWriter) null;
+          this.LockFile = null;
         }
         try
         {
