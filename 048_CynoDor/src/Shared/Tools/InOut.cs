@@ -488,7 +488,7 @@ namespace CynoDor.Shared.Tools
             // FileShare.ReadWrite is needed because the owner keeps the file open for writing.
             using (FileStream fileStream = new FileStream(filename, FileMode.Open, FileAccess.Read, FileShare.ReadWrite))
             {
-              using (StreamReader streamReader = new StreamReader((Stream) fileStream))
+              using (StreamReader streamReader = new StreamReader(fileStream))
                 message = streamReader.ReadToEnd();
             }
             return false;
