@@ -69,7 +69,7 @@ namespace CynoDor.Shared.Tools
         ftpWebRequest.Method = "STOR";
         // An HTTP proxy would only allow downloads and listings, not STOR, so the upload bypasses
         // any proxy.
-        ftpWebRequest.Proxy = (IWebProxy) null;
+        ftpWebRequest.Proxy = null;
         FileInfo fileInfo = new FileInfo(filename);
         using (Stream requestStream = ftpWebRequest.GetRequestStream())
         {
@@ -147,7 +147,7 @@ namespace CynoDor.Shared.Tools
     public static FtpWebRequest GetFtpWebRequest(string url, string username, string password, bool ssl, bool usePassive = true)
     {
       FtpWebRequest webRequest = (FtpWebRequest) WebRequest.Create(url);
-      webRequest.Credentials = (ICredentials) new NetworkCredential(username, password);
+      webRequest.Credentials = new NetworkCredential(username, password);
       webRequest.EnableSsl = ssl;
       webRequest.UsePassive = usePassive;
       webRequest.KeepAlive = false;
@@ -157,7 +157,7 @@ namespace CynoDor.Shared.Tools
       if (ssl)
         ServicePointManager.ServerCertificateValidationCallback = (RemoteCertificateValidationCallback) ((sender, certificate, chain, errors) => errors == SslPolicyErrors.None);
       else
-        ServicePointManager.ServerCertificateValidationCallback = (RemoteCertificateValidationCallback) null;
+        ServicePointManager.ServerCertificateValidationCallback = null;
       return webRequest;
     }
   }
