@@ -474,16 +474,16 @@ namespace CynoDor.Shared.Tools
         // that cannot be deleted is held elsewhere, and its text is returned in message.
         if (File.Exists(filename))
         {
-          bool flag;
+          bool isOwner;
           try
           {
-            flag = !InOut.TryDeleteFile(filename);
+            isOwner = !InOut.TryDeleteFile(filename);
           }
           catch (Exception ex)
           {
-            flag = true;
+            isOwner = true;
           }
-          if (flag)
+          if (isOwner)
           {
             // FileShare.ReadWrite is needed because the owner keeps the file open for writing.
             using (FileStream fileStream = new FileStream(filename, FileMode.Open, FileAccess.Read, FileShare.ReadWrite))
