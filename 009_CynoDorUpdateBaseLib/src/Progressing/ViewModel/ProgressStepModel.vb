@@ -12,7 +12,7 @@ Namespace Progressing.ViewModel
         ''' <summary>
         ''' This field backs IsFaultilyEnded.
         ''' </summary>
-        Private _IsIsFaultilyEnded As Boolean = False
+        Private _IsFaultilyEnded As Boolean = False
         Private _IsSuccessfullyEnded As Boolean = False
         Private _IsWorking As Boolean
 
@@ -55,12 +55,12 @@ Namespace Progressing.ViewModel
         Public Property IsFaultilyEnded() As Boolean
 
             Get
-                Return _IsIsFaultilyEnded
+                Return _IsFaultilyEnded
             End Get
             Set(ByVal value As Boolean)
                 ' The end flag is stored before IsWorking is cleared. The IsWaitingForExecution
                 ' notification raised from there therefore already sees the step as ended.
-                _IsIsFaultilyEnded = value
+                _IsFaultilyEnded = value
 
                 'Notify property changed
                 Me.RaisePropertyChanged("IsFaultilyEnded")
