@@ -281,10 +281,10 @@ Public Class DocumentDLG
 
         Dim dlgSize As Drawing.Size = MinimumSize
         i = 2
-        Dim dHeigth As Integer = 24
+        Dim dHeight As Integer = 24
         ' The dialog gains 24 px per column: (Count - 2 - protected count) × 24. For example, 7
         ' columns with 1 protected gives 4 × 24 = 96 px.
-        dlgSize.Height += (_docData.DTTableView.Table.Columns.Count - 2 - _protectedColumns.Count)*dHeigth
+        dlgSize.Height += (_docData.DTTableView.Table.Columns.Count - 2 - _protectedColumns.Count)*dHeight
         MinimumSize = dlgSize
 
         Dim maxSize As Drawing.Size = dlgSize
@@ -292,12 +292,12 @@ Public Class DocumentDLG
         maxSize.Height = dlgSize.Height + 2000
         MaximumSize = maxSize
 
-        pnlMain.Height += (_docData.DTTableView.Table.Columns.Count - 2 - _protectedColumns.Count)*dHeigth
+        pnlMain.Height += (_docData.DTTableView.Table.Columns.Count - 2 - _protectedColumns.Count)*dHeight
 
         lblFile.Width = maxStringlen
         txtFile.Left = lblFile.Right
         ' i is 2 here, so txtFile sits at 24 × 3 = 72 px.
-        txtFile.Top = dHeigth*(i + 1)
+        txtFile.Top = dHeight*(i + 1)
 
         Dim txtFileWidth As Integer = pnlMain.Width - lblFile.Right - 30
 
@@ -323,7 +323,7 @@ Public Class DocumentDLG
 
                 Dim lbl As New Label()
                 lbl.Name = "Label" + i.ToString()
-                lbl.Top = dHeigth*(z + 2)
+                lbl.Top = dHeight*(z + 2)
                 lbl.Left = 8
                 lbl.Width = lblFile.Width
                 lbl.Text = _docData.DTTableView.Table.Columns(i).Caption
@@ -341,11 +341,11 @@ Public Class DocumentDLG
                 If newControl Is Nothing Then
                     Select Case _docData.DTTableView.Table.Columns(i).DataType.FullName
                         Case GetType(Boolean).FullName
-                            AddCheckBox(i, k, dHeigth, z)
+                            AddCheckBox(i, k, dHeight, z)
                         Case GetType(DateTime).FullName
-                            AddDateTimePicker(i, k, dHeigth, z)
+                            AddDateTimePicker(i, k, dHeight, z)
                         Case Else
-                            AddTextBox(i, k, dHeigth, z)
+                            AddTextBox(i, k, dHeight, z)
                     End Select
                 Else
                     ' The Name must be set before the control is added to pnlMain:
@@ -353,7 +353,7 @@ Public Class DocumentDLG
                     ' "CustomControl" prefix, and EditRow finds it by this Tag.
                     newControl.Tag = _docData.DTTableView.Table.Columns(i).ColumnName
                     newControl.Name = "CustomControl" + i.ToString()
-                    newControl.Top = dHeigth*(z + 2)
+                    newControl.Top = dHeight*(z + 2)
                     newControl.Left = txtFile.Left
                     newControl.Width = pnlMain.Width - lblFile.Right - 30
                     newControl.Anchor = txtFile.Anchor
