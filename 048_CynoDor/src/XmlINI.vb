@@ -48,7 +48,7 @@ Public Class XmlINI
     Private ReadOnly Property Document() As XDocument
         Get
             Dim rootName As XNamespace = XNamespace.Get("")
-            Dim elemetName As XName = rootName.GetName("Ini")
+            Dim elementName As XName = rootName.GetName("Ini")
 
             If _document Is Nothing Then
                 ' A missing file gives an in-memory document with an empty root. The file is
@@ -58,7 +58,7 @@ Public Class XmlINI
                     Dim content = File.ReadAllText(FileName)
                     _document = XDocument.Parse(content)
                 Else
-                    _document = New XDocument(New XDeclaration("1.0", Nothing, Nothing), New XElement(elemetName))
+                    _document = New XDocument(New XDeclaration("1.0", Nothing, Nothing), New XElement(elementName))
                 End If
             End If
             Return _document
