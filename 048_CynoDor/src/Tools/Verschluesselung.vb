@@ -55,8 +55,7 @@ Namespace CynoDor.Tools
                 oCryptoStream.Write(inputByteArray, 0, inputByteArray.Length)
                 oCryptoStream.FlushFinalBlock()
 
-                Dim encoding__1 As System.Text.Encoding = System.Text.Encoding.UTF8
-                Return encoding__1.GetString(oMemStream.ToArray())
+                Return System.Text.Encoding.UTF8.GetString(oMemStream.ToArray())
 
             Catch ex As System.Exception
                 Return String.Empty
