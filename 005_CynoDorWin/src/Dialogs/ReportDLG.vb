@@ -90,7 +90,7 @@ Public Class ReportDLG
             Dim args As String() = Environment.GetCommandLineArgs
             If args.Length > 1 Then
                 Dim all As String = ""
-                Dim tmp As String()
+                Dim parts As String()
                 For i As Integer = 1 To args.Length - 1
                     all += " " & args(i)
                 Next
@@ -99,22 +99,22 @@ Public Class ReportDLG
                 ' the parts C:\R, a.rpt, hof.mdb and Jahr=2020. Fewer than three parts throws, and
                 ' the catch below adds context.
                 all = all.Remove(0, 1)
-                tmp = all.Split("*"c)
-                ReportPath = tmp(0).Trim(""""c)
-                ReportFile = tmp(1).Trim(""""c)
-                DBName = tmp(2).Trim(""""c)
+                parts = all.Split("*"c)
+                ReportPath = parts(0).Trim(""""c)
+                ReportFile = parts(1).Trim(""""c)
+                DBName = parts(2).Trim(""""c)
                 ' A file name that is not found as given is resolved against ReportPath.
                 If ReportFile IsNot Nothing AndAlso Not IO.File.Exists(ReportFile) Then
                     ReportFile = IO.Path.Combine(ReportPath, ReportFile)
                 End If
 
-                If tmp.Length - 1 > 2 Then
-                    Dim subTmp As String()
-                    subTmp = tmp(3).Trim.Split("="c)
+                If parts.Length - 1 > 2 Then
+                    Dim keyValue As String()
+                    keyValue = parts(3).Trim.Split("="c)
                     ' Only the fourth part is checked for weinbau. When it parses as true, no
                     ' parameters are read and CreateIndizes does nothing.
-                    If subTmp(0).ToLower = "weinbau" Then
-                        Boolean.TryParse(subTmp(1), Weinbau)
+                    If keyValue(0).ToLower = "weinbau" Then
+                        Boolean.TryParse(keyValue(1), Weinbau)
                     End If
 
                     If Not Weinbau Then
@@ -122,9 +122,9 @@ Public Class ReportDLG
                         ' Every part from the fourth onward becomes a parameter, including a
                         ' weinbau=false part. A repeated key or a part without "=" throws. A value
                         ' is cut at its second "=".
-                        For i As Integer = 3 To tmp.Length - 1
-                            subTmp = tmp(i).Split("="c)
-                            Params.Add(subTmp(0), subTmp(1))
+                        For i As Integer = 3 To parts.Length - 1
+                            keyValue = parts(i).Split("="c)
+                            Params.Add(keyValue(0), keyValue(1))
                         Next
                     End If
                 End If
