@@ -160,15 +160,15 @@ namespace CynoDor.Tools
                 // keeps a period as the separator. Pro takes precedence over Runtime.
                 if (!String.IsNullOrEmpty(miVersion))
                 {
-                    var tmpVersion = Convert.ToInt32(miVersion);
-                    var tmp = (tmpVersion / 100.0).ToString(new CultureInfo("en-US"));
+                    var versionCode = Convert.ToInt32(miVersion);
+                    var versionText = (versionCode / 100.0).ToString(new CultureInfo("en-US"));
 
                     if (isPro)
-                        commandArgsVersion = "Pro " + tmp;
+                        commandArgsVersion = "Pro " + versionText;
                     else if (isRuntime)
-                        commandArgsVersion = "Runtime " + tmp;
+                        commandArgsVersion = "Runtime " + versionText;
                     else
-                        commandArgsVersion = "Professional " + tmp;
+                        commandArgsVersion = "Professional " + versionText;
                 }
 
                 Globals.AppInfo.Ini.WriteString("Allgemein", "CommandArgsMapinfoVersion", commandArgsVersion);
