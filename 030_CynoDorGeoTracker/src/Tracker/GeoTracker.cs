@@ -718,12 +718,12 @@ namespace CynoDor.GeoTracker.Tracker
     /// Every MapBasic command goes through here. Failures are logged and rethrown as the exception
     /// built by GetLastException, which keeps the original as the inner exception.
     /// </summary>
-    private void MiDo(string cmd, bool throwExeption = true)
+    private void MiDo(string cmd, bool throwException = true)
     {
       Globals.Info.Debug.Write(cmd);
       try
       {
-        Globals.Info.MiGis.Exec(cmd, throwExeption);
+        Globals.Info.MiGis.Exec(cmd, throwException);
       }
       catch (Exception e)
       {
