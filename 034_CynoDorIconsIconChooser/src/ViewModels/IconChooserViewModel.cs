@@ -417,7 +417,7 @@ namespace CynoDor.Icons.IconChooser.ViewModels
             {
                 return icons;
             }
-            var generatedEntriy = string.Empty;
+            var generatedEntry = string.Empty;
             IconViewModel parent = null;
             var keys = new List<string>();
             var baseDir = new DirectoryInfo(BaseDirectory);
@@ -442,7 +442,7 @@ namespace CynoDor.Icons.IconChooser.ViewModels
                 AllNodes.Clear();
                 if (isFileIcon)
                 {
-                    generatedEntriy = baseDir.Name.ToLower();
+                    generatedEntry = baseDir.Name.ToLower();
                 }
                 foreach (var listEntry in list)
                 {
@@ -460,7 +460,7 @@ namespace CynoDor.Icons.IconChooser.ViewModels
                         else
                         {
                             var parentDir = new DirectoryInfo(baseDir.Parent.FullName);
-                            generatedEntriy = parentDir.Name.ToLower();
+                            generatedEntry = parentDir.Name.ToLower();
                             listEntryMod = listEntry.Replace(parentDir.FullName, parentDir.Name);
                         }
 
@@ -485,8 +485,8 @@ namespace CynoDor.Icons.IconChooser.ViewModels
                         if (index == 0)
                         {
                             var key = keys[index];
-                            generatedEntriy = key.ToLower();
-                            if (!AllNodes.ContainsKey(generatedEntriy))
+                            generatedEntry = key.ToLower();
+                            if (!AllNodes.ContainsKey(generatedEntry))
                             {
                                 var vi = new IconViewModel(null);
                                 if (listEntry.Contains(baseDirName) || !isFileIcon)
@@ -501,7 +501,7 @@ namespace CynoDor.Icons.IconChooser.ViewModels
                                 // a single segment. Otherwise it stays a folder without a Key.
                                 if (index == keys.Count - 1)
                                 {
-                                    vi.Key = generatedEntriy;
+                                    vi.Key = generatedEntry;
                                     if (isFileIcon)
                                     {
                                         vi.IconSource =
@@ -512,14 +512,14 @@ namespace CynoDor.Icons.IconChooser.ViewModels
                                     }
                                     else
                                     {
-                                        vi.IconSource = IconResourceReader.GetIcon(generatedEntriy);
+                                        vi.IconSource = IconResourceReader.GetIcon(generatedEntry);
                                         vi.IconType = IconTypeToExclude.Invert();
                                     }
                                 }
                                 icons.Add(vi);
-                                AllNodes.Add(generatedEntriy, vi);
+                                AllNodes.Add(generatedEntry, vi);
                             }
-                            parent = AllNodes[generatedEntriy];
+                            parent = AllNodes[generatedEntry];
                             continue;
                         }
                         {
@@ -535,11 +535,11 @@ namespace CynoDor.Icons.IconChooser.ViewModels
                                         // keys "icons", "\a" and "\a\b.png". The preselection
                                         // below adds a leading backslash to SelectedIcon to match
                                         // this form.
-                                        generatedEntriy = "\\" + key.ToLower();
+                                        generatedEntry = "\\" + key.ToLower();
                                     }
                                     else
                                     {
-                                        generatedEntriy = generatedEntriy + "\\" + key.ToLower();
+                                        generatedEntry = generatedEntry + "\\" + key.ToLower();
                                     }
                                 }
                                 else
@@ -549,11 +549,11 @@ namespace CynoDor.Icons.IconChooser.ViewModels
                                         // Nodes from the parent folder get keys starting with
                                         // "..\", which keeps them apart from the keys under the
                                         // base root.
-                                        generatedEntriy = "..\\" + key.ToLower();
+                                        generatedEntry = "..\\" + key.ToLower();
                                     }
                                     else
                                     {
-                                        generatedEntriy = generatedEntriy + "\\" + key.ToLower();
+                                        generatedEntry = generatedEntry + "\\" + key.ToLower();
                                     }
                                 }
                             }
@@ -562,9 +562,9 @@ namespace CynoDor.Icons.IconChooser.ViewModels
                                 // Resource keys keep every segment, lowercased and joined by "/",
                                 // for example "Images/Save_16x16.png" gives "images" and
                                 // "images/save_16x16.png".
-                                generatedEntriy = generatedEntriy + "/" + key.ToLower();
+                                generatedEntry = generatedEntry + "/" + key.ToLower();
                             }
-                            if (!AllNodes.ContainsKey(generatedEntriy))
+                            if (!AllNodes.ContainsKey(generatedEntry))
                             {
                                 var vi = new IconViewModel(parent);
                                 string headerValue = GetIconHeader(key);
@@ -620,7 +620,7 @@ namespace CynoDor.Icons.IconChooser.ViewModels
                                     if (index == keys.Count - 1)
                                     {
                                         vi.Header = headerValue;
-                                        vi.Key = generatedEntriy;
+                                        vi.Key = generatedEntry;
                                         var bitmap = new BitmapImage();
                                         bitmap.BeginInit();
                                         bitmap.UriSource = new Uri(listEntry);
@@ -655,15 +655,15 @@ namespace CynoDor.Icons.IconChooser.ViewModels
                                     }
                                     if (index == keys.Count - 1)
                                     {
-                                        vi.Key = generatedEntriy;
-                                        vi.IconSource = IconResourceReader.GetIcon(generatedEntriy);
+                                        vi.Key = generatedEntry;
+                                        vi.IconSource = IconResourceReader.GetIcon(generatedEntry);
                                         vi.IconType = IconTypeToExclude.Invert();
                                     }
                                 }
                                 parent?.Children.Add(vi);
-                                AllNodes.Add(generatedEntriy, vi);
+                                AllNodes.Add(generatedEntry, vi);
                             }
-                            parent = AllNodes[generatedEntriy];
+                            parent = AllNodes[generatedEntry];
                         }
                     }
                 }
@@ -675,7 +675,7 @@ namespace CynoDor.Icons.IconChooser.ViewModels
                                        ? "\\" + SelectedIcon
                                        : SelectedIcon;
                 }
-                generatedEntriy = string.Empty;
+                generatedEntry = string.Empty;
                 if (SelectedIcon != null && AllNodes.ContainsKey(SelectedIcon.ToLower()))
                 {
                     // Splitting "\a\b.png" gives "", "a" and "b.png", so the rebuilt prefixes are
@@ -689,23 +689,23 @@ namespace CynoDor.Icons.IconChooser.ViewModels
                     {
                         if (index == 0)
                         {
-                            generatedEntriy = keys[index].ToLower();
+                            generatedEntry = keys[index].ToLower();
                         }
                         else
                         {
                             if (isFileIcon)
                             {
-                                generatedEntriy = generatedEntriy + "\\" + keys[index].ToLower();
+                                generatedEntry = generatedEntry + "\\" + keys[index].ToLower();
                             }
                             else
                             {
-                                generatedEntriy = generatedEntriy + "/" + keys[index].ToLower();
+                                generatedEntry = generatedEntry + "/" + keys[index].ToLower();
                             }
                         }
-                        if (AllNodes.ContainsKey(generatedEntriy) &&
-                            generatedEntriy.ToLower() == SelectedIcon.ToLower())
+                        if (AllNodes.ContainsKey(generatedEntry) &&
+                            generatedEntry.ToLower() == SelectedIcon.ToLower())
                         {
-                            SelectedVI = AllNodes[generatedEntriy];
+                            SelectedVI = AllNodes[generatedEntry];
                             break;
                         }
                     }
