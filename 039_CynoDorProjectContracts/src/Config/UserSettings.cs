@@ -16,7 +16,7 @@ namespace CynoDor.Project.Contracts.Config
         private const string DefaultCynoDorManagement = "Standard";
         private string _lastUser;
         private string _lastGroupCollectionId;
-        private bool _dDebugTypeInitialized;
+        private bool _debugTypeInitialized;
         private DebugType _debugType;
 
         #endregion
@@ -88,7 +88,7 @@ namespace CynoDor.Project.Contracts.Config
             {
                 // Read once; unknown integers fall back to None, and afterwards the cache wins
                 // over later edits to the file.
-                if (!_dDebugTypeInitialized)
+                if (!_debugTypeInitialized)
                 {
                     switch (GetInteger(UserSettingsSection.Allgemein, UserSettingsKey.DebugType, 0))
                     {
@@ -102,7 +102,7 @@ namespace CynoDor.Project.Contracts.Config
                             _debugType = DebugType.None;
                             break;
                     }
-                    _dDebugTypeInitialized = true;
+                    _debugTypeInitialized = true;
                 }
                 return _debugType;
             }
