@@ -190,12 +190,12 @@ namespace CynoDor.Project.Contracts.Config
         public void SetFunktionItemValue(IGcfControlInfo.ItemNameEnum itemName, string value)
         {
             bool found = false;
-            var funktinList = FunktionList;
+            var funktionList = FunktionList;
             string itemNameUpperCase = itemName.ToString().ToUpper() + "=";
             int itemNameLength = itemName.ToString().Length + 1;
 
             int currentPosition = -1;
-            foreach (var itemValue in funktinList)
+            foreach (var itemValue in funktionList)
             {
                 currentPosition++;
                 if (itemValue.Length > itemNameLength
@@ -209,17 +209,17 @@ namespace CynoDor.Project.Contracts.Config
             {
                 // If no entry matched, the array grows by one slot and the existing entries are
                 // copied in front of it. The new item then lands at the end.
-                currentPosition = funktinList.Length;
-                var currentList = funktinList;
-                funktinList = new string[currentPosition + 1];
+                currentPosition = funktionList.Length;
+                var currentList = funktionList;
+                funktionList = new string[currentPosition + 1];
                 if (currentList != null)
-                    Array.Copy(currentList, funktinList, Math.Min(currentPosition + 1, currentList.Length));
+                    Array.Copy(currentList, funktionList, Math.Min(currentPosition + 1, currentList.Length));
             }
             // The item is written with the enum name as it stands, for example "Dock=Fill".
             // Lookups ignore case, so they still match it.
-            funktinList[currentPosition] = $"{itemName}={value}";
+            funktionList[currentPosition] = $"{itemName}={value}";
 
-            FunktionList = funktinList;
+            FunktionList = funktionList;
         }
 
         public string ToolTip
