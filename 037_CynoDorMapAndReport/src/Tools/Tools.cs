@@ -69,8 +69,8 @@ namespace CynoDor.MapAndReport.Tools {
         /// after a second '|' are ignored.
         /// </summary>
         public static Tuple<string, string> GetPatternFromString(string pattern) {
-            var strArray = pattern.Split('|');
-            return strArray.Length <= 1 ? new Tuple<string, string>(pattern, pattern) : new Tuple<string, string>(strArray[0], strArray[1]);
+            var parts = pattern.Split('|');
+            return parts.Length <= 1 ? new Tuple<string, string>(pattern, pattern) : new Tuple<string, string>(parts[0], parts[1]);
         }
     }
 }
