@@ -5,11 +5,11 @@ Public Class Tools
   ''' restore the flag. Hidden and System are cleared but not reported, so they are never restored.
   ''' </summary>
   Public Shared Function PrepareFileForMove(ByVal fileName As String) As Boolean
-    Dim ret As Boolean
+    Dim wasReadOnly As Boolean
 
     If IO.File.Exists(fileName) Then
       Dim fi As New IO.FileInfo(fileName)
-      ret = fi.IsReadOnly
+      wasReadOnly = fi.IsReadOnly
       If fi.IsReadOnly Then
         fi.IsReadOnly = False
       End If
@@ -30,10 +30,10 @@ Public Class Tools
         IO.File.SetAttributes(fileName, attributes)
       End If
     Else
-      ret = False
+      wasReadOnly = False
     End If
 
-    Return ret
+    Return wasReadOnly
   End Function
 
   Public Shared Sub FollowUpFileAfterMove(ByVal fileName As String, ByVal readonlyFlag As Boolean)
