@@ -133,13 +133,13 @@ Public MustInherit Class ConfigBase
       If String.IsNullOrEmpty(basePath) Then
         basePath = IconPath
       End If
-      Dim ret = String.Format("{0}/{1}", basePath, GetComponentByName(componentName).IconSource)
+      Dim sourcePath = String.Format("{0}/{1}", basePath, GetComponentByName(componentName).IconSource)
       ' ".png" is added only when IconSource has no extension: "CynoDor_16x16" gets the suffix,
       ' "compression.gif" is kept. An unknown component name throws.
-      If String.IsNullOrEmpty(Path.GetExtension(ret)) Then
-        ret &= ".png"
+      If String.IsNullOrEmpty(Path.GetExtension(sourcePath)) Then
+        sourcePath &= ".png"
       End If
-      Return ret
+      Return sourcePath
     End Function
   End Class
 End Namespace
