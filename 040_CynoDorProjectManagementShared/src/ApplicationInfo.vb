@@ -425,9 +425,9 @@ Public NotInheritable Class ApplicationInfo
         End Get
     End Property
 
-    Public ReadOnly Property ConnenctionInfoString As String
+    Public ReadOnly Property ConnectionInfoString As String
         Get
-            Return ProjektManagementDataStoreBL.ConnenctionInfoString
+            Return ProjektManagementDataStoreBL.ConnectionInfoString
         End Get
     End Property
 

@@ -39,7 +39,7 @@ Partial Public Class ProjektManagementDataStoreBL
     ''' </value>
     ''' <returns>Sting mit Informationen</returns>
     ''' <remarks></remarks>
-    Public ReadOnly Property ConnenctionInfoString As String
+    Public ReadOnly Property ConnectionInfoString As String
         Get
             ' The value is built once and cached, so a later change to DataStore.Connection is
             ' not reflected here.

@@ -566,7 +566,7 @@ Partial Public Class MapBasicEntryPoints
             w.AddInfo("Anwendung", applicationType)
             w.AddInfo("Lizenzart", applicationRights)
             w.AddInfo("Datenbankversion", Globals.AppInfo.DbVersionString)
-            w.AddInfo("Datenbank", Globals.AppInfo.ConnenctionInfoString)
+            w.AddInfo("Datenbank", Globals.AppInfo.ConnectionInfoString)
             w.AddInfo("Benutzer", Globals.Info.UserName)
             w.AddDirectoryPath()
             w.AddInfo(ag.Name, $"{ag.FullVersion}")

@@ -973,7 +973,7 @@ namespace CynoDor.ViewModels
                         {
                             AboutWindow aboutWindow = new AboutWindow(Assembly.GetExecutingAssembly());
                             aboutWindow.AddInfo("Datenbankversion", Globals.AppInfo.DbVersionString);
-                            aboutWindow.AddInfo("Datenbank", Globals.AppInfo.ConnenctionInfoString);
+                            aboutWindow.AddInfo("Datenbank", Globals.AppInfo.ConnectionInfoString);
                             aboutWindow.AddDirectoryPath();
                             aboutWindow.AddSystemAndSupportInfo();
                             aboutWindow.Owner = GetView(null) as Window;

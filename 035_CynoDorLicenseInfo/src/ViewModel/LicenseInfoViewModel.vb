@@ -9,7 +9,7 @@ Public Class LicenseInfoViewModel
     Inherits ViewModelBase
 
     Public Sub New()
-        SetStatusText(ApplicationInfo.GetInfo().ProjektManagementDataStoreBL.ConnenctionInfoString, ViewModelBase.StatusTextTypeEnum.Normal)
+        SetStatusText(ApplicationInfo.GetInfo().ProjektManagementDataStoreBL.ConnectionInfoString, ViewModelBase.StatusTextTypeEnum.Normal)
     End Sub
 
     Private _licenseTreeViewList As List(Of TreeViewItemViewModel)

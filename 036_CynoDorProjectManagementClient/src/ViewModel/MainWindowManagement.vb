@@ -860,7 +860,7 @@ Namespace ViewModel
             ' handlers, errors here are not caught.
             Dim aboutDialog = New Client.Windows.AboutWindow(System.Reflection.Assembly.GetExecutingAssembly()) With {.Owner = Window.GetWindow(Owner)}
             aboutDialog.AddInfo("Datenbankversion", ApplicationInfo.GetInfo.DbVersionString)
-            aboutDialog.AddInfo("Datenbank", ApplicationInfo.GetInfo.ConnenctionInfoString)
+            aboutDialog.AddInfo("Datenbank", ApplicationInfo.GetInfo.ConnectionInfoString)
             aboutDialog.AddDirectoryPath()
             aboutDialog.AddSystemAndSupportInfo()
             aboutDialog.ShowDialog()
@@ -973,7 +973,7 @@ Namespace ViewModel
         ''' The version shown comes from the database version string, not from the program assembly.
         ''' </summary>
         Private Sub InitStatusBar()
-            StatusBarLabelServer = ApplicationInfo.GetInfo.ConnenctionInfoString
+            StatusBarLabelServer = ApplicationInfo.GetInfo.ConnectionInfoString
             StatusBarLabel = $"{ CynoDor.Project.Management.Shared.Globals.AppInfo.AppAlias} Management Version {ApplicationInfo.GetInfo.DbVersionString}"
         End Sub
 

@@ -5,7 +5,7 @@ Public Class ImportLicenseWindow
   Public Sub New()
     Me.InitializeComponent()
     Try
-      Me.txtStatusBar.Text = ApplicationInfo.GetInfo.ConnenctionInfoString
+      Me.txtStatusBar.Text = ApplicationInfo.GetInfo.ConnectionInfoString
     Catch ex As Exception
       ApplicationInfo.GetInfo.Message.Show(ex)
     End Try

@@ -208,7 +208,7 @@ Public Class LoginWindowManagementVM
             If Info.UserSettings.CynoDorManagement <> Value Then
                 Info.UserSettings.CynoDorManagement = Value
                 AppInfo.RefreshConfig()
-                SetStatusText(AppInfo.ConnenctionInfoString, StatusTextTypeEnum.Normal)
+                SetStatusText(AppInfo.ConnectionInfoString, StatusTextTypeEnum.Normal)
                 UpdateDatabaseWorker.CheckDataBase()
             End If
             RefreshLastGroupCollectionList(LoginName)
@@ -390,7 +390,7 @@ Public Class LoginWindowManagementVM
         RefreshLastGroupCollectionList(Info.UserSettings.LastUser)
         RefreshStartApp()
         ConfigurationDataEnabled = Info.UserSettings.UseMultiCynoDorManagement
-        SetStatusText(AppInfo.ConnenctionInfoString, StatusTextTypeEnum.Normal)
+        SetStatusText(AppInfo.ConnectionInfoString, StatusTextTypeEnum.Normal)
         RaisePropertyChanged(NameOf(SelectedLastGroupCollection))
     End Sub
 
@@ -446,7 +446,7 @@ Public Class LoginWindowManagementVM
     ''' </summary>
     Private Sub ResetLoginFailed()
         If LoginFailed Then
-            SetStatusText(AppInfo.ConnenctionInfoString, StatusTextTypeEnum.Normal)
+            SetStatusText(AppInfo.ConnectionInfoString, StatusTextTypeEnum.Normal)
             LoginFailed = False
         End If
     End Sub
