@@ -51,7 +51,7 @@ namespace CynoDor.Gis.MapInfo64.Error
             return GetExMessage(stackDetail);
         }
 
-        public string GetStackStrace {
+        public string GetStackTrace {
             get         {
                 // The condensed trace begins with the innermost exception's lines and each line is
                 // prefixed "; ", so a leading semicolon can remain and is trimmed here.
@@ -104,8 +104,8 @@ namespace CynoDor.Gis.MapInfo64.Error
                     }                    break;
                 case StackDetail.Short:
                     string[] saStackTrace = null;
-                    if (GetStackStrace != null)             {
-                        saStackTrace = GetStackStrace.Split(';');
+                    if (GetStackTrace != null)             {
+                        saStackTrace = GetStackTrace.Split(';');
                     }                    if (saStackTrace != null && saStackTrace.Length > 0)             {
                         msg += Environment.NewLine + Environment.NewLine + "Stack:" + Environment.NewLine;
                         string strSevere = "";

@@ -60,7 +60,7 @@ namespace CynoDor.Gis.MapInfo64.Error
         private static void WriteDebug(Info info)   {
             try
             {
-                string s = info.GetStackStrace.Replace(Environment.NewLine, ";");
+                string s = info.GetStackTrace.Replace(Environment.NewLine, ";");
                 string m = info.GetMessage(Error.Info.StackDetail.Full);
                 // Semicolons in the message become commas so the message does not shift the CSV
                 // columns.

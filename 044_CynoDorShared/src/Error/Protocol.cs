@@ -65,7 +65,7 @@ namespace CynoDor.Shared.Error
 			{
 				// Each stack line becomes its own semicolon field, so a row can have more columns
 				// than the header; only the trailing trace spills over.
-				string st = info.GetStackStrace.Replace(Environment.NewLine, ";");
+				string st = info.GetStackTrace.Replace(Environment.NewLine, ";");
 				// Semicolons in the message become commas so they cannot shift the Meldung column.
 				string msg = info.GetMessage(Shared.Error.Base.Info.StackDetail.Full).Replace(Environment.NewLine, " - ").Replace(";", ",");
 				string msg2 = string.Format("{0};{1};{2};{3};{4};{5};{6};{7};{8};{9};{10}", DateTime.Now.ToShortDateString(), DateTime.Now.ToLongTimeString(),

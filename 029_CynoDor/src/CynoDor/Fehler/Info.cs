@@ -82,7 +82,7 @@ namespace CynoDor.Fehler
 
         #region " Methoden für den StackTrace "
 
-        public string GetStackStrace
+        public string GetStackTrace
         {
             get
             {
@@ -159,9 +159,9 @@ namespace CynoDor.Fehler
                     }
                     break;
                 case StackDetail.Short:
-                    if (GetStackStrace != null)
+                    if (GetStackTrace != null)
                     {
-                        strStackLines = GetStackStrace.Split(';');
+                        strStackLines = GetStackTrace.Split(';');
                     }
                     if (strStackLines != null && strStackLines.Length > 0)
                     {

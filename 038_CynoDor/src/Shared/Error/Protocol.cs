@@ -52,7 +52,7 @@ namespace CynoDor.Shared.Error
             {
                 // Stack lines become separate semicolon fields, so one entry stays on a single
                 // line of the log.
-                var stackStrace = info.GetStackStrace.Replace(Environment.NewLine, ";");
+                var stackTrace = info.GetStackTrace.Replace(Environment.NewLine, ";");
 
                 // Semicolons in the message turn into commas so the message stays one column; line
                 // breaks become " - ".
@@ -68,7 +68,7 @@ namespace CynoDor.Shared.Error
                             info.GetFunction + ";" +
                             info.GetExceptionTyp + ";" +
                             message + ";" +
-                            stackStrace;
+                            stackTrace;
 
                 // A missing file or one of 1,000,000 bytes or more is overwritten from scratch,
                 // which restarts the log with a new header.

@@ -78,7 +78,7 @@ namespace CynoDor.Shared.Error.Base
             return GetExMessage(stackDetail);
         }
 
-        public string GetStackStrace
+        public string GetStackTrace
         {
             get
             {
@@ -170,10 +170,10 @@ namespace CynoDor.Shared.Error.Base
                         //Full short Stackdetails for User
 
                         string[] arrStack = null;
-                        if (GetStackStrace != null)
+                        if (GetStackTrace != null)
                         {
-                            // Split on ';' because GetStackStrace joins its entries with "; ".
-                            arrStack = GetStackStrace.Split(";".ToCharArray());
+                            // Split on ';' because GetStackTrace joins its entries with "; ".
+                            arrStack = GetStackTrace.Split(";".ToCharArray());
                         }
 
                         if (arrStack != null && arrStack.Length > 0)

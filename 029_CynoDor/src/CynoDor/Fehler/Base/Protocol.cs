@@ -179,7 +179,7 @@ namespace CynoDor.Fehler.Base
 
                 // Trace lines become further ';' columns, so one entry may have more fields than
                 // the header row.
-                string strLine = pInfo.GetStackStrace.Replace(System.Environment.NewLine, ";");
+                string strLine = pInfo.GetStackTrace.Replace(System.Environment.NewLine, ";");
                 string strMsg = null;
                 strMsg = pInfo.GetMessage(Info.StackDetail.Full).Replace(Environment.NewLine, " - ");
                 // Semicolons inside the message are replaced so they do not shift the columns of

@@ -87,7 +87,7 @@ namespace CynoDor.Shared.Error.Base
 		/// <summary>
 		/// Semicolon-separated "Type.Method:Line" entries, with the innermost exception first.
 		/// </summary>
-		public string GetStackStrace
+		public string GetStackTrace
 		{
 			get
 			{
@@ -198,9 +198,9 @@ namespace CynoDor.Shared.Error.Base
 				case StackDetail.Short:
 					//Stack in ein Stringarray kopieren
 					sStack = null;
-					if (GetStackStrace != null)
+					if (GetStackTrace != null)
 					{
-						sStack = GetStackStrace.Split(";".ToCharArray());
+						sStack = GetStackTrace.Split(";".ToCharArray());
 					}
 
 					if (sStack != null)
