@@ -51,7 +51,7 @@ namespace CynoDor.RibbonDesigner
             }
         }
 
-        private void CntTree_TreeItemChanced(object sender, EventArgs e)
+        private void CntTree_TreeItemChanged(object sender, EventArgs e)
         {
             ViewModel.SelectedVI = CntTree.ViewModel.SelectedVI;
         }

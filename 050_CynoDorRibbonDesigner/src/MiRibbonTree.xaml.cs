@@ -29,13 +29,13 @@ namespace CynoDor.RibbonDesigner
         /// <summary>
         /// Raised when another node was selected.
         /// </summary>
-        public event EventHandler TreeItemChanced;
+        public event EventHandler TreeItemChanged;
 
         private void CntTree_ItemSelected(object sender, RoutedEventArgs e)
         {
             SelectedNodeItem = e.OriginalSource as TreeViewItem;
             ViewModel.SelectedVI = SelectedNodeItem?.DataContext as MiUiBaseVI;
-            TreeItemChanced?.Invoke(this, EventArgs.Empty);
+            TreeItemChanged?.Invoke(this, EventArgs.Empty);
         }
     }
 

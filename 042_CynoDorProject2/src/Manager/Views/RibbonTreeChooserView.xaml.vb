@@ -26,7 +26,7 @@ Namespace Manager.Views
             End Get
         End Property
 
-        Private Sub CntTree_OnTreeItemChanced(sender As Object, e As EventArgs)
+        Private Sub CntTree_OnTreeItemChanged(sender As Object, e As EventArgs)
 
             ' This assumes a node is selected and that its DataContext is an MiUiBaseVI.
             Dim ui = DirectCast(DirectCast(sender, MiRibbonTree).SelectedNodeItem.DataContext, MiUiBaseVI)
