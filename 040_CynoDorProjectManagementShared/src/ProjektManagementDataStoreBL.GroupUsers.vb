@@ -59,11 +59,11 @@ Partial Public Class ProjektManagementDataStoreBL
     ''' <remarks></remarks>
     Public Function GetUserExcludeGroupusers(ByVal groupId As Guid) As IEnumerable(Of User)
         ' With no override ids, every group user is returned unfiltered.
-        If GetGroupOveridesSettingsUserIDs(groupId) Is Nothing Then
+        If GetGroupOverridesSettingsUserIDs(groupId) Is Nothing Then
             Return GroupAllUsers(groupId)
         End If
 
-        Dim users As List(Of User) = (From g In GetGroupOveridesSettingsUserIDs(groupId) Select GetUser(g)).ToList
+        Dim users As List(Of User) = (From g In GetGroupOverridesSettingsUserIDs(groupId) Select GetUser(g)).ToList
 
         '- alle ObjektReferences in Gruppen die mit dieser Gruppe verknüpft sind
         Dim u1 As IEnumerable(Of User) = GroupAllUsers(groupId)
@@ -100,7 +100,7 @@ Partial Public Class ProjektManagementDataStoreBL
             Return "OverridesGroupSetting"
         End Get
     End Property
-    Public Function GetGroupOveridesSettings(ByVal groupId As Guid) As XElement
+    Public Function GetGroupOverridesSettings(ByVal groupId As Guid) As XElement
         Dim value As String = GetGroupMetaDataValue(KeyOverridesGroupApplicationSettings, groupId).Trim
         ' An empty or unparsable value is logged rather than thrown. Callers always receive an
         ' element, falling back to an empty root with the same name as the metadata key.
@@ -121,15 +121,15 @@ Partial Public Class ProjektManagementDataStoreBL
     ''' <param name="groupId"></param>
     ''' <param name="wert"></param>
     ''' <remarks></remarks>
-    Public Sub SaveGroupOveridesSettings(ByVal groupId As Guid, ByVal wert As String)
+    Public Sub SaveGroupOverridesSettings(ByVal groupId As Guid, ByVal wert As String)
         SetGroupMetaData(KeyOverridesGroupApplicationSettings, wert, groupId)
     End Sub
 
-    Public Function GroupOveridesSettingsUser(ByVal groupId As Guid, ByVal userId As Guid) As XElement
-        Dim groupOverrides As XElement = GetGroupOveridesSettings(groupId)
-        Return GroupOveridesSettingsUser(groupOverrides, userId)
+    Public Function GroupOverridesSettingsUser(ByVal groupId As Guid, ByVal userId As Guid) As XElement
+        Dim groupOverrides As XElement = GetGroupOverridesSettings(groupId)
+        Return GroupOverridesSettingsUser(groupOverrides, userId)
     End Function
-    Public Shared Function GroupOveridesSettingsUser(ByVal overrideSettings As XElement, ByVal userId As Guid) As XElement
+    Public Shared Function GroupOverridesSettingsUser(ByVal overrideSettings As XElement, ByVal userId As Guid) As XElement
         'XElement Bought side effect free "no module state " alle datenn kommen transpiren aus einder XElement Instanz
         Dim userElemList As List(Of XElement) = (From e In overrideSettings.Elements Where e.FirstAttribute.Value = userId.ToString).ToList
         If userElemList.Count > 0 Then
@@ -140,12 +140,12 @@ Partial Public Class ProjektManagementDataStoreBL
 
     End Function
 
-    Public Function GroupOveridesSettingsUserValue(ByVal groupId As Guid, ByVal userId As Guid, ByVal attribute As String, ByRef userExists As Boolean) As String
+    Public Function GroupOverridesSettingsUserValue(ByVal groupId As Guid, ByVal userId As Guid, ByVal attribute As String, ByRef userExists As Boolean) As String
         'XElement Bought side effect free "no module state " alle datenn kommen transpiren aus einder XElement Instanz
-        Dim groupOverrides As XElement = Me.GroupOveridesSettingsUser(groupId, userId)
-        Return GroupOveridesSettingsUserValue(groupOverrides, attribute, userExists)
+        Dim groupOverrides As XElement = Me.GroupOverridesSettingsUser(groupId, userId)
+        Return GroupOverridesSettingsUserValue(groupOverrides, attribute, userExists)
     End Function
-    Public Shared Function GroupOveridesSettingsUserValue(ByVal overrideSettings As XElement, ByVal attribute As String, ByRef userExists As Boolean) As String
+    Public Shared Function GroupOverridesSettingsUserValue(ByVal overrideSettings As XElement, ByVal attribute As String, ByRef userExists As Boolean) As String
         'XElement Bought side effect free "no module state " alle datenn kommen transpiren aus einder XElement Instanz. 
         Dim userElem As XElement = overrideSettings
         ' Callers can tell an absent user (userExists False) from a user without the requested

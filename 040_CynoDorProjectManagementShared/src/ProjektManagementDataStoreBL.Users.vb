@@ -90,13 +90,13 @@ Partial Public Class ProjektManagementDataStoreBL
 #End Region
 
 #Region "Group applikation overides settings"
-    Public Function GetGroupOveridesSettingsUserIDs(groupId As Guid) As IEnumerable(Of Guid)
+    Public Function GetGroupOverridesSettingsUserIDs(groupId As Guid) As IEnumerable(Of Guid)
         Dim metaValue = GetGroupMetaDataValue(KeyOverridesGroupApplicationSettings, groupId).Trim
         If String.IsNullOrEmpty(metaValue) Then
             Return Nothing
         Else
             Try
-                Dim overrideSettings = GetGroupOveridesSettings(groupId)
+                Dim overrideSettings = GetGroupOverridesSettings(groupId)
                 If (From ll In overrideSettings.Elements Select ll.Attribute(XName.Get("UserID"))).ToList.Count > 0 Then
                     ' Distinct drops repeated user IDs. Nothing, not an empty list, is returned
                     ' when the meta value is empty, there are no entries, or reading fails; a

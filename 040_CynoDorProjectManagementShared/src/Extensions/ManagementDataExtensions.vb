@@ -117,18 +117,18 @@ Namespace Extensions
 
         Private Function OverridesGroupSetting(groupId As Guid, userId As Guid, attribute As String, ByRef userExists As Boolean) As String
             Using mgmtStore As ProjektManagementDataStoreBL = ApplicationInfo.GetInfo.ProjektManagementDataStoreBL
-                Return mgmtStore.GroupOveridesSettingsUserValue(groupId, userId, attribute, userExists)
+                Return mgmtStore.GroupOverridesSettingsUserValue(groupId, userId, attribute, userExists)
             End Using
         End Function
 
-        Private Function GroupOveridesSettingsUserElement(groupId As Guid, userId As Guid) As XElement
+        Private Function GroupOverridesSettingsUserElement(groupId As Guid, userId As Guid) As XElement
             Using mgmtStore As ProjektManagementDataStoreBL = ApplicationInfo.GetInfo.ProjektManagementDataStoreBL
-                Return mgmtStore.GroupOveridesSettingsUser(groupId, userId)
+                Return mgmtStore.GroupOverridesSettingsUser(groupId, userId)
             End Using
         End Function
 
         Private Function OverridesGroupSetting(overrideSetting As XElement, attribute As String, ByRef userExists As Boolean) As String
-            Dim value As String = ProjektManagementDataStoreBL.GroupOveridesSettingsUserValue(overrideSetting, attribute, userExists)
+            Dim value As String = ProjektManagementDataStoreBL.GroupOverridesSettingsUserValue(overrideSetting, attribute, userExists)
             Return value
         End Function
 
@@ -166,7 +166,7 @@ Namespace Extensions
         <System.Runtime.CompilerServices.Extension()>
         Public Function GetConfigFileName(group As Group, user As User) As String
             If user.IsNotNull Then
-                Dim groupOverrides As XElement = GroupOveridesSettingsUserElement(group.GroupID, user.UserID)
+                Dim groupOverrides As XElement = GroupOverridesSettingsUserElement(group.GroupID, user.UserID)
                 Return GetConfigFileNameWithOverride(group, groupOverrides)
             End If
 

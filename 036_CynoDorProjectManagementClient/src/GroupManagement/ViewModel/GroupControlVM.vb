@@ -548,7 +548,7 @@ Namespace GroupManagement.ViewModel
             ' overrides are read.
             SaveOverridesGroupApplicationSettings()
             Using projektManagementDataStoreBL = ApplicationInfo.GetInfo.ProjektManagementDataStoreBL
-                Dim myElement As XElement = projektManagementDataStoreBL.GetGroupOveridesSettings(GroupVM.Group.GroupID)
+                Dim myElement As XElement = projektManagementDataStoreBL.GetGroupOverridesSettings(GroupVM.Group.GroupID)
                 OverridesGroupApplicationSettings = New OverridesGroupElementXml(myElement, GroupVM)
             End Using
         End Sub

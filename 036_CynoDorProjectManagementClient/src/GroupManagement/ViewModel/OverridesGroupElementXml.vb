@@ -132,7 +132,7 @@ Namespace GroupManagement.ViewModel
             Using pmdBL As [Shared].ProjektManagementDataStoreBL = ApplicationInfo.GetInfo.ProjektManagementDataStoreBL
                 ' ToString serializes the whole tree, including the UserName attributes added for
                 ' display.
-                pmdBL.SaveGroupOveridesSettings(GroupID, Me.ToString())
+                pmdBL.SaveGroupOverridesSettings(GroupID, Me.ToString())
                 pmdBL.SaveChanges()
 
             End Using
