@@ -10,11 +10,11 @@ Namespace ViewModel
     Public MustInherit Class PdfReportBase
         Protected Sub New()
         End Sub
-        Protected Property TableColumsCount As Integer
+        Protected Property TableColumnsCount As Integer
         Private _emptyRowCell As PdfPCell
 
         ''' <summary>
-        ''' Built once on first use, so its column span is whatever TableColumsCount holds at that
+        ''' Built once on first use, so its column span is whatever TableColumnsCount holds at that
         ''' moment. Set that count before the first spacer row is added. The same cell instance is
         ''' reused in every later table.
         ''' </summary>
@@ -22,7 +22,7 @@ Namespace ViewModel
             Get
                 If _emptyRowCell Is Nothing Then
                     _emptyRowCell = New PdfPCell
-                    _emptyRowCell.Colspan = TableColumsCount
+                    _emptyRowCell.Colspan = TableColumnsCount
                     _emptyRowCell.FixedHeight = 10
                     _emptyRowCell.Border = 0
                 End If

@@ -127,8 +127,8 @@ Public Class RelationPathWindowVM
         Dim doc = CreatePdfDoc(filename)
         ' This must be set before EmptyRowCell is first read, because its Colspan is fixed when
         ' the cell is cached.
-        TableColumsCount = 5
-        Dim pdfTable = New PdfPTable(TableColumsCount) With {.WidthPercentage = 100}
+        TableColumnsCount = 5
+        Dim pdfTable = New PdfPTable(TableColumnsCount) With {.WidthPercentage = 100}
 
         ' These are relative widths, one per column. The total is 13, so Pfad gets 6/13 of the
         ' page width.
@@ -172,12 +172,12 @@ Public Class RelationPathWindowVM
         doc.Open()
         Return doc
     End Function
-    Private Property TableColumsCount As Integer
+    Private Property TableColumnsCount As Integer
     Private _emptyRowCell As PdfPCell
     Private ReadOnly Property EmptyRowCell As PdfPCell
         Get
             If _emptyRowCell Is Nothing Then
-                _emptyRowCell = New PdfPCell With {.Colspan = TableColumsCount, .FixedHeight = 10}
+                _emptyRowCell = New PdfPCell With {.Colspan = TableColumnsCount, .FixedHeight = 10}
                 _emptyRowCell.Border = 0
             End If
             Return _emptyRowCell

@@ -21,9 +21,9 @@ Public Class GroupReportPdf
         ' Every row must fill exactly six columns. Where used here, EmptyCell(3) covers the three
         ' narrow indent columns and the three content cells fill the rest. For example, 3 + 1 + 2
         ' = 6 for a path cell with span 2. A row left short shifts every later cell.
-        TableColumsCount = 6
+        TableColumnsCount = 6
 
-        Dim table As PdfPTable = New PdfPTable(TableColumsCount)
+        Dim table As PdfPTable = New PdfPTable(TableColumnsCount)
         table.WidthPercentage = 100
         Dim relativeWidths As List(Of Single) = New List(Of Single)
         relativeWidths.Add(1F)
@@ -70,7 +70,7 @@ Public Class GroupReportPdf
                         Dim reportedGroup = manager.GetGroup(dataGroupTreeViewItem.Group.GroupID)
 
                         If folderHierarchy <> lastFolder Then
-                            AddHeader(pdfTable, folderHierarchy, TableColumsCount)
+                            AddHeader(pdfTable, folderHierarchy, TableColumnsCount)
                             pdfTable.AddCell(EmptyRowCell)
                             lastFolder = folderHierarchy
                         End If

@@ -25,8 +25,8 @@ Namespace UserManagement.ViewModel
             Dim doc As Document = CreatePdfDoc(fname)
 
             ' Set before building the table because AddHeader receives it as the column span.
-            TableColumsCount = 6
-            Dim table As New PdfPTable(TableColumsCount)
+            TableColumnsCount = 6
+            Dim table As New PdfPTable(TableColumnsCount)
             table.WidthPercentage = 100.0F
 
             ' Ratios 1:3:5:3:5:5 add up to 22. The first column takes 1/22, about 4.5%, and serves
@@ -52,7 +52,7 @@ Namespace UserManagement.ViewModel
             End Using
 
             For Each grp As UserGroup In ugrplist
-                AddHeader(table, grp.Name, TableColumsCount)
+                AddHeader(table, grp.Name, TableColumnsCount)
                 table.AddCell(EmptyRowCell)
                 AddHeader2(table, "Benutzer")
 
@@ -186,8 +186,8 @@ Namespace UserManagement.ViewModel
             Dim fname As String = Tempfile("Benutzer_Report")
             Dim doc As Document = CreatePdfDoc(fname)
 
-            TableColumsCount = 6
-            Dim table As New PdfPTable(TableColumsCount)
+            TableColumnsCount = 6
+            Dim table As New PdfPTable(TableColumnsCount)
             table.WidthPercentage = 100.0F
 
             ' Ratios 1:3:4:5:4:5 also add up to 22, with the same narrow indent column.
@@ -205,7 +205,7 @@ Namespace UserManagement.ViewModel
             For Each uRights In uRightsList
 
                 'User Header 
-                AddHeader(table, uRights.User.Name, TableColumsCount)
+                AddHeader(table, uRights.User.Name, TableColumnsCount)
 
                 ' Spans all six columns, so this line fills a complete row.
                 Dim cell As PdfPCell = GetStandartCell($"{"Lizenzart:"} {GetUserLicenseString(uRights.User)}")
