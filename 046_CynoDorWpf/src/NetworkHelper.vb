@@ -87,7 +87,7 @@ Public Class NetworkHelper
     End Function
     <Runtime.InteropServices.DllImport("Netapi32", CharSet:=Runtime.InteropServices.CharSet.Auto, _
      SetLastError:=True), Security.SuppressUnmanagedCodeSecurity()> _
-    Public Shared Function NetServerEnum(ByVal ServerNane As String, ByVal dwLevel As Integer, ByRef pBuf As IntPtr, ByVal dwPrefMaxLen As Integer, ByRef dwEntriesRead As Integer, ByRef dwTotalEntries As Integer, ByVal dwServerType As Integer, ByVal domain As String, ByRef dwResumeHandle As Integer) As Integer
+    Public Shared Function NetServerEnum(ByVal ServerName As String, ByVal dwLevel As Integer, ByRef pBuf As IntPtr, ByVal dwPrefMaxLen As Integer, ByRef dwEntriesRead As Integer, ByRef dwTotalEntries As Integer, ByVal dwServerType As Integer, ByVal domain As String, ByRef dwResumeHandle As Integer) As Integer
     End Function
 #End Region
 
