@@ -100,7 +100,7 @@ Public Class PrintDataTablePdf
     ''' The handler fills ds with the sub-tables for the given row; hideTables is passed through
     ''' unchanged.
     ''' </summary>
-    Public Event GetSubDataSet(ByVal sourcSelName As String, ByVal row As DataRow, ByRef ds As List(Of KarteiBL.PrintInfo), ByVal rowId As Integer, ByRef hideTables As List(Of String))
+    Public Event GetSubDataSet(ByVal sourceSelName As String, ByVal row As DataRow, ByRef ds As List(Of KarteiBL.PrintInfo), ByVal rowId As Integer, ByRef hideTables As List(Of String))
 #End Region
 
 #Region "Constructor"
@@ -226,8 +226,8 @@ Public Class PrintDataTablePdf
         Table.AddCell(GetStandartCell(Data.DataTools.GetTrimmedRecValueS(row, colinfo.Name)))
     End Sub
 
-    Private Sub RaiseGetSubDataSet(ByVal sourcSelName As String, ByVal row As DataRow, ByRef ds As List(Of KarteiBL.PrintInfo), ByVal rowIndex As Integer, ByRef hideTables As List(Of String))
-        RaiseEvent GetSubDataSet(sourcSelName, row, ds, rowIndex, hideTables)
+    Private Sub RaiseGetSubDataSet(ByVal sourceSelName As String, ByVal row As DataRow, ByRef ds As List(Of KarteiBL.PrintInfo), ByVal rowIndex As Integer, ByRef hideTables As List(Of String))
+        RaiseEvent GetSubDataSet(sourceSelName, row, ds, rowIndex, hideTables)
     End Sub
 
     Private Function GetStandartCell(ByVal value As String) As PdfPCell

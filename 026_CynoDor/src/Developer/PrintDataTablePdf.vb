@@ -11,7 +11,7 @@ Namespace Developer
             Public Name As String
             Public Caption As String
         End Structure
-        Public Delegate Sub GetSubDataSetEventHandler(sourcSelName As String, row As DataRow, ByRef ds As List(Of KarteiBL.PrintInfo), rowId As Integer, ByRef hideTables As List(Of String))
+        Public Delegate Sub GetSubDataSetEventHandler(sourceSelName As String, row As DataRow, ByRef ds As List(Of KarteiBL.PrintInfo), rowId As Integer, ByRef hideTables As List(Of String))
 
         Public Event GetSubDataSet As GetSubDataSetEventHandler
 
@@ -161,7 +161,7 @@ Namespace Developer
         ''' </summary>
         Public Sub Print()
           Try
-            Dim sourcSelName As String = "" 'the calling sourcelayer
+            Dim sourceSelName As String = "" 'the calling sourcelayer
             Dim hideTables As New List(Of String)
             Dim rowIndex As Integer
             For Each Row As DataRow In PrintDataTable.Rows
@@ -193,7 +193,7 @@ Namespace Developer
                 ' rowIndex is the position of the row within this table. hideTables is shared by
                 ' all rows of this call, and handlers may replace both lists because they are
                 ' passed ByRef.
-                RaiseEvent GetSubDataSet(sourcSelName, Row, lstDatatablelst, rowIndex, hideTables)
+                RaiseEvent GetSubDataSet(sourceSelName, Row, lstDatatablelst, rowIndex, hideTables)
                 For Each printInfo In lstDatatablelst
                     ' The sub printer appends its rows into this same Table, one level deeper.
                     ' Nested records therefore appear directly below the record they belong to.
@@ -232,13 +232,13 @@ Namespace Developer
         ''' <summary>
         ''' forwards the events of sub printers to the handlers of this printer
         ''' </summary>
-        ''' <param name="sourcSelName"></param>
+        ''' <param name="sourceSelName"></param>
         ''' <param name="row"></param>
         ''' <param name="ds"></param>
         ''' <param name="rowIndex"></param>
         ''' <param name="hideTables"></param>
-        Private Sub RaiseGetSubDataSet(sourcSelName As String, Row As DataRow, ByRef ds As List(Of KarteiBL.PrintInfo), rowIndex As Integer, ByRef hideTables As List(Of String))
-            RaiseEvent GetSubDataSet(sourcSelName, Row, ds, rowIndex, hideTables)
+        Private Sub RaiseGetSubDataSet(sourceSelName As String, Row As DataRow, ByRef ds As List(Of KarteiBL.PrintInfo), rowIndex As Integer, ByRef hideTables As List(Of String))
+            RaiseEvent GetSubDataSet(sourceSelName, Row, ds, rowIndex, hideTables)
         End Sub
         Private Function GetStandartCell(ByVal value As String) As PdfPCell
             Dim txtFont As Font = FontFactory.GetFont("Arial", 8)
