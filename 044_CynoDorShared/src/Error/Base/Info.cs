@@ -139,7 +139,7 @@ namespace CynoDor.Shared.Error.Base
                 {
                     // Adds only the innermost message. The messages of the exceptions in between
                     // are skipped.
-                    strMessage += " -> " + GetInnerExeptionMessage(Exception);
+                    strMessage += " -> " + GetInnerExceptionMessage(Exception);
 
                 }
 
@@ -219,7 +219,7 @@ namespace CynoDor.Shared.Error.Base
             
         }
 
-        private string GetInnerExeptionMessage( Exception ex)
+        private string GetInnerExceptionMessage( Exception ex)
         {
             if (ex.InnerException == null)
             {
@@ -227,7 +227,7 @@ namespace CynoDor.Shared.Error.Base
             }
             else
             {
-                return GetInnerExeptionMessage(ex.InnerException);
+                return GetInnerExceptionMessage(ex.InnerException);
             }
         }
         /// <summary>

@@ -170,7 +170,7 @@ namespace CynoDor.Shared.Error.Base
 			//Falls eine Innerexception vorhanden ist, diese ebenfalls mit in der Fehlermldung einlesen
 			if (Exception.InnerException != null)
 			{
-				returnValue += " -> " + GetInnerExeptionMessage(Exception);
+				returnValue += " -> " + GetInnerExceptionMessage(Exception);
 			}
 
 			returnValue += Environment.NewLine;
@@ -241,7 +241,7 @@ namespace CynoDor.Shared.Error.Base
 		/// <summary>
 		/// Only the innermost message is used, so messages of intermediate exceptions are left out.
 		/// </summary>
-		private string GetInnerExeptionMessage(Exception valEx)
+		private string GetInnerExceptionMessage(Exception valEx)
 		{
 			string returnValue;
 
