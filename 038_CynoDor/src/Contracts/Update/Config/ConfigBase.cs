@@ -110,9 +110,9 @@ namespace CynoDor.Contracts.Update.Config
             return appComponentName;
         }
 
-        public string GetIconSourcePath(string copmonentName)
+        public string GetIconSourcePath(string componentName)
         {
-            var sourcePath = IconPath + "/" + GetComponentByName(copmonentName).IconSource;
+            var sourcePath = IconPath + "/" + GetComponentByName(componentName).IconSource;
             // Only a missing extension gets ".png": "CynoDor_LOGO" becomes
             // ".../Images/CynoDor_LOGO.png", "compression.gif" stays.
             if (string.IsNullOrEmpty(System.IO.Path.GetExtension(sourcePath)))

@@ -128,9 +128,9 @@ namespace CynoDor.Contracts.Update.Config
             return string.Empty;
         }
 
-        public string GetIconSourcePath(string copmonentName)
+        public string GetIconSourcePath(string componentName)
         {
-            string path = IconPath + "/" + GetComponentByName(copmonentName).IconSource;
+            string path = IconPath + "/" + GetComponentByName(componentName).IconSource;
             // IconSource without an extension gets ".png", e.g. "CynoDor_LOGO" becomes
             // ".../Images/CynoDor_LOGO.png", while "compression.gif" stays as given.
             if (string.IsNullOrEmpty(IOPath.GetExtension(path)))
