@@ -402,8 +402,8 @@ Namespace Gis
             ''' </summary>
             ''' <param name="layerName">Name der Ebene in dem Pfad</param>
             ''' <param name="newIndex">Neue Index in dem Layer Object</param>
-            ''' <param name="mapBasicSstring">MapInfo MapBasic syntaxe</param>
-            Sub AddLayer(ByVal layerName As String, ByVal newIndex As Integer, ByVal mapBasicSstring As String)
+            ''' <param name="mapBasicString">MapInfo MapBasic syntaxe</param>
+            Sub AddLayer(ByVal layerName As String, ByVal newIndex As Integer, ByVal mapBasicString As String)
 
             ''' <summary>
             ''' Remove all Kartenebenen aus zeichnungenfens <paramref name="layerName"/>

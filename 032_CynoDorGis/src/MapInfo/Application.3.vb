@@ -1349,7 +1349,7 @@ Namespace MapInfo
                 layer.Index = newIndex
             End Sub
 
-            Public Overrides Sub AddLayer(layerName As String, newIndex As Integer, mapBasicSstring As String)
+            Public Overrides Sub AddLayer(layerName As String, newIndex As Integer, mapBasicString As String)
                 Dim kom As String
                 Dim setKom As String
                 If Me.Id = 0 Then
@@ -1361,10 +1361,10 @@ Namespace MapInfo
                 End If
 
                 kom &= """" & layerName & """ "
-                If Not String.IsNullOrEmpty(mapBasicSstring) Then
+                If Not String.IsNullOrEmpty(mapBasicString) Then
                     ' The Set Map Layer statement follows in the same command string and names the
                     ' layer, so both run in one call.
-                    kom &= $"{setKom}""{layerName}"" {mapBasicSstring}"
+                    kom &= $"{setKom}""{layerName}"" {mapBasicString}"
                 End If
 
                 MiApplicationGis.Execute(kom)

@@ -992,7 +992,7 @@ Partial Public Class Application
             layer.Index = newIndex
         End Sub
 
-        Public Overrides Sub AddLayer(layerName As String, newIndex As Integer, mapBasicSstring As String)
+        Public Overrides Sub AddLayer(layerName As String, newIndex As Integer, mapBasicString As String)
             Dim commad As String
             Dim commad2 As String
             If _id = 0 Then
@@ -1003,10 +1003,10 @@ Partial Public Class Application
                 commad2 = String.Format("Set Map Window {0} Layer ", Id)
             End If
             commad &= String.Format("{0}{1}{2} ", Chr(34), layerName, Chr(34))
-            If Not String.IsNullOrEmpty(mapBasicSstring) Then
+            If Not String.IsNullOrEmpty(mapBasicString) Then
                 ' The optional style text is appended as a "Set Map Layer" command in the same
                 ' string, so add and style run in one Execute.
-                commad &= String.Format("{0}{1}{2}{3} {4}", commad2, Chr(34), layerName, Chr(34), mapBasicSstring)
+                commad &= String.Format("{0}{1}{2}{3} {4}", commad2, Chr(34), layerName, Chr(34), mapBasicString)
             End If
             MiApplicationGis.Execute(commad, True)
             Dim layer As New LayerInfo(MiApplicationGis, Me, 0)

@@ -330,7 +330,7 @@ Partial Public Class Application
         ''' The optional Set Map clause is appended to the same command, so the layer is added and
         ''' styled in one Execute.
         ''' </summary>
-        Public Overrides Sub AddLayer(ByVal layerName As String, ByVal newIndex As Integer, ByVal mapBasicSstring As String)
+        Public Overrides Sub AddLayer(ByVal layerName As String, ByVal newIndex As Integer, ByVal mapBasicString As String)
             'Add <Lyr1>, <Lyr2>, ... Map From <Table Name> Alias <Layer Name> {Cosmetic | Before <Layer Name> | After <Layer Name> | First | Last }
             Dim sBuilder As String
             Dim mBuilder As String
@@ -342,8 +342,8 @@ Partial Public Class Application
                 mBuilder = "Set Map Window " & Id & " Layer "
             End If
             sBuilder = sBuilder & """" & layerName & """ "
-            If Not String.IsNullOrEmpty(mapBasicSstring) Then
-                sBuilder = sBuilder & mBuilder & """" & layerName & """ " & mapBasicSstring
+            If Not String.IsNullOrEmpty(mapBasicString) Then
+                sBuilder = sBuilder & mBuilder & """" & layerName & """ " & mapBasicString
             End If
             MiApplicationGis.Execute(sBuilder, True)
             Dim lyr As New LayerInfo(MiApplicationGis, Me, 0) 'neue Layer ist immer Aktive Layer 0

@@ -236,7 +236,7 @@ namespace CynoDor.Gis
 
             void AddLayer(string layerName, int newIndex);
 
-            void AddLayer(string layerName, int newIndex, string mapBasicSstring);
+            void AddLayer(string layerName, int newIndex, string mapBasicString);
 
             /// <summary>
             /// RemoveLayers(string) and RemoveLayers(int) differ only by argument type, so a layer

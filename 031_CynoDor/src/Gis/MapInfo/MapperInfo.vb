@@ -304,7 +304,7 @@ Namespace Gis.MapInfo
                 info.Index = newIndex
             End Sub
 
-            Public Overrides Sub AddLayer(layerName As String, newIndex As Integer, mapBasicSstring As String)
+            Public Overrides Sub AddLayer(layerName As String, newIndex As Integer, mapBasicString As String)
 
                 Dim cmdAddLayer As String
                 Dim cmdSetLayer As String
@@ -317,10 +317,10 @@ Namespace Gis.MapInfo
                     cmdSetLayer = "Set Map Window " & Id & " Layer "
                 End If
                 cmdAddLayer &= """" & layerName & """" & " "
-                If Not String.IsNullOrEmpty(mapBasicSstring) Then
+                If Not String.IsNullOrEmpty(mapBasicString) Then
                     ' The Set Map Layer clause goes into the same execute string, so it is applied
                     ' right after the layer is added.
-                    cmdAddLayer &= cmdSetLayer & """" & layerName & """" & " " & mapBasicSstring
+                    cmdAddLayer &= cmdSetLayer & """" & layerName & """" & " " & mapBasicString
                 End If
                 MiApplicationGis.Execute(cmdAddLayer)
                 'eventuell verschieben

@@ -216,7 +216,7 @@ namespace CynoDor.Contracts.Gis
       /// <summary>
       /// Overload that also passes a MapBasic command string for the new layer.
       /// </summary>
-      void AddLayer(string layerName, int newIndex, string mapBasicSstring);
+      void AddLayer(string layerName, int newIndex, string mapBasicString);
       void RemoveLayers(string layerName);
       void RemoveLayers(int layerId);
       void RemoveLayers(List<string> layerNameList);

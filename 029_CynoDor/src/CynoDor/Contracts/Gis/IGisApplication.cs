@@ -364,11 +364,11 @@ namespace CynoDor.Contracts.Gis
 			/// handeln der <b>nicht</b> im Tabellenbereich des Kartei-Layoutsteuerung hinterlegt sein muss, bzw.
 			/// kein Cosmetic Layer ist
 			/// </param>
-			/// <param Name="mapBasicSstring">Optional ein MapBasicString der anstelle des LAYER Befehles ausgeführt
+			/// <param Name="mapBasicString">Optional ein MapBasicString der anstelle des LAYER Befehles ausgeführt
 			/// wird. Im MakroString ist als TableName %D enthalten, er wird durch den layerName ersetzt.
 			/// z.B Map From kh_vektor_strasse Where RowID = 5
 			/// </param>
-			void AddLayer(string layerName, int newIndex, string mapBasicSstring);
+			void AddLayer(string layerName, int newIndex, string mapBasicString);
 
 			/// <summary>
 			/// Entfernt der Karteitafel den angegebenen Layer

@@ -1444,9 +1444,9 @@ try	{
     layer.Index = newIndex;
 	}
 
-    //parameter "mapBasicSstring" wird unveraendert in LayerName geschrieben
-    //der Einsatz von "mapBasicSstring" muss vorher in Basic getestet werden 
-    public override void AddLayer(string layerName, int newIndex, string mapBasicSstring)
+    //parameter "mapBasicString" wird unveraendert in LayerName geschrieben
+    //der Einsatz von "mapBasicString" muss vorher in Basic getestet werden 
+    public override void AddLayer(string layerName, int newIndex, string mapBasicString)
 	{
 		string kom, kom2;
     if (!(this.Id == 0))
@@ -1463,8 +1463,8 @@ try	{
     kom += "\"" + layerName + "\" ";
 		// The extra MapBasic text is added unchanged after a "Set Map ... Layer" clause for the
 		// new layer, in the same command.
-		if (!string.IsNullOrEmpty(mapBasicSstring)) {
-    kom += $"{kom2}\"{layerName}\" {mapBasicSstring}";
+		if (!string.IsNullOrEmpty(mapBasicString)) {
+    kom += $"{kom2}\"{layerName}\" {mapBasicString}";
 		}
 
 		MiApplicationGis.Execute(kom, true);
