@@ -17,10 +17,10 @@ namespace CynoDor
         /// </summary>
         /// <param name="filename"></param>
         /// <param name="dataTable"></param>
-        /// <param name="overwite">Überschreiben wenn die Datei existiert, wenn false nicht speichern</param>
+        /// <param name="overwrite">Überschreiben wenn die Datei existiert, wenn false nicht speichern</param>
         /// <param name="writeHeader">Writes the column names as header in the row 0</param>
         /// <param name="hidePrimaryKey">when hidePrimaryKey is true the column marked as primary key is not shown in excel</param>
-        public static bool SaveAsXlsx(string filename, System.Data.DataTable dataTable, bool overwite = true, bool writeHeader = true, bool hidePrimaryKey = true)
+        public static bool SaveAsXlsx(string filename, System.Data.DataTable dataTable, bool overwrite = true, bool writeHeader = true, bool hidePrimaryKey = true)
         {
             if (dataTable == null || string.IsNullOrEmpty(filename))
             {
@@ -69,7 +69,7 @@ namespace CynoDor
                 bool exists = fileOut.Exists;
                 if (exists)
                 {
-                    if (overwite)
+                    if (overwrite)
                     {
                         fileOut.Delete();
                     }

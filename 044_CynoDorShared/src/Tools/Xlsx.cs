@@ -18,12 +18,12 @@ namespace CynoDor.Shared.Tools {
 		/// </summary>
 		/// <param name="filename">A name for the Excel file.</param>
 		/// <param name="dataTable">A datatable to export.</param>
-		/// <param name="overwite">if true: overwrite an existing file</param>
+		/// <param name="overwrite">if true: overwrite an existing file</param>
 		/// <param name="writeHeader"></param>
 		/// <param name="hidePrimaryKey">if the data table contains a primary key: hide it in Excel</param>
 		/// <returns>True if successful</returns>
-		public static bool SaveAsXlsx(string filename, DataTable dataTable, bool overwite = true, bool writeHeader = true, bool hidePrimaryKey = true) {
-			return SaveAsXlsx(filename, dataTable, overwite ? WritingType.Overwrite : WritingType.DoNotOverwrite, writeHeader, hidePrimaryKey);
+		public static bool SaveAsXlsx(string filename, DataTable dataTable, bool overwrite = true, bool writeHeader = true, bool hidePrimaryKey = true) {
+			return SaveAsXlsx(filename, dataTable, overwrite ? WritingType.Overwrite : WritingType.DoNotOverwrite, writeHeader, hidePrimaryKey);
 		}
 
 		public enum WritingType {

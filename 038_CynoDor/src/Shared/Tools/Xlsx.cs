@@ -24,12 +24,12 @@ namespace CynoDor.Shared.Tools
         /// </summary>
         /// <param name="filename">Filename of the output file</param>
         /// <param name="dataTable"><see cref="System.Data.DataTable"/> containing the data</param>
-        /// <param name="overwite">Overwrite existing files?</param>
+        /// <param name="overwrite">Overwrite existing files?</param>
         /// <param name="writeHeader">Writes the column captions as header to the sheet?</param>
         /// <param name="hidePrimaryKey">Hides the column of the first primary key</param>
-        public static bool SaveAsXlsx(string filename, DataTable dataTable, bool overwite = true, bool writeHeader = true, bool hidePrimaryKey = true)
+        public static bool SaveAsXlsx(string filename, DataTable dataTable, bool overwrite = true, bool writeHeader = true, bool hidePrimaryKey = true)
         {
-            return SaveAsXlsx(filename, dataTable, overwite ? WritingType.Overwrite : WritingType.DoNotOverwrite, writeHeader, hidePrimaryKey);
+            return SaveAsXlsx(filename, dataTable, overwrite ? WritingType.Overwrite : WritingType.DoNotOverwrite, writeHeader, hidePrimaryKey);
         }
 
         /// <summary>

@@ -12,9 +12,9 @@ namespace CynoDor.Shared.Tools
 {
     public class Xlsx
     {
-        public static bool SaveAsXlsx(string filename, DataTable dataTable, bool overwite = true, bool writeHeader = true, bool hidePrimaryKey = true)
+        public static bool SaveAsXlsx(string filename, DataTable dataTable, bool overwrite = true, bool writeHeader = true, bool hidePrimaryKey = true)
         {
-            return SaveAsXlsx(filename, dataTable, overwite ? WritingType.Overwrite : WritingType.DoNotOverwrite, writeHeader, hidePrimaryKey);
+            return SaveAsXlsx(filename, dataTable, overwrite ? WritingType.Overwrite : WritingType.DoNotOverwrite, writeHeader, hidePrimaryKey);
         }
         public static bool SaveAsXlsx(string filename, DataTable dataTable, WritingType mode, bool writeHeader = true, bool hidePrimaryKey = true)
         {
