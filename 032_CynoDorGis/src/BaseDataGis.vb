@@ -324,11 +324,11 @@ Public MustInherit Class BaseDataGis
     ''' column names. Example: with columns A, B and C, "2,1,2,,9" gives "B;A" if no column 9
     ''' exists. Repeated indexes are dropped and the order of first appearance is kept.
     ''' </summary>
-    Public Function GetCleanedColumnList(columList As String) As String Implements IGisData.ITable.GetCleanedColumnList
+    Public Function GetCleanedColumnList(columnList As String) As String Implements IGisData.ITable.GetCleanedColumnList
       Dim lst = New List(Of Integer)
       Dim result As String = ""
       ' An empty input splits into a single empty entry, which is skipped, so the result is "".
-      For Each idx As String In columList.Split(","c)
+      For Each idx As String In columnList.Split(","c)
         If Not idx.Trim().IsEmpty Then ' Keine leeren Strings zulassen ("1,2,,,")
           ' Integer.Parse allows surrounding spaces, but any other non-numeric entry throws a
           ' FormatException. The minus one turns the 1-based input into the 0-based index that

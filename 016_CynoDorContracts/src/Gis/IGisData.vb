@@ -533,7 +533,7 @@ Namespace Gis
             Function SetTable(setting As TableSet, setOn As Boolean) As Boolean
 
             Sub UpdateTableObjectWithFirstSelTabObject(ByVal selectionTableName As String)
-            Function GetCleanedColumnList(ByVal columList As String) As String
+            Function GetCleanedColumnList(ByVal columnList As String) As String
 
         End Interface
     End Interface

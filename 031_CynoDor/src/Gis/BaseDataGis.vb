@@ -270,11 +270,11 @@ Namespace Gis
       ''' <summary>
       ''' Cleans up column string to have maximal one occurence of a column and no not existing columns
       ''' </summary>
-      ''' <param name="columList"></param>
-      Public Function GetCleanedColumnList(ByVal columList As String) As String Implements IGisData.ITable.GetCleanedColumnList
+      ''' <param name="columnList"></param>
+      Public Function GetCleanedColumnList(ByVal columnList As String) As String Implements IGisData.ITable.GetCleanedColumnList
         Dim idList As New List(Of Integer)
-        Dim columListClean As String = ""
-        For Each id In columList.Split(","c)
+        Dim columnListClean As String = ""
+        For Each id In columnList.Split(","c)
           ' Skips empty entries, such as the one after a trailing comma in "1,3,".
           If id.Trim.IsEmpty Then Continue For
           ' The input holds 1-based column indices separated by commas, and Column() is 0-based,
@@ -287,12 +287,12 @@ Namespace Gis
             idList.Add(nId)
             ' The output is separated by semicolons, not commas as in the input. Example: "2,2,5",
             ' where columns 1 and 4 exist and are named A and E, gives "A;E".
-            columListClean &= ";" & Column(nId).Name
+            columnListClean &= ";" & Column(nId).Name
           End If
         Next
         ' Strips the leading semicolon. If no column matched, an empty string is returned.
-        If columListClean.Length > 0 Then columListClean = columListClean.Remove(0, 1)
-        Return columListClean
+        If columnListClean.Length > 0 Then columnListClean = columnListClean.Remove(0, 1)
+        Return columnListClean
       End Function
 
       Public Overridable Sub Commit() Implements IGisData.ITable.Commit

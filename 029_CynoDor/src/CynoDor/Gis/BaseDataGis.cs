@@ -689,10 +689,10 @@ namespace CynoDor.Gis
 			/// <summary>
 			/// Gets columns number list and transfer that into column name list.
 			/// </summary>
-			/// <param name="columList">Column number list.</param>
+			/// <param name="columnList">Column number list.</param>
 			/// <returns></returns>
 			/// <remarks></remarks>
-			public string GetCleanedColumnList(string columList)
+			public string GetCleanedColumnList(string columnList)
 			{
 				List<int> lstUniqe = new List<int>();
 				string colList = "";
@@ -700,7 +700,7 @@ namespace CynoDor.Gis
 
 				// The input holds 1-based column numbers separated by commas. Blank entries are
 				// skipped.
-				foreach (string a in columList.Split(',')) {
+				foreach (string a in columnList.Split(',')) {
 					if (!StringExtensions.IsEmpty(a.Trim())) {
 						// The number is converted to a 0-based index, for example "3" gives index
 						// 2. A non-numeric entry makes int.Parse throw.

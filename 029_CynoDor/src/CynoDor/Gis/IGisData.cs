@@ -869,7 +869,7 @@ namespace CynoDor.Gis
             /// <summary>
             /// Takes and returns a column list as a single string.
             /// </summary>
-            string GetCleanedColumnList(string columList);
+            string GetCleanedColumnList(string columnList);
 
             /// <summary>
             /// Pairs a table name with its platform. Both fields are readonly, so the default
