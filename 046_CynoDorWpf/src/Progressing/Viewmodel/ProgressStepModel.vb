@@ -27,13 +27,13 @@ Public Class ProgressStepModel
         End Set
     End Property
 
-    Private _IsIsFaultilyEnded As Boolean = False
+    Private _IsFaultilyEnded As Boolean = False
     Public Property IsFaultilyEnded As Boolean
         Get
-            Return _IsIsFaultilyEnded
+            Return _IsFaultilyEnded
         End Get
         Set(ByVal value As Boolean)
-            _IsIsFaultilyEnded = value
+            _IsFaultilyEnded = value
             RaisePropertyChanged("IsFaultilyEnded")
             ' Any assignment ends the working state, including setting False. Going through
             ' IsWorking also refreshes IsWaitingForExecution.
