@@ -251,7 +251,7 @@ Public Class LoginWindowManagementVM
         End Set
     End Property
 
-    Public Property AutoStartCollectionVisibilty As Visibility = Visibility.Visible
+    Public Property AutoStartCollectionVisibility As Visibility = Visibility.Visible
 
     Private _startCynoDorManagement As Boolean
     Public Property StartCynoDorManagement As Boolean
@@ -278,7 +278,7 @@ Public Class LoginWindowManagementVM
             If Value Then
                 StartCynoDorCity = False
                 AutoStartApplicationType = ApplicationTypeEnum.CynoDorProject
-                AutoStartCollectionVisibilty = Visibility.Visible
+                AutoStartCollectionVisibility = Visibility.Visible
             End If
             RaisePropertyChanged(NameOf(StartCynoDorProject))
         End Set
