@@ -217,8 +217,8 @@ Namespace Developer
                     ' "Icons.Resources.resources" becomes "Icons.Resources".
                     Dim location = assembly.GetManifestResourceNames()(0)
                     location = location.Remove(location.LastIndexOf("."))
-                    Dim newResourceMananger As New ResourceManager(location, assembly)
-                    _ResourceManager = newResourceMananger
+                    Dim newResourceManager As New ResourceManager(location, assembly)
+                    _ResourceManager = newResourceManager
                 End If
             End If
         End Sub
