@@ -14,8 +14,8 @@ Namespace MapInfo
                 Dim renamedWindowName As String = Nothing
                 Dim renamedWindowId As Integer
                 ' Fixed file name, so every call overwrites the previous export.
-                Dim wormi As String = Path.Combine(Globals.Info.TempPath, $"tmpMapWindow{".wor" }")
-                Dim woxmi As String = wormi.Replace(".wor", ".wox")
+                Dim workspacePath As String = Path.Combine(Globals.Info.TempPath, $"tmpMapWindow{".wor" }")
+                Dim woxPath As String = workspacePath.Replace(".wor", ".wox")
                 Try
                     If renameMainWindow Then
                         'Temporarily rename the project window while the workspace is exported
@@ -24,27 +24,27 @@ Namespace MapInfo
                         mapinfoApplication.Window(renamedWindowId).Name = "workbook"
                     End If
                     ' Old files are removed first so a stale export is not mistaken for this one.
-                    InOut.DeleteFile(wormi)
-                    InOut.DeleteFile(woxmi)
+                    InOut.DeleteFile(workspacePath)
+                    InOut.DeleteFile(woxPath)
 
                     If windowId > 0 Then
 
                         ' Only this window's definition is written, not the whole workspace.
                         Dim wor As String = mapinfoApplication.MiEval($"WindowInfo({windowId},{15})", True)
-                        File.WriteAllText(wormi, wor, Encoding.GetEncoding(1250))
+                        File.WriteAllText(workspacePath, wor, Encoding.GetEncoding(1250))
                     Else
-                        mapinfoApplication.ExportWorkspace(wormi)
+                        mapinfoApplication.ExportWorkspace(workspacePath)
                     End If
 
                 Catch ex As Exception
-                    wormi = Nothing
+                    workspacePath = Nothing
                 End Try
                 ' Restore only when a name was captured; it stays Nothing when renaming is off or
                 ' fails before capture.
                 If renameMainWindow AndAlso CInt(mapinfoApplication.FrontMapAlias()) > 0 AndAlso Not String.IsNullOrEmpty(renamedWindowName) Then
                     mapinfoApplication.Window(renamedWindowId).Name = renamedWindowName
                 End If
-                Return wormi
+                Return workspacePath
 
             End If
             Return Nothing
