@@ -378,9 +378,9 @@ Partial Public Class KarteiBL
 		Return retval
 	End Function
 
-	Private Function SetCurrentValue(columnName As String, ByRef value As String, ByRef exeptionMessage As String) As String
+	Private Function SetCurrentValue(columnName As String, ByRef value As String, ByRef exceptionMessage As String) As String
 
-		Return SetCurrentValue(columnName, value, exeptionMessage, "")
+		Return SetCurrentValue(columnName, value, exceptionMessage, "")
 
 	End Function
 	''' <summary>
@@ -390,7 +390,7 @@ Partial Public Class KarteiBL
 	''' added. The return value is always read back from the row in the Finally block, so callers
 	''' see what is stored, not what was passed in.
 	''' </summary>
-	Private Function SetCurrentValue(columnNameList As String, ByRef value As String, ByRef exeptionMessage As String, typ As String) As String
+	Private Function SetCurrentValue(columnNameList As String, ByRef value As String, ByRef exceptionMessage As String, typ As String) As String
 
 		Dim feldValue As String
 		Dim columnName As String = Nothing
@@ -441,12 +441,12 @@ Partial Public Class KarteiBL
 					Dim valueChanged As Boolean = False
 					For a As Integer = 0 To count - 1
 						columnName = columnNames(a)
-						' exeptionMessage is ByRef and reused for every column, so each column's
+						' exceptionMessage is ByRef and reused for every column, so each column's
 						' conversion message is appended to exepMessage straight after the call.
-						newValue = CynoDor.Data.DataTools.ConvertValue(values(a), columnName, kartei, exeptionMessage)
+						newValue = CynoDor.Data.DataTools.ConvertValue(values(a), columnName, kartei, exceptionMessage)
 
 						' *** Für Kontrolle OK/NOK
-						exepMessage = exepMessage & exeptionMessage
+						exepMessage = exepMessage & exceptionMessage
 
 						If IsDBNull(kartei.Rows(0)(columnName)) Then
 							If newValue IsNot Nothing AndAlso newValue.ToString <> "" Then
@@ -494,10 +494,10 @@ Partial Public Class KarteiBL
 			Catch ex As Exception
 				' columnName is the column being handled when the error was raised, or Nothing if
 				' it came before the loop.
-				exeptionMessage = columnName & ": " & ex.Message
+				exceptionMessage = columnName & ": " & ex.Message
 
 				' *** Für Kontrolle OK/NOK
-				exepMessage = exepMessage & exeptionMessage
+				exepMessage = exepMessage & exceptionMessage
 
 			End Try
 
@@ -508,7 +508,7 @@ Partial Public Class KarteiBL
 
 				feldValue = ""
 				If exepMessage.Trim.Length > 0 Then
-					exeptionMessage = "Memofeld: " & exepMessage
+					exceptionMessage = "Memofeld: " & exepMessage
 				End If
 				' Reassembles the memo text from all its columns, so the returned text reflects
 				' any truncation or conversion.

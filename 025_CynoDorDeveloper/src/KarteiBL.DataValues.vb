@@ -66,7 +66,7 @@ Partial Public Class KarteiBL
 
 #Region "SetDataValue"
 
-    Public Function SetDataValue(ByVal controlInfo As IGcfControlInfo, ByRef value As String, ByRef exeptionMessage As String) As String
+    Public Function SetDataValue(ByVal controlInfo As IGcfControlInfo, ByRef value As String, ByRef exceptionMessage As String) As String
         Select Case controlInfo.Typ
             Case "EditBox", "BrowseBox", "BrowseFileBox", "CheckBox", "DropList", "MultiTextBox"
                 ' In read-only mode no events are raised and the stored value is returned
@@ -80,9 +80,9 @@ Partial Public Class KarteiBL
                     Dim resultValue As String
                     If controlInfo.Typ = "MultiTextBox" Then
                         Dim tab As String = controlInfo.GetFunktionItemValue(IGcfControlInfo.ItemNameEnum.MultiText)
-                        resultValue = SetCurrentValue(tab, value, exeptionMessage, "MultiTextBox")
+                        resultValue = SetCurrentValue(tab, value, exceptionMessage, "MultiTextBox")
                     Else
-                        resultValue = SetCurrentValue(controlInfo.DbSpalte, value, exeptionMessage)
+                        resultValue = SetCurrentValue(controlInfo.DbSpalte, value, exceptionMessage)
                     End If
                     ' Handlers receive the value read back after the write, not the value passed
                     ' in.
@@ -105,7 +105,7 @@ Partial Public Class KarteiBL
 #End Region
 
 #Region "SetTableDataValue"
-    Public Function SetTableDataValue(ByVal controlInfo As GcfControlInfo, ByVal valRow As DataRow, ByRef exeptionMessage As String) As String
+    Public Function SetTableDataValue(ByVal controlInfo As GcfControlInfo, ByVal valRow As DataRow, ByRef exceptionMessage As String) As String
         Dim stopSetValue As Boolean
         ' Cancellation is checked before the control type, so a cancelled call returns Nothing
         ' even for an unsupported type.
@@ -118,25 +118,25 @@ Partial Public Class KarteiBL
                 Dim drpInfo As DropTableInfo = GetDropTableInfo(controlInfo)
                 ' DropTable and StyleBox store the key column of the chosen link row. TreeBox
                 ' stores its ListField column.
-                resultValue = SetCurrentValue(controlInfo.DbSpalte, valRow(drpInfo.LinkTabKeyColName).ToString, exeptionMessage)
+                resultValue = SetCurrentValue(controlInfo.DbSpalte, valRow(drpInfo.LinkTabKeyColName).ToString, exceptionMessage)
                 ' Events and dependent updates run only when the write left no error message.
-                If ObjectExtensions.IsNull(exeptionMessage) Then
+                If ObjectExtensions.IsNull(exceptionMessage) Then
                     RaiseEvent AfterSetTableDataValue(controlInfo, valRow)
-                    UpdateTableDataValue(controlInfo, valRow, exeptionMessage)
+                    UpdateTableDataValue(controlInfo, valRow, exceptionMessage)
                 End If
             Case "StyleBox"
                 Dim drpInfo As DropTableInfo = GetDropTableInfo(controlInfo)
-                resultValue = SetCurrentValue(controlInfo.DbSpalte, valRow(drpInfo.LinkTabKeyColName).ToString, exeptionMessage)
-                If ObjectExtensions.IsNull(exeptionMessage) Then
+                resultValue = SetCurrentValue(controlInfo.DbSpalte, valRow(drpInfo.LinkTabKeyColName).ToString, exceptionMessage)
+                If ObjectExtensions.IsNull(exceptionMessage) Then
                     RaiseEvent AfterSetTableDataValue(controlInfo, valRow)
-                    UpdateTableDataValue(controlInfo, valRow, exeptionMessage)
+                    UpdateTableDataValue(controlInfo, valRow, exceptionMessage)
                 End If
             Case "TreeBox"
                 Dim sKey As String = controlInfo.GetFunktionItemValue(IGcfControlInfo.ItemNameEnum.ListField)
-                resultValue = SetCurrentValue(controlInfo.DbSpalte, valRow(sKey).ToString, exeptionMessage)
-                If ObjectExtensions.IsNull(exeptionMessage) Then
+                resultValue = SetCurrentValue(controlInfo.DbSpalte, valRow(sKey).ToString, exceptionMessage)
+                If ObjectExtensions.IsNull(exceptionMessage) Then
                     RaiseEvent AfterSetTableDataValue(controlInfo, valRow)
-                    UpdateTableDataValue(controlInfo, valRow, exeptionMessage)
+                    UpdateTableDataValue(controlInfo, valRow, exceptionMessage)
                 End If
             Case Else
                 Throw New NotSupportedException(controlInfo.DebugInfo() & String.Format(ERR_0026, "SetDropTableDataValue"))
@@ -170,7 +170,7 @@ Partial Public Class KarteiBL
     End Function
 
     Private Function CheckPrimaryKey(ByVal tableName As String, ByVal colName As String, ByVal value As String) As String
-        Dim exeptionMessage As String = Nothing
+        Dim exceptionMessage As String = Nothing
         Dim table As ITable
 
         ' This builds a temp selection of rows whose colName equals value. Any row means the key
@@ -178,13 +178,13 @@ Partial Public Class KarteiBL
         table = DataGis.CreateTempTable(tableName, "tmpPrimaryCol", colName, value, True)
         If table.IsNotNull() Then
             If table.Rows.Count > 0 Then
-                exeptionMessage = String.Format(WRN_0011, colName, DlgInfo.Tabelle, Environment.NewLine, value)
+                exceptionMessage = String.Format(WRN_0011, colName, DlgInfo.Tabelle, Environment.NewLine, value)
             End If
             ' The temp table is closed once it has been counted.
             table.Close()
         End If
 
-        Return exeptionMessage
+        Return exceptionMessage
     End Function
 
     Private Function GetOriginalValue(ByVal row As DataRow, ByVal colName As String) As String
@@ -208,7 +208,7 @@ Partial Public Class KarteiBL
 
 #Region "UpdateTableDataValue"
 
-    Private Sub UpdateTableDataValue(ByVal controlInfo As GcfControlInfo, ByVal valRow As DataRow, ByRef exeptionMessage As String)
+    Private Sub UpdateTableDataValue(ByVal controlInfo As GcfControlInfo, ByVal valRow As DataRow, ByRef exceptionMessage As String)
         Dim linkCol As String = controlInfo.GetFunktionItemValue(IGcfControlInfo.ItemNameEnum.ListTable)
 
         ' The LIKE filter on FieldID=5 also matches 15 or 50, so each hit is checked again below
@@ -246,7 +246,7 @@ Partial Public Class KarteiBL
                         End If
                         ' Each dependent EditBox gets the matching column of the chosen row, and
                         ' RefreshData is raised with that control's id.
-                        SetCurrentValue(ctlInfo.DbSpalte, valRow(tabCol).ToString, exeptionMessage)
+                        SetCurrentValue(ctlInfo.DbSpalte, valRow(tabCol).ToString, exceptionMessage)
                         RaiseEvent RefreshData(ctlInfo.Id)
                     End If
                 End If

@@ -355,11 +355,11 @@ Partial Public Class KarteiBL
         Return temp
     End Function
 
-    Private Function SetCurrentValue(columnName As String, ByRef value As String, ByRef exeptionMessage As String) As String
-        Return SetCurrentValue(columnName, value, exeptionMessage, "")
+    Private Function SetCurrentValue(columnName As String, ByRef value As String, ByRef exceptionMessage As String) As String
+        Return SetCurrentValue(columnName, value, exceptionMessage, "")
     End Function
 
-    Private Function SetCurrentValue(columnNameList As String, ByRef value As String, ByRef exeptionMessage As String, typ As String) As String
+    Private Function SetCurrentValue(columnNameList As String, ByRef value As String, ByRef exceptionMessage As String, typ As String) As String
         Dim oldValue As String = ""
 
         Dim isChanged As Boolean
@@ -409,10 +409,10 @@ Partial Public Class KarteiBL
                 isValueUnchanged = False
                 For colIndex As Integer = 0 To colCount - 1
                     columnName = currentColumnNameArr(colIndex)
-                    ' Any message left in exeptionMessage is added to msgExeption, so conversion
+                    ' Any message left in exceptionMessage is added to msgExeption, so conversion
                     ' problems from every column are collected.
-                    newValue = DataTools.ConvertValue(newValueArr(colIndex), columnName, dt, exeptionMessage)
-                    msgExeption += exeptionMessage
+                    newValue = DataTools.ConvertValue(newValueArr(colIndex), columnName, dt, exceptionMessage)
+                    msgExeption += exceptionMessage
 
                     ' If the stored value is DBNull, only a non-empty converted value counts as a
                     ' change. A converted value of Nothing also clears modified.
@@ -467,8 +467,8 @@ Partial Public Class KarteiBL
             End If
         Catch ex As Exception
             ' columnName is the column being converted or written when the failure happened.
-            exeptionMessage = columnName & ": " & ex.Message
-            msgExeption += exeptionMessage
+            exceptionMessage = columnName & ": " & ex.Message
+            msgExeption += exceptionMessage
         Finally
             ' The returned value is read back from the row after any write. The caller therefore
             ' sees what was stored, such as truncated or converted text, rather than the input.
@@ -478,8 +478,8 @@ Partial Public Class KarteiBL
                 oldValue = ""
                 If msgExeption.Trim.Length > 0 Then
                     ' The prefix is added only when at least one message was collected, so an
-                    ' empty exeptionMessage means the update had no problems.
-                    exeptionMessage = "Memofeld: " & msgExeption
+                    ' empty exceptionMessage means the update had no problems.
+                    exceptionMessage = "Memofeld: " & msgExeption
                 End If
                 For Each Str As String In columnNameList.Split(","c)
                     columnName = Str

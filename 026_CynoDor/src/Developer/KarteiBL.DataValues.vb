@@ -67,7 +67,7 @@ Partial Public Class KarteiBL
     ''' SetTableDataValue and are rejected here. Read-only mode, or a BeforeSetDataValue handler
     ''' that cancels, leaves the data unchanged and returns the value currently stored.
     ''' </summary>
-    Public Overridable Function SetDataValue(controlinfo As GcfControlInfo, ByRef value As String, ByRef exeptionMessage As String) As String _
+    Public Overridable Function SetDataValue(controlinfo As GcfControlInfo, ByRef value As String, ByRef exceptionMessage As String) As String _
     Implements IKarteiBl.SetDataValue
         Select Case controlinfo.Typ
             Case "EditBox", "BrowseBox", "BrowseFileBox", "CheckBox", "DropList", "MultiTextBox"
@@ -86,11 +86,11 @@ Partial Public Class KarteiBL
                 If controlinfo.Typ = "MultiTextBox" Then
                     'Reservefelder; 
                     Dim columnName = controlinfo.GetFunktionItemValue(IGcfControlInfo.ItemNameEnum.Attribut)
-                    newValue = SetCurrentValue(columnName, value, exeptionMessage, "MultiTextBox")
+                    newValue = SetCurrentValue(columnName, value, exceptionMessage, "MultiTextBox")
 
                 Else
                     'normale Datenfelder;
-                    newValue = SetCurrentValue(controlinfo.DbSpalte, value, exeptionMessage)
+                    newValue = SetCurrentValue(controlinfo.DbSpalte, value, exceptionMessage)
                 End If
 
                 'execute AfterSetDataValue-Event
@@ -114,10 +114,10 @@ Partial Public Class KarteiBL
 
     ''' <summary>
     ''' Returns Nothing on every path; an error from the write comes back only through
-    ''' exeptionMessage. A BeforeSetTableDataValue handler that cancels stops the call before
+    ''' exceptionMessage. A BeforeSetTableDataValue handler that cancels stops the call before
     ''' anything is written.
     ''' </summary>
-    Public Overridable Function SetTableDataValue(controlInfo As GcfControlInfo, valRow As DataRow, ByRef exeptionMessage As String) As String _
+    Public Overridable Function SetTableDataValue(controlInfo As GcfControlInfo, valRow As DataRow, ByRef exceptionMessage As String) As String _
     Implements IKarteiBl.SetTableDataValue
         'execute BeforeSetTableDataValue-Event
         Dim cancel As Boolean
@@ -132,25 +132,25 @@ Partial Public Class KarteiBL
                 'get dim from dropTableInfo
                 Dim dropTableInfo = GetDropTableInfo(controlInfo)
                 ' The stored value is the lookup key from the selected row, not its display text.
-                Dim newValue = SetCurrentValue(controlInfo.DbSpalte, valRow(dropTableInfo.LinkTabKeyColName).ToString, exeptionMessage)
+                Dim newValue = SetCurrentValue(controlInfo.DbSpalte, valRow(dropTableInfo.LinkTabKeyColName).ToString, exceptionMessage)
 
                 'execute AfterSetDataValue-Event
-                If exeptionMessage.IsNull Then
+                If exceptionMessage.IsNull Then
                     RaiseEvent AfterSetTableDataValue(controlInfo, valRow)
                     'update all RowData
-                    UpdateTableDataValue(controlInfo, valRow, exeptionMessage)
+                    UpdateTableDataValue(controlInfo, valRow, exceptionMessage)
                 End If
 
             Case "StyleBox"
                 'get dim from dropTableInfo
                 Dim dropTableInfo = GetDropTableInfo(controlInfo)
-                Dim newValue = SetCurrentValue(controlInfo.DbSpalte, valRow(dropTableInfo.LinkTabKeyColName).ToString, exeptionMessage)
+                Dim newValue = SetCurrentValue(controlInfo.DbSpalte, valRow(dropTableInfo.LinkTabKeyColName).ToString, exceptionMessage)
 
                 'execute AfterSetTableDataValue-Event
-                If exeptionMessage.IsNull Then
+                If exceptionMessage.IsNull Then
                     RaiseEvent AfterSetTableDataValue(controlInfo, valRow)
                     'update all RowData
-                    UpdateTableDataValue(controlInfo, valRow, exeptionMessage)
+                    UpdateTableDataValue(controlInfo, valRow, exceptionMessage)
                 End If
 
             Case "TreeBox"
@@ -159,12 +159,12 @@ Partial Public Class KarteiBL
                 Dim mainTabKeyColName = controlInfo.GetFunktionItemValue(IGcfControlInfo.ItemNameEnum.LinkTabKeyColName)
                 ' TreeBox reads its key column from its own LinkTabKeyColName item, because
                 ' GetDropTableInfo accepts only DropTable and StyleBox.
-                Dim newValue = SetCurrentValue(controlInfo.DbSpalte, valRow(mainTabKeyColName).ToString, exeptionMessage)
+                Dim newValue = SetCurrentValue(controlInfo.DbSpalte, valRow(mainTabKeyColName).ToString, exceptionMessage)
                 'execute AfterSetTableDataValue-Event
-                If exeptionMessage.IsNull Then
+                If exceptionMessage.IsNull Then
                     RaiseEvent AfterSetTableDataValue(controlInfo, valRow)
                     'update allRowData
-                    UpdateTableDataValue(controlInfo, valRow, exeptionMessage)
+                    UpdateTableDataValue(controlInfo, valRow, exceptionMessage)
                 End If
 
             Case Else
@@ -230,7 +230,7 @@ Partial Public Class KarteiBL
         End If
     End Function
 
-    Private Sub UpdateTableDataValue(controlInfo As GcfControlInfo, valRow As DataRow, ByRef exeptionMessage As String)
+    Private Sub UpdateTableDataValue(controlInfo As GcfControlInfo, valRow As DataRow, ByRef exceptionMessage As String)
         'get linkControlColname;
         Dim linkControlColName = controlInfo.GetFunktionItemValue(IGcfControlInfo.ItemNameEnum.LinkControlColName)
 
@@ -274,7 +274,7 @@ Partial Public Class KarteiBL
                             errText &= String.Format(CynoDor.Resources.Resources.ERR_0029, linkValueColName)
                             Throw New CynoDor.Shared.Error.ExceptionEx(errText)
                         Else
-                            Dim newValue = SetCurrentValue(ctlInfo.DbSpalte, valRow(linkValueColName).ToString, exeptionMessage)
+                            Dim newValue = SetCurrentValue(ctlInfo.DbSpalte, valRow(linkValueColName).ToString, exceptionMessage)
                             RaiseEvent RefreshData(ctlInfo.Id)
                         End If
                     End If
