@@ -401,7 +401,7 @@ Partial Public Class KarteiBL
 		Dim count As Integer
 		Dim saveValue As Boolean = True
 		' *** Für Kontrolle OK/NOK
-		Dim exepMessage As String = ""
+		Dim msgException As String = ""
 
 		Try
 			Try
@@ -427,7 +427,7 @@ Partial Public Class KarteiBL
 
 						' *** Kontrolle des Feldlimits
 						If count * 254 < value.Length Then
-							exepMessage = "Der Inhalt wurde auf " & count * 254 & " Zeichen verkürzt"
+							msgException = "Der Inhalt wurde auf " & count * 254 & " Zeichen verkürzt"
 						End If
 					Else
 						ReDim columnNames(0)
@@ -442,11 +442,11 @@ Partial Public Class KarteiBL
 					For a As Integer = 0 To count - 1
 						columnName = columnNames(a)
 						' exceptionMessage is ByRef and reused for every column, so each column's
-						' conversion message is appended to exepMessage straight after the call.
+						' conversion message is appended to msgException straight after the call.
 						newValue = CynoDor.Data.DataTools.ConvertValue(values(a), columnName, kartei, exceptionMessage)
 
 						' *** Für Kontrolle OK/NOK
-						exepMessage = exepMessage & exceptionMessage
+						msgException = msgException & exceptionMessage
 
 						If IsDBNull(kartei.Rows(0)(columnName)) Then
 							If newValue IsNot Nothing AndAlso newValue.ToString <> "" Then
@@ -497,7 +497,7 @@ Partial Public Class KarteiBL
 				exceptionMessage = columnName & ": " & ex.Message
 
 				' *** Für Kontrolle OK/NOK
-				exepMessage = exepMessage & exceptionMessage
+				msgException = msgException & exceptionMessage
 
 			End Try
 
@@ -507,8 +507,8 @@ Partial Public Class KarteiBL
 			If typ = "MultiTextBox" Then
 
 				feldValue = ""
-				If exepMessage.Trim.Length > 0 Then
-					exceptionMessage = "Memofeld: " & exepMessage
+				If msgException.Trim.Length > 0 Then
+					exceptionMessage = "Memofeld: " & msgException
 				End If
 				' Reassembles the memo text from all its columns, so the returned text reflects
 				' any truncation or conversion.

@@ -369,7 +369,7 @@ Partial Public Class KarteiBL
         Dim newValueArr() As String
         Dim colCount As Integer
         Dim modified As Boolean = True
-        Dim msgExeption As String = ""
+        Dim msgException As String = ""
 
         Try
             If IsReadOnly = False Then
@@ -396,7 +396,7 @@ Partial Public Class KarteiBL
                     Next
                     ' Text beyond the combined capacity of all columns is dropped. The message
                     ' only reports that the content was shortened.
-                    If maxLength < value.Length Then msgExeption = "Der Inhalt wurde auf " & maxLength & " Zeichen verkürzt"
+                    If maxLength < value.Length Then msgException = "Der Inhalt wurde auf " & maxLength & " Zeichen verkürzt"
                 Else
                     ReDim currentColumnNameArr(0)
                     ReDim newValueArr(0)
@@ -409,10 +409,10 @@ Partial Public Class KarteiBL
                 isValueUnchanged = False
                 For colIndex As Integer = 0 To colCount - 1
                     columnName = currentColumnNameArr(colIndex)
-                    ' Any message left in exceptionMessage is added to msgExeption, so conversion
+                    ' Any message left in exceptionMessage is added to msgException, so conversion
                     ' problems from every column are collected.
                     newValue = DataTools.ConvertValue(newValueArr(colIndex), columnName, dt, exceptionMessage)
-                    msgExeption += exceptionMessage
+                    msgException += exceptionMessage
 
                     ' If the stored value is DBNull, only a non-empty converted value counts as a
                     ' change. A converted value of Nothing also clears modified.
@@ -468,7 +468,7 @@ Partial Public Class KarteiBL
         Catch ex As Exception
             ' columnName is the column being converted or written when the failure happened.
             exceptionMessage = columnName & ": " & ex.Message
-            msgExeption += exceptionMessage
+            msgException += exceptionMessage
         Finally
             ' The returned value is read back from the row after any write. The caller therefore
             ' sees what was stored, such as truncated or converted text, rather than the input.
@@ -476,10 +476,10 @@ Partial Public Class KarteiBL
 
 
                 oldValue = ""
-                If msgExeption.Trim.Length > 0 Then
+                If msgException.Trim.Length > 0 Then
                     ' The prefix is added only when at least one message was collected, so an
                     ' empty exceptionMessage means the update had no problems.
-                    exceptionMessage = "Memofeld: " & msgExeption
+                    exceptionMessage = "Memofeld: " & msgException
                 End If
                 For Each Str As String In columnNameList.Split(","c)
                     columnName = Str
