@@ -86,13 +86,13 @@ Partial Public Class KarteiBL
     End Function
 
     'setzt linkbox-wert im HauptTable 
-    Public Sub SetLinkBoxCurrentValue(controlInfo As Project.ManagementData.Config.GcfControlInfo, newValue As Integer, ByRef exeptionMsg As String)
+    Public Sub SetLinkBoxCurrentValue(controlInfo As Project.ManagementData.Config.GcfControlInfo, newValue As Integer, ByRef exceptionMsg As String)
 
         Dim intOldValue As Integer = GetLinkBoxCurrentValue(controlInfo)
         ' An unchanged value causes no save and no refresh.
         If intOldValue = newValue Then Exit Sub
 
-        SetCurrentValue(controlInfo.DbSpalte, newValue.ToString(), exeptionMsg)
+        SetCurrentValue(controlInfo.DbSpalte, newValue.ToString(), exceptionMsg)
 
         ' SaveDataEventArgs is a structure passed ByRef, so a Cancel set by SaveData or its
         ' handlers is visible here.

@@ -933,7 +933,7 @@ Partial Public Class KarteiBL
 
     End Function
     Public Sub SetLinkBoxCurrentValue(ByVal controlInfo As GcfControlInfo, ByVal newValue As Integer, _
-                                      ByRef exeptionMsg As String) Implements IKarteiBl.SetLinkBoxCurrentValue
+                                      ByRef exceptionMsg As String) Implements IKarteiBl.SetLinkBoxCurrentValue
 
         Dim linkBoxValue As Integer
         Dim saveArgs As IKarteiBl.SaveDataEventArgs
@@ -942,7 +942,7 @@ Partial Public Class KarteiBL
 
         ' An unchanged value skips save, selection rebuild and refresh.
         If linkBoxValue <> newValue Then
-            SetCurrentValue(controlInfo.DbSpalte, newValue.ToString(), exeptionMsg)
+            SetCurrentValue(controlInfo.DbSpalte, newValue.ToString(), exceptionMsg)
             saveArgs.SenderFunction = IKarteiBl.SenderFunctionEnum.LinkBox_Validation
             ' The change is saved at once with LinkBox_Validation as sender. The selection is
             ' rebuilt only when the save was not cancelled, but the refresh always runs.

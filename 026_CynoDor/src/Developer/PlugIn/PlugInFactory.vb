@@ -130,8 +130,8 @@ Friend Class PluginServices
         Catch ex As System.Reflection.ReflectionTypeLoadException
             ApplicationInfoDev.GetInfo.Protocol.Write(ex)
             ' LoaderExceptions holds one cause for each type that could not load.
-            For Each oExeption As Exception In ex.LoaderExceptions
-                ApplicationInfoDev.GetInfo.Protocol.Write(oExeption)
+            For Each oException As Exception In ex.LoaderExceptions
+                ApplicationInfoDev.GetInfo.Protocol.Write(oException)
             Next
         Catch ex As Exception
             ApplicationInfoDev.GetInfo.Protocol.Write(ex)
