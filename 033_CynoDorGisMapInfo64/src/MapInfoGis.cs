@@ -176,10 +176,10 @@ namespace CynoDor.Gis.MapInfo64
         }
 
         /// <summary>
-        /// Errors are written to the console first and then rethrown only when throwExeption is
+        /// Errors are written to the console first and then rethrown only when throwException is
         /// true.
         /// </summary>
-        public void Exec(string command, bool throwExeption = true)
+        public void Exec(string command, bool throwException = true)
         {
             try
             {
@@ -188,7 +188,7 @@ namespace CynoDor.Gis.MapInfo64
             catch (Exception e)
             {
                 Console.WriteLine(e);
-                if (throwExeption)
+                if (throwException)
                     throw;
             }
         }
