@@ -253,18 +253,18 @@ Namespace Global.CynoDor.Developer
 							_allTables.Add(linkedTable, tabInfo)
 						End If
 
-						Dim linkInfoReslt(count) As LinkInfoResultTable
+						Dim linkInfoResults(count) As LinkInfoResultTable
 
 						i += 1
 						Dim tmpToTabName As String = selectionName & i.ToString
 
 						Dim tmpFromTabName As String = tmpToTabName
 
-						linkInfoReslt(0).TmpFromTableName = currTableSelName
-						linkInfoReslt(0).LinkInfo = linkInfo(0)
-						linkInfoReslt(0).TmpToTableName = tmpToTabName
-						linkInfoReslt(0).ToTabTabType = currTableType
-						_linkInfos.Add(linkInfoReslt)
+						linkInfoResults(0).TmpFromTableName = currTableSelName
+						linkInfoResults(0).LinkInfo = linkInfo(0)
+						linkInfoResults(0).TmpToTableName = tmpToTabName
+						linkInfoResults(0).ToTabTabType = currTableType
+						_linkInfos.Add(linkInfoResults)
 
 						' The child reads its rows from the temp table built for this link.
 						_pathTables.Add(currTableName)
