@@ -786,7 +786,7 @@ Public NotInheritable Class TableRelationVM
                     ' their messages when a table or type check has already failed. Inside the
                     ' chain, AndAlso stops at the first failing column check.
                     valid = valid And CheckSourceColumnEmpty(errorStr) AndAlso CheckSourceColumnExists(errorStr) AndAlso _
-                                CheckDestinationColumnEmpty(errorStr) AndAlso CheckDestinationColumnExits(errorStr) AndAlso _
+                                CheckDestinationColumnEmpty(errorStr) AndAlso CheckDestinationColumnExists(errorStr) AndAlso _
                                 CheckColumnDatatypes(errorStr)
 
                 Case LinkType.SELF_REFERENCING
@@ -856,7 +856,7 @@ Public NotInheritable Class TableRelationVM
         Return valid
     End Function
 
-    Private Function CheckDestinationColumnExits(ByRef errorStr As String) As Boolean
+    Private Function CheckDestinationColumnExists(ByRef errorStr As String) As Boolean
         Dim valid As Boolean = SourceColumnList.IsNotEmpty AndAlso DestinationColumnList.IsNotEmpty AndAlso
                                     DestinationColumnList.FirstOrDefault(Function(c) c.Name = DestinationColumn.Name).IsNotNull
         If Not valid Then
