@@ -353,7 +353,7 @@ Namespace ImExport.ViewModel
         Private _ftpCheckVersion As Integer
 
         Private Sub DoesFtpFileExist()
-            ' Cleared in Checker_Finshed, including when the check fails.
+            ' Cleared in Checker_Finished, including when the check fails.
             IsLoading = True
             Dim ftpPath As String
             If TypeOf ExportPathFtp Is CloudServerTreeViewItemModel Then
@@ -371,7 +371,7 @@ Namespace ImExport.ViewModel
             _ftpCheckVersion += 1
             Dim checkVersion = _ftpCheckVersion
             AddHandler ftpHelper.Finished, Sub(args)
-                                               If checkVersion = _ftpCheckVersion Then Checker_Finshed(args)
+                                               If checkVersion = _ftpCheckVersion Then Checker_Finished(args)
                                            End Sub
             ftpHelper.IsFileExistingAsync()
         End Sub
@@ -427,7 +427,7 @@ Namespace ImExport.ViewModel
 
 #Region "Checker"
 
-        Private Sub Checker_Finshed(e As System.ComponentModel.RunWorkerCompletedEventArgs)
+        Private Sub Checker_Finished(e As System.ComponentModel.RunWorkerCompletedEventArgs)
             Try
                 If e.Error.IsNotNull Then
                     Fehler.Message.Show(e.Error)
