@@ -265,7 +265,7 @@ Namespace Manager.ViewModel
 				End If
 			End Get
 		End Property
-		Private ReadOnly Property Exlcusive As Boolean
+		Private ReadOnly Property Exclusive As Boolean
 			Get
 				' Exactly one MacroUser entry counts as private. Otherwise the icon depends on
 				' IsReadonly.
@@ -278,7 +278,7 @@ Namespace Manager.ViewModel
 		''' </summary>
 		Public ReadOnly Property LockImageSource As String
 			Get
-				If Exlcusive Then
+				If Exclusive Then
 					Return String.Format("/CynoDor.Management;component/Images/{0}.png", "macro_private")
 				Else
 					Return If(IsReadonly, String.Format("/CynoDor.Management;component/Images/{0}.png", "macro_public_readonly"), String.Format("/CynoDor.Management;component/Images/{0}.png", "macro_public"))
@@ -288,7 +288,7 @@ Namespace Manager.ViewModel
 
 		Public ReadOnly Property LockImageTooltip As String
 			Get
-				If Exlcusive Then
+				If Exclusive Then
 					Return "privat"
 				Else
 					Return If(IsReadonly, "öffentlich (schreibgeschützt)", "öffentlich")
