@@ -28,14 +28,14 @@ Public MustInherit Class CloudTreeViewItemModelBase
         Me._FullPath = path
         Me.IsExpanded = isExpandedInitialy
         Me.ChildrenLoaded = False
-        Me.FileFiter = filter
+        Me.FileFilter = filter
 
     End Sub
 
     ''' <summary>
     ''' Filter der angibt, welche im Cloud gleichnamigene Dateien nur in Frage kommen
     ''' </summary>
-    Protected Property FileFiter() As String
+    Protected Property FileFilter() As String
 
     Public Property ChildrenLoaded() As Boolean
 
@@ -226,7 +226,7 @@ Public MustInherit Class CloudTreeViewItemModelBase
                                 name = System.IO.Path.GetFileName(name)
                                 ' Path.Combine joins with "\" on Windows, so it is replaced to
                                 ' form an FTP URL path.
-                                childrendirs.Add(name, New CloudDirectoryTreeViewItemModel(Me.CloudPath, Path.Combine(Fullname, name).Replace("\", "/"), Me, Me.FileFiter))
+                                childrendirs.Add(name, New CloudDirectoryTreeViewItemModel(Me.CloudPath, Path.Combine(Fullname, name).Replace("\", "/"), Me, Me.FileFilter))
                             End If
                         End If
 
@@ -247,16 +247,16 @@ Public MustInherit Class CloudTreeViewItemModelBase
                                 ' names ending in ".gax", "*abc*" keeps names containing "abc",
                                 ' and "abc*" keeps names starting with "abc". A filter with no
                                 ' leading or trailing "*" keeps every file.
-                                If Not Me.FileFiter.IsEmpty Then 'wenn filter angegeben
-                                    If Me.FileFiter.StartsWithIC("*") Then 'filter beginnt mit *
-                                        If Me.FileFiter.EndsWithIC("*") Then 'filter hat am anfang und am ende *
-                                            shouldAdd = name.ContainsIC(Me.FileFiter.Replace("*", "")) 'alle dateien rausnehmen, die nicht den text enthalten
+                                If Not Me.FileFilter.IsEmpty Then 'wenn filter angegeben
+                                    If Me.FileFilter.StartsWithIC("*") Then 'filter beginnt mit *
+                                        If Me.FileFilter.EndsWithIC("*") Then 'filter hat am anfang und am ende *
+                                            shouldAdd = name.ContainsIC(Me.FileFilter.Replace("*", "")) 'alle dateien rausnehmen, die nicht den text enthalten
                                         Else
-                                            shouldAdd = name.EndsWithIC(Me.FileFiter.Replace("*", "")) 'alle dateien rausnehmen, die nicht den Namen enthalten
+                                            shouldAdd = name.EndsWithIC(Me.FileFilter.Replace("*", "")) 'alle dateien rausnehmen, die nicht den Namen enthalten
                                         End If
 
-                                    ElseIf Me.FileFiter.EndsWithIC("*") Then
-                                        shouldAdd = name.StartsWithIC(Me.FileFiter.Replace("*", ""))
+                                    ElseIf Me.FileFilter.EndsWithIC("*") Then
+                                        shouldAdd = name.StartsWithIC(Me.FileFilter.Replace("*", ""))
                                     End If
 
                                 End If
