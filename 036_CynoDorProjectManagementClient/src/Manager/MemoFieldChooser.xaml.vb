@@ -4,16 +4,16 @@ Imports CynoDor.Project.Management.Client.Fehler
 Namespace Manager
 Public Class MemoFieldChooser
 
-    Private _viewModel As ViewModel.MemoFiledCooserVM
+    Private _viewModel As ViewModel.MemoFieldChooserVM
 
     ''' <summary>
     ''' Re-reads DataContext on every access. If the cast fails, the error is logged and the last
     ''' value read, or Nothing, is returned.
     ''' </summary>
-    Public ReadOnly Property ViewModel As ViewModel.MemoFiledCooserVM
+    Public ReadOnly Property ViewModel As ViewModel.MemoFieldChooserVM
         Get
             Try
-                _viewModel = CType(DataContext, ViewModel.MemoFiledCooserVM)
+                _viewModel = CType(DataContext, ViewModel.MemoFieldChooserVM)
             Catch ex As Exception
                 Protocol.Write(ex)
             End Try

@@ -10,7 +10,7 @@ Namespace Manager.ViewModel
     ''' Moves ColumnInfo items between SourceColumns and DestinationColumns. The view fills the two
     ''' Selected lists with the items to move.
     ''' </summary>
-    Public Class MemoFiledCooserVM : Inherits ViewModelBase
+    Public Class MemoFieldChooserVM : Inherits ViewModelBase
 
         Public Property ViewModelInProgress As Boolean
 
@@ -44,7 +44,7 @@ Namespace Manager.ViewModel
         Public ReadOnly Property MoveToDestinationCommand() As ICommand
             Get
                 If _moveToDestinationCommand Is Nothing Then
-                    _moveToDestinationCommand = New ViewModelCommand(Of MemoFiledCooserVM)(Me, Function(a) CanMoveToSelectedExecute(), AddressOf MoveToSelectedExecute)
+                    _moveToDestinationCommand = New ViewModelCommand(Of MemoFieldChooserVM)(Me, Function(a) CanMoveToSelectedExecute(), AddressOf MoveToSelectedExecute)
                 End If
                 Return _moveToDestinationCommand
             End Get
@@ -62,7 +62,7 @@ Namespace Manager.ViewModel
         Public ReadOnly Property MoveToSourceCommand() As ICommand
             Get
                 If _moveToSourceCommand Is Nothing Then
-                    _moveToSourceCommand = New ViewModelCommand(Of MemoFiledCooserVM)(Me, Function(a) CanMoveToSourceExecute(), AddressOf MoveToSourceExecute)
+                    _moveToSourceCommand = New ViewModelCommand(Of MemoFieldChooserVM)(Me, Function(a) CanMoveToSourceExecute(), AddressOf MoveToSourceExecute)
                 End If
                 Return _moveToSourceCommand
             End Get
