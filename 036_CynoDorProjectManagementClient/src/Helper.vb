@@ -17,7 +17,7 @@ Public Class Helper
     ' ShowDialog blocks until the window closes, so the result is read only after the user has
     ' chosen.
     messageBoxTwoButtons.ShowDialog()
-    Return messageBoxTwoButtons.MessegeBoxTwoButtonsResult
+    Return messageBoxTwoButtons.MessageBoxTwoButtonsResult
   End Function
 
   Public Shared Sub ShowMessageDetails(title As String, description As String, details As List(Of String), footer As String)

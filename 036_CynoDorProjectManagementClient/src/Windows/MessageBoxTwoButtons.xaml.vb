@@ -53,7 +53,7 @@ Public Class MessageBoxTwoButtons
   ''' Meant to be read after the window closes. If reading fails, None is returned instead of an
   ''' exception.
   ''' </summary>
-  Public ReadOnly Property MessegeBoxTwoButtonsResult() As ViewModel.MessageBoxTwoButtonsVm.MessageBoxTwoButtonsResultEnum
+  Public ReadOnly Property MessageBoxTwoButtonsResult() As ViewModel.MessageBoxTwoButtonsVm.MessageBoxTwoButtonsResultEnum
     Get
       Try
         Return ViewModel.MessageBoxTwoButtonsResult
