@@ -15,7 +15,7 @@ Public Class DragAndDropInfo
         End Get
     End Property
 
-    Public ReadOnly Property TargetitemIsBelowInsertCurso As Boolean
+    Public ReadOnly Property TargetItemIsBelowInsertCursor As Boolean
         Get
             Return _TargetitemIsBelowInsertCursor
         End Get
