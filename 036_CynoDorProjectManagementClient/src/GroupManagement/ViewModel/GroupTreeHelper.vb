@@ -80,17 +80,17 @@ Namespace GroupManagement.ViewModel
         ''' </summary>
         Public Function GetGroupFolderItemsWith(folder As GroupFolderTreeViewItem, ByRef parentFolder As GroupFolderTreeViewItem, loadHiddenTables As Boolean) As ObservableCollection(Of GroupFolderTreeViewItem)
             Dim root = GetRootFolderItems(loadHiddenTables, String.Empty)
-            Dim addes = GetItemInStructure(folder, parentFolder, loadHiddenTables, False)
+            Dim topItem = GetItemInStructure(folder, parentFolder, loadHiddenTables, False)
 
-            If (addes.IsNotNull) Then
-                Dim ro = root.Where(Function(i) i.Id = addes.Id).FirstOrDefault()
+            If (topItem.IsNotNull) Then
+                Dim ro = root.Where(Function(i) i.Id = topItem.Id).FirstOrDefault()
                 If (ro.IsNotNull()) Then
                     Dim index = root.IndexOf(ro)
-                    root.Insert(index, addes)
+                    root.Insert(index, topItem)
                     root.Remove(ro)
 
                 Else
-                    root.Add(addes)
+                    root.Add(topItem)
                 End If
 
             End If
@@ -253,8 +253,8 @@ Namespace GroupManagement.ViewModel
 
             Dim neededFolders = GetNeededFolders(allGroupItems, folderItems, allFolderItems, False)
 
-            Dim addes = neededFolders.Union(allGroupItems.OfType(Of BaseGroupTreeViewItem)).ToList()
-            Dim foundItems = addes.Where(Function(i) i.Parent.IsNull()).OrderBy(Function(i) i.Order).ToList()
+            Dim allItems = neededFolders.Union(allGroupItems.OfType(Of BaseGroupTreeViewItem)).ToList()
+            Dim foundItems = allItems.Where(Function(i) i.Parent.IsNull()).OrderBy(Function(i) i.Order).ToList()
             ' found holds only the matching items. The tree built above also contains ancestors
             ' that did not match, and those are traversed but not returned.
             Dim found = tableItems.Cast(Of BaseTreeViewItem).Union(groupItems.Cast(Of BaseTreeViewItem)).Union(folderItems.Cast(Of BaseTreeViewItem)).ToList()
