@@ -146,7 +146,7 @@ Namespace UserManagement.ViewModel
                         ' group check fails, the Else branch below saves them instead.
                         context.SaveChanges()
 
-                        Dim allUserst As New UserTreeViewItem With {.User = createdUser, .InterfaceName = "default"}
+                        Dim createdUserItem As New UserTreeViewItem With {.User = createdUser, .InterfaceName = "default"}
 
                     Else
                         context.SaveChanges()
