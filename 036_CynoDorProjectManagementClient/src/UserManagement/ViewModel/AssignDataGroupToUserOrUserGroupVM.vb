@@ -139,8 +139,8 @@ Namespace UserManagement.ViewModel
                         ' SourceData by Id, because the view may still reference items from the
                         ' replaced collection.
                         If _sourceDataView.Count > 0 Then
-                            Dim choosenElement = CType(_sourceDataView.GetItemAt(0), BaseTreeViewItem)
-                            itemselect = (From g As BaseTreeViewItem In SourceData Where g.Id = choosenElement.Id Select g).FirstOrDefault()
+                            Dim chosenElement = CType(_sourceDataView.GetItemAt(0), BaseTreeViewItem)
+                            itemselect = (From g As BaseTreeViewItem In SourceData Where g.Id = chosenElement.Id Select g).FirstOrDefault()
                             If itemselect IsNot Nothing Then itemselect.IsSelected = True
                         Else
                             itemselect = (From g As BaseTreeViewItem In SourceData Select g).First()
@@ -148,28 +148,28 @@ Namespace UserManagement.ViewModel
                         End If
 
                     Else
-                        Dim choosenElement As BaseTreeViewItem
+                        Dim chosenElement As BaseTreeViewItem
 
                         ' SourceData holds only root items, so a nested item cannot be found by
                         ' Id. Its parent is selected instead and marked to be expanded.
                         Dim tmpParent = itemToSelect.Parent
                         If tmpParent IsNot Nothing Then
 
-                            choosenElement = tmpParent
+                            chosenElement = tmpParent
                             _cblSourceItemExpanded = True
                         Else
-                            choosenElement = itemToSelect
+                            chosenElement = itemToSelect
 
                         End If
 
                         If itemToSelect IsNot Nothing Then
-                            Dim g1 As Integer = (From g As BaseTreeViewItem In SourceData Where g.Id = choosenElement.Id Select g).Count()
+                            Dim g1 As Integer = (From g As BaseTreeViewItem In SourceData Where g.Id = chosenElement.Id Select g).Count()
 
                             ' The Count check keeps First from throwing when the item is no longer
                             ' in this tree, for example right after it was moved out. In that case
                             ' nothing is selected.
                             If g1 > 0 Then
-                                itemselect = (From g As BaseTreeViewItem In SourceData Where g.Id = choosenElement.Id Select g).First()
+                                itemselect = (From g As BaseTreeViewItem In SourceData Where g.Id = chosenElement.Id Select g).First()
                                 If itemselect IsNot Nothing Then itemselect.IsSelected = True
                             End If
                         Else
@@ -311,8 +311,8 @@ Namespace UserManagement.ViewModel
                     If itemToSelect Is Nothing Then
                         If _targetDataView.Count > 0 Then
 
-                            Dim choosenElement = CType(_targetDataView.GetItemAt(0), BaseTreeViewItem)
-                            itemselect = (From g As BaseTreeViewItem In TargetData Where g.Id = choosenElement.Id Select g).FirstOrDefault()
+                            Dim chosenElement = CType(_targetDataView.GetItemAt(0), BaseTreeViewItem)
+                            itemselect = (From g As BaseTreeViewItem In TargetData Where g.Id = chosenElement.Id Select g).FirstOrDefault()
                             If itemselect IsNot Nothing Then itemselect.IsSelected = True
 
                         Else
@@ -320,20 +320,20 @@ Namespace UserManagement.ViewModel
                             If itemselect IsNot Nothing Then itemselect.IsSelected = True
                         End If
                     Else
-                        Dim choosenElement As BaseTreeViewItem
+                        Dim chosenElement As BaseTreeViewItem
 
                         Dim tmpParent = itemToSelect.Parent
                         If tmpParent IsNot Nothing Then
-                            choosenElement = tmpParent
+                            chosenElement = tmpParent
                             _cblTargetItemExpanded = True
                         Else
-                            choosenElement = itemToSelect
+                            chosenElement = itemToSelect
                         End If
 
                         If itemToSelect IsNot Nothing Then
-                            Dim g1 As Integer = (From g As BaseTreeViewItem In TargetData Where g.Id = choosenElement.Id Select g).Count()
+                            Dim g1 As Integer = (From g As BaseTreeViewItem In TargetData Where g.Id = chosenElement.Id Select g).Count()
                             If g1 > 0 Then
-                                itemselect = (From g As BaseTreeViewItem In TargetData Where g.Id = choosenElement.Id Select g).First()
+                                itemselect = (From g As BaseTreeViewItem In TargetData Where g.Id = chosenElement.Id Select g).First()
                                 If itemselect IsNot Nothing Then itemselect.IsSelected = True
                             End If
                         Else
