@@ -309,10 +309,10 @@ Partial Public Class MacroManagerControl
                     ViewModel.PreviousSelectedMacro = CType(row.Item, MacroVM)
                 Else
                     ' Without a container, the item is read straight from Items.
-                    Dim itema As Object = macroGrid.Items(previewIndex)
+                    Dim item As Object = macroGrid.Items(previewIndex)
                     ' Return ends the whole handler.
-                    If itema Is Nothing Then Return
-                    ViewModel.PreviousSelectedMacro = CType(itema, MacroVM)
+                    If item Is Nothing Then Return
+                    ViewModel.PreviousSelectedMacro = CType(item, MacroVM)
                 End If
             End If
         End If
