@@ -136,8 +136,8 @@ Namespace PathManagement.ViewModel
                 Dim newPath As FilePath
                 ' The data store object is disposed right after creating the path. The refresh
                 ' below reads through a new context.
-                Using projectManagmentBl = ApplicationInfo.GetInfo().ProjektManagementDataStoreBL
-                    newPath = projectManagmentBl.CreateAndAddFilePath(NewDatabasePathBasename, ApplicationInfo.GetInfo().AppPath)
+                Using projectManagementBl = ApplicationInfo.GetInfo().ProjektManagementDataStoreBL
+                    newPath = projectManagementBl.CreateAndAddFilePath(NewDatabasePathBasename, ApplicationInfo.GetInfo().AppPath)
                 End Using
                 RefreshFilepathItems()
                 ' Raised after the refresh so that the view can find the new path in the list.
