@@ -600,7 +600,7 @@ Public Class Exporter
         End Using
     End Sub
 
-    Private Sub AddGcfOrCfgConfigToZip(group As Xml.Group, filesToZip As Entry4ZipCollection, stylesExistinDataFolder As Boolean, isgcf As Boolean)
+    Private Sub AddGcfOrCfgConfigToZip(group As Xml.Group, filesToZip As Entry4ZipCollection, stylesExistsInDataFolder As Boolean, isgcf As Boolean)
         Dim config = group.Configuration
         If Not String.IsNullOrEmpty(config) Then
             ' Config paths are relative to the "Programmpfad" entry.
@@ -639,7 +639,7 @@ Public Class Exporter
             ' the archive.
             LibFullPath = Path.Combine(libFolder, gcfFolder)
             Dim libzipFolder = Path.Combine("lib", gcfFolder)
-            CheckAndAddLibToZip(libzipFolder, stylesExistinDataFolder, filesToZip)
+            CheckAndAddLibToZip(libzipFolder, stylesExistsInDataFolder, filesToZip)
         End If
     End Sub
 
