@@ -30,7 +30,7 @@ Public Class RegexValidationRule : Inherits ValidationRule
 
     End Sub
 
-    Public Overrides Function Validate(value As Object, ultureInfo As CultureInfo) As System.Windows.Controls.ValidationResult
+    Public Overrides Function Validate(value As Object, cultureInfo As CultureInfo) As System.Windows.Controls.ValidationResult
         If value Is Nothing OrElse Not _regex.Match(value.ToString()).Success Then
             Return New ValidationResult(False, Message)
         End If

@@ -34,7 +34,7 @@ Public Class RegexValidationRuleCaseInSensitive : Inherits ValidationRule
     ''' <returns></returns>
     Public Property Negating As Boolean
 
-    Public Overrides Function Validate(value As Object, ultureInfo As CultureInfo) As ValidationResult
+    Public Overrides Function Validate(value As Object, cultureInfo As CultureInfo) As ValidationResult
         If Not Negating Then
             If value Is Nothing OrElse Not _regex.Match(value.ToString()).Success Then
                 Return New ValidationResult(False, Message)
