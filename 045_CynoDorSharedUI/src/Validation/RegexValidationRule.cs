@@ -31,7 +31,7 @@ namespace CynoDor.SharedUI.Validation
         public RegexValidationRule()
         { }
 
-        public override ValidationResult Validate(object value, CultureInfo ultureInfo)
+        public override ValidationResult Validate(object value, CultureInfo cultureInfo)
         {
             // Match searches anywhere in the text; anchor the pattern with ^ and $ to test the
             // whole input.
@@ -74,7 +74,7 @@ namespace CynoDor.SharedUI.Validation
         public bool Negating { get; set; }
 
 
-        public override ValidationResult Validate(object value, CultureInfo ultureInfo)
+        public override ValidationResult Validate(object value, CultureInfo cultureInfo)
         {
             if (!Negating)
             {
