@@ -258,13 +258,13 @@ Namespace FileExplorer.ViewModel
             Children = New ObservableCollection(Of CynoDor.Wpf.ViewModel.TreeViewItemViewModel)()
 
             Try
-                Dim entrys = NetworkHelper.GetDomainsInNetwork().OrderBy(Function(d) d.Name)
+                Dim entries = NetworkHelper.GetDomainsInNetwork().OrderBy(Function(d) d.Name)
 
                 ' With more than one domain, each domain gets its own node. With zero or one
                 ' domain, the domain level is skipped and computers are listed directly under the
                 ' root, unsorted.
-                If (entrys.Count() > 1) Then
-                    For Each entry In entrys
+                If (entries.Count() > 1) Then
+                    For Each entry In entries
                         Children.Add(New NetworkDomainTreeViewItemModel(entry.Name, Me, DoLoadFiles, IsEditable, FileFilter))
                     Next
                 Else
