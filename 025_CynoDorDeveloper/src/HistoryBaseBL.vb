@@ -20,7 +20,7 @@ Friend Class HistoryBaseBL
     Friend mEditors() As EditorStruct
     Friend mSqlColumns,
         mSqlInsert As String
-    Private mIsInitializied As Boolean
+    Private mIsInitialized As Boolean
     ''' <summary>
     ''' SQL_UPDATE_TMP writes {1} inside double quotes and is appended to MapBasic statements.
     ''' </summary>
@@ -125,7 +125,7 @@ Friend Class HistoryBaseBL
             End If
             mSqlColumns &= ")"
             mSqlInsert = "INSERT INTO {0} " & mSqlColumns & " VALUES ({1})"
-            mIsInitializied = True
+            mIsInitialized = True
         End If
     End Sub
 
@@ -212,7 +212,7 @@ Friend Class HistoryBaseBL
     ''' </summary>
     Friend ReadOnly Property IsInitialized() As Boolean
         Get
-            Return mIsInitializied
+            Return mIsInitialized
         End Get
     End Property
 End Class

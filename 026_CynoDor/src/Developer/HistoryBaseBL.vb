@@ -47,7 +47,7 @@ Friend Class HistoryBaseBL
     Friend mEditors() As EditorStruct
     Friend mSqlColumns As String
     Friend mSqlInsert As String
-    Private mIsInitializied As Boolean
+    Private mIsInitialized As Boolean
 
     Friend Sub New(gis As Contracts.Gis.IGisData, cfg As Gcf)
         mAppInfo = cfg.GetApplicationInfo
@@ -141,7 +141,7 @@ Friend Class HistoryBaseBL
 
             mSqlColumns += ")"
             mSqlInsert = "INSERT INTO {0} " + mSqlColumns + " VALUES ({1})"
-            mIsInitializied = True
+            mIsInitialized = True
         End If
     End Sub
 
@@ -238,7 +238,7 @@ Friend Class HistoryBaseBL
 
     Friend ReadOnly Property IsInitialized As Boolean
         Get
-            Return mIsInitializied
+            Return mIsInitialized
         End Get
     End Property
 End Class
