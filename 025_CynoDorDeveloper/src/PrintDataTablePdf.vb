@@ -47,7 +47,7 @@ Public Class PrintDataTablePdf
     ''' Built once on first access from the table's columns. A caption is used in place of the
     ''' column name where one is set.
     ''' </summary>
-    Private ReadOnly Property Colums() As List(Of ColumInfo)
+    Private ReadOnly Property Columns() As List(Of ColumInfo)
         Get
             If _columns Is Nothing Then
                 _columns = New List(Of ColumInfo)
@@ -168,16 +168,16 @@ Public Class PrintDataTablePdf
             End If
 
             'Sicher stellen das die Werte immer Paarweise geschrieben werden
-            Dim countCol As Integer = Colums.Count
+            Dim countCol As Integer = Columns.Count
             ' E.g. 5 columns give colHalf = 3: the pairs are columns (0,3), (1,4) and (2, blank).
             ' The first half fills the left pair and the second half the right pair.
             Dim colHalf As Integer = CInt(Math.Ceiling(countCol / 2))
 
             For j As Integer = 0 To colHalf - 1
-                AddValue(Colums(j), row)
+                AddValue(Columns(j), row)
                 Dim pos As Integer = colHalf + j
                 If pos < countCol Then
-                    AddValue(Colums(pos), row)
+                    AddValue(Columns(pos), row)
                 Else
                     ' Two empty cells keep each line at four cells when the column count is odd.
                     Table.AddCell(GetStandartCell(""))

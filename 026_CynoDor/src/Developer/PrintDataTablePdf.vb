@@ -108,7 +108,7 @@ Namespace Developer
         ''' Liste aller Spalten des PrintTables
         ''' </summary>
         ''' <returns></returns>
-        Private ReadOnly Property Colums() As List(Of ColumInfo)
+        Private ReadOnly Property Columns() As List(Of ColumInfo)
             Get
                 ' The column list is built on first use and then cached. Columns added to the
                 ' table later are not picked up.
@@ -171,15 +171,15 @@ Namespace Developer
                     Table.AddCell(GetSHader2Cell(TableName))
                 End If
 
-                Dim colCount As Integer = Colums.Count
+                Dim colCount As Integer = Columns.Count
                 ' The columns are split into a left and a right half. For example, 5 columns give
                 ' j = 3: rows pair columns 0/3, 1/4 and 2 with nothing.
                 Dim j As Integer = Math.Ceiling(colCount / 2)
                 For i As Integer = 0 To j - 1
-                    AddValue(Colums(i), Row)
+                    AddValue(Columns(i), Row)
                     Dim next_i As Integer = j + i
                     If next_i < colCount Then
-                        AddValue(Colums(next_i), Row)
+                        AddValue(Columns(next_i), Row)
                     Else
                         ' Two empty cells fill the missing right pair, so every row keeps exactly
                         ' 4 cells and the next record's header starts on a new row.
