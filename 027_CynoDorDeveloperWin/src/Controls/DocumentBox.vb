@@ -97,7 +97,7 @@ Partial Class DocumentBox
   End Sub
 
   Private Sub GridEditDocument(ByRef docData As DocumentData, _
-                               ByVal selecionTableName As String) Handles DocumentGrid.EditDocument
+                               ByVal selectionTableName As String) Handles DocumentGrid.EditDocument
     ' Unlike adding, editing also hands over the grid's current delete permission; a read-only
     ' record always gives AllowEdits False.
     docData = New DocumentData With {.Path = KarteiBL.GetDocumentBoxFilePath(CtlInfo),

@@ -89,7 +89,7 @@ Namespace Win.Controls
             }
         End Sub
 
-        Private Sub GridEditDocument(ByRef docData As DocumentDLG.DocumentData, ByVal selecionTableName As String) Handles DocumentGrid.EditDocument
+        Private Sub GridEditDocument(ByRef docData As DocumentDLG.DocumentData, ByVal selectionTableName As String) Handles DocumentGrid.EditDocument
             ' Unlike adding, editing passes the grid's current delete permission on to the dialog.
             docData = New DocumentDLG.DocumentData With {.Path = KarteiBL.GetDocumentBoxFilePath(CtlInfo), .AllowEdits = Not KarteiBL.IsReadOnly, .Caption = Lbl1.Text, .AllowDelete = DocumentGrid.AllowDelete}
         End Sub
