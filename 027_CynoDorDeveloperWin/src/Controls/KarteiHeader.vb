@@ -79,12 +79,12 @@ Friend Class KarteiHeader
     Private Sub CmbHeaderRowSelected(ByVal sender As Object, ByVal e As Infragistics.Win.UltraWinGrid.RowSelectedEventArgs) Handles cmbHeader.RowSelected
         ' Static keeps its value between calls on this instance. The first selection comes from
         ' the FirstRow action in InitHeaderData and must not fetch a record.
-        Static m_KarrteiKartenRowSelected As Boolean
+        Static m_KarteiKartenRowSelected As Boolean
         Try
             ' The header's own rebinding after the background load sets Tag, so no record is
             ' fetched while the rows are replaced.
             If cmbHeader.Tag Is Nothing Then
-                If m_KarrteiKartenRowSelected Then
+                If m_KarteiKartenRowSelected Then
                     ' Skipping the current position stops DataPositionChanged, which sets
                     ' SelectedRow, from fetching the same record again.
                     If cmbHeader.ActiveRow.ListIndex <> _karteiBL.DataPosition Then
@@ -92,7 +92,7 @@ Friend Class KarteiHeader
                     End If
                 Else
                     ' erstmaliger Aufruf nach Neulauf
-                    m_KarrteiKartenRowSelected = True
+                    m_KarteiKartenRowSelected = True
                 End If
             End If
         Catch ex As Exception
