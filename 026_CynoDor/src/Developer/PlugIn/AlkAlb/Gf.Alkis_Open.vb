@@ -63,7 +63,7 @@ Public Class AlkAlbPlugIn
     ''' <summary>
     ''' Zusätzliche Tabellen in temp anlegen, mit select nach der oID
     ''' </summary>
-    Private Sub KartiBLBeforeDialogSet() Handles _karteiBL.BeforeDialogSet
+    Private Sub KarteiBLBeforeDialogSet() Handles _karteiBL.BeforeDialogSet
         Try
             ' Id 1 copies the Buchung rows whose index1 matches the first selected row. Id 2
             ' narrows that table by index0, so it needs the table created by Id 1. Errors are only
