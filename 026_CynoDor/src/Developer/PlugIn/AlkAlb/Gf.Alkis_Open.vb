@@ -83,7 +83,7 @@ Public Class AlkAlbPlugIn
 
     End Sub
 
-    Private Sub mKartiBL_AfterDialogClosed() Handles _karteiBL.AfterDialogClosed
+    Private Sub KarteiBLAfterDialogClosed() Handles _karteiBL.AfterDialogClosed
         Try
             ' Closes only the table that was created for the same dialog Id.
             If Not Me.CurrentDialogInfo Is Nothing AndAlso Me.CurrentDialogInfo.Id = 2 Then
