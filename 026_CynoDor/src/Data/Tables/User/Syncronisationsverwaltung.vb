@@ -205,7 +205,7 @@ Namespace Global.CynoDor.Data.Tables.User
 
         Friend Function GetSyncManagerRowBySyncId(ByVal syncId As Long) As SyncManagerRow
             Dim result As SyncManagerRow = Nothing
-            Dim row As DataRow = SelectSyncDatatTableRowById(syncId)
+            Dim row As DataRow = SelectSyncDataTableRowById(syncId)
             If row IsNot Nothing Then
                 result = New SyncManagerRow(row, Me._syncDataTable)
             End If
@@ -213,7 +213,7 @@ Namespace Global.CynoDor.Data.Tables.User
             Return result
         End Function
 
-        Private Function SelectSyncDatatTableRowById(ByVal syncId As Long) As DataRow
+        Private Function SelectSyncDataTableRowById(ByVal syncId As Long) As DataRow
             Dim result As DataRow = Nothing
             Dim view As DataView = New DataView(Me._syncDataTable) With
                  {
@@ -233,7 +233,7 @@ Namespace Global.CynoDor.Data.Tables.User
         End Function
 
         Public Sub DeleteSynManagerRowBySyncId(ByVal syncId As Long)
-            Dim row As DataRow = SelectSyncDatatTableRowById(syncId)
+            Dim row As DataRow = SelectSyncDataTableRowById(syncId)
             If row IsNot Nothing Then
 
                 'Prüfen ob der Eintrag gelöscht werden soll
