@@ -438,12 +438,12 @@ Namespace Global.CynoDor.Developer
 				Dim bd As New Text.StringBuilder
 				Dim allOk As Boolean = True
 
-				For Each linkaInfoList As LinkInfoResultTable() In _linkInfos
-					Dim count As Integer = linkaInfoList.Length - 1
+				For Each linkInfoList As LinkInfoResultTable() In _linkInfos
+					Dim count As Integer = linkInfoList.Length - 1
 					Dim i As Integer
 
 					For i = 0 To count
-						Dim linkInfo As Contracts.Data.Tables.ILink.LinkInfo = linkaInfoList(i).LinkInfo
+						Dim linkInfo As Contracts.Data.Tables.ILink.LinkInfo = linkInfoList(i).LinkInfo
 
 						statusSetter.Invoke(String.Format("{1}Prüfe Datenbestand von {0} ...", linkInfo.NachTab, Environment.NewLine))
 
