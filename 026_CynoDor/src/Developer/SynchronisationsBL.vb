@@ -1599,11 +1599,11 @@ Namespace Global.CynoDor.Developer
                 Initialize(baseTable, column, "", "")
             End Sub
 
-            Private Sub New(baseTable As String, baseColumn As String, ByRef parrenttable As String, parentcol As String)
-                Initialize(baseTable, baseColumn, parrenttable, parentcol)
+            Private Sub New(baseTable As String, baseColumn As String, ByRef parentTable As String, parentcol As String)
+                Initialize(baseTable, baseColumn, parentTable, parentcol)
             End Sub
 
-            Private Sub Initialize(baseTable As String, baseKeyColumn As String, parrentTable As String, parrentColumn As String)
+            Private Sub Initialize(baseTable As String, baseKeyColumn As String, parentTable As String, parentColumn As String)
                 Dim linkInfos As New List(Of ILink.LinkInfo)
                 Dim col As ColumnInfo
                 _columnTable.Table = baseTable
@@ -1616,7 +1616,7 @@ Namespace Global.CynoDor.Developer
                     col.Column = linkinfo.NachTabKey
                     ' A link is followed unless both its table and its column match the parent's
                     ' or any column above it, so the walk never returns to a column of its path.
-                    If (col.Table <> parrentTable OrElse col.Column <> parrentColumn) AndAlso Not _pathColumns.Contains(col.Table & "." & col.Column) Then
+                    If (col.Table <> parentTable OrElse col.Column <> parentColumn) AndAlso Not _pathColumns.Contains(col.Table & "." & col.Column) Then
                         Dim colupdate As New ColumnUpdate(col.Table, col.Column, baseTable, baseKeyColumn)
                         _updateCol.Add(colupdate)
                     End If
