@@ -694,7 +694,7 @@ namespace CynoDor.Gis
 			/// <remarks></remarks>
 			public string GetCleanedColumnList(string columnList)
 			{
-				List<int> lstUniqe = new List<int>();
+				List<int> lstUnique = new List<int>();
 				string colList = "";
 				int i = 0;
 
@@ -707,8 +707,8 @@ namespace CynoDor.Gis
 						i = checked(int.Parse(a) - 1);
 						// Repeated numbers and numbers with no existing column are skipped. For
 						// example "1,3,1" with columns A, B, C gives "A;C".
-						if (!lstUniqe.Contains(i) && Column(i).Exists) {
-							lstUniqe.Add(i);
+						if (!lstUnique.Contains(i) && Column(i).Exists) {
+							lstUnique.Add(i);
 							colList = colList + ";" + Column(i).Name;
 						}
 					}
