@@ -237,7 +237,7 @@ Partial Public Class Application
     Public Overrides Function ShowSelection(ByVal mapId As String, ByVal minZoom As Double) As Boolean
         Dim kom As String
         Dim hasGeoms As Boolean
-        Dim addToSelectionstableSucces As Boolean
+        Dim addToSelectionstableSuccess As Boolean
         Dim frontWinName As String = ""
         Dim zoomLevelCur As String = "0"
         Dim exportFile = IO.Path.Combine(Globals.TempPath, "tmpShowSelection.TAB")
@@ -269,7 +269,7 @@ Partial Public Class Application
             ' preceding Close frees the alias and file left by an earlier run.
             If Left(LCase(selTableName), 8) = "cosmetic" Then
                 MiDo($"Close Table tmpShowSelection")
-                addToSelectionstableSucces = True
+                addToSelectionstableSuccess = True
                 kom = $"Commit Table Selection As {HandleQuotes(exportFile)} "
                 kom += $"Open Table {HandleQuotes(exportFile)} As tmpShowSelection "
                 kom += $"Select * from tmpShowSelection "
@@ -279,7 +279,7 @@ Partial Public Class Application
             ' temporary table, or removing layer 1, takes it away again while keeping the new
             ' extent.
             MiDo($"Add Map {frontWinName} Layer selection Set Map Zoom Entire Layer 1")
-            If addToSelectionstableSucces Then
+            If addToSelectionstableSuccess Then
                 MiDo($"Close Table tmpShowSelection")
             Else
                 MiDo($"remove map {frontWinName} layer 1")
