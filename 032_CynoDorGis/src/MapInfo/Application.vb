@@ -978,14 +978,14 @@ Partial Public Class Application
         End Sub
 
         Public Overrides Sub AddLayer(layerName As String, newIndex As Integer)
-            Dim commad As String
+            Dim command As String
             If _id = 0 Then
-                commad = "Add Map Layer "
+                command = "Add Map Layer "
             Else
-                commad = String.Format("Add Map Window {0} Layer ", Id)
+                command = String.Format("Add Map Window {0} Layer ", Id)
             End If
-            commad &= """" & layerName & """"
-            MiApplicationGis.Execute(commad, True)
+            command &= """" & layerName & """"
+            MiApplicationGis.Execute(command, True)
             ' The added layer is addressed as index 0 (MapBasic position 1) and then moved to
             ' newIndex.
             Dim layer As New LayerInfo(MiApplicationGis, Me, 0)
@@ -993,47 +993,47 @@ Partial Public Class Application
         End Sub
 
         Public Overrides Sub AddLayer(layerName As String, newIndex As Integer, mapBasicString As String)
-            Dim commad As String
-            Dim commad2 As String
+            Dim command As String
+            Dim command2 As String
             If _id = 0 Then
-                commad = "Add Map Layer "
-                commad2 = "Set Map Layer "
+                command = "Add Map Layer "
+                command2 = "Set Map Layer "
             Else
-                commad = String.Format("Add Map Window {0} Layer ", Id)
-                commad2 = String.Format("Set Map Window {0} Layer ", Id)
+                command = String.Format("Add Map Window {0} Layer ", Id)
+                command2 = String.Format("Set Map Window {0} Layer ", Id)
             End If
-            commad &= String.Format("{0}{1}{2} ", Chr(34), layerName, Chr(34))
+            command &= String.Format("{0}{1}{2} ", Chr(34), layerName, Chr(34))
             If Not String.IsNullOrEmpty(mapBasicString) Then
                 ' The optional style text is appended as a "Set Map Layer" command in the same
                 ' string, so add and style run in one Execute.
-                commad &= String.Format("{0}{1}{2}{3} {4}", commad2, Chr(34), layerName, Chr(34), mapBasicString)
+                command &= String.Format("{0}{1}{2}{3} {4}", command2, Chr(34), layerName, Chr(34), mapBasicString)
             End If
-            MiApplicationGis.Execute(commad, True)
+            MiApplicationGis.Execute(command, True)
             Dim layer As New LayerInfo(MiApplicationGis, Me, 0)
             layer.Index = newIndex
         End Sub
 
         Public Overrides Sub RemoveLayers(layerName As String)
-            Dim commad As String
+            Dim command As String
             If _id = 0 Then
-                commad = "Remove Map Layer "
+                command = "Remove Map Layer "
             Else
-                commad = String.Format("Remove Map Window {0} Layer ", Id)
+                command = String.Format("Remove Map Window {0} Layer ", Id)
             End If
-            commad &= MiApplicationGis.HandleQuotes(layerName)
-            MiApplicationGis.Execute(commad, True)
+            command &= MiApplicationGis.HandleQuotes(layerName)
+            MiApplicationGis.Execute(command, True)
         End Sub
 
         Public Overrides Sub RemoveLayers(layerId As Integer)
-            Dim commad As String
+            Dim command As String
             If _id = 0 Then
-                commad = "Remove Map Layer "
+                command = "Remove Map Layer "
             Else
-                commad = String.Format("Remove Map Window {0} Layer ", Id)
+                command = String.Format("Remove Map Window {0} Layer ", Id)
             End If
             ' Callers pass a zero-based index, and MapBasic positions are 1-based.
-            commad &= layerId + 1
-            MiApplicationGis.Execute(commad, True)
+            command &= layerId + 1
+            MiApplicationGis.Execute(command, True)
         End Sub
 
         Public Overrides Sub RemoveLayers(layerNameList As List(Of String))
