@@ -105,7 +105,7 @@ namespace CynoDor.Gis.MapInfo64.Ribbon
 
         private List<Control> GetControlsRecursive(List<Control> controls, string tabName)
         {
-            var contrls = new List<Control>();
+            var allControls = new List<Control>();
             if (controls != null)
             {
                 foreach (var control in controls)
@@ -114,15 +114,15 @@ namespace CynoDor.Gis.MapInfo64.Ribbon
                     // deepest entries first.
                     if (control.Controls?.Count > 0)
                     {
-                        contrls.AddRange(GetControlsRecursive(control.Controls, tabName));
+                        allControls.AddRange(GetControlsRecursive(control.Controls, tabName));
                     }
                     control.TabName = tabName;
                     // The current cursor is saved so it can be restored later.
                     control.OriginalCursor = control.Cursor;
-                    contrls.Add(control);
+                    allControls.Add(control);
                 }
             }
-            return contrls;
+            return allControls;
         }
 
 
