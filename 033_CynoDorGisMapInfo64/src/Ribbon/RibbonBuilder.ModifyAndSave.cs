@@ -698,9 +698,9 @@ namespace CynoDor.Gis.MapInfo64.Ribbon
 				}
 			}
 
-			if (miControl is IControlGroup controllGroup)
+			if (miControl is IControlGroup controlGroup)
 			{
-				control.Controls = GetControls(controllGroup.Controls, miControl.Name, tabName);
+				control.Controls = GetControls(controlGroup.Controls, miControl.Name, tabName);
 			}
 
 			if (miControl is IRibbonGalleryControl galleryControl)
