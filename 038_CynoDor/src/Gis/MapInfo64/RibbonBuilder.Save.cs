@@ -239,11 +239,11 @@ namespace CynoDor.Gis.MapInfo64
             if (miControl.Visible)
                 control.Visible = miControl.Visible;
 
-            int ccontrolHelpIdentifier;
+            int controlHelpIdentifier;
             // The help identifier is taken only when its text form parses as an int. Anything else
             // leaves HelpId unset.
-            if (miControl.ContextHelpIdentifier != null && int.TryParse(miControl.ContextHelpIdentifier.ToString(), out ccontrolHelpIdentifier))
-                control.HelpId = ccontrolHelpIdentifier;
+            if (miControl.ContextHelpIdentifier != null && int.TryParse(miControl.ContextHelpIdentifier.ToString(), out controlHelpIdentifier))
+                control.HelpId = controlHelpIdentifier;
 
             if (miControl is MapInfo.Types.IRibbonButtonControl)
             {
