@@ -151,11 +151,11 @@ namespace CynoDor.Gis.MapInfo64
                 // recursiv call for inner controls
 				if (control.Controls != null)
 				{
-					foreach (Control contrl in control.Controls)
+					foreach (Control child in control.Controls)
 					{
 						var mi = miControl as IControlGroup;
 						if (mi != null)
-							RemoveRibbonControl(contrl, mi.Controls);
+							RemoveRibbonControl(child, mi.Controls);
 					}
 				}
 				// Controls owned by this add-in are removed. Controls of other applications cannot
