@@ -99,9 +99,9 @@ namespace CynoDor.Shared.Error.Base
             {
                 // Keeps the last word before "(" as the method name.
                 string[] strArray = line.Replace("..", ".").Split('(')[0].Split(' ');
-                string fuctionName = strArray[strArray.Length - 1];
+                string functionName = strArray[strArray.Length - 1];
                 string number = GetLineNumberFromStack(line);
-                s = fuctionName + ":" + number;
+                s = functionName + ":" + number;
             }
             string str = s;
             return str;
