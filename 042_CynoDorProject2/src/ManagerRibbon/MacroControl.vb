@@ -12,10 +12,10 @@ Public Class MacroControl
     ''' The tooltip, front-window and help-id helpers read this, so it must be set before they are
     ''' called.
     ''' </summary>
-    Private Property Marco As Macro
+    Private Property CurrentMacro As Macro
 
     Public Sub New(macro As Macro, name As String, useLargeIcon As Boolean)
-        Marco = macro
+        CurrentMacro = macro
 
         Dim macroControl As New Control With {.Name = name}
         macroControl.Caption = macro.Name
@@ -55,7 +55,7 @@ Public Class MacroControl
     End Sub
 
     Public Sub New(menuMacro As MenuMacro, name As String, useLargeIcon As Boolean, ind As Integer, parentName As String)
-        Marco = menuMacro.Macro
+        CurrentMacro = menuMacro.Macro
 
         Dim macroControl As New Control With {.Name = name}
         macroControl.Type = Control.TypeEnum.Button
@@ -112,15 +112,15 @@ Public Class MacroControl
     End Sub
 
     Private Function GetTooltipDescription() As String
-        Return Marco.MacroType.GetEnumDescription()
+        Return CurrentMacro.MacroType.GetEnumDescription()
     End Function
 
     Private Function GetTooltipText() As String
-        Select Case Marco.MacroType
+        Select Case CurrentMacro.MacroType
             Case MacroTypeEnum.Report
-            Case MacroTypeEnum.Suche : Return $"Führt die Suche {Marco.Name} aus."
-            Case MacroTypeEnum.Macro : Return $"Führt das Macro {Marco.Name} aus."
-            Case MacroTypeEnum.Thematische_Karte : Return $"Fügt die thematische Karte {Marco.Name} der aktuellen Karte hinzu."
+            Case MacroTypeEnum.Suche : Return $"Führt die Suche {CurrentMacro.Name} aus."
+            Case MacroTypeEnum.Macro : Return $"Führt das Macro {CurrentMacro.Name} aus."
+            Case MacroTypeEnum.Thematische_Karte : Return $"Fügt die thematische Karte {CurrentMacro.Name} der aktuellen Karte hinzu."
             Case MacroTypeEnum.Kartenansicht : Return "Ändert die Ansicht der aktuellen Karte"
         End Select
         Return Nothing
@@ -136,7 +136,7 @@ Public Class MacroControl
     End Function
 
     Private Function GetRequiresFrontWindow() As Control.FrontWindowEnum
-        Select Case Marco.MacroType
+        Select Case CurrentMacro.MacroType
             Case MacroTypeEnum.Thematische_Karte, MacroTypeEnum.Sonstiges, MacroTypeEnum.Kartenansicht, MacroTypeEnum.Kartenmacro
                 Return Control.FrontWindowEnum.Map
             Case MacroTypeEnum.Analysis
@@ -145,7 +145,7 @@ Public Class MacroControl
     End Function
 
     Private Function GetMacroHelpId() As Integer
-        Select Case Marco.MacroType
+        Select Case CurrentMacro.MacroType
             ' Macro types not listed here get help id 0.
             Case MacroTypeEnum.Macro : Return 20009
             Case MacroTypeEnum.Suche : Return 20040
