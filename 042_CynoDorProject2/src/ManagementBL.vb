@@ -128,7 +128,7 @@ Partial Public Class ManagementBL
     Private Sub CallConflictManagement(grp As Group, fileName As String, ByRef tbl As Table, ByRef showMsgOnlyOnce As Boolean, ByRef dontShowConfMsg As Boolean)
         Try
             If grp.GetGroupUserState(CynoDor.Project.Management.Shared.Globals.AppInfo.User) = GroupUserState.Editor Then
-                ConflictManangement(fileName, tbl, dontShowConfMsg)
+                ConflictManagement(fileName, tbl, dontShowConfMsg)
             Else
                 If Not showMsgOnlyOnce Then
                     Dim msg =
@@ -232,7 +232,7 @@ Partial Public Class ManagementBL
         Return ""
     End Function
 
-    Private Sub ConflictManangement(oldRelativeFilename As String, tbl As Table, showmsgonlyonce As Boolean)
+    Private Sub ConflictManagement(oldRelativeFilename As String, tbl As Table, showmsgonlyonce As Boolean)
 
         ' These Static locals belong to this instance and survive between calls, so a path the
         ' user chose to reuse applies to every later conflict handled by the same
@@ -267,7 +267,7 @@ Partial Public Class ManagementBL
                     ' branch and prompt the user instead of trying the same path again. The
                     ' inner message names the path that was tried.
                     savedPath = Nothing
-                    ConflictManangement(newFilename, tbl, showmsgonlyonce)
+                    ConflictManagement(newFilename, tbl, showmsgonlyonce)
                     Return
                 End If
             End If
