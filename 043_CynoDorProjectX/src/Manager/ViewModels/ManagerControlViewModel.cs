@@ -88,7 +88,7 @@ namespace CynoDor.ProjectX.Manager.ViewModels
                         break;
                     case ControlModeEnum.Light:
                         // Light mode offers only the single macro type the dialog was opened for,
-                        // which matches the filter in GetFilterdMacros.
+                        // which matches the filter in GetFilteredMacros.
                         this.MacroTypes = new ObservableCollection<MacroTypeViewModel>() { new MacroTypeViewModel(macroType) };
                         break;
                     default:
@@ -426,7 +426,7 @@ namespace CynoDor.ProjectX.Manager.ViewModels
             MacroWorker.RunWorkerCompleted += MacroWorker_RunWorkerCompleted;
             MacroWorker.RunWorkerAsync();
         }
-        private IEnumerable<Macro> GetFilterdMacros(IEnumerable<Macro> macros)
+        private IEnumerable<Macro> GetFilteredMacros(IEnumerable<Macro> macros)
         {
             // Item-level entries (SyntaxItem, StaticItem) are never listed as macros on their own.
             IEnumerable<Macro> result = macros.Where(m => (m.MacroType != MacroTypeEnum.SyntaxItem) && !(m.MacroType == MacroTypeEnum.StaticItem));
@@ -462,7 +462,7 @@ namespace CynoDor.ProjectX.Manager.ViewModels
                     case ContextTypeEnum.Admin:
                         using (var projectBL = Globals.AppInfo.ProjektManagementDataStoreBL)
                         {
-                            var macros = GetFilterdMacros(projectBL.GetMacros()).ToList();
+                            var macros = GetFilteredMacros(projectBL.GetMacros()).ToList();
                             // LazyLoad runs here on the worker thread so the UI thread does not
                             // pay for it when building view models.
                             foreach (var macro in macros)
@@ -476,7 +476,7 @@ namespace CynoDor.ProjectX.Manager.ViewModels
                             var macros = new List<Macro>();
                             foreach (var g in this.Groups)
                             {
-                                macros.AddRange(GetFilterdMacros(
+                                macros.AddRange(GetFilteredMacros(
                                   projectBL.GetMacros(g).ToList()));
                             }
                             foreach (var macro in macros)
@@ -490,12 +490,12 @@ namespace CynoDor.ProjectX.Manager.ViewModels
                             // Returning without a result leaves e.Result null, which the completed
                             // handler ignores.
                             if (Globals.AppInfo.User.IsNull()) return;
-                            var macros = GetFilterdMacros(
+                            var macros = GetFilteredMacros(
                                projectBL.GetUserMacros(Globals.AppInfo.User.UserID, Groups)).ToList();
                             // Macros reached through table relations are appended after the user's
                             // own macros, ordered by Sort; the view's sort on Macro.Sort reorders
                             // the whole list anyway.
-                            macros.AddRange(GetFilterdMacros(projectBL.GetUserMacrosWithTableRelations(Globals.AppInfo.User.UserID, Groups)).OrderBy(m => m.Sort));
+                            macros.AddRange(GetFilteredMacros(projectBL.GetUserMacrosWithTableRelations(Globals.AppInfo.User.UserID, Groups)).OrderBy(m => m.Sort));
                             foreach (var macro in macros)
                                 macro.LazyLoad();
                             e.Result = macros;
