@@ -174,10 +174,10 @@ namespace CynoDor.ProjectX.Search.ViewModels
                 OnPropertyChanged(n => n.IsLoading);
             }
         }
-        public ResultTableControlViewModel(FrameworkElement rtCtrl, ResultTable resltTable, bool multiResult)
+        public ResultTableControlViewModel(FrameworkElement rtCtrl, ResultTable resultTable, bool multiResult)
         {
             // Title stays null for a single result whose label is hidden.
-            Title = (resltTable.LabelVisible || multiResult) ? resltTable.Label : null;
+            Title = (resultTable.LabelVisible || multiResult) ? resultTable.Label : null;
 
             SearchDataTable = new DataTable();
             ResultCtrl = new DataGrid
@@ -198,7 +198,7 @@ namespace CynoDor.ProjectX.Search.ViewModels
 
             // This must run after ResultCtrl is created, because OnResultTableChanged returns
             // early while the grid is null and would then build no columns.
-            ResultTable = resltTable;
+            ResultTable = resultTable;
             ResultCtrl.SelectionChanged += (a, b) => RefreshCount();
             ResultCtrl.DataContextChanged += (a, b) => RefreshCount();
             // Adding or clearing rows changes the grid's items without changing the selection, so
