@@ -120,10 +120,10 @@ namespace CynoDor.ProjectX.Search.QueryBuilder.Oracle
         ///Outer list will be combined by OR
         ///Inner lists will be combined by AND
         /// </summary>
-        public string BuildWhereStatement(WhereStatement whereStatemnt)
+        public string BuildWhereStatement(WhereStatement whereStatement)
         {
             List<string> strStmnt = new List<string>(); // this list will be combined by OR
-            foreach (var outerClause in whereStatemnt)
+            foreach (var outerClause in whereStatement)
             {
                 List<string> strOuterLvl = new List<string>(); // these strings will be combined by AND
                 foreach (var innerClause in outerClause)

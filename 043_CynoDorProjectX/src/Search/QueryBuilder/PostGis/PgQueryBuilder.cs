@@ -172,11 +172,11 @@ namespace CynoDor.ProjectX.Search.QueryBuilder.PostGis
         /// parentheses, so AND binds tighter than OR: x=1 OR x=2 AND x=3 means x=1 OR (x=2 AND
         /// x=3).
         /// </summary>
-        public string BuildWhereStatement(WhereStatement whereStatemnt)
+        public string BuildWhereStatement(WhereStatement whereStatement)
         {
             List<string> l1 = new List<string>();
 
-            foreach (List<WhereClause> andClause in whereStatemnt)
+            foreach (List<WhereClause> andClause in whereStatement)
             {
                 List<string> l2 = new List<string>();
 
