@@ -3112,10 +3112,10 @@ namespace CynoDor.Gis.MapInfo64
                     foreach (var child in control.Controls)
                     {
                         // null prüfen
-                        var contolGroup = foundControl as IControlGroup;
-                        if (contolGroup != null)
+                        var controlGroup = foundControl as IControlGroup;
+                        if (controlGroup != null)
                         {
-                            RemoveRibbonControl(child, contolGroup.Controls);
+                            RemoveRibbonControl(child, controlGroup.Controls);
                         }
                     }
                 }
