@@ -120,7 +120,7 @@ Public Class Part005_WinTests
                                      Return True
                                  End Function)
                            result = dlg.ShowDialog()
-                           chosen = dlg.ChoosenValues
+                           chosen = dlg.ChosenValues
                        End Using
                    End Sub)
         Assert.Equal(DialogResult.OK, result)

@@ -6,7 +6,7 @@ Namespace Dialogs
   ''' </summary>
   Public Class ListChooser
     Inherits CynoDor.Win.Dialogs.BaseDLG
-    Private mChoosenValues As New List(Of String)
+    Private mChosenValues As New List(Of String)
 
 
     ''' <summary>
@@ -71,10 +71,10 @@ Namespace Dialogs
     ''' Filled only by the OK button; after Cancel it keeps the values from the last OK, or stays
     ''' empty.
     ''' </summary>
-    Public ReadOnly Property ChoosenValues As List(Of String)
+    Public ReadOnly Property ChosenValues As List(Of String)
       Get
-        If mChoosenValues Is Nothing Then mChoosenValues = New List(Of String)
-        Return mChoosenValues
+        If mChosenValues Is Nothing Then mChosenValues = New List(Of String)
+        Return mChosenValues
       End Get
     End Property
 
@@ -118,10 +118,10 @@ Namespace Dialogs
     ''' The designer gives OK_Button DialogResult.OK, so the form closes after this copy.
     ''' </summary>
     Private Sub OK_Button_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles OK_Button.Click
-      Me.ChoosenValues.Clear()
+      Me.ChosenValues.Clear()
 
       For Each itm As String In lstWahl.Items
-        ChoosenValues.Add(itm)
+        ChosenValues.Add(itm)
 
       Next
     End Sub
