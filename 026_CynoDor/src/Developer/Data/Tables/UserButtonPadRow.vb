@@ -13,6 +13,7 @@ Public Class UserButtonPadRow
     Public Const ColPadWidth As String = "Pad_Width"
     Public Const ColPadShow As String = "Pad_Show"
     Public Const ColStatus As String = "Status"
+    Public Const ColTableOrder As String = "TableOrder"
 
     ''' <summary>
     ''' Friend constructor: rows come from UserButtonPadTable through its DataRowBuilder.
@@ -68,10 +69,10 @@ Public Class UserButtonPadRow
 
     Public Property TableOrder As Integer
         Get
-            Return CInt(Me.Item(ColPadShow))
+            Return CInt(Me.Item(ColTableOrder))
         End Get
         Set(Value As Integer)
-            Me.Item(ColPadShow) = Value
+            Me.Item(ColTableOrder) = Value
         End Set
     End Property
 

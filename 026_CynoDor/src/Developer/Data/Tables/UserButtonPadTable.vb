@@ -19,6 +19,7 @@ Public Class UserButtonPadTable
         Columns.Add(New DataColumn("Pad_Width", GetType(Integer)))
         Columns.Add(New DataColumn("Pad_Show", GetType(Boolean)))
         Columns.Add(New DataColumn("Status", GetType(Boolean)))
+        Columns.Add(New DataColumn("TableOrder", GetType(Integer)))
 
     End Sub
 
