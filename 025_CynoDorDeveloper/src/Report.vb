@@ -156,7 +156,9 @@ Public Class Report
                         Dim linkGcfId As Integer = CInt(value)
                         Dim lnkInfos As Tables.ILink.LinkInfo()
                         lnkInfos = _karteiBl.Gcf.LinkBL.GetLinkInfos(linkGcfId, dlgInfo.Tabelle)
-                        If Not lnkInfos Is Nothing AndAlso lnkInfos.Length = 1 Then
+                        ' The block above has exported these tables already: one it has listed for
+                        ' an index is not built and exported a second time under the same name.
+                        If Not lnkInfos Is Nothing AndAlso lnkInfos.Length = 1 AndAlso Not indArr.Contains(lnkInfos(0).NachTab + "_" + lnkInfos(0).VonTabKey + ";" + lnkInfos(0).NachTabKey) Then
                             Dim bt As New KarteiBL.BrowseTable("", dlgInfo.Tabelle)
                             Dim tmpTab As IGisData.ITable = _dataGis.CreateTempTable(bt.SelName, "tmpDialogButton", lnkInfos)
 

@@ -503,6 +503,29 @@ Public Class Part025_Developer
     End Sub
 
     <Fact>
+    Public Sub Report_ExportsTheLinkedTableOfADialogButtonOnce()
+        Dim path = MakeGcx(linkedRecordsBox:=True)
+        Try
+            ' the linked Haltung records behind a DialogButton (link 1) instead of a box
+            Dim ds As New DataSet
+            ds.ReadXmlSchema(GetType(CynoDor.Project.Management.Shared.Globals).Assembly.GetManifestResourceStream("CynoDor.Project.Management.Shared.gcx.xsd"))
+            ds.ReadXml(path)
+            With ds.Tables("Control").Select("Typ = 'DialogBox'").Single()
+                .Item("Typ") = "DialogButton" : .Item("Funktion") = "DIALOGNR=2;CITEMLINKGCFID=1"
+            End With
+            ds.WriteXml(path, XmlWriteMode.IgnoreSchema)
+            Dim bl As New KarteiBL(True)
+            Assert.Equal(1, bl.Init(New Gcf(path), MapInfoWithSelectedSchacht(), 0))
+            Global.MapInfo.Application.Log.Clear()
+            ' No OleDb here: the report stops at the index table of its .mdb, after the tables are exported into it.
+            Assert.Throws(Of NotImplementedException)(Function() New Report(False, "Schacht.rpt", bl))
+            Assert.Single(Global.MapInfo.Application.Log, Function(l) l.StartsWith("Do: Commit Table") AndAlso l.EndsWith("Table ""Haltung_ID"""))
+        Finally
+            File.Delete(path)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub PrintDataTablePdf_WritesTheRecordsFieldsIntoThePdf()
         CynoDor.ApplicationInfoDev.Init(New Global.MapInfo.Types.StandInMapInfoPro(), Nothing)
         Dim dt As New DataTable("Schacht")

@@ -146,7 +146,9 @@ Public Class Report
                         temp = contInfos(i).GetFunktionItemValue(IGcfControlInfo.ItemNameEnum.nummer)
                         Dim lnkId = CInt(temp)
                         Dim lnkInfos = _karteiBl.Gcf.LinkBL.GetLinkInfos(lnkId, dlgInfo.Tabelle)
-                        If lnkInfos IsNot Nothing AndAlso lnkInfos.Length = 1 Then
+                        ' The block above has exported these tables already: one it has listed for
+                        ' an index is not built and exported a second time under the same name.
+                        If lnkInfos IsNot Nothing AndAlso lnkInfos.Length = 1 AndAlso Not indArr.Contains(lnkInfos(0).NachTab & "_" & lnkInfos(0).VonTabKey & ";" & lnkInfos(0).NachTabKey) Then
                             Dim tmpBr As New KarteiBL.BrowseTable("", dlgInfo.Tabelle)
                             _dataGis.CreateTempTable(tmpBr.SelName, "tmpDialogButton", lnkInfos)
                             temp = lnkInfos(0).VonTab & ";" & lnkInfos(0).VonTabKey
