@@ -325,9 +325,10 @@ Public Class MultiEditorGisPickerBL
     Dim id As Long
 
     If DataGis.Table("gmMetaTable").Open Then
-      ' Uses the IdField entry from the metadata table and falls back to 0 when the value cannot
-      ' be converted.
-      id = ObjectExtensions.ConvertTo(Of Integer)(MiDataGIS.Table("gmMetaTable").ExecuteScalar($"Select Value From gmMetaTable WHERE TableName = {MiDataGIS.HandleQuotes(_gisTab)} And Key = {MiDataGIS.HandleQuotes(TableMetaDataKey.IdField.ToString())}", True), 0)
+      ' Uses the table's MinZoom entry from the metadata table (GetGisPickerGcf takes id as the
+      ' card's minimum zoom, as the multieditor row's MinZoom below) and falls back to 0 when the
+      ' value cannot be converted.
+      id = ObjectExtensions.ConvertTo(Of Integer)(MiDataGIS.Table("gmMetaTable").ExecuteScalar($"Select Value From gmMetaTable WHERE TableName = {MiDataGIS.HandleQuotes(_gisTab)} And Key = {MiDataGIS.HandleQuotes(TableMetaDataKey.MinZoom.ToString())}", True), 0)
     Else
       id = MultieditorDataTable.Rows(0).Item("MinZoom")
     End If

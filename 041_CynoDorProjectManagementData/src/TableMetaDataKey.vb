@@ -114,8 +114,6 @@ Public Enum TableMetaDataKey
 	CornerRadiusFactor
 	' Names 036 (CynoDor.Management) uses.
 	TableTitleIcon
-	' Name the record card (025, MultiEditorGisPickerBL) reads: the id of the picked object
-	IdField
 	' Names 042 (CynoDor.Project2) uses.
 	AddColumnMetaDataMI
 	MainTableQueryStr

@@ -855,6 +855,29 @@ Public Class Part025_DeveloperCard
     End Sub
 
     <Fact>
+    Public Sub MultiEditorPicker_TakesTheTablesMinZoomFromTheMetadataTable()
+        Dim gis = Part025_Developer.MapInfoWithSelectedSchacht()
+        For Each t In {"gmMultieditor", "tmpME"}
+            OpenTable(t, 1, "Bezug", "Ziel", "KarteiTyp", "Spalte", "Info", "MinZoom")
+        Next
+        For Each t In {"gmLink", "tmpLink", "tmpLinkME2"}
+            OpenTable(t, 1, "Id", "Tab1", "Tab2", "Link1", "Link2", "Verbindung", "LinkTyp", "KeineLoeschWeitergabe", "Sortsequence")
+        Next
+        OpenTable("gmMetaTable", 1, "TableName", "Key", "Value")
+        With Global.MapInfo.Application.EvalValues
+            .Item("tmpGT.col1 & ""@³"" & tmpGT.col2 & ""@³"" & tmpGT.col3 & ""@³"" & tmpGT.col4 & ""@³"" & tmpGT.col5 & ""@³"" & tmpGT.col6") = "Schacht@³Haltung@³1@³1,2@³@³0"
+            .Item(String.Join(" & ""@³"" & ", Enumerable.Range(1, 9).Select(Function(i) $"tmpGT.col{i}"))) = "7@³Schacht@³Haltung@³ID@³SchachtID@³Tabellen_Verbindung@³@³False@³1"
+            .Item("TableInfo(Schacht, 4)") = "4"
+            .Item("tmpScalar.col1") = "5000"
+        End With
+        gis.GisData.Selection.Set(CynoDor.Contracts.Gis.IGis.TableType.MapInfoTable, "Schacht")
+        Dim picker As New MultiEditorGisPickerBL(gis)
+        picker.InitializeBl()
+        Assert.Contains(Global.MapInfo.Application.Log, Function(l) l.StartsWith("Do: Select Value From gmMetaTable WHERE TableName = ""Schacht"" And Key = ""MinZoom"""))
+        Assert.Equal(5000, picker.GisPickerGcf.GetDialogInfo(1).MinZoom)
+    End Sub
+
+    <Fact>
     Public Sub MultiEditorCard_EditingALinkedRecordOpensItsGeneratedCard()
         Part025_Developer.MapInfoWithSelectedSchacht()
         Dim meCols = {"Bezug", "Ziel", "KarteiTyp", "Spalte", "Info", "MinZoom", "Spalten", "AutoZeilenhöhe", "x", "y", "SpaltenVerbinden"}
