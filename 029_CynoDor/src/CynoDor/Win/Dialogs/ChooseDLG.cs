@@ -282,8 +282,8 @@ namespace CynoDor.Win.Dialogs
         /// <summary>
         /// Only rows with a non-null value in the column are listed, so list positions can differ
         /// from row positions. The last matching preselected value decides the starting entry, else
-        /// the first. The caller's selectedIndex is ignored and does not receive the result; only
-        /// selectedValue is written back.
+        /// the first. The chosen value and its list position are written back to selectedValue and
+        /// selectedIndex.
         /// </summary>
         public static bool GetChooseDLG(DataRowCollection recs, string columnName, string dialogTitel, string title, ref string selectedValue, ref int selectedIndex, string preselectedValue = "")
         {
@@ -311,7 +311,8 @@ namespace CynoDor.Win.Dialogs
             {
                 return false;
             }
-            return ChooseDLG.GetChooseDLG(values, dialogTitel, title, ref selectedValue, ref j);
+            selectedIndex = j;
+            return ChooseDLG.GetChooseDLG(values, dialogTitel, title, ref selectedValue, ref selectedIndex);
         }
 
         /// <summary>
@@ -340,7 +341,8 @@ namespace CynoDor.Win.Dialogs
             {
                 return false;
             }
-            return ChooseDLG.GetChooseDLG(values, dialogTitel, title, ref selectedValue, ref j);
+            selectedIndex = j;
+            return ChooseDLG.GetChooseDLG(values, dialogTitel, title, ref selectedValue, ref selectedIndex);
         }
 
         /// <summary>
