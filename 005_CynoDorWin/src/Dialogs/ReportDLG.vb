@@ -205,13 +205,12 @@ Public Class ReportDLG
             ' takes the file branch.
             If InStr(1, DBName, "dsn") = 1 Then
                 Dim ci As ConnectionInfo = GetConnectionInfo(DBName)
-                ' ApplyLogon works on the report's tables, so FileName is set first. Load runs
-                ' only if every table passes the connectivity test.
-                Doc.FileName = ReportFile
+                ' ApplyLogon works on the report's tables, so the report is loaded first; it is
+                ' not loaded again afterwards, which would drop the logon.
+                Doc.Load(ReportFile)
                 Application.DoEvents()
                 If ApplyLogon(Doc, ci) Then
                     Application.DoEvents()
-                    Doc.Load(ReportFile)
                 End If
             Else
                 ' Files outside the temp path are opened through a temporary copy. Files already
