@@ -215,6 +215,8 @@ Partial Public Class UpdateInstaller
 
         Dim project As ComponentConfig = Config.Client.Components.Where(Function(c) c.Name = "Project").FirstOrDefault()
         Dim updateInfos As ViewModel.UpdateInfoModelCollection = UpdateClientHelper.GetUpdateinfosByDownloadedZipfiles(project, Globals.AppInfo.Customer.ID)
+        ' Only other components were updated: the project's version in Version.xml stays.
+        If updateInfos.Count = 0 Then Exit Sub
 
         Dim versionNumber As VersionNumber2 = UpdateClientHelper.GetTargetVersionFromFilename(updateInfos.Item(0).Filename)
 
