@@ -231,6 +231,7 @@ namespace MarketplaceContentManagement
                                 }
 
                                 var shouldWebreak = false;
+                                var isTerminating = false;
 
                                 // Check if Add-in is running
                                 // If so, terminate it on UI thread
@@ -245,27 +246,40 @@ namespace MarketplaceContentManagement
                                                 Resources.ProgressMessage_TerminateRunningApp, DateTime.Now,
                                                 _progressAmount_Terminate));
                                             Common.TerminateMapBasicApplication(mapInfo, addInItem.MbxName);
-
-                                            int nWait = 0;
-
-                                            while ( nWait < 5 && mapInfo.GetMapBasicApplication(addInItem.MbxName) != null)
-                                            {
-                                                ++nWait;
-                                                Thread.SpinWait(1000);
-                                            }
-
-                                            if (mapInfo.GetMapBasicApplication(addInItem.MbxName) != null)
-                                            {
-                                                result = new InstallResult()
-                                                {
-                                                    Location = Resources.InstallResult_AppNotShutdown,
-                                                    ErrorType = EnumErrorType.UnableToTerminateRunningApp
-                                                };
-                                                shouldWebreak = true;
-                                            }
+                                            isTerminating = true;
                                         }                                       
                                     }
                                 });
+
+                                // Wait up to five seconds for it to end; here and not on the UI thread,
+                                // which MapInfo Pro needs meanwhile to end it
+                                bool IsAppRunning()
+                                {
+                                    var isRunning = false;
+                                    uiDispatcher.InvokeOnUi(() => isRunning = mapInfo.GetMapBasicApplication(addInItem.MbxName) != null);
+                                    return isRunning;
+                                }
+
+                                if (isTerminating)
+                                {
+                                    int nWait = 0;
+
+                                    while ( nWait < 5 && IsAppRunning())
+                                    {
+                                        ++nWait;
+                                        Thread.Sleep(1000);
+                                    }
+
+                                    if (IsAppRunning())
+                                    {
+                                        result = new InstallResult()
+                                        {
+                                            Location = Resources.InstallResult_AppNotShutdown,
+                                            ErrorType = EnumErrorType.UnableToTerminateRunningApp
+                                        };
+                                        shouldWebreak = true;
+                                    }
+                                }
 
                                 if (!shouldWebreak)
                                 {

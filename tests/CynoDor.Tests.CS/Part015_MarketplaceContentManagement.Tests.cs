@@ -147,6 +147,36 @@ namespace CynoDor.Tests
             Assert.Equal("Product nope was not found in the store.", update.Location);
         }
 
+        /// <summary>A host where a running add-in ends a moment after "terminate application", as in MapInfo Pro.</summary>
+        private class SlowToEndMapInfoPro : StandInMapInfoPro, IMapInfoPro
+        {
+            private DateTime _endsAt = DateTime.MaxValue;
+
+            public new void RunMapBasicCommand(string command, bool interactive = false)
+            {
+                base.RunMapBasicCommand(command, interactive);
+                if (command.StartsWith("terminate application")) _endsAt = DateTime.Now.AddMilliseconds(300);
+            }
+
+            public new IMapBasicApplication GetMapBasicApplication(string mbxName) =>
+                DateTime.Now < _endsAt ? base.GetMapBasicApplication(mbxName) : null;
+        }
+
+        [Fact]
+        public void Install_WhileTheAddinRuns_WaitsForItToEnd()
+        {
+            MarketplaceTestStore.Publish("p3", "Busy", "1.0");
+            var pro = new SlowToEndMapInfoPro();
+            foreach (var value in _pro.EvalValues) pro.EvalValues[value.Key] = value.Value;
+            pro.RunMapBasicApplication("Busy.mbx");
+
+            var result = new InstallPackage().InstallProduct("p3", pro);
+
+            Assert.Contains("Do: terminate application \"Busy.mbx\"", pro.Log);
+            Assert.Equal(EnumInstallResult.Successful, result.Result);
+            Assert.Equal("1.0", File.ReadAllText(Path.Combine(AppInfoStorageFactory.ToolFolder, "Busy", "Busy.mbx")));
+        }
+
         [Fact]
         public void SqliteStorage_CreateReadUpsert()
         {
