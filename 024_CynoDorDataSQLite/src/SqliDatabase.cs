@@ -235,7 +235,7 @@ namespace CynoDor.Data.SQLite
 						foreach (SqliColumn pgsqlPragmaTableInfo in pgsqlPragmaTableInfos)
 						{
 							var oldCol = dataTable.Columns[pgsqlPragmaTableInfo.Name];
-							if (pgsqlPragmaTableInfo.Type == oldCol.DataType) continue;
+							if (oldCol == null || pgsqlPragmaTableInfo.Type == oldCol.DataType) continue;
 
 							var ordinal = oldCol.Ordinal;
 							dataTable.Columns.Remove(oldCol);

@@ -127,6 +127,18 @@ namespace CynoDor.Tests
         }
 
         [SqliteFact]
+        public void DataTable_QueryOfSomeColumnsOfTheTable()
+        {
+            using (var db = NewDatabase())
+            {
+                db.CreateTableFromDatatableWithContent(Persons("persons"), "persons");
+                var read = db.GetDataTable("persons", "SELECT id, name FROM persons ORDER BY id");
+                Assert.Equal(new[] { "id", "name" }, read.Columns.Cast<DataColumn>().Select(c => c.ColumnName));
+                Assert.Equal("O'Brien", read.Rows[1]["name"]);
+            }
+        }
+
+        [SqliteFact]
         public void Transaction_RollbackDiscardsAndCommitKeeps()
         {
             using (var db = NewDatabase())
