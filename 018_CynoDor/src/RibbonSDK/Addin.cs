@@ -1046,8 +1046,8 @@ namespace CynoDor.RibbonSDK
         }
 
         /// <summary>
-        /// This resolves the parent the same way as RemoveControl and then removes the control
-        /// rather than running it.
+        /// This resolves the parent the same way as RemoveControl and then runs the control's
+        /// command with its command parameter, as a click does.
         /// </summary>
         private static void ExecuteControl(string name, string app)
         {
@@ -1059,25 +1059,23 @@ namespace CynoDor.RibbonSDK
                 return;
 
             IMapInfoControlCollection miControls;
-            string parentGroup;
 
             var controlType = element.Parent?.Parent?.Attribute("Type")?.Value;
             if (controlType == MapInfo.Types.ControlType.StackPanel.ToString() || controlType == MapInfo.Types.ControlType.DropDownButton.ToString())
             {
                 var ribbonGroupName = element.Parent.Parent.Attribute("Name")?.Value;
-                parentGroup = ribbonGroupName;
                 miControls = RibbonBuilder.GetMIRibbonControlGroup(ribbonGroupName, app);
             }
             else
             {
                 var ribbonTabName = element.Parent?.Parent?.Parent?.Parent?.Attribute("Name")?.Value;
                 var ribbonGroupName = element.Parent?.Parent?.Attribute("Name")?.Value;
-                parentGroup = ribbonGroupName;
                 var miTab = RibbonBuilder.GetMIRibbonTab(ribbonTabName, app);
                 miControls = RibbonBuilder.GetMIRibbonGroup(ribbonGroupName, miTab, app)?.Controls;
             }
 
-            RibbonBuilder.RemoveRibbonControl(name, app, parentGroup, miControls);
+            var miControl = (miControls?.FirstOrDefault(c => c.Name.IsEqual(name)) ?? miControls?.FirstOrDefault(c => c.Name.IsEqual(RibbonBuilder.GetUniqueName(name, app)))) as ICommandControl;
+            miControl?.Command?.Execute(miControl.CommandParameter);
         }
 
         public static void UpdateToleranceCursor(string cursor)
