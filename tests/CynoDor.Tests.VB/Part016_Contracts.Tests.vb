@@ -142,6 +142,13 @@ Public Class Part016_ContractsTests
         Assert.Equal("d", col(2).Key)
     End Sub
 
+    <Fact>
+    Public Sub Rectangle_WidthIsTheXExtentHeightTheYExtent()
+        Dim r As New Geometry.Rectangle(1, 2, 11, 7)
+        Assert.Equal(10.0, r.Width)
+        Assert.Equal(5.0, r.Height)
+    End Sub
+
     <Theory>
     <InlineData(IGis.TableType.MapInfo, False, True, False)>
     <InlineData(IGis.TableType.PostGis, False, False, True)>

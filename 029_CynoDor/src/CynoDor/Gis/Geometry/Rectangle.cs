@@ -22,11 +22,11 @@ namespace CynoDor.Gis.Geometry
 
         public double Width
         {
-            get { return Y2 - Y1; }
+            get { return X2 - X1; }
         }
         public double Height
         {
-            get { return X2 - X1; }
+            get { return Y2 - Y1; }
         }
   }
 }

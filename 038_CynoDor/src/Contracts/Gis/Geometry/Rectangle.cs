@@ -13,8 +13,8 @@ namespace CynoDor.Contracts.Gis.Geometry
         /// Corners are stored as given with no ordering check, so these differences turn negative
         /// when reversed.
         /// </summary>
-        public double Width => Y2 - Y1;
-        public double Height => X2 - X1;
+        public double Width => X2 - X1;
+        public double Height => Y2 - Y1;
 
         public Rectangle()
         {
