@@ -52,6 +52,14 @@ Public Class Part032_Gis
     End Sub
 
     <Fact>
+    Public Sub Application_MapById_AfterAMapAskedForByName_TakesThatWindow()
+        Dim app = ComMapInfo()
+        app.Map("Karte").RemoveLayers("Kanal")
+        app.Map(5).RemoveLayers("Kanal")
+        Assert.Equal("Do: Remove Map Window 5 Layer ""Kanal""", Sent().Last(Function(l) l.StartsWith("Do: ")))
+    End Sub
+
+    <Fact>
     Public Sub Application_ShowSelection_InAMapThatIsNotInFront_WorksOnThatMap()
         Dim app = ComMapInfo()
         With StandInMapInfo.EvalValues

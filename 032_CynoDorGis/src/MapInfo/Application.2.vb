@@ -147,7 +147,8 @@ Partial Public Class Application
     ''' one and discards the layer wrappers cached in the old one.
     ''' </summary>
     Public Overrides Function Map(ByVal id As Integer) As IGisApplication.IMapper
-        If _maperInfo Is Nothing OrElse _maperInfo.Id <> id Then
+        ' _id, not Id: a mapper cached by name has id 0 and its Id throws.
+        If _maperInfo Is Nothing OrElse _maperInfo._id <> id Then
             _maperInfo = New MapperInfo(Me, id)
         End If
 

@@ -192,7 +192,8 @@ Namespace MapInfo
         ''' layers go with it.
         ''' </summary>
         Public Overrides Function Map(id As Integer) As IMapper
-            If _maperInfo Is Nothing OrElse _maperInfo.Id <> id Then
+            ' _id, not Id: a mapper cached by name has id 0 and its Id throws.
+            If _maperInfo Is Nothing OrElse _maperInfo._id <> id Then
                 _maperInfo = New MapperInfo(Me, id)
             End If
             Return _maperInfo
@@ -1035,7 +1036,7 @@ Namespace MapInfo
             End Enum
 
             Private _name As String
-            Private _id As Integer
+            Friend _id As Integer
 
             Public Sub New(gisApp As Application, name As String)
                 MiApplicationGis = gisApp

@@ -132,7 +132,8 @@ Namespace Gis.MapInfo
         ''' Only one MapperInfo is cached. Asking for a different id or name replaces it.
         ''' </summary>
         Public Overrides Function Map(id As Integer) As IGisApplication.IMapper
-            If _maperInfo Is Nothing OrElse _maperInfo.Id <> id Then _maperInfo = New MapperInfo(Me, id)
+            ' _id, not Id: a mapper cached by name has id 0 and its Id throws.
+            If _maperInfo Is Nothing OrElse _maperInfo._id <> id Then _maperInfo = New MapperInfo(Me, id)
             Return _maperInfo
         End Function
 
