@@ -108,6 +108,13 @@ Public Class Part032_Gis
     End Sub
 
     <Fact>
+    Public Sub Common_ProjektionsClause_GaussKruegerZone3_HasMeridian9AndFalseEasting3500000()
+        ComMapInfo()
+        Assert.Equal("CoordSys Earth Projection 8, 1000, ""m"", 9, 0, 1, 3500000, 0",
+                     New CynoDor.Gis.MapInfo.Common().ProjektionsClause(IGis.GisProjection.Gauss_Krüger_D_r_zone3))
+    End Sub
+
+    <Fact>
     Public Sub ApplicationAndData_OverIMapInfoPro_RunMapBasicThroughTheAddInHost()
         ' A host that serves no automation object: MapBasic goes through its .NET API.
         StandInMapInfo.Stop()

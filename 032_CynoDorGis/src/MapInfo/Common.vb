@@ -502,16 +502,16 @@ Namespace MapInfo
                     Return $"CoordSys NonEarth Units {HandleQuotes("m")}"
 
                 Case IGis.GisProjection.Gauss_Krüger_D_r_zone3
-                    Return $"CoordSys Earth Projection 8, 1000, {HandleQuotes("m")}, 3, 0, 1, 1500000, 0"
-
-                Case IGis.GisProjection.Gauss_Krüger_D_r_zone4
-                    Return $"CoordSys Earth Projection 8, 1000, {HandleQuotes("m")}, 6, 0, 1, 2500000, 0"
-
-                Case IGis.GisProjection.Gauss_Krüger_D_r_zone5
                     Return $"CoordSys Earth Projection 8, 1000, {HandleQuotes("m")}, 9, 0, 1, 3500000, 0"
 
-                Case IGis.GisProjection.Gauss_Krüger_D_r_zone6
+                Case IGis.GisProjection.Gauss_Krüger_D_r_zone4
                     Return $"CoordSys Earth Projection 8, 1000, {HandleQuotes("m")}, 12, 0, 1, 4500000, 0"
+
+                Case IGis.GisProjection.Gauss_Krüger_D_r_zone5
+                    Return $"CoordSys Earth Projection 8, 1000, {HandleQuotes("m")}, 15, 0, 1, 5500000, 0"
+
+                Case IGis.GisProjection.Gauss_Krüger_D_r_zone6
+                    Return $"CoordSys Earth Projection 8, 1000, {HandleQuotes("m")}, 18, 0, 1, 6500000, 0"
 
                 Case Else
                     Throw New NotImplementedException(" ProjectionsClause")

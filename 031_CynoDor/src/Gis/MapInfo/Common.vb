@@ -297,18 +297,18 @@ Public Class Common
 
   Public Function ProjektionsClause(projektion As IGis.GisProjection) As String
     ' The gk cases differ in two values only: each next case adds 3 to the first and 1,000,000 to
-    ' the second, e.g. gk4 uses 9 and 3500000. Unlisted values throw.
+    ' the second, e.g. gk4 uses 12 and 4500000. Unlisted values throw.
     Select Case projektion
       Case IGis.GisProjection.unit100
         Return $"CoordSys NonEarth Units {HandleQuotes("m")}"
       Case IGis.GisProjection.gk2
-        Return $"CoordSys Earth Projection 8, 1000, {HandleQuotes("m")}, 3, 0, 1, 1500000, 0"
-      Case IGis.GisProjection.gk3
         Return $"CoordSys Earth Projection 8, 1000, {HandleQuotes("m")}, 6, 0, 1, 2500000, 0"
-      Case IGis.GisProjection.gk4
+      Case IGis.GisProjection.gk3
         Return $"CoordSys Earth Projection 8, 1000, {HandleQuotes("m")}, 9, 0, 1, 3500000, 0"
-      Case IGis.GisProjection.gk5
+      Case IGis.GisProjection.gk4
         Return $"CoordSys Earth Projection 8, 1000, {HandleQuotes("m")}, 12, 0, 1, 4500000, 0"
+      Case IGis.GisProjection.gk5
+        Return $"CoordSys Earth Projection 8, 1000, {HandleQuotes("m")}, 15, 0, 1, 5500000, 0"
       Case Else
         Throw New NotImplementedException(" ProjectionsClause")
     End Select
