@@ -91,6 +91,15 @@ Public Class Part042_Project2Tests
     End Sub
 
     <Fact>
+    Public Sub MacroButton_OfAMacroNamingItsParentControl_GoesToThatDeveloperTab()
+        Dim entry As New ManagerRibbon.MenuMacro With {.Macro = New CynoDor.Project.ManagementData.Macro With {.Name = "Thema", .ParentRibbonControl = "Kanal"}}
+
+        Dim button = New ManagerRibbon.MacroControl(entry, "btnThema", False, 0, "")
+
+        Assert.Equal("TabDeveloperKanal", button.ParentControlName)
+    End Sub
+
+    <Fact>
     Public Sub CheckLicense_GivesNoLicenceWithoutTheManagementDatabase()
         ' The licence is looked up in the management database (SQL Server), which does not run here; the check stops there
         ' (unset connection, or no server to connect to): the check gives no licence type.

@@ -102,7 +102,7 @@ Public Class MacroControl
             If Not menuMacro.Group.IsNull AndAlso menuMacro.Macro.ParentRibbonControl.IsNullOrEmpty Then
                 ParentControlName = menuMacro.Group.GetRibbonTabName()
             End If
-            If Not menuMacro.Macro.ParentRibbonControl.IsNullOrEmpty Then ParentControlName = $"TabDeveloper{parentName}"
+            If Not menuMacro.Macro.ParentRibbonControl.IsNullOrEmpty Then ParentControlName = $"TabDeveloper{menuMacro.Macro.ParentRibbonControl}"
         End If
 
         ' A derived parent always gets index 99 instead of the passed index.
