@@ -54,11 +54,12 @@ Public Class Part036_ManagementTests
     Dim server = model.ToServerManagementConfiguration()
     Assert.Equal("master", server.Database)
     Assert.Equal("sa", server.ToSqlServerSettings().UserName)
-    ' a management entry keeps its configuration id
+    ' a management entry keeps its configuration id and reports SQL Server as its kind
     Dim mc As New ManagementConfiguration With {.Name = "Test", .Server = "127.0.0.1", .Database = "V", .IntegratedSecurity = True}
     Dim item = DatabaseSettingsViewItem.FromManagementConfiguration(mc)
     Assert.Equal(mc.ConfigId, item.ToDbManagementConfiguration().ConfigId)
     Assert.True(item.ToDbManagementConfiguration().ToSqlServerSettings().IntegratedSecurity)
+    Assert.Equal(IGis.TableType.MsSql, item.DbLinkSource.DbType)
 
     path.DatabaseType = IGis.TableType.Oracle
     path.Schema = "GIS"

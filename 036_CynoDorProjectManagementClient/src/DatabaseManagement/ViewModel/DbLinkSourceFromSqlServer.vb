@@ -177,7 +177,7 @@ Namespace DatabaseManagement.ViewModel
         ''' </summary>
         Public Property DbType As IGis.TableType Implements IDbLinkSource.DbType
             Get
-                Return IGis.TableType.OracleSpatial
+                Return IGis.TableType.MsSql
             End Get
             Set(value As IGis.TableType)
             End Set
