@@ -108,7 +108,7 @@ Public Class FileTreeViewItemModel
 #Region "MustOverrides"
 
     Protected Overrides Sub LoadFilesAndDirectories()
-        Me.Children.Clear()
+        Me.Children = New System.Collections.ObjectModel.ObservableCollection(Of TreeViewItemViewModel)()
     End Sub
 
 #End Region
