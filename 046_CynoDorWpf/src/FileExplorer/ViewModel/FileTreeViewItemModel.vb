@@ -139,7 +139,7 @@ Namespace FileExplorer.ViewModel
         ''' Loads the files and directories.
         ''' </summary>
         Protected Overrides Sub LoadFilesAndDirectories()
-            Children.Clear()
+            Children = New System.Collections.ObjectModel.ObservableCollection(Of TreeViewItemViewModel)()
         End Sub
 
 #Region "Commands"
