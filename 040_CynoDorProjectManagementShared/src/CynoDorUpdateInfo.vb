@@ -21,11 +21,11 @@ Public Class CynoDorUpdateInfo
         Using metaDataStore = New CynoDor_ProjektManagementDataStore(ApplicationInfo.GetInfo.CynoDorConfigConnectionInfo.EntityConnectionString)
 
             Dim cntInt = metaDataStore.CynoDorMetaData.Count(Function(m) m.Key = "UpdateCheck")
-            ' If no row exists yet, a new row is stored from a freshly initialised info. The info
-            ' held before is replaced, not written. cntInt stays 0, so the update branch below
-            ' does not run.
+            ' If no row exists yet, a new row is stored with the current info. cntInt stays 0, so
+            ' the update branch below does not run.
             If cntInt = 0 Then
-                AddNewServiceInfoInDb(metaDataStore)
+                metaDataStore.AddToCynoDorMetaData(CynoDorMetaData.CreateCynoDorMetaData(Guid.NewGuid, "UpdateCheck", GetXmlFromInfo))
+                metaDataStore.SaveChanges()
             End If
 
             ' If several rows share the key, only the first one is updated.
