@@ -124,6 +124,10 @@ Partial Public Class ProjektManagementDataStoreBL
 
         Dim dbPath As SD.DatabasePath = SD.DatabasePath.CreateDatabasePath(id, name, serverName, databaseName)
         dbPath.Type = databaseType
+        dbPath.DSN = dsn
+        dbPath.UserName = username
+        dbPath.Password = password
+        dbPath.MetaData = metaData
         dbPath.Description = description
 
         DataStore.AddToDatabasePath(dbPath)

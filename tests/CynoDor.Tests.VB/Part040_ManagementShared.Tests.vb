@@ -116,6 +116,16 @@ Public Class Part040_ManagementSharedTests
     End Sub
 
     <Fact>
+    Public Sub CreateAndAddDatabasePath_KeepsDsnCredentialsAndMetaData()
+        Using bl As New ProjektManagementDataStoreBL(New CynoDor_ProjektManagementDataStore(New EntityConnectionInfo("127.0.0.1", "CynoDor040").EntityConnectionString))
+            ' No SQL Server here: the save fails and the new path stays added in the store.
+            Assert.ThrowsAny(Of Exception)(Function() bl.CreateAndAddDatabasePath(Guid.NewGuid, "Kataster", "GIS01", "kataster", "Sql", "KatasterDsn", "gis", "geheim", "<Meta/>", "", False))
+            Dim added = bl.DataStore.ObjectStateManager.GetObjectStateEntries(System.Data.Entity.EntityState.Added).Select(Function(e) e.Entity).OfType(Of DatabasePath).Single
+            Assert.Equal({"KatasterDsn", "gis", "geheim", "<Meta/>"}, {added.DSN, added.UserName, added.Password, added.MetaData})
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub NameHelpers_FreeNamesCopyNamesAndTableAliases()
         Dim taken As New List(Of String) From {"Projekt", "Projekt 1"}
         Assert.Equal("Projekt 2", ProjektManagementDataStoreBL.GetNextFreeName("Projekt", Function(n) If(taken.Contains(n), CObj(1), Nothing)))
