@@ -104,12 +104,20 @@ Partial Public Class ProjektManagementDataStoreBL
 #Region "Meta-Daten"
     Public Sub SetICMetaData(key As String, value As String, currICprjId As Guid)
 
-        ' Only the first matching entry is changed, and nothing is saved here.
+        ' Only the first matching entry is changed, or one is added to the project if none matches;
+        ' nothing is saved here.
         Dim entries = (From m In DataStore.InternetCityProjektMetaData Where (m.Key = key AndAlso m.InternetCityProjekt.InternetCityProjektID = currICprjId)).ToList
         If entries.Count > 0 Then
             Dim entry = entries(0)
             If entry.Value <> value Then
                 entry.Value = value
+            End If
+        Else
+            Dim icPrj = (From p In DataStore.InternetCityProjekt Where p.InternetCityProjektID = currICprjId).FirstOrDefault
+            If icPrj IsNot Nothing Then
+                Dim newIcMetadata = InternetCityProjektMetaData.CreateInternetCityProjektMetaData(Guid.NewGuid, key, value)
+                newIcMetadata.InternetCityProjekt = icPrj
+                DataStore.AddToInternetCityProjektMetaData(newIcMetadata)
             End If
         End If
     End Sub
