@@ -116,6 +116,18 @@ Public Class Part040_ManagementSharedTests
     End Sub
 
     <Fact>
+    Public Sub XmlConfig_EmptyOrMalformedFile_LoadsAsAnEmptyConfigurationThatSaves()
+        Dim file = Path.Combine(_dir, "CynoDor.Config.xml")
+        IO.File.WriteAllText(file, "")
+        Assert.Null(Config.LoadFromFile(file).SqlServer)
+        IO.File.WriteAllText(file, "<Ini><SQL-Server>")
+        Dim cfg = Config.LoadFromFile(file)
+        cfg.SqlServer = New SqlServer With {.Server = "127.0.0.1"}
+        cfg.Save()
+        Assert.Equal("127.0.0.1", Config.LoadFromFile(file).SqlServer.Server)
+    End Sub
+
+    <Fact>
     Public Sub CreateAndAddDatabasePath_KeepsDsnCredentialsAndMetaData()
         Using bl As New ProjektManagementDataStoreBL(New CynoDor_ProjektManagementDataStore(New EntityConnectionInfo("127.0.0.1", "CynoDor040").EntityConnectionString))
             ' No SQL Server here: the save fails and the new path stays added in the store.

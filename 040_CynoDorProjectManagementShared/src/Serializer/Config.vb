@@ -121,13 +121,14 @@ Namespace Serializer
 		End Function
 
 		Public Shared Function LoadFromFile(ByVal fileName As String) As Config
-			Dim config As Config
+			Dim config As Config = Nothing
 
-			' A missing file gives an empty configuration. FileName is still set, so Save creates
-			' the file at that path.
+			' A missing, empty or unreadable file gives an empty configuration. FileName is still
+			' set, so Save creates the file at that path.
 			If File.Exists(fileName) Then
 				config = Config.Deserialize(File.ReadAllText(fileName))
-			Else
+			End If
+			If config Is Nothing Then
 				config = New Config() With {.ManagementConfigurations = New List(Of ManagementConfiguration)}
 			End If
 
