@@ -296,6 +296,7 @@ namespace CynoDor.RibbonDesigner
                 return ((XmlAsControl.Requires != Control.RequiresEnum.None) ||
                         (RequiresWritable != Control.BoolEnum.None) ||
                         (RequiresSelection != Control.BoolEnum.None) ||
+                        (RequiresEditable != Control.BoolEnum.None) ||
                         (!String.IsNullOrEmpty(RequiresTable)) ||
                         (RequiresFrontWindow != Control.FrontWindowEnum.None) ||
                         (RequiresMappable != Control.BoolEnum.None));
