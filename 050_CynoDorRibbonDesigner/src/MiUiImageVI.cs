@@ -149,8 +149,6 @@ namespace CynoDor.RibbonDesigner
 			{
 				if (XmlAsControl.IconDll == value)
 					return;
-				if (XmlAsControl.IconDll == null)
-					return;
 				// Rejects a file the resource reader cannot open before anything is changed. The
 				// message shows only the file name.
 				if (!ResourceReader.CheckFile(GetFullName(value)))
