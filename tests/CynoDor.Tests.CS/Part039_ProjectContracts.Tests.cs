@@ -164,6 +164,10 @@ namespace CynoDor.Tests
             Assert.False(reloaded.IntegratedSecurity);
             Assert.Equal("sa", reloaded.SqlUserName);
             Assert.Equal("geheim", reloaded.SqlUserPassword);
+
+            // an empty or malformed file loads as empty settings
+            File.WriteAllText(file, "<AppSettings>");
+            Assert.Empty(AppSettings.LoadFromFile(file).ManagementConfigurations);
         }
 
         [Fact]

@@ -120,11 +120,10 @@ namespace CynoDor.Project.Contracts.Config
 
         public static AppSettings LoadFromFile(string fileName)
         {
-            // A missing file gives empty settings with an empty list. Those settings are written
-            // to disk only on Save.
-            var appSettings = File.Exists(fileName)
-                ? Deserialize(File.ReadAllText(fileName))
-                : new AppSettings { ManagementConfigurations = new List<ManagementConfiguration>() };
+            // A missing, empty or unreadable file gives empty settings with an empty list. Those
+            // settings are written to disk only on Save.
+            var appSettings = (File.Exists(fileName) ? Deserialize(File.ReadAllText(fileName)) : null)
+                ?? new AppSettings { ManagementConfigurations = new List<ManagementConfiguration>() };
             appSettings.FileName = fileName;
             return appSettings;
         }
