@@ -106,6 +106,15 @@ namespace CynoDor.Tests
         }
 
         [Fact]
+        public void Serializer_NodesWithoutChildLists_HaveNoChildren()
+        {
+            Assert.Empty(new CynoDor.Gis.MapInfo64.Serializer.Group().Children);
+            Assert.Empty(new CynoDor.Gis.MapInfo64.Serializer.MiniToolbar().Children);
+            Assert.Empty(new CynoDor.Gis.MapInfo64.Serializer.Tab().Children);
+            Assert.Empty(new Ribbon().Children);
+        }
+
+        [Fact]
         public void SerializerV1_Format10_BecomesTheCurrentModel()
         {
             var file = TempFile("<Ribbon><Tabs><Tab Name=\"TabOld\" Caption=\"Alt\" Index=\"2\"><Groups><Group Name=\"GrpOld\" Caption=\"G\">" +

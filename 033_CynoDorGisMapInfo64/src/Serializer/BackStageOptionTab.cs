@@ -215,8 +215,7 @@ namespace CynoDor.Gis.MapInfo64.Serializer
         }
 
         /// <summary>
-        /// When Controls is null the sequence yields one null element rather than being empty, so
-        /// callers walking Children must skip nulls.
+        /// When Controls is null the sequence is empty.
         /// </summary>
         [XmlIgnore]
         public IEnumerable<IMiXml> Children
@@ -225,7 +224,7 @@ namespace CynoDor.Gis.MapInfo64.Serializer
             {
                 if (Controls == null)
                 {
-                    yield return null;
+                    yield break;
                 }
                 else
                 {

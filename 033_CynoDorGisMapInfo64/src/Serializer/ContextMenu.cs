@@ -168,8 +168,7 @@ namespace CynoDor.Gis.MapInfo64.Serializer
         }
 
         /// <summary>
-        /// When Controls is null the sequence yields one null element rather than nothing, so
-        /// callers must skip nulls.
+        /// When Controls is null the sequence is empty.
         /// </summary>
         [XmlIgnore]
         public IEnumerable<IMiXml> Children
@@ -178,7 +177,7 @@ namespace CynoDor.Gis.MapInfo64.Serializer
             {
                 if (Controls == null)
                 {
-                    yield return null;
+                    yield break;
                 }
                 else
                 {

@@ -219,11 +219,9 @@ namespace CynoDor.Gis.MapInfo64.Serializer
         {
             get
             {
-                // With no controls this yields a single null instead of nothing, so callers that
-                // enumerate Children must allow for a null entry.
+                // With no controls this yields nothing.
                 if (Controls == null)
                 {
-                    yield return null;
                     yield break;
                 }
 

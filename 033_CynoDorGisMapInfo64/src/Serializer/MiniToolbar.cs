@@ -180,10 +180,9 @@ namespace CynoDor.Gis.MapInfo64.Serializer
 		{
 			get
 			{
-				// As in Group, a missing list yields one null entry rather than an empty sequence.
+				// As in Group, a missing list yields an empty sequence.
 				if (Controls == null)
 				{
-					yield return null;
 					yield break;
 				}
 

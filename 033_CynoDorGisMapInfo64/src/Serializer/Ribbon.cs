@@ -568,11 +568,10 @@ namespace CynoDor.Gis.MapInfo64.Serializer
         {
             get
             {
-                // With no tabs, the sequence yields a single null element rather than being empty,
-                // so callers enumerating it see one null item.
+                // With no tabs, the sequence is empty.
                 if (Tabs == null)
                 {
-                    yield return null;
+                    yield break;
                 }
                 else
                 {

@@ -168,8 +168,7 @@ namespace CynoDor.Gis.MapInfo64.Serializer
 		public Control.TypeEnum Type { get => Control.TypeEnum.Unknown; set { } }
 
 		/// <summary>
-		/// On null Groups this yields a single null item rather than an empty sequence, so callers
-		/// iterating Children must handle a null element.
+		/// On null Groups this yields an empty sequence.
 		/// </summary>
 		[XmlIgnore]
 		public IEnumerable<CynoDor.Gis.MapInfo64.Contracts.IMiXml> Children
@@ -178,7 +177,7 @@ namespace CynoDor.Gis.MapInfo64.Serializer
 			{
 				if (Groups == null)
 				{
-					yield return null;
+					yield break;
 				}
 				else
 				{
