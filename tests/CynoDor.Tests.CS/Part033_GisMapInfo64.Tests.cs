@@ -7,6 +7,7 @@ using CynoDor.Gis.MapInfo64.Error;
 using CynoDor.Gis.MapInfo64.Licensing;
 using MapInfo.Types;
 using Xunit;
+using ChangeState = CynoDor.Gis.MapInfo64.Contracts.ChangeState;
 using Ribbon = CynoDor.Gis.MapInfo64.Serializer.Ribbon;
 
 namespace CynoDor.Tests
@@ -112,6 +113,14 @@ namespace CynoDor.Tests
             Assert.Empty(new CynoDor.Gis.MapInfo64.Serializer.MiniToolbar().Children);
             Assert.Empty(new CynoDor.Gis.MapInfo64.Serializer.Tab().Children);
             Assert.Empty(new Ribbon().Children);
+        }
+
+        [Fact]
+        public void ChangeState_CombinedChanges_KeepTheirOwnMembers()
+        {
+            var changes = ChangeState.Visibility | ChangeState.IsLarge;
+
+            Assert.Equal(new[] { ChangeState.Visibility, ChangeState.IsLarge }, CynoDor.Gis.MapInfo64.Extensions.Extensions.GetFlags(changes));
         }
 
         [Fact]

@@ -17,7 +17,7 @@ namespace CynoDor.Gis.MapInfo64.Extensions
         {
             return Enum.GetValues(typeof(T))
                 .Cast<T>()
-                .Where(e => Convert.ToInt32(e) > 0 && flagsEnumValue.HasFlag(e))
+                .Where(e => Convert.ToInt64(e) > 0 && flagsEnumValue.HasFlag(e))
                 .ToArray();
         }
 
