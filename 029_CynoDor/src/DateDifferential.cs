@@ -296,40 +296,40 @@ public class DateDifferential
         {
             if (firstDate.Millisecond > 0 || secondDate.Millisecond > 0)
             {
-                firstDate.AddMilliseconds(-firstDate.Millisecond);
-                secondDate.AddMilliseconds(-secondDate.Millisecond);
-                firstDate.AddSeconds(1.0);
-                secondDate.AddSeconds(1.0);
+                firstDate = firstDate.AddMilliseconds(-firstDate.Millisecond);
+                secondDate = secondDate.AddMilliseconds(-secondDate.Millisecond);
+                firstDate = firstDate.AddSeconds(1.0);
+                secondDate = secondDate.AddSeconds(1.0);
             }
         }
         if (detail.CompareTo(DateDifferential.DetailType.Seconds) < 0)
         {
             if (firstDate.Second > 0 || secondDate.Second > 0)
             {
-                firstDate.AddSeconds(-firstDate.Second);
-                secondDate.AddSeconds(-secondDate.Second);
-                firstDate.AddMinutes(1.0);
-                secondDate.AddMinutes(1.0);
+                firstDate = firstDate.AddSeconds(-firstDate.Second);
+                secondDate = secondDate.AddSeconds(-secondDate.Second);
+                firstDate = firstDate.AddMinutes(1.0);
+                secondDate = secondDate.AddMinutes(1.0);
             }
         }
         if (detail.CompareTo(DateDifferential.DetailType.Minutes) < 0)
         {
             if (firstDate.Minute > 0 || secondDate.Minute > 0)
             {
-                firstDate.AddMinutes(-firstDate.Minute);
-                secondDate.AddMinutes(-secondDate.Minute);
-                firstDate.AddHours(1.0);
-                secondDate.AddHours(1.0);
+                firstDate = firstDate.AddMinutes(-firstDate.Minute);
+                secondDate = secondDate.AddMinutes(-secondDate.Minute);
+                firstDate = firstDate.AddHours(1.0);
+                secondDate = secondDate.AddHours(1.0);
             }
         }
         if (detail.CompareTo(DateDifferential.DetailType.Hours) < 0)
         {
             if (firstDate.Hour > 0 || secondDate.Hour > 0)
             {
-                firstDate.AddHours(-firstDate.Hour);
-                secondDate.AddHours(-secondDate.Hour);
-                firstDate.AddDays(1.0);
-                secondDate.AddDays(1.0);
+                firstDate = firstDate.AddHours(-firstDate.Hour);
+                secondDate = secondDate.AddHours(-secondDate.Hour);
+                firstDate = firstDate.AddDays(1.0);
+                secondDate = secondDate.AddDays(1.0);
             }
         }
 
