@@ -37,12 +37,13 @@ namespace CynoDor.Data.Tables
 			ciVersion.DataTypeFullName = typeof (double).FullName;
 			// добавлено поле Type
 			ti.ColumnInfos.Add(ciVersion);
-			ti.ColumnInfos.Add(new ColumnInfo{ColumnName = COL_TYPE, DataTypeFullName = typeof(String).FullName, ColumnSize = 50, AllowNull = true});
+			ColumnInfo ciType = new ColumnInfo{ColumnName = COL_TYPE, DataTypeFullName = typeof(String).FullName, ColumnSize = 50, AllowNull = true};
+			ti.ColumnInfos.Add(ciType);
 
 
-			// Version alone is the primary key, so two types cannot store the same version number.
+			// Type is the primary key, so each type keeps one row with its own version.
 			IndexInfo ii = new IndexInfo {TableName = TBL_NAME, IndexName = "PK_" + TBL_NAME, PrimaryKey = true};
-			ii.ColumnInfos.Add(ciVersion);
+			ii.ColumnInfos.Add(ciType);
 			ti.PrimaryKey = ii;
 
 			return ti;
@@ -95,9 +96,9 @@ namespace CynoDor.Data.Tables
 			}
 			if (dt.DefaultView.Count == 0)
 			{
-				// If no row has this type, the first row of any type is reused and retagged; a new
-				// row is added only when the table is empty.
-				dt.DefaultView.RowFilter = "";
+				// If no row has this type, a row without a type (written before the Type column) is
+				// reused and tagged; else a new row is added, so other types keep their rows.
+				dt.DefaultView.RowFilter = dt.Columns[COL_TYPE] != null ? $"{COL_TYPE} IS NULL" : "";
 				if (dt.DefaultView.Count == 0)
 				{
 					DataRow dr = dt.NewRow();

@@ -14,8 +14,7 @@ namespace CynoDor.Data.Tables
         public const string COL_TYPE = "Type";
 
         /// <summary>
-        /// The primary key is on Version alone, so two rows of different types cannot hold the same
-        /// version number.
+        /// The primary key is on Type, so each type keeps one row with its own version.
         /// </summary>
         static public DataTools.TableInfo GetTableInfo()
         {
@@ -24,21 +23,21 @@ namespace CynoDor.Data.Tables
             var tmpColInfo = new DataTools.ColumnInfo { ColumnName = COL_VERSION, DataTypeFullName = typeof(double).FullName};
             DataTools.ColumnInfo versionColumnInfo = tmpColInfo;
             tableinfo.ColumnInfos.Add(versionColumnInfo);
-            tableinfo.ColumnInfos.Add(new DataTools.ColumnInfo()
+            DataTools.ColumnInfo typeColumnInfo = new DataTools.ColumnInfo()
             {
                 ColumnName = COL_TYPE,
                 DataTypeFullName = typeof(string).FullName,
                 ColumnSize = 50,
                 AllowNull = true
-            }
-            );
+            };
+            tableinfo.ColumnInfos.Add(typeColumnInfo);
             DataTools.IndexInfo indexInfo = new DataTools.IndexInfo()
             {
                 TableName = TBL_NAME,
                 IndexName = "PK_GSysVersion",
                 PrimaryKey = true
             };
-            indexInfo.ColumnInfos.Add(versionColumnInfo);
+            indexInfo.ColumnInfos.Add(typeColumnInfo);
             tableinfo.PrimaryKey = indexInfo;
             return tableinfo;
         }
@@ -97,11 +96,11 @@ namespace CynoDor.Data.Tables
                 dt.DefaultView.RowFilter = GetRowFilter(type);
             }
 
-            // No row has this type: clear the filter and either add the first row or take over the
-            // first existing row.
+            // No row has this type: a row without a type (written before the Type column) is taken
+            // over, else a new row is added, so the rows of other types keep their versions.
             if (dt.DefaultView.Count == 0)
             {
-                dt.DefaultView.RowFilter = "";
+                dt.DefaultView.RowFilter = dt.Columns[COL_TYPE] != null ? $"{COL_TYPE} IS NULL" : "";
                 if (dt.DefaultView.Count == 0)
                 {
                     var row = dt.NewRow();
@@ -112,7 +111,7 @@ namespace CynoDor.Data.Tables
                 }
                 else
                 {
-                    // The row is relabelled with this type, so its previous type loses its entry.
+                    // The untyped row is labelled with this type.
                     var viewRow = dt.DefaultView[0];
                     viewRow[COL_VERSION] = value;
                     viewRow[COL_TYPE] = type;
