@@ -247,7 +247,8 @@ public class Application : BaseApplicationGis
 
     public override IGisApplication.IMapper Map(int id)
 	{
-		if (_maperInfo == null || _maperInfo.Id != id)
+		// _id, not Id: a mapper cached by name has id 0 and its Id throws.
+		if (_maperInfo == null || _maperInfo._id != id)
 			_maperInfo = new MapperInfo(this, id);
 
 		return _maperInfo;
@@ -1166,7 +1167,7 @@ try	{
 
 	internal class MapperInfo: BaseApplicationGis.BaseMapperInfo
 	{
-    private readonly int _id;
+    internal readonly int _id;
     private string _name;
     private LayerInfo _layer = null;
     private GroupLayerInfo _groupLayer = null;
