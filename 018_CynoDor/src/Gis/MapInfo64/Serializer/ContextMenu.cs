@@ -168,9 +168,8 @@ namespace CynoDor.Gis.MapInfo64.Serializer
             {
                 if (Controls == null)
                 {
-                    // With no Controls list this yields a single null element, not an empty
-                    // sequence, so callers iterating Children must handle a null item.
-                    yield return null;
+                    // With no Controls list this yields an empty sequence.
+                    yield break;
                 }
                 else
                 {

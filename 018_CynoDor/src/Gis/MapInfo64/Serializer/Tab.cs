@@ -154,9 +154,8 @@ namespace CynoDor.Gis.MapInfo64.Serializer
         {
             get
             {
-                // With no Groups this yields a single null rather than an empty sequence, so
-                // callers must allow for a null child.
-                if (Groups is null) yield return null;
+                // With no Groups this yields an empty sequence.
+                if (Groups is null) yield break;
                 else
                     foreach (Group group in Groups)
                     {
