@@ -95,6 +95,8 @@ namespace CynoDor.Tests
             ConfigVersion.SetVersion(3.1, "Kanal", ds);
             Assert.Equal(3.1, ConfigVersion.GetVersion(ds, "Kanal"));
             Assert.Equal(1, versions.Rows.Count);
+            ConfigVersion.SetVersion(1.0, "Haltung", ds);
+            Assert.Equal(3.1, ConfigVersion.GetVersion(ds, "Kanal"));
             Assert.Equal(ConfigVersion.Name, ConfigVersion.GetTabInfo().TableName);
         }
 

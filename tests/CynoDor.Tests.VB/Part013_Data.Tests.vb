@@ -162,6 +162,9 @@ Public Class Part013_DataTests
         Assert.Throws(Of InvalidOperationException)(Function() New TestUpgrade(db, 1.7, item, True, failAfterChecks:=True))
         Assert.Equal(1.6, Tables.GSysVersion.GetVersion(db, TestUpgrade.Type))
         Assert.False(db.HasTransaction)
+        ' another kind of data gets a row of its own
+        Tables.GSysVersion.SetVersion(3.0, "Part013b", db)
+        Assert.Equal(1.6, Tables.GSysVersion.GetVersion(db, TestUpgrade.Type))
 
         ' an older, empty version table without the Type column takes the version
         Dim tbl = db.HandleTableName(schema, Tables.GSysVersion.TBL_NAME)

@@ -84,10 +84,11 @@ Namespace Tables
             If Not dtGSysVersion.Columns(COL_TYPE) Is Nothing Then
                 dtGSysVersion.DefaultView.RowFilter = GetRowFilter(type)
             End If
-            ' With no row for this type, an empty table gets a new row. Otherwise the first row of
-            ' the whole table is taken over and gets this type and value.
+            ' With no row for this type, a row without a type (written before the Type column) is
+            ' taken over and gets this type and value; else a new row is added, so the rows of
+            ' other types keep their versions.
             If dtGSysVersion.DefaultView.Count = 0 Then
-                dtGSysVersion.DefaultView.RowFilter = ""
+                dtGSysVersion.DefaultView.RowFilter = If(dtGSysVersion.Columns(COL_TYPE) Is Nothing, "", $"{COL_TYPE} IS NULL")
                 If dtGSysVersion.DefaultView.Count = 0 Then
                     Dim drGSysVersion = dtGSysVersion.NewRow()
                     drGSysVersion(COL_VERSION) = value

@@ -71,8 +71,8 @@ namespace CynoDor.Project.Contracts.Config.Tables
         #endregion
 
         /// <summary>
-        /// Expects the table to exist. Updates the row of the given type, otherwise reuses any
-        /// first row, and adds a row only when the table is empty.
+        /// Expects the table to exist. Updates the row of the given type, otherwise reuses a row
+        /// without a type, and else adds a row.
         /// </summary>
         public static void SetVersion(double value, string type, DataSet db)
         {
@@ -83,9 +83,9 @@ namespace CynoDor.Project.Contracts.Config.Tables
             }
             if (dtGSysVersion.DefaultView.Count == 0)
             {
-                // No row matches the type, so the filter is dropped to look for any row before
-                // adding a new one.
-                dtGSysVersion.DefaultView.RowFilter = "";
+                // No row matches the type, so a row without a type is looked for before adding a
+                // new one; the rows of other types keep their versions.
+                dtGSysVersion.DefaultView.RowFilter = dtGSysVersion.Columns[ColType] != null ? $"{ColType} IS NULL" : "";
                 if (dtGSysVersion.DefaultView.Count == 0)
                 {
                     DataRow dtRow = dtGSysVersion.NewRow();
@@ -98,8 +98,7 @@ namespace CynoDor.Project.Contracts.Config.Tables
                 }
                 else
                 {
-                    // Reuses the existing row for the new type, so the table keeps at most one row
-                    // in this case.
+                    // Reuses the row without a type for this type.
                     var dr = dtGSysVersion.DefaultView[0];
                     dr[ColVersion] = value;
                     dr[ColType] = type;
