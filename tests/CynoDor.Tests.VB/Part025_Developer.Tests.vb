@@ -45,6 +45,16 @@ Public Class Part025_Developer
     Inherits CardContextTests
 
     ''' <summary>
+    ''' The DataSet of a .gcx written by MakeGcx, read with 040's gcx.xsd, to change before it is written back.
+    ''' </summary>
+    Friend Shared Function ReadGcx(path As String) As DataSet
+        Dim ds As New DataSet
+        ds.ReadXmlSchema(GetType(CynoDor.Project.Management.Shared.Globals).Assembly.GetManifestResourceStream("CynoDor.Project.Management.Shared.gcx.xsd"))
+        ds.ReadXml(path)
+        Return ds
+    End Function
+
+    ''' <summary>
     ''' A .gcx (the DataSet of 040's gcx.xsd) with one main dialog on table Schacht and its field controls; with
     ''' linkedRecordsBox a DialogBox lists the linked Haltung records (dialog 2, Schacht.ID = Haltung.SchachtID).
     ''' </summary>
@@ -194,9 +204,7 @@ Public Class Part025_Developer
         Dim path = MakeGcx()
         Try
             ' Bezeichnung: caption on top, caption column 20, field 5 (SpaltenAbstand 10)
-            Dim ds As New DataSet
-            ds.ReadXmlSchema(GetType(CynoDor.Project.Management.Shared.Globals).Assembly.GetManifestResourceStream("CynoDor.Project.Management.Shared.gcx.xsd"))
-            ds.ReadXml(path)
+            Dim ds = ReadGcx(path)
             With ds.Tables("Control").Select("DBSpalte = 'Bezeichnung'").Single()
                 .Item("Oben1") = True : .Item("Breite") = 5 : .Item("Breite1") = 20
             End With
@@ -333,9 +341,7 @@ Public Class Part025_Developer
                 bmp.Save(pic, Drawing.Imaging.ImageFormat.Png)
             End Using
             ' a PictureBox showing the picture file beside the .gcx (ITM_33: a path relative to the .gcx)
-            Dim ds As New DataSet
-            ds.ReadXmlSchema(GetType(CynoDor.Project.Management.Shared.Globals).Assembly.GetManifestResourceStream("CynoDor.Project.Management.Shared.gcx.xsd"))
-            ds.ReadXml(path)
+            Dim ds = ReadGcx(path)
             Dim r = ds.Tables("Control").NewRow()
             r.ItemArray = ds.Tables("Control").Rows(0).ItemArray
             r("Id") = 6 : r("Typ") = "PictureBox" : r("DBSpalte") = DBNull.Value : r("Zeile") = 6 : r("Hoehe") = 3 : r("Funktion") = "ITM_33=" & IO.Path.GetFileName(pic)
@@ -401,9 +407,7 @@ Public Class Part025_Developer
     <Fact>
     Public Sub Card_ALabelWithTheSumOfTheLinkedRecords_ShowsItOnEveryRefresh()
         Dim path = MakeGcx(linkedRecordsBox:=True)
-        Dim ds As New DataSet
-        ds.ReadXmlSchema(GetType(CynoDor.Project.Management.Shared.Globals).Assembly.GetManifestResourceStream("CynoDor.Project.Management.Shared.gcx.xsd"))
-        ds.ReadXml(path)
+        Dim ds = ReadGcx(path)
         ' a Label without a column: the sum of Laenge over the Schacht's Haltung records
         Dim r = ds.Tables("Control").NewRow()
         r("Id") = 6 : r("DialogId") = 1 : r("ParentControlId") = 0 : r("Typ") = "Label" : r("Text1") = "Summe" : r("Zeile") = 6 : r("Spalte") = 1
@@ -507,9 +511,7 @@ Public Class Part025_Developer
         Dim path = MakeGcx(linkedRecordsBox:=True)
         Try
             ' the linked Haltung records behind a DialogButton (link 1) instead of a box
-            Dim ds As New DataSet
-            ds.ReadXmlSchema(GetType(CynoDor.Project.Management.Shared.Globals).Assembly.GetManifestResourceStream("CynoDor.Project.Management.Shared.gcx.xsd"))
-            ds.ReadXml(path)
+            Dim ds = ReadGcx(path)
             With ds.Tables("Control").Select("Typ = 'DialogBox'").Single()
                 .Item("Typ") = "DialogButton" : .Item("Funktion") = "DIALOGNR=2;CITEMLINKGCFID=1"
             End With
@@ -817,12 +819,7 @@ Public Class Part025_DeveloperCard
     Public Sub MultiEditorCard_ShowsTheLinkedRecordsOfTheSelectedRecord()
         Part025_Developer.MapInfoWithSelectedSchacht()
         ' gmMultieditor: a Schacht shows its Haltung records; gmLink: Schacht.ID = Haltung.SchachtID
-        For Each t In {"gmMultieditor", "tmpME"}
-            OpenTable(t, 1, "Bezug", "Ziel", "KarteiTyp", "Spalte", "Info", "MinZoom")
-        Next
-        For Each t In {"gmLink", "tmpLink", "tmpLinkME2"}
-            OpenTable(t, 1, "Id", "Tab1", "Tab2", "Link1", "Link2", "Verbindung", "LinkTyp", "KeineLoeschWeitergabe", "Sortsequence")
-        Next
+        OpenMultiEditorAndLinkTables("Bezug", "Ziel", "KarteiTyp", "Spalte", "Info", "MinZoom")
         For Each t In {"Haltung", "tmpKarteiCtl_0_1_1_1"}
             OpenTable(t, 1, "HID", "SchachtID", "Laenge")
         Next
@@ -857,12 +854,7 @@ Public Class Part025_DeveloperCard
     <Fact>
     Public Sub MultiEditorPicker_TakesTheTablesMinZoomFromTheMetadataTable()
         Dim gis = Part025_Developer.MapInfoWithSelectedSchacht()
-        For Each t In {"gmMultieditor", "tmpME"}
-            OpenTable(t, 1, "Bezug", "Ziel", "KarteiTyp", "Spalte", "Info", "MinZoom")
-        Next
-        For Each t In {"gmLink", "tmpLink", "tmpLinkME2"}
-            OpenTable(t, 1, "Id", "Tab1", "Tab2", "Link1", "Link2", "Verbindung", "LinkTyp", "KeineLoeschWeitergabe", "Sortsequence")
-        Next
+        OpenMultiEditorAndLinkTables("Bezug", "Ziel", "KarteiTyp", "Spalte", "Info", "MinZoom")
         OpenTable("gmMetaTable", 1, "TableName", "Key", "Value")
         With Global.MapInfo.Application.EvalValues
             .Item("tmpGT.col1 & ""@³"" & tmpGT.col2 & ""@³"" & tmpGT.col3 & ""@³"" & tmpGT.col4 & ""@³"" & tmpGT.col5 & ""@³"" & tmpGT.col6") = "Schacht@³Haltung@³1@³1,2@³@³0"
@@ -881,12 +873,7 @@ Public Class Part025_DeveloperCard
     Public Sub MultiEditorCard_EditingALinkedRecordOpensItsGeneratedCard()
         Part025_Developer.MapInfoWithSelectedSchacht()
         Dim meCols = {"Bezug", "Ziel", "KarteiTyp", "Spalte", "Info", "MinZoom", "Spalten", "AutoZeilenhöhe", "x", "y", "SpaltenVerbinden"}
-        For Each t In {"gmMultieditor", "tmpME"}
-            OpenTable(t, 1, meCols)
-        Next
-        For Each t In {"gmLink", "tmpLink", "tmpLinkME2"}
-            OpenTable(t, 1, "Id", "Tab1", "Tab2", "Link1", "Link2", "Verbindung", "LinkTyp", "KeineLoeschWeitergabe", "Sortsequence")
-        Next
+        OpenMultiEditorAndLinkTables(meCols)
         For Each t In {"Haltung", "tmpKarteiCtl_0_1_1_1", "tmpNewDlgSelection"}
             OpenTable(t, 1, "HID", "SchachtID", "Laenge")
         Next
@@ -935,9 +922,7 @@ Public Class Part025_DeveloperCard
         Dim path = Part025_Developer.MakeGcx()
         Try
             ' Material as a TreeBox over table Baum, read again on every drop-down (ALWAYSNEW)
-            Dim ds As New DataSet
-            ds.ReadXmlSchema(GetType(CynoDor.Project.Management.Shared.Globals).Assembly.GetManifestResourceStream("CynoDor.Project.Management.Shared.gcx.xsd"))
-            ds.ReadXml(path)
+            Dim ds = Part025_Developer.ReadGcx(path)
             With ds.Tables("Control").Select("DBSpalte = 'Material'").Single()
                 .Item("Typ") = "TreeBox" : .Item("Funktion") = "TREEBOXBASETABLE=Baum;TREEBOXCOLUMN=Wert;SPALTENNAME=Wert;ALWAYSNEW=True"
             End With
@@ -972,6 +957,19 @@ Public Class Part025_DeveloperCard
     End Sub
 
     ''' <summary>A table open in the stand-in MapInfo with these columns (text) and this many rows.</summary>
+    ''' <summary>
+    ''' The multi-editor table gmMultieditor and its copy tmpME (with meCols), and the link tables gmLink, tmpLink and
+    ''' tmpLinkME2, open with one record each.
+    ''' </summary>
+    Private Shared Sub OpenMultiEditorAndLinkTables(ParamArray meCols As String())
+        For Each t In {"gmMultieditor", "tmpME"}
+            OpenTable(t, 1, meCols)
+        Next
+        For Each t In {"gmLink", "tmpLink", "tmpLinkME2"}
+            OpenTable(t, 1, "Id", "Tab1", "Tab2", "Link1", "Link2", "Verbindung", "LinkTyp", "KeineLoeschWeitergabe", "Sortsequence")
+        Next
+    End Sub
+
     Private Shared Sub OpenTable(name As String, rows As Integer, ParamArray columns As String())
         Dim t As New Global.MapInfo.StandInTable()
         For Each c In columns
