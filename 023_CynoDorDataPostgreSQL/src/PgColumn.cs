@@ -189,6 +189,8 @@ namespace CynoDor.Data.PostgreSQL
                     break;
                 case "datetime":
                 case "datetime2":
+                case "timestamp without time zone":
+                case "timestamp with time zone":
                     Type = typeof(DateTime);
                     Format = "{0:G}";
                     Searchable = true;
@@ -236,6 +238,8 @@ namespace CynoDor.Data.PostgreSQL
                     Searchable = true;
                     break;
                 case "float":
+                case "real":
+                case "double precision":
                     Type = typeof(double);
                     Searchable = true;
                     break;
@@ -250,12 +254,19 @@ namespace CynoDor.Data.PostgreSQL
                     Type = typeof(long);
                     Searchable = true;
                     break;
+                case "boolean":
+                    Type = typeof(bool);
+                    Searchable = true;
+                    break;
                 case "varchar2":
                 case "char":
                 case "varchar":
                 case "nchar":
                 case "nvarchar":
                 case "nvarchar2":
+                case "character":
+                case "character varying":
+                case "text":
                     Type = typeof(string);
                     Searchable = true;
                     break;
@@ -268,8 +279,8 @@ namespace CynoDor.Data.PostgreSQL
                     Type = typeof(string);
                     Searchable = false;
                     break;
-                // Unlisted names, including "text" and the time zone types, are treated as
-                // non-searchable strings.
+                // Unlisted names, such as "uuid" or "interval", are treated as non-searchable
+                // strings.
                 default:
                     Type = typeof(string);
                     Searchable = false;

@@ -89,6 +89,12 @@ namespace CynoDor.Tests
                     Assert.Equal(new byte[] { 1, 2 }, row["data"]);
                     var columns = db.GetColumns(name).ToList();
                     Assert.Equal(typeof(long), columns.Single(c => c.Name == "big").Type);
+                    // PostgreSQL's type names keep their type and can be searched.
+                    Assert.Equal(typeof(DateTime), columns.Single(c => c.Name == "at").Type);
+                    Assert.True(columns.Single(c => c.Name == "at").Searchable);
+                    Assert.Equal(typeof(bool), new PgColumn { DataType = "boolean" }.Type);
+                    Assert.Equal(typeof(double), new PgColumn { DataType = "double precision" }.Type);
+                    Assert.True(new PgColumn { DataType = "character varying" }.Searchable);
                     // Columns equal by name are one in hash-based sets.
                     Assert.Equal(4, columns.Concat(db.GetColumns(name)).Distinct().Count());
                 }

@@ -283,6 +283,8 @@ namespace CynoDor.Data.PostgreSQL
                     Searchable = true;
                     return;
                 case "datetime2":
+                case "timestamp without time zone":
+                case "timestamp with time zone":
                     Type = typeof(DateTime);
                     Format = "{0:G}";
                     Searchable = true;
@@ -327,6 +329,8 @@ namespace CynoDor.Data.PostgreSQL
                     Searchable = true;
                     return;
                 case "float":
+                case "real":
+                case "double precision":
                     Type = typeof(Double);
                     Searchable = true;
                     return;
@@ -341,12 +345,19 @@ namespace CynoDor.Data.PostgreSQL
                     Type = typeof(Int64);
                     Searchable = true;
                     return;
+                case "boolean":
+                    Type = typeof(Boolean);
+                    Searchable = true;
+                    return;
                 case "varchar2":
                 case "char":
                 case "varchar":
                 case "nchar":
                 case "nvarchar":
                 case "nvarchar2":
+                case "character":
+                case "character varying":
+                case "text":
                     Type = typeof(String);
                     Searchable = true;
                     return;
@@ -359,7 +370,7 @@ namespace CynoDor.Data.PostgreSQL
                     Searchable = false;
                     return;
             }
-            // This is the fallback for every name not listed, such as "text", "boolean" or "uuid".
+            // This is the fallback for every name not listed, such as "uuid" or "interval".
             // The column is shown as a string and cannot be searched.
             Type = typeof(String);
             Searchable = false;
