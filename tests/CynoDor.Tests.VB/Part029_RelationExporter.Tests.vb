@@ -83,14 +83,14 @@ Public Class Part029_RelationExporterTests
     End Sub
 
     <Fact>
-    Public Sub Exporter_AsksForTheOdbcPasswordAndWritesXlsx()
+    Public Sub Exporter_ReadsAMissingOdbcSourceThroughMapInfoAndWritesXlsx()
         StartMapInfo()
         With StandInMapInfo.EvalValues
             .Add("GetMetadata$(Kanal, ""\DATALINK\ToolKit"")", "ODBC")
             .Add("GetMetadata$(Kanal, ""\DATALINK\ConnectionString"")", "DSN=CynoDorKanal;DATABASE=kanaldb;UID=gis")
             .Add("GetMetadata$(Kanal, ""\DATALINK\Query"")", "SELECT ""ID"",""OBJECT"" FROM ""KANAL""")
         End With
-        Dim prompt As String = Nothing, user As String = Nothing
+        Dim prompt As String = Nothing
         Dim exporter As New RelationExporter2Excel()
         Part005_WinTests.OnUiThread(Sub()
                        Dim tm As New Windows.Forms.Timer With {.Interval = 100}
@@ -99,19 +99,17 @@ Public Class Part029_RelationExporterTests
                                                If login Is Nothing Then Return
                                                tm.Stop()
                                                prompt = login.Controls("cntDb").Text
-                                               user = login.Controls("cntUser").Text
                                                login.Controls("cntPassword").Text = "geheim"
                                                CType(login.Controls("cntOk"), Button).PerformClick()
                                            End Sub
                        tm.Start()
-                       ' No ODBC data source CynoDorKanal here: opening fails, the password is asked for, and opening
-                       ' with the completed connection string fails again: the table is read through MapInfo instead
-                       ' (where the stand-in, which holds no table info for Kanal, stops).
+                       ' No ODBC data source CynoDorKanal here: opening fails, and as no login was refused, no password
+                       ' is asked for: the table is read through MapInfo instead (where the stand-in, which holds no
+                       ' table info for Kanal, stops).
                        Record.Exception(Sub() exporter.GetDataSetToExport({New Relation("Kanal", "Kanal")}))
                        Assert.Contains("Do: SELECT * FROM Kanal INTO ExportTmp NOSELECT", StandInMapInfo.Log)
                    End Sub)
-        Assert.Equal("Anmeldung an der Datenbank kanaldb", prompt)
-        Assert.Equal("gis", user)
+        Assert.Null(prompt)
 
         ' The chosen tables go into one workbook, a sheet each (here under Mono no program opens it).
         Dim before = Directory.GetFiles(Path.GetTempPath(), "Export*.xlsx")

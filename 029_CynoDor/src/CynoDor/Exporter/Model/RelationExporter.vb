@@ -79,9 +79,9 @@ Namespace CynoDor.Exporter.Model
                     odbcConn.Open()
                     Exit For
                 Catch ex As OdbcException
-                    ' Only this error code leads to the password prompt; any other failure returns
-                    ' Nothing.
-                    If (ex.ErrorCode = -2146232009) Then
+                    ' Only a refused login (SQL state 28000) leads to the password prompt; any other
+                    ' failure returns Nothing.
+                    If (ex.Errors.Cast(Of OdbcError)().Any(Function(e) e.SQLState = "28000")) Then
                         ConnectionString = CompleteConnectionString(connectionStringRead)
                         If String.IsNullOrEmpty(ConnectionString) Then Return Nothing
                         odbcConn = New OdbcConnection(ConnectionString)

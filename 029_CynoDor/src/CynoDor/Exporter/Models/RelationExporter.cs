@@ -96,9 +96,9 @@ namespace CynoDor.Exporter.Models
                 }
                 catch (OdbcException sqlEx)
                 {
-                    // Only this error code leads to a password prompt; any other failure drops to
-                    // the fallback.
-                    if (sqlEx.ErrorCode == -2146232009)
+                    // Only a refused login (SQL state 28000) leads to a password prompt; any other
+                    // failure drops to the fallback.
+                    if (sqlEx.Errors.Cast<OdbcError>().Any(e => e.SQLState == "28000"))
                     {
                         connection = CompleteConnectionString(stringFromTableInfo);
                         if (string.IsNullOrEmpty(connection))
