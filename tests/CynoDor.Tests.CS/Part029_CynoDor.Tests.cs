@@ -281,6 +281,13 @@ namespace CynoDor.Tests
             files.AddFile("a.txt", target);
             Assert.Empty(Zip2.ExtractFiles(zip, files, "geheim", true, false));
             Assert.Equal("Inhalt A", File.ReadAllText(target));
+
+            // A root given with its closing separator: the folder keeps its path below the root.
+            var sub = Directory.CreateDirectory(Path.Combine(src, "sub")).FullName;
+            File.WriteAllText(Path.Combine(sub, "b.txt"), "B");
+            var dirZip = Path.Combine(_dir, "dir.zip");
+            Zip2.CreateDirectory(new DirectoryInfo(sub), new DirectoryInfo(_dir + Path.DirectorySeparatorChar), dirZip, true);
+            Assert.True(Zip2.IsFileExistingInZip(dirZip, "src/sub/b.txt"));
         }
 
         [Fact]

@@ -31,9 +31,10 @@ namespace CynoDor.Tools
                     // rootDirectory.
                     if (!Microsoft.VisualBasic.Information.IsNothing(rootDirectory) && directory.FullName.Length > rootDirectory.FullName.Length)
                     {
-                        // The +1 also drops the separator after the root. Example: root "C:\data"
-                        // (7 chars) and folder "C:\data\a\b" give "a\b".
-                        subdirectory = directory.FullName.Remove(0, rootDirectory.FullName.Length + 1);
+                        // The +1 also drops the separator after the root, which is left off the
+                        // root first. Example: root "C:\data" or "C:\data\" and folder
+                        // "C:\data\a\b" give "a\b"; root "C:\" gives "data\a\b".
+                        subdirectory = directory.FullName.Remove(0, rootDirectory.FullName.TrimEnd(Path.DirectorySeparatorChar, Path.AltDirectorySeparatorChar).Length + 1);
                     }
 
                     zip1.AddDirectory(directory.FullName, subdirectory);
