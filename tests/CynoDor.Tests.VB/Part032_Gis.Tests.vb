@@ -460,25 +460,27 @@ Set Legend
         Dim nl = Environment.NewLine
         Dim definition = $"!table{nl}!version 300{nl}!charset WindowsLatin1{nl}{nl}Definition Table{nl}  Type NATIVE Charset ""WindowsLatin1""{nl}  Fields 1{nl}    Name Char (20) ;"
         Dim tabFile = Path.Combine(Path.GetTempPath(), $"t032_{Guid.NewGuid():N}.TAB")
-        File.WriteAllText(tabFile, definition & $"{nl}begin_metadata{nl}""\IsReadOnly"" = ""FALSE""{nl}""\Autor"" = ""Bär""{nl}""\Abfrage"" = ""Name = """"A""""""{nl}end_metadata{nl}",
+        File.WriteAllText(tabFile, definition & $"{nl}begin_metadata{nl}""\IsReadOnly"" = ""FALSE""{nl}""\Autor"" = ""Bär""{nl}""\Abfrage"" = ""Name = """"A""""""{nl}""\Zustaendige Dienststelle"" = ""Tiefbau""{nl}end_metadata{nl}",
                           Text.Encoding.GetEncoding(1252))
         Try
             Dim md As New CynoDor.Gis.MI.MetaData(tabFile)
             Assert.Equal("Bär", md.GetValue("Autor"))
             Assert.Equal("Name = ""A""", md.GetValue("\Abfrage"))
+            Assert.Equal("Tiefbau", md.GetValue("Zustaendige Dienststelle")) ' a key longer than 20 characters
 
             md.SetValue("Autor", "Müller")
+            md.SetValue("Zustaendige Dienststelle", "Kanalbau")
             md.SetValue("Bemerkung", "mit ""Anführung""")
             md.SetValue("IsReadOnly", "TRUE")
             md.RemoveKey("Abfrage")
             Assert.True(md.Update())
 
             Dim reread As New CynoDor.Gis.MI.MetaData(tabFile)
-            Assert.Equal({"IsReadOnly=FALSE", "Autor=Müller", "Bemerkung=mit ""Anführung"""}, reread.GetItems().Select(Function(i) $"{i.Key}={i.Value}"))
+            Assert.Equal({"IsReadOnly=FALSE", "Autor=Müller", "Zustaendige Dienststelle=Kanalbau", "Bemerkung=mit ""Anführung"""}, reread.GetItems().Select(Function(i) $"{i.Key}={i.Value}"))
             Assert.True(reread.GetItems()(0).IsReadOnly)
             Dim written = File.ReadAllText(tabFile, Text.Encoding.GetEncoding(1252))
             Assert.StartsWith(definition, written)
-            Assert.Contains($"begin_metadata{nl}""\IsReadOnly"" = ""FALSE""{nl}""\Autor"" = ""Müller""{nl}""\Bemerkung"" = ""mit """"Anführung""""""{nl}end_metadata", written)
+            Assert.Contains($"begin_metadata{nl}""\IsReadOnly"" = ""FALSE""{nl}""\Autor"" = ""Müller""{nl}""\Zustaendige Dienststelle"" = ""Kanalbau""{nl}""\Bemerkung"" = ""mit """"Anführung""""""{nl}end_metadata", written)
         Finally
             File.Delete(tabFile)
         End Try

@@ -9,11 +9,6 @@ Namespace MI
     ''' </summary>
     Public Class MetaData
 
-        ''' <summary>
-        ''' Applied before the backslash is added, so a key given without one can be stored with 21
-        ''' characters.
-        ''' </summary>
-        Private Const MiMetaMaxkey As Byte = 20
         Private Const MiMetaReadonly As String = "\IsReadOnly"
         Private Const MiMetaActiveobject As String = "\ActiveObject"
 
@@ -295,12 +290,9 @@ Namespace MI
 
 
         Private Shared Sub FormatKey(ByRef key As String)
-            ' Example: Ab"c becomes \Abc. Quotes are removed, the key is cut to 20 characters, and
-            ' a backslash is added if missing.
+            ' Example: Ab"c becomes \Abc. Quotes are removed and a backslash is added if missing; the
+            ' length is kept, as keys read from the file keep theirs.
             key = key.Replace("""", "")
-            If key.Length > MiMetaMaxkey Then
-                key = key.Substring(0, MiMetaMaxkey)
-            End If
             If Not key.StartsWithIC("\") Then
                 key = "\" & key
             End If

@@ -11,11 +11,6 @@ Public Class MetaData
   Dim _tabFile As String
   Dim _tabText As String
   Dim _metaText As String
-  ''' <summary>
-  ''' FormatKey cuts a key to 20 characters before adding the prefix. A 25-character name without a
-  ''' backslash becomes "\" plus its first 20 characters, 21 in all.
-  ''' </summary>
-  Const MiMetaMaxkey As Byte = 20
 #Disable Warning BC42303 ' Bezeichner muss grammatisch übereinstimmende Kleinschreibung aufweisen.
   Const MiMetaReadonly As String = "\IsReadOnly"
   Const MiMetaActiveobject As String = "\ActiveObject"
@@ -292,14 +287,12 @@ Public Class MetaData
   End Function
 
   ''' <summary>
-  ''' Works on the caller's variable (ByRef). The order matters: quotes are removed, then the key is
-  ''' truncated, then the prefix is added.
+  ''' Works on the caller's variable (ByRef). Quotes are removed, then the prefix is added; the
+  ''' length is kept, as keys read from the file keep theirs.
   ''' </summary>
   Private Shared Sub FormatKey(ByRef key As String)
     ' Anführungszeichen entfernen
     key = key.Replace("""", "")
-    ' Länge ist begrenzt
-    If key.Length > MiMetaMaxkey Then key = key.Substring(0, MiMetaMaxkey)
     ' Präfix muss vorhanden sein
     If Not key.StartsWithIC("\") Then key = String.Concat("\", key)
   End Sub
