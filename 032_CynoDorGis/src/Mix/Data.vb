@@ -808,11 +808,11 @@ Public Class Data
     End Function
 
     ''' <summary>
-    ''' Values are wrapped in double quotes. Commands for database backends pass through FixCommand,
-    ''' which turns these into single quotes.
+    ''' Values are wrapped in double quotes, embedded ones doubled as in MapBasic. Commands for
+    ''' database backends pass through FixCommand, which turns these into single quotes ('' inside).
     ''' </summary>
     Public Overrides Function HandleQuotes(ByVal val As String) As String
-        Return $"""{val}"""
+        Return $"""{val?.Replace("""", """""")}"""
     End Function
 
     Public Overrides ReadOnly Property GisId As Integer

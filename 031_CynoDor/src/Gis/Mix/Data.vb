@@ -800,11 +800,11 @@ Public Class Data
     End Function
 
     ''' <summary>
-    ''' Literals are built in double quotes, as MapInfo expects; FixCommand and fixQuotes turn them
-    ''' into single quotes for DBMS sources.
+    ''' Literals are built in double quotes with embedded ones doubled, as MapInfo expects; FixCommand
+    ''' and fixQuotes turn them into single quotes ('' inside) for DBMS sources.
     ''' </summary>
     Public Overrides Function HandleQuotes(val As String) As String
-        Return $"""{val}"""
+        Return $"""{val?.Replace("""", """""")}"""
     End Function
 
 
