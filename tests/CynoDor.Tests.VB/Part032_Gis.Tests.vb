@@ -308,10 +308,10 @@ Public Class Part032_Gis
             Assert.Equal("neu_s032", pg.ExecuteScalar($"SELECT name FROM public.{name} WHERE id = 1"))
             Assert.True(mix.Execute("Update Schacht Set Name = ""neu%SESSIONID%""", "Schacht"))
             Assert.Equal("Do: Update Schacht Set Name = ""neu%SESSIONID%""", Sent().Last())
-            ' A value with double quotes stays one literal on both backends.
+            ' A value with double quotes or an apostrophe stays one literal on both backends.
             Assert.True(mix.Execute($"Update Schacht Set Name = {mix.HandleQuotes("Kanal ""alt""")}", "Schacht"))
             Assert.Equal("Do: Update Schacht Set Name = ""Kanal """"alt""""""", Sent().Last())
-            Assert.Equal("1", mix.ExecuteScalar($"SELECT count(*) FROM public.{name} WHERE name <> {mix.HandleQuotes("Kanal ""alt""")}", name))
+            Assert.Equal("1", mix.ExecuteScalar($"SELECT count(*) FROM public.{name} WHERE name <> {mix.HandleQuotes("Kanal ""alt"" l'eau")}", name))
 
             Assert.Equal(IGis.TableType.MapInfo, mix.Table("Schacht").TableType)
             Assert.Equal(name, mix.Table(name).UserTableName)

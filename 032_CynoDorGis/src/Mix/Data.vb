@@ -133,15 +133,16 @@ Public Class Data
     End Function
 
     ''' <summary>
-    ''' fixQuotes turns double quotes in sqlWhere into single quotes, but only when the base table
-    ''' is a database table or a view. MapInfo queries keep their double quotes.
+    ''' fixQuotes turns double quotes in sqlWhere into single quotes (doubling the single quotes
+    ''' inside), but only when the base table is a database table or a view. MapInfo queries keep
+    ''' their double quotes.
     ''' </summary>
     Public Overloads Function CreateTempTable(ByVal sourceTab As String, ByVal resultTab As String, ByVal sqlWhere As String, ByVal fixQuotes As Boolean) As IGisData.ITable
         Dim baseTableName As String = TableManager.GetBaseTableName(sourceTab, False)
         Dim gisDataGis As IGisData = TableManager.GetBaseTableGis(baseTableName, False)
         ' Korrektur der Anführungszeichen für Attributabfrage
         If fixQuotes AndAlso {TableType.Db, TableType.View}.Contains(gisDataGis.Table(baseTableName).TableType) Then
-            sqlWhere = sqlWhere.Replace(Chr(34), Chr(39))
+            sqlWhere = sqlWhere.Replace(Chr(39), "''").Replace(Chr(34), Chr(39))
         End If
 
         Dim tempTab = gisDataGis.CreateTempTable(sourceTab, resultTab, sqlWhere)
@@ -804,12 +805,12 @@ Public Class Data
     ''' id. With session "7", SELECT "a" FROM T%SESSIONID% becomes SELECT 'a' FROM T_7.
     ''' </summary>
     Private Function FixCommand(command As String) As String
-        Return command.Replace(Chr(34), Chr(39)).Replace("%SESSIONID%", "_" & SessionId)
+        Return command.Replace(Chr(39), "''").Replace(Chr(34), Chr(39)).Replace("%SESSIONID%", "_" & SessionId)
     End Function
 
     ''' <summary>
     ''' Values are wrapped in double quotes, embedded ones doubled as in MapBasic. Commands for
-    ''' database backends pass through FixCommand, which turns these into single quotes ('' inside).
+    ''' database backends pass through FixCommand, which turns these into single quotes and doubles the single quotes inside.
     ''' </summary>
     Public Overrides Function HandleQuotes(ByVal val As String) As String
         Return $"""{val?.Replace("""", """""")}"""

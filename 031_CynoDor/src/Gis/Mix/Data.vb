@@ -92,7 +92,7 @@ Public Class Data
         ' Filters are written with double-quoted literals (see HandleQuotes). For DBMS tables and
         ' views every double quote becomes a single quote, including any meant for other uses.
         If fixQuotes AndAlso {TableType.Dbms, TableType.View}.Contains(tabInf.Table(baseTableName).TableType) Then
-            sqlWhere = sqlWhere.Replace("""", "'")
+            sqlWhere = sqlWhere.Replace("'", "''").Replace("""", "'")
         End If
 
         Dim res = tabInf.CreateTempTable(sourceTab, resultTab, sqlWhere)
@@ -796,12 +796,12 @@ Public Class Data
     ''' T_s1 WHERE A = 'x'.
     ''' </summary>
     Private Function FixCommand(command As String) As String
-        Return command.Replace(""""c, "'"c).Replace("%SESSIONID%", "_" & SessionId)
+        Return command.Replace("'", "''").Replace(""""c, "'"c).Replace("%SESSIONID%", "_" & SessionId)
     End Function
 
     ''' <summary>
     ''' Literals are built in double quotes with embedded ones doubled, as MapInfo expects; FixCommand
-    ''' and fixQuotes turn them into single quotes ('' inside) for DBMS sources.
+    ''' and fixQuotes turn them into single quotes, doubling the single quotes inside, for DBMS sources.
     ''' </summary>
     Public Overrides Function HandleQuotes(val As String) As String
         Return $"""{val?.Replace("""", """""")}"""
