@@ -363,6 +363,8 @@ Public Class ConfigTablesBL
         Select Case dt.TableName.ToLower()
             Case "gmMetaGroup".ToLower()
                 SaveMapInfoConfigTableGmMetaGroup(dt)
+            Case "gmMetaTable".ToLower()
+                SaveMapInfoConfigTableGmMetaTable(dt, bl)
             Case "gmStaticLabel".ToLower()
                 SaveMapInfoConfigTableGmStaticLabel(dt, bl)
             ' A table without a branch here is only written to the protocol, and the commit below
@@ -758,6 +760,29 @@ Public Class ConfigTablesBL
                 row1.Key = "PrimaryKey"
                 row1.Value = col.Name
                 GmMetaTable.Rows.Add(row1)
+            Next
+        Next
+    End Sub
+
+    Private Sub SaveMapInfoConfigTableGmMetaTable(dt As DataTable, bl As ProjektManagementDataStoreBL)
+        Dim tables = Groups.GetTables()
+        For Each row As DataRow In dt.Rows
+            Dim tblName As String = row.GetTrimmedRecValueS("TableName")
+            Dim metaKey As String = row.GetTrimmedRecValueS("Key")
+            ' PrimaryKey rows are written from the key columns, not from the table metadata.
+            If metaKey <> GmMetaTable.KeyPrimaryKey Then
+                ' First throws when no table has this DisplayName, which ends the whole save.
+                Dim tbl = (From t In tables Where t.DisplayName = tblName Select t).First()
+                bl.MergeTableMetaData(tbl.TableID, metaKey, row.GetTrimmedRecValueS("Value"))
+            End If
+        Next
+        For Each tbl In tables
+            tbl.TableMetaData.LazyLoad()
+            ' Metadata no row of its table carries any more is removed, except values over 254
+            ' characters, which the export leaves out.
+            Dim toDelete = (From m In tbl.TableMetaData Where m.Value.Length <= 254 AndAlso dt.Select($"{"TableName"}={ADO.Tools.HQ(tbl.DisplayName)} AND {"Key"}={ADO.Tools.HQ(m.Key)}").Count = 0 Select m).ToList()
+            For Each md In toDelete
+                bl.DeleteTableMetaData(md)
             Next
         Next
     End Sub
