@@ -21,10 +21,10 @@ Public Class GroupChooserWindow
             Me.LicenseLogManager = licenseLogManager
 
             ' Assigning Groups is the first access to ViewModel, so it creates the view model with
-            ' LicenseLogManager and DataGis as they stand at this moment. LicenseLogManager must
-            ' therefore be set above this line.
-            Me.Groups = groups
+            ' LicenseLogManager and DataGis as they stand at this moment. Both must therefore be
+            ' set above this line.
             Me.DataGis = dataGis
+            Me.Groups = groups
 
             Me.DataContext = Me.ViewModel
 
