@@ -83,6 +83,10 @@ namespace CynoDor.Tests
             Assert.False(Zip.CheckPassword(F("d.zip"), "falsch"));
             using (var ms = Zip.ExtractAsStream(F("d.zip"), "dir/a.txt", "geheim"))
                 Assert.Equal("Hallo", new StreamReader(ms).ReadToEnd());
+
+            // A root given with its closing separator: the folder keeps its name below the root.
+            Zip.CreateDirectory(new DirectoryInfo(F("dir")), new DirectoryInfo(_dir + Path.DirectorySeparatorChar), F("r.zip"), true);
+            Assert.True(Zip.IsFileExistingInZip(F("r.zip"), "dir/a.txt"));
         }
 
         [Fact]

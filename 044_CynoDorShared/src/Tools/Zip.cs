@@ -80,7 +80,7 @@ namespace CynoDor.Shared.Tools {
 			using (ZipFile zipFile = new ZipFile(destFileName)) {
 				string directoryPathInDestination = string.Empty;
 				if ((directory.FullName.Length > rootDirectory?.FullName.Length)) {
-					directoryPathInDestination = directory.FullName.Remove(0, rootDirectory.FullName.Length + 1);
+					directoryPathInDestination = directory.FullName.Remove(0, rootDirectory.FullName.TrimEnd(Path.DirectorySeparatorChar, Path.AltDirectorySeparatorChar).Length + 1);
 				}
 				zipFile.AddDirectory(directory.FullName, directoryPathInDestination);
 				zipFile.UseZip64WhenSaving = Zip64Option.AsNecessary;

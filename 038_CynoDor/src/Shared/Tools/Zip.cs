@@ -89,7 +89,7 @@ namespace CynoDor.Shared.Tools
                 var directoryInZip = String.Empty;
                 if (directory.FullName.Length > rootDirectory?.FullName.Length)
                 {
-                    directoryInZip = directory.FullName.Remove(0, rootDirectory.FullName.Length + 1);
+                    directoryInZip = directory.FullName.Remove(0, rootDirectory.FullName.TrimEnd(Path.DirectorySeparatorChar, Path.AltDirectorySeparatorChar).Length + 1);
                 }
 
                 zip.AddDirectory(directory.FullName, directoryInZip);

@@ -34,9 +34,9 @@ namespace CynoDor.Shared.Tools
                 string targetDirectory = String.Empty;
                 // A null root makes this comparison false, so the folder's contents go to the
                 // archive root. Otherwise the root prefix and its separator are cut off. Example:
-                // C:\data\maps\north under root C:\data becomes "maps\north".
+                // C:\data\maps\north under root C:\data or C:\data\ becomes "maps\north".
                 if (directory.FullName.Length > rootDirectory?.FullName.Length)
-                    targetDirectory = directory.FullName.Remove(0, rootDirectory.FullName.Length + 1);
+                    targetDirectory = directory.FullName.Remove(0, rootDirectory.FullName.TrimEnd(Path.DirectorySeparatorChar, Path.AltDirectorySeparatorChar).Length + 1);
 
                 oZip.AddDirectory(directory.FullName, targetDirectory);
                 // Switches to Zip64 only when the archive grows past the classic zip limits on
