@@ -20,7 +20,6 @@ namespace CynoDor.Gis.MI
 
         // Constants 
         // --- MetaData ---
-        const byte MiMetaMaxkey = 20;
         const string MiMetaReadonly = @"\IsReadOnly"; // intern
         const string MiMetaActiveobject = @"\ActiveObject"; // intern
 
@@ -352,16 +351,12 @@ namespace CynoDor.Gis.MI
         }
 
         /// <summary>
-        /// Normalises a key: quotes are removed, at most 20 characters are kept and a leading
-        /// backslash is added.
+        /// Normalises a key: quotes are removed and a leading backslash is added; the length is
+        /// kept, as keys read from the file keep theirs.
         /// </summary>
         static void FormatKey(ref string key)
         {
             key = key.Replace("\"", "");
-            // Truncation happens before the backslash is added, so a 25-character key without one
-            // becomes 21 characters: a backslash plus its first 20.
-            if (key.Length > MiMetaMaxkey)
-                key = key.Substring(0, MiMetaMaxkey);
             if (!key.StartsWithIC(@"\"))
                 key = @"\" + key;
         }
