@@ -76,10 +76,10 @@ namespace CynoDor.Gis.MapInfo.Mix {
     } // ExecuteScalar
 
     /// <summary>
-    /// Uses double quotes, unlike the SQL back-ends; embedded double quotes are not escaped.
+    /// Uses double quotes, unlike the SQL back-ends; embedded double quotes are doubled.
     /// </summary>
     public override String HandleQuotes(String val) {
-      return "\"" + val + "\"";
+      return "\"" + val?.Replace("\"", "\"\"") + "\"";
     } // HandleQuotes
   }
 }
