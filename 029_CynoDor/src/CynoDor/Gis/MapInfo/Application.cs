@@ -2225,9 +2225,7 @@ try	{
 
 			private void SetMapLayer(string param, string val)
 			{
-        // This targets a layer by number only, with no window. It applies to the front mapper, not
-        // necessarily to Map.
-        MiAppGis.Mido($"Set Map Layer {MiIndex} {param} {val}");
+        MiAppGis.Mido($"Set Map Window {Map.Id} Layer {MiIndex} {param} {val}");
 			}
 
 			#endregion METHODS
