@@ -215,8 +215,8 @@ namespace CynoDor.AddIn
             ResetRibbon(FrontWindowEnum.Map);
         }
         /// <summary>
-        /// Saves the collection first, then commits every changed table; errors are only logged, so
-        /// one failing table stops the commits that follow.
+        /// Saves the collection first, then commits every changed table; an error is logged and passed
+        /// on, so one failing table stops the commits that follow and HandleCommand returns false.
         /// </summary>
         void SaveAll()
         {
@@ -246,6 +246,7 @@ namespace CynoDor.AddIn
             catch(Exception exception)
             {
                 Globals.Info.Protocol.Write(exception);
+                throw;
             }
         }
 
