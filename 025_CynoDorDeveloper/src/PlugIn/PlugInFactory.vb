@@ -66,7 +66,8 @@ Friend Class PlugInFactory
                         localCfg = Path.Combine(configFile, localCfg)
 
                         ' If the config file is missing, it is copied from the ClientSetup folder
-                        ' when that folder has it. Failures here are only logged.
+                        ' when that folder has it, and the user is told to restart. A failed copy
+                        ' is only logged.
                         If Not File.Exists(localCfg) Then
                             Try
                                 Dim setupCfgFile = Path.Combine(Path.Combine(Globals.Info.AppPath, "ClientSetup"), Path.GetFileName(localCfg))
@@ -76,7 +77,7 @@ Friend Class PlugInFactory
                                                                              "Die MapInfo-Installation wurde repariert. Bitte starten Sie CynoDor neu",
                                                                              Environment.NewLine))
                                 End If
-                            Catch ex As Exception
+                            Catch ex As Exception When Not TypeOf ex Is WarningException
                                 Globals.Info.Protocol.Write(ex)
                             End Try
                         End If

@@ -64,12 +64,11 @@ Friend Class PlugInFactory
                                 Dim tmpConfigFile = IO.Path.Combine(IO.Path.Combine(ApplicationInfoDev.GetInfo.AppPath, "ClientSetup"), IO.Path.GetFileName(gisConfigFile))
                                 If IO.File.Exists(tmpConfigFile) Then
                                     IO.File.Copy(tmpConfigFile, gisConfigFile)
-                                    ' The Catch below catches this warning and only writes it to
-                                    ' the protocol. Execution then goes on to the checks that
-                                    ' follow.
+                                    ' The Catch below lets this warning pass, so the user is told
+                                    ' to restart; only a failed copy is written to the protocol.
                                     Throw New [Error].WarningException($"PlugIns können nicht vom Netzwerk geladen werden.{Environment.NewLine}Die MapInfo-Installation wurde repariert. Bitte starten Sie CynoDor neu")
                                 End If
-                            Catch ex As Exception
+                            Catch ex As Exception When Not TypeOf ex Is [Error].WarningException
                                 ApplicationInfoDev.GetInfo.Protocol.Write(ex)
                             End Try
                         End If
