@@ -978,6 +978,8 @@ Public Class Part025_DeveloperCard
                                    Return text
                                End Function
                 Assert.Equal("Beton", dropDown())
+                ' no cancel value configured (default -1): the row with 0 in X can be picked
+                Assert.Null(DirectCast(button.Control, Global.Infragistics.Win.UltraWinTree.UltraTree).Nodes(0).Tag)
                 Global.MapInfo.Application.EvalValues(row) = "001@³0@³PVC@³PVC@³"
                 Assert.Equal("PVC", dropDown())
                 dlg.Close()

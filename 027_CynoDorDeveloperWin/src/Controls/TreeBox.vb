@@ -30,7 +30,7 @@ Friend Class TreeBox
     Private _alwaysNew As Boolean
     Private _subCtlInfos As GcfControlInfo()
     Private _autoApply As Boolean
-    Private _cancelValue As Double
+    Private _cancelValue As Double = -1
 
 #Region "Konstruktor"
     Public Sub New()

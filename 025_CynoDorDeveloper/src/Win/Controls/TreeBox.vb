@@ -18,7 +18,7 @@ Namespace Win.Controls
 		Private _alwaysNew As Boolean
 		Private _subCtlInfos As List(Of GcfControlInfo)
 		Private _autoApply As Boolean
-		Private _cancelValue As Double
+		Private _cancelValue As Double = -1
 
 		Public Sub New()
 			InitializeComponent()
