@@ -616,6 +616,7 @@ Public Class Part025_Developer
         Dim dll = IO.Path.Combine(IO.Path.GetDirectoryName(path), "Defekt.dll")
         Dim dir = IO.Directory.CreateDirectory(IO.Path.Combine(IO.Path.GetTempPath(), $"cd025_mi_{Guid.NewGuid():N}")).FullName
         Dim culture = Threading.Thread.CurrentThread.CurrentCulture
+        Dim appPath = CynoDor.Project.Management.Shared.ApplicationInfo.GetInfo.AppPath
         Try
             File.WriteAllText(dll, "kein Assembly")
             IO.Directory.CreateDirectory(IO.Path.Combine(dir, "ClientSetup"))
@@ -633,6 +634,7 @@ Public Class Part025_Developer
             Assert.True(File.Exists(IO.Path.Combine(dir, "MapInfow.exe.config")))
         Finally
             Threading.Thread.CurrentThread.CurrentCulture = culture
+            CynoDor.Project.Management.Shared.ApplicationInfo.GetInfo.AppPath = appPath
             Global.MapInfo.Application.AppName = Nothing : Global.MapInfo.Application.AppVersion = Nothing : Global.MapInfo.Application.AppFullName = Nothing
             File.Delete(path) : File.Delete(dll) : IO.Directory.Delete(dir, True)
         End Try
