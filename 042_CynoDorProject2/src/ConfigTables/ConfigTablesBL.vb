@@ -769,8 +769,9 @@ Public Class ConfigTablesBL
         For Each row As DataRow In dt.Rows
             Dim tblName As String = row.GetTrimmedRecValueS("TableName")
             Dim metaKey As String = row.GetTrimmedRecValueS("Key")
-            ' PrimaryKey rows are written from the key columns, not from the table metadata.
-            If metaKey <> GmMetaTable.KeyPrimaryKey Then
+            ' PrimaryKey rows are written from the key columns and MainTable rows from the
+            ' applications' dialogs, not from the table metadata.
+            If metaKey <> GmMetaTable.KeyPrimaryKey AndAlso metaKey <> "MainTable" Then
                 ' First throws when no table has this DisplayName, which ends the whole save.
                 Dim tbl = (From t In tables Where t.DisplayName = tblName Select t).First()
                 bl.MergeTableMetaData(tbl.TableID, metaKey, row.GetTrimmedRecValueS("Value"))
