@@ -3,8 +3,11 @@ using System.Collections;
 using System.Globalization;
 using System.IO;
 using System.Linq;
+using System.Reflection;
+using System.Reflection.Emit;
 using System.Resources;
 using System.Threading;
+using System.Threading.Tasks;
 using CynoDor.Tools;
 using Xunit;
 using StandInMapInfo = MapInfo.Application;
@@ -54,7 +57,10 @@ namespace CynoDor.Tests
                 Assert.Equal(expected, new MapInfoGis.MapInfoExecutable { Version = 1750, Type = MapInfoGis.MapInfoExecutable.TypeEnum.Professional }.Name);
         }
 
-        /// <summary>A MapInfo Pro path gives its file version, "Major.Minor" read the same in a German culture; -preload is kept.</summary>
+        /// <summary>
+        /// A MapInfo Pro path gives its file version, "Major.Minor" read the same in a German culture; -preload is kept.
+        /// A two-digit major and minor (17.50) is the version code 1750.
+        /// </summary>
         [Fact]
         public void CheckArguments_MapInfoProPathAndPreload_InAGermanCulture()
         {
@@ -69,6 +75,16 @@ namespace CynoDor.Tests
                 Assert.True(Run(() => new StartBL().CheckCommandLine(new[] { "-preload", exe })));
                 Assert.Equal("Pro 1", CommandArgsVersion);
                 Assert.True((bool)typeof(StartBL).Assembly.GetType("CynoDor.Globals").GetProperty("PreloadMi").GetValue(null));
+                var dir2 = Directory.CreateDirectory(Path.Combine(dir, "17.50")).FullName;
+                var mapInfoPro = AppDomain.CurrentDomain.DefineDynamicAssembly(new AssemblyName("mapinfopro"), AssemblyBuilderAccess.Save, dir2);
+                mapInfoPro.SetCustomAttribute(new CustomAttributeBuilder(typeof(AssemblyFileVersionAttribute).GetConstructor(new[] { typeof(string) }), new object[] { "17.50.0.0" }));
+                mapInfoPro.DefineDynamicModule("mapinfopro.exe", "mapinfopro.exe");
+                mapInfoPro.DefineVersionInfoResource();
+                mapInfoPro.Save("mapinfopro.exe");
+                // A failing check shows its error dialog and waits there.
+                var check = Task.Run(() => Run(() => new StartBL().CheckCommandLine(new[] { Path.Combine(dir2, "mapinfopro.exe") })));
+                Assert.True(check.Wait(60000) && check.Result);
+                Assert.Equal("Pro 17.5", CommandArgsVersion);
             }
             finally
             {

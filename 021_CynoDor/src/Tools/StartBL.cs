@@ -100,7 +100,7 @@ namespace CynoDor.Tools
                                         switch (version.Length)
                                         {
                                             case 5:
-                                                miVersion = version;
+                                                miVersion = version.Replace(".", "");
                                                 break;
                                             case 4:
                                                 miVersion = (Double.Parse(version, CultureInfo.InvariantCulture) * 10).ToString();
@@ -135,7 +135,7 @@ namespace CynoDor.Tools
                                         switch (version.Length)
                                         {
                                             case 5:
-                                                miVersion = version;
+                                                miVersion = version.Replace(".", "");
                                                 break;
                                             case 4:
                                                 miVersion = (Double.Parse(version, CultureInfo.InvariantCulture) * 10).ToString();
