@@ -122,7 +122,9 @@ Public Class Part016_ContractsTests
         Assert.True(col.Remove("a"))
         Assert.False(col.ContainsKey("a"))
         Assert.Equal(1, col.Count)
-        Assert.Throws(Of KeyNotFoundException)(Function() col.Remove("a"))
+        ' A key that is not there is not removed, also not through the dictionary's pairs.
+        Assert.False(col.Remove("a"))
+        Assert.False(DirectCast(col, ICollection(Of KeyValuePair(Of String, Item))).Remove(New KeyValuePair(Of String, Item)("a", a)))
         Assert.Equal("Add,Add,Replace,Remove", String.Join(",", actions))
     End Sub
 

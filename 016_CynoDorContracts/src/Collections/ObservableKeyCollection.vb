@@ -63,8 +63,9 @@ Namespace Collections
         End Function
 
         Public Overloads Function Remove(key As TKey) As Boolean Implements IDictionary(Of TKey, TItem).Remove
-            ' A missing key throws here, before either store is changed.
-            Dim item As TItem = _KeyList.Item(key)
+            ' A missing key returns False, before either store is changed.
+            Dim item As TItem
+            If Not _KeyList.TryGetValue(key, item) Then Return False
             _KeyList.Remove(key)
             Return MyBase.Remove(item)
         End Function
