@@ -991,13 +991,13 @@ namespace CynoDor.ViewModels
             try
             {
                 _latestTenGroupCollections = null;
-                SelectedAppType = GetLastCalledApplication();
                 Feeds.Clear();
                 using (ProjektManagementDataStoreBL bl = Globals.AppInfo.ProjektManagementDataStoreBL)
                 {
                     User = bl.GetUser(UserName);
                     if (User != null) AddMessages(bl);
                 }
+                SelectedAppType = GetLastCalledApplication();
             }
             catch (Exception ex) { Globals.AppInfo.Message.Show(ex); }
         }
