@@ -284,6 +284,10 @@ namespace MapInfo.MiPro.Samples.CommandEditor
                             //we don't want to bothered by issues
                         }
                     }
+
+                    // No shortcut list was read (no section in either menu file, or none readable):
+                    // the dialog starts with none.
+                    WindowShortcutsBackup = WindowShortcutsBackup ?? new List<MapInfoProKeyShortcut>();
                 }
                 else
                 {
