@@ -91,8 +91,8 @@ namespace CynoDor.Contracts.Collections
 		/// </summary>
 		public bool Remove(TKey key)
 		{
-			// A missing key throws KeyNotFoundException here, before either store is changed.
-			TItem item = this._KeyList[key];
+			// A missing key returns false, before either store is changed.
+			if (!this._KeyList.TryGetValue(key, out TItem item)) return false;
 			this._KeyList.Remove(key);
 			return base.Remove(item);
 		}
