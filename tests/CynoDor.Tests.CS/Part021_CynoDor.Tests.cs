@@ -59,7 +59,7 @@ namespace CynoDor.Tests
 
         /// <summary>
         /// A MapInfo Pro path gives its file version, "Major.Minor" read the same in a German culture; -preload is kept.
-        /// A two-digit major and minor (17.50) is the version code 1750.
+        /// A two-digit major and minor (17.50) is the version code 1750, and 17.0 is 1700.
         /// </summary>
         [Fact]
         public void CheckArguments_MapInfoProPathAndPreload_InAGermanCulture()
@@ -75,16 +75,19 @@ namespace CynoDor.Tests
                 Assert.True(Run(() => new StartBL().CheckCommandLine(new[] { "-preload", exe })));
                 Assert.Equal("Pro 1", CommandArgsVersion);
                 Assert.True((bool)typeof(StartBL).Assembly.GetType("CynoDor.Globals").GetProperty("PreloadMi").GetValue(null));
-                var dir2 = Directory.CreateDirectory(Path.Combine(dir, "17.50")).FullName;
-                var mapInfoPro = AppDomain.CurrentDomain.DefineDynamicAssembly(new AssemblyName("mapinfopro"), AssemblyBuilderAccess.Save, dir2);
-                mapInfoPro.SetCustomAttribute(new CustomAttributeBuilder(typeof(AssemblyFileVersionAttribute).GetConstructor(new[] { typeof(string) }), new object[] { "17.50.0.0" }));
-                mapInfoPro.DefineDynamicModule("mapinfopro.exe", "mapinfopro.exe");
-                mapInfoPro.DefineVersionInfoResource();
-                mapInfoPro.Save("mapinfopro.exe");
-                // A failing check shows its error dialog and waits there.
-                var check = Task.Run(() => Run(() => new StartBL().CheckCommandLine(new[] { Path.Combine(dir2, "mapinfopro.exe") })));
-                Assert.True(check.Wait(60000) && check.Result);
-                Assert.Equal("Pro 17.5", CommandArgsVersion);
+                foreach (var (fileVersion, shown) in new[] { ("17.50", "Pro 17.5"), ("17.0", "Pro 17") })
+                {
+                    var dir2 = Directory.CreateDirectory(Path.Combine(dir, fileVersion)).FullName;
+                    var mapInfoPro = AppDomain.CurrentDomain.DefineDynamicAssembly(new AssemblyName("mapinfopro"), AssemblyBuilderAccess.Save, dir2);
+                    mapInfoPro.SetCustomAttribute(new CustomAttributeBuilder(typeof(AssemblyFileVersionAttribute).GetConstructor(new[] { typeof(string) }), new object[] { fileVersion + ".0.0" }));
+                    mapInfoPro.DefineDynamicModule("mapinfopro.exe", "mapinfopro.exe");
+                    mapInfoPro.DefineVersionInfoResource();
+                    mapInfoPro.Save("mapinfopro.exe");
+                    // A failing check shows its error dialog and waits there.
+                    var check = Task.Run(() => Run(() => new StartBL().CheckCommandLine(new[] { Path.Combine(dir2, "mapinfopro.exe") })));
+                    Assert.True(check.Wait(60000) && check.Result);
+                    Assert.Equal(shown, CommandArgsVersion);
+                }
             }
             finally
             {

@@ -103,7 +103,7 @@ namespace CynoDor.Tools
                                                 miVersion = version.Replace(".", "");
                                                 break;
                                             case 4:
-                                                miVersion = (Double.Parse(version, CultureInfo.InvariantCulture) * 10).ToString();
+                                                miVersion = (Double.Parse(version, CultureInfo.InvariantCulture) * 100).ToString();
                                                 break;
                                             case 3:
                                                 miVersion = (Double.Parse(version, CultureInfo.InvariantCulture) * 100).ToString();
@@ -138,7 +138,7 @@ namespace CynoDor.Tools
                                                 miVersion = version.Replace(".", "");
                                                 break;
                                             case 4:
-                                                miVersion = (Double.Parse(version, CultureInfo.InvariantCulture) * 10).ToString();
+                                                miVersion = (Double.Parse(version, CultureInfo.InvariantCulture) * 100).ToString();
                                                 break;
                                             case 3:
                                                 miVersion = (Double.Parse(version, CultureInfo.InvariantCulture) * 100).ToString();
