@@ -615,25 +615,22 @@ Public Class Part025_Developer
         ds.WriteXml(path, XmlWriteMode.IgnoreSchema)
         Dim dll = IO.Path.Combine(IO.Path.GetDirectoryName(path), "Defekt.dll")
         Dim dir = IO.Directory.CreateDirectory(IO.Path.Combine(IO.Path.GetTempPath(), $"cd025_mi_{Guid.NewGuid():N}")).FullName
-        Dim culture = Threading.Thread.CurrentThread.CurrentCulture
         Dim appPath = CynoDor.Project.Management.Shared.ApplicationInfo.GetInfo.AppPath
         Try
             File.WriteAllText(dll, "kein Assembly")
             IO.Directory.CreateDirectory(IO.Path.Combine(dir, "ClientSetup"))
             File.WriteAllText(IO.Path.Combine(dir, "ClientSetup", "MapInfow.exe.config"), "<configuration />")
             Dim gis = MapInfoWithSelectedSchacht()
-            ' MapInfo Pro 21 installed in dir on a German system; the card's program folder (AppPath) holds ClientSetup
+            ' MapInfo Pro 21 installed in dir; the card's program folder (AppPath) holds ClientSetup
             Global.MapInfo.Application.AppName = "MapInfo Pro" : Global.MapInfo.Application.AppVersion = "2100"
             Global.MapInfo.Application.AppFullName = IO.Path.Combine(dir, "MapInfoPro.exe")
             CynoDor.Project.Management.Shared.ApplicationInfo.GetInfo.AppPath = dir
-            Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
             Dim bl As New KarteiBL(True)
             Dim ex = Assert.Throws(Of CynoDor.Shared.Error.WarningException)(Sub() bl.Init(New Gcf(path), gis, 0))
             ' the missing config file is copied from ClientSetup and the user is told to restart
             Assert.Contains("Die MapInfo-Installation wurde repariert", ex.Message)
             Assert.True(File.Exists(IO.Path.Combine(dir, "MapInfow.exe.config")))
         Finally
-            Threading.Thread.CurrentThread.CurrentCulture = culture
             CynoDor.Project.Management.Shared.ApplicationInfo.GetInfo.AppPath = appPath
             Global.MapInfo.Application.AppName = Nothing : Global.MapInfo.Application.AppVersion = Nothing : Global.MapInfo.Application.AppFullName = Nothing
             File.Delete(path) : File.Delete(dll) : IO.Directory.Delete(dir, True)

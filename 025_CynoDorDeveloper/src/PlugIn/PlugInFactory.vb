@@ -56,8 +56,9 @@ Friend Class PlugInFactory
 
                 If _plugInObj Is Nothing Then
                     Dim appGis As IGisApplication = Globals.info.AppGis
-                    ' True for version values of 110 and above, e.g. 110 × 10 / 100 = 11.
-                    If CInt(appGis.Version) * 10 / 100 >= 11 Then
+                    ' True for versions of 11.0 and above: "11.0" without its dot is 110, and
+                    ' 110 × 10 / 100 = 11, whatever the culture.
+                    If CInt(appGis.Version.Replace(".", "")) * 10 / 100 >= 11 Then
                         Dim mapApp As Gis.MapInfo.Application = CType(appGis, Gis.MapInfo.Application)
                         Dim configFile As String = mapApp.ApplicationPath
                         ' The runtime and the full MapInfo product each read their own config

@@ -47,9 +47,10 @@ Friend Class PlugInFactory
                 If _plugInObj Is Nothing Then
                     Dim gisApp = ApplicationInfoDev.GetInfo.Gis.GisApplication
 
-                    ' This is Version/10 with real division. Version 110 gives 11 and passes.
-                    ' Version 105 gives 10.5 and fails.
-                    If gisApp.GisType = Contracts.Gis.IGis.GisType.MapInfo AndAlso ((CInt(gisApp.Version) * 10) / 100) >= 11 Then
+                    ' This is Version/10 with real division, the version read without its dot
+                    ' whatever the culture. Version "11.0" gives 11 and passes; "10.5" gives 10.5
+                    ' and fails.
+                    If gisApp.GisType = Contracts.Gis.IGis.GisType.MapInfo AndAlso ((CInt(gisApp.Version.Replace(".", "")) * 10) / 100) >= 11 Then
                         ' #### erzeuge config-Datei
                         Dim gis = DirectCast(gisApp, Gis.MapInfo.Application)
                         Dim appPath As String = gis.ApplicationPath
