@@ -103,8 +103,6 @@ namespace CynoDor.Tools
                                                 miVersion = version.Replace(".", "");
                                                 break;
                                             case 4:
-                                                miVersion = (Double.Parse(version, CultureInfo.InvariantCulture) * 100).ToString();
-                                                break;
                                             case 3:
                                                 miVersion = (Double.Parse(version, CultureInfo.InvariantCulture) * 100).ToString();
                                                 break;
@@ -138,8 +136,6 @@ namespace CynoDor.Tools
                                                 miVersion = version.Replace(".", "");
                                                 break;
                                             case 4:
-                                                miVersion = (Double.Parse(version, CultureInfo.InvariantCulture) * 100).ToString();
-                                                break;
                                             case 3:
                                                 miVersion = (Double.Parse(version, CultureInfo.InvariantCulture) * 100).ToString();
                                                 break;
