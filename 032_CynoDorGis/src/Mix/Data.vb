@@ -809,11 +809,12 @@ Public Class Data
     End Function
 
     ''' <summary>
-    ''' Values are wrapped in double quotes, embedded ones doubled as in MapBasic. Commands for
-    ''' database backends pass through FixCommand, which turns these into single quotes and doubles the single quotes inside.
+    ''' Values are quoted as MapInfo quotes them (double quotes, embedded ones doubled). Commands
+    ''' for database backends pass through FixCommand, which turns these into single quotes and
+    ''' doubles the single quotes inside.
     ''' </summary>
     Public Overrides Function HandleQuotes(ByVal val As String) As String
-        Return $"""{val?.Replace("""", """""")}"""
+        Return MiDataGis.HandleQuotes(val)
     End Function
 
     Public Overrides ReadOnly Property GisId As Integer
