@@ -167,6 +167,16 @@ namespace CynoDor.Tests
             Assert.Equal("sa", reloaded.SqlUserName);
             Assert.Equal("geheim", reloaded.SqlUserPassword);
 
+            // a value XmlSerializer cannot write (half of an emoji; control characters it writes as &#x1;)
+            // leaves the file as it was and raises no HasSaved
+            var saved = File.ReadAllText(file);
+            var hasSaved = false;
+            settings.HasSaved += (s, e) => hasSaved = true;
+            settings.UpdateStage = "\uD83D";
+            settings.Save();
+            Assert.Equal(saved, File.ReadAllText(file));
+            Assert.False(hasSaved);
+
             // an empty or malformed file loads as empty settings
             File.WriteAllText(file, "<AppSettings>");
             Assert.Empty(AppSettings.LoadFromFile(file).ManagementConfigurations);

@@ -143,7 +143,9 @@ namespace CynoDor.Project.Contracts.Config
             // HasSaved is raised only after the file was actually written.
             if (!string.IsNullOrEmpty(FileName))
             {
-                File.WriteAllText(FileName, Serialize());
+                var xml = Serialize();
+                if (xml == null) return;
+                File.WriteAllText(FileName, xml);
                 _hasSavedHandler?.Invoke(this, EventArgs.Empty);
                 return;
             }
@@ -188,8 +190,8 @@ namespace CynoDor.Project.Contracts.Config
                 }
                 catch (Exception exp)
                 {
-                    // A failure is logged and null is returned, so Save then writes null through
-                    // File.WriteAllText.
+                    // A failure is logged and null is returned, so Save then leaves the file as it
+                    // is and raises no HasSaved.
                     Globals.Info.Protocol.Write(exp);
                 }
             }
