@@ -125,6 +125,13 @@ Public Class Part040_ManagementSharedTests
         cfg.SqlServer = New SqlServer With {.Server = "127.0.0.1"}
         cfg.Save()
         Assert.Equal("127.0.0.1", Config.LoadFromFile(file).SqlServer.Server)
+        ' A value XmlSerializer cannot write (a lone surrogate; ChrW(1) it writes as &#x1;) leaves the file as it was and raises no HasSaved.
+        Dim saved = False
+        AddHandler cfg.HasSaved, Sub() saved = True
+        cfg.SqlServer.Server = "127.0.0.1" & ChrW(&HD800)
+        cfg.Save()
+        Assert.False(saved)
+        Assert.Equal("127.0.0.1", Config.LoadFromFile(file).SqlServer.Server)
     End Sub
 
     <Fact>

@@ -149,10 +149,13 @@ Namespace Serializer
 
 		Public Sub Save()
 			' Without a file name nothing is written and the user gets an info message. HasSaved
-			' fires only after a write.
+			' fires only after a write; a failed serialization leaves the file as it was.
 			If FileName.IsNotEmpty Then
-				File.WriteAllText(FileName, Serialize())
-				HasSavedHandler?.Invoke(Me, New EventArgs())
+				Dim xml = Serialize()
+				If xml IsNot Nothing Then
+					File.WriteAllText(FileName, xml)
+					HasSavedHandler?.Invoke(Me, New EventArgs())
+				End If
 			Else
 				ApplicationInfo.GetInfo.Message.Show(New InfoException("kein Dateiname angegeben"))
 			End If
