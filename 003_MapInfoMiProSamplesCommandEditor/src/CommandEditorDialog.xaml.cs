@@ -673,21 +673,22 @@ namespace MapInfo.MiPro.Samples.CommandEditor
                             IDictionary<char, MappedKeyCommand> cmds = null;
                             if (_mapInfoApplication.WindowKeyShortcuts.TryGetValue(item.WindowType, out cmds) && cmds != null)
                             {
-                                // CharCode is the dictionary key, so two shortcuts with the same
-                                // character for one window type collide here.
-                                cmds.Add(item.CharCode, new MappedKeyCommand
+                                // CharCode is the dictionary key: a later row with the same character
+                                // for one window type, or an entry still in a table not cleared above
+                                // (window types other than the map window), is replaced.
+                                cmds[item.CharCode] = new MappedKeyCommand
                                 {
                                     Command = item.CommandId,
                                     Control = item.Control,
                                     Shift = item.Shift
-                                });
+                                };
                             }
                             else
                             {
-                                // A window type with no table yet gets a new one registered before
-                                // its first shortcut is added.
+                                // A window type with no table yet, or a null one, gets a new one
+                                // registered before its first shortcut is added.
                                 cmds = new MapInfoDictionary<char, MappedKeyCommand>();
-                                _mapInfoApplication.WindowKeyShortcuts.Add(item.WindowType, cmds);
+                                _mapInfoApplication.WindowKeyShortcuts[item.WindowType] = cmds;
                                 cmds.Add(item.CharCode, new MappedKeyCommand
                                 {
                                     Command = item.CommandId,
