@@ -493,9 +493,10 @@ namespace CynoDor.RibbonDesigner
 				// parent directory.
 				if (!File.Exists(file)) file = Path.Combine(Directory.GetParent(path).FullName, filename);
 				if (!File.Exists(file)) return null;
-				var fileStream = new FileStream(file, FileMode.Open, FileAccess.Read);
+				using var fileStream = new FileStream(file, FileMode.Open, FileAccess.Read);
 				var image = new BitmapImage();
 				image.BeginInit();
+				image.CacheOption = BitmapCacheOption.OnLoad;
 				image.StreamSource = fileStream;
 				image.EndInit();
 				return image;
