@@ -415,14 +415,45 @@ Public Class Part005_WinTests
     Public Sub ReportDLG_ShowsTheHandedReport()
         Dim source As Object = Nothing
         Dim doc As New CrystalDecisions.CrystalReports.Engine.ReportDocument With {.FileName = "Kartei.rpt"}
-        OnUiThread(Sub()
-                       Using dlg As New ReportDLG(doc)
-                           dlg.Show()
-                           dlg.InitReport()
-                           source = dlg.Controls.OfType(Of CrystalDecisions.Windows.Forms.CrystalReportViewer).First().ReportSource
-                       End Using
-                   End Sub)
+        Dim second = Path.Combine(Path.GetTempPath(), "p005_" & Guid.NewGuid().ToString("N") & ".rpt")
+        IO.File.WriteAllText(second, "x")
+        Dim shown As String = Nothing
+        ' Mono's file dialog opens on the desktop folder and refuses to open anything where that folder is missing.
+        Dim desktop = Environment.GetEnvironmentVariable("XDG_DESKTOP_DIR")
+        Environment.SetEnvironmentVariable("XDG_DESKTOP_DIR", Path.GetTempPath())
+        Try
+            OnUiThread(Sub()
+                           Using dlg As New ReportDLG(doc)
+                               dlg.Show()
+                               dlg.InitReport()
+                               source = dlg.Controls.OfType(Of CrystalDecisions.Windows.Forms.CrystalReportViewer).First().ReportSource
+                               ' A second report through Datei > Öffnen; the stand-in loads no report, so loading it ends in its message.
+                               Drive(Function(f)
+                                         If f Is dlg Then Return False
+                                         f.Controls.OfType(Of System.Windows.Forms.ComboBox).First(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown).Text = second
+                                         Click(f, "Open")
+                                         Return True
+                                     End Function,
+                                     Function(f)
+                                         If f Is dlg OrElse f.Text = "Bericht wählen" Then Return False
+                                         Dim all As New Stack(Of Control)({f})
+                                         While all.Count > 0
+                                             Dim c = all.Pop()
+                                             shown &= c.Text & vbLf
+                                             For Each child As Control In c.Controls : all.Push(child) : Next
+                                         End While
+                                         f.DialogResult = DialogResult.Cancel
+                                         Return True
+                                     End Function)
+                               DirectCast(dlg.MainMenuStrip.Items(0), ToolStripMenuItem).DropDownItems(0).PerformClick()
+                           End Using
+                       End Sub)
+        Finally
+            Environment.SetEnvironmentVariable("XDG_DESKTOP_DIR", desktop)
+            IO.File.Delete(second)
+        End Try
         Assert.Same(doc, source)
+        Assert.Contains(Path.GetFileName(second), shown)
     End Sub
 
 End Class

@@ -268,14 +268,16 @@ Public Class ReportDLG
     Private Sub ChooseReportDlg()
         If OpenFileDialog1.ShowDialog = Windows.Forms.DialogResult.OK Then
             ReportFile = OpenFileDialog1.FileName
+            ' The old report is let go, so LoadReport builds the chosen one.
+            CleanUp()
+            Doc = Nothing
         End If
     End Sub
 
     Private Sub ÖffnenToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs) Handles ÖffnenToolStripMenuItem.Click
         Try
             ChooseReportDlg()
-            ' LoadReport builds a document only while Doc is Nothing, so a newly picked file takes
-            ' effect only if no report is loaded.
+            ' A cancelled picker leaves the shown report as it is.
             LoadReport()
 
         Catch ex As Exception
