@@ -436,12 +436,7 @@ Public Class Part005_WinTests
                                      End Function,
                                      Function(f)
                                          If f Is dlg OrElse f.Text = "Bericht wählen" Then Return False
-                                         Dim all As New Stack(Of Control)({f})
-                                         While all.Count > 0
-                                             Dim c = all.Pop()
-                                             shown &= c.Text & vbLf
-                                             For Each child As Control In c.Controls : all.Push(child) : Next
-                                         End While
+                                         shown = Find(Of Control)(f, "TbDetails").Text
                                          f.DialogResult = DialogResult.Cancel
                                          Return True
                                      End Function)
